@@ -1,0 +1,127 @@
+Option Compare Text
+Option Strict Off
+Option Explicit On
+
+
+Imports Chilkat
+Imports System.Math
+
+Partial Module mCalcolo
+    ''' <summary>
+    ''' Sets the legal heating dates for the climate zone, then trims the cooling season so it
+    ''' starts after and ends before the heating period. Always returns True.
+    ''' </summary>
+    Function cLimitiFunzionamento(ByVal xmlGen As Chilkat.Xml, ByVal forza_zona_climatica As String) As Boolean
+        Dim ngstag(11) As Double
+        Dim ext(364) As Double
+        Dim ng(364) As Double
+        Dim ngmese(11) As Single
+        Dim text1 As String
+        Dim d As Date
+        mTrasmissione.cInterpolazione_GiorniAnno(ext, DClimatici.Tmae)
+        ' An empty forced zone falls back to the zone read from the XML.
+        If Len(forza_zona_climatica) = 0 Then
+            text1 = xmlGen.FindChild("Dati_Climatici|Zona_Climatica").Content
+        Else
+            text1 = forza_zona_climatica
+        End If
+        Select Case text1
+            Case "A"
+                mHeatingP412.ds.gOn = 1
+                mHeatingP412.ds.mOn = 12
+                mHeatingP412.ds.gOff = 15
+                mHeatingP412.ds.mOff = 3
+            Case "B"
+                mHeatingP412.ds.gOn = 1
+                mHeatingP412.ds.mOn = 12
+                mHeatingP412.ds.gOff = 31
+                mHeatingP412.ds.mOff = 3
+            Case "C"
+                mHeatingP412.ds.gOn = 15
+                mHeatingP412.ds.mOn = 11
+                mHeatingP412.ds.gOff = 31
+                mHeatingP412.ds.mOff = 3
+            Case "D"
+                mHeatingP412.ds.gOn = 1
+                mHeatingP412.ds.mOn = 11
+                mHeatingP412.ds.gOff = 15
+                mHeatingP412.ds.mOff = 4
+            Case "E"
+                mHeatingP412.ds.gOn = 15
+                mHeatingP412.ds.mOn = 10
+                mHeatingP412.ds.gOff = 15
+                mHeatingP412.ds.mOff = 4
+            Case "F"
+                mHeatingP412.ds.gOn = 5
+                mHeatingP412.ds.mOn = 10
+                mHeatingP412.ds.gOff = 22
+                mHeatingP412.ds.mOff = 4
+        End Select
+        ' Heating crosses the year end, so the end date goes in the next year, and +1 counts both
+        ' ends. Zone E: 15 Oct 2010 to 15 Apr 2011 is 182 days, giving 183.
+        mHeatingP412.ds.ng = Abs(DateDiff("d", DateSerial(2010, mHeatingP412.ds.mOn, mHeatingP412.ds.gOn), DateSerial(2011, mHeatingP412.ds.mOff, mHeatingP412.ds.gOff))) + 1
+        d = New Date(2010, 1, 1)
+        dsinv.gOn = 0
+        dsinv.mOn = 0
+        dsinv.gOff = 0
+        dsinv.mOff = 0
+        dsinv.ng = 0
+        'RISCALDAMENTO
+        If mHeatingP.ds.mOff > mHeatingP412.ds.mOff Then
+            dsinv.mOff = mHeatingP412.ds.mOff
+            dsinv.gOff = mHeatingP412.ds.gOff
+        ElseIf mHeatingP.ds.mOff = mHeatingP412.ds.mOff Then
+            If mHeatingP.ds.gOff >= mHeatingP412.ds.gOff Then
+                dsinv.mOff = mHeatingP412.ds.mOff
+                dsinv.gOff = mHeatingP412.ds.gOff
+            Else
+                dsinv.mOff = mHeatingP.ds.mOff
+                dsinv.gOff = mHeatingP.ds.gOff
+            End If
+        ElseIf mHeatingP.ds.mOff < mHeatingP412.ds.mOff Then
+            dsinv.mOff = mHeatingP.ds.mOff
+            dsinv.gOff = mHeatingP.ds.gOff
+        End If
+        If mHeatingP.ds.mOn < mHeatingP412.ds.mOn Then
+            dsinv.mOn = mHeatingP412.ds.mOn
+            dsinv.gOn = mHeatingP412.ds.gOn
+        ElseIf mHeatingP.ds.mOn = mHeatingP412.ds.mOn Then
+            If mHeatingP.ds.gOn <= mHeatingP412.ds.gOn Then
+                dsinv.mOn = mHeatingP412.ds.mOn
+                dsinv.gOn = mHeatingP412.ds.gOn
+            Else
+                dsinv.mOn = mHeatingP.ds.mOn
+                dsinv.gOn = mHeatingP.ds.gOn
+            End If
+        ElseIf mHeatingP.ds.mOn > mHeatingP412.ds.mOn Then
+            dsinv.mOn = mHeatingP412.ds.mOn
+            dsinv.gOn = mHeatingP412.ds.gOn
+        End If
+
+        DatiC.IStagione.dsH = mHeatingP.ds
+
+        'Operazioni sul raffreddamento per sottrarre i periodi gia nel riscaldamento
+
+        If DateSerial(0, mCoolingP.ds.mOn, mCoolingP.ds.gOn) <= DateSerial(0, dsinv.mOff, dsinv.gOff) Then
+            ' DateSerial rolls an overflowing day into the next month, e.g. 31 Mar + 1 gives 1
+            ' Apr.
+            d = DateSerial(0, dsinv.mOff, dsinv.gOff + 1)
+            mCoolingP.ds.mOn = Month(d)
+            mCoolingP.ds.gOn = Day(d)
+        End If
+
+        If DateSerial(0, mCoolingP.ds.mOff, mCoolingP.ds.gOff) >= DateSerial(0, dsinv.mOn, dsinv.gOn) Then
+            ' A day of 0 rolls back to the previous month's last day, e.g. 1 Dec - 1 gives 30 Nov.
+            d = DateSerial(0, dsinv.mOn, dsinv.gOn - 1)
+            mCoolingP.ds.mOff = Month(d)
+            mCoolingP.ds.gOff = Day(d)
+
+        End If
+
+        ' Cooling stays within one year and is counted without the +1 used for heating.
+        mCoolingP.ds.ng = Abs(DateDiff("d", DateSerial(2010, mCoolingP.ds.mOn, mCoolingP.ds.gOn), DateSerial(2010, mCoolingP.ds.mOff, mCoolingP.ds.gOff)))
+        DatiC.IStagione.dsC = mCoolingP.ds
+        cLimitiFunzionamento = True
+    End Function
+
+End Module
