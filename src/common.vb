@@ -845,7 +845,7 @@ Module common
         Microsoft.Win32.Registry.CurrentUser.CreateSubKey("SOFTWARE\Aldenex\IXDEZAnet\Recent File List")
         bLicenzaOk = False
         projectsPath = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\Aldenex\MasterClima"
-        datiUtentiPath = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\Aldenex\MasterClima\Tabelle"
+        datiUtentiPath = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & "\Aldenex\MasterClima\Tabelle\"
         version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString()
         windState = 2 'WindowState.Maximized
         windLeft = 0

@@ -59,6 +59,7 @@ Public Class licenzaWnd
 
 
     Private Sub licButNo_Click(sender As Object, e As RoutedEventArgs) Handles licButNo.Click
-
+        ' Not accepting returns False from ShowDialog, and the start closes the program.
+        Me.DialogResult = False
     End Sub
 End Class
