@@ -20,7 +20,7 @@ Public Class GasConverter
         ' The grid column holds the zero-based index, so reordering this list changes which text
         ' an existing value shows. Duplicate strings still get distinct keys.
         Dim oDict() As String = cVetro.GetGas
-        For Each str In oDict
+        For Each str As String In oDict
             dic(dic.Count) = str
         Next
         ' The cast selects the dictionary overload of SetSource, which maps stored keys to display
@@ -35,7 +35,7 @@ Public Class ServizioHConverter
 
         Dim dic As New Dictionary(Of Integer, String)
         Dim oDict() As String = cImpiantoConv.GetServizioH
-        For Each str In oDict
+        For Each str As String In oDict
             dic(dic.Count) = str
         Next
         SetSource(CType(dic, IDictionary))
@@ -48,7 +48,7 @@ Public Class ServizioCConverter
 
         Dim dic As New Dictionary(Of Integer, String)
         Dim oDict() As String = cImpiantoConv.GetServizioC
-        For Each str In oDict
+        For Each str As String In oDict
             dic(dic.Count) = str
         Next
         SetSource(CType(dic, IDictionary))
@@ -61,7 +61,7 @@ Public Class ServizioWConverter
 
         Dim dic As New Dictionary(Of Integer, String)
         Dim oDict() As String = cImpiantoConv.GetServizioW
-        For Each str In oDict
+        For Each str As String In oDict
             dic(dic.Count) = str
         Next
         SetSource(CType(dic, IDictionary))
@@ -74,7 +74,7 @@ Public Class ImpiantoConverter
 
         Dim dic As New Dictionary(Of Integer, String)
         Dim oDict() As String = cImpiantoConv.GetImpianto
-        For Each str In oDict
+        For Each str As String In oDict
             dic(dic.Count) = str
         Next
         SetSource(CType(dic, IDictionary))
@@ -87,7 +87,7 @@ Public Class VettoreConverter
 
         Dim dic As New Dictionary(Of Integer, String)
         Dim oDict() As String = cImpiantoConv.GetVettore
-        For Each str In oDict
+        For Each str As String In oDict
             dic(dic.Count) = str
         Next
         SetSource(CType(dic, IDictionary))

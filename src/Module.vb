@@ -70,7 +70,7 @@ Public Class AmbienteConfinante
     Public Property Sottrazioni As System.Collections.ObjectModel.ObservableCollection(Of AmbienteConfinante)
     Public Property IsExpanded As Boolean
 
-    Public Sub New(code As String)
+    Public Sub New(Optional code As String = "")
         Codice = code
         ' Sub-items have the same type, so a space can hold nested subtractions to any depth.
         Sottrazioni = New System.Collections.ObjectModel.ObservableCollection(Of AmbienteConfinante)

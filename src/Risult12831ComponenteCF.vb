@@ -123,7 +123,7 @@ Public MustInherit Class Ris12831ComponenteCell
 End Class
 
 Public Class Ris12831CompCell
-    Inherits Ris12831ComponenteGC
+    Inherits Ris12831ComponenteCell
 
     Public Sub New(ByVal row As Row)
         MyBase.New(row)

@@ -172,7 +172,7 @@ Public MustInherit Class Ris12831LocaleCell
 End Class
 
 Public Class Ris12831LocCell
-    Inherits Ris12831LocaleGC
+    Inherits Ris12831LocaleCell
 
     Public Sub New(ByVal row As Row)
         MyBase.New(row)

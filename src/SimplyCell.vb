@@ -9,7 +9,7 @@ Imports c1.Wpf
 ''' Adds nothing to its base; used for column 0 of group rows.
 ''' </summary>
 Public Class SimplyCell
-    Inherits NodeCell
+    Inherits CustomCell
     Public Sub New(ByVal row As Row)
         MyBase.New(row)
     End Sub

@@ -164,7 +164,7 @@ Public MustInherit Class RisServizioCell
 End Class
 Public Class RisZNCCell
 
-    Inherits RisGroupCell
+    Inherits RisServizioCell
 
     Public Sub New(row As Row)
         MyBase.New(row)

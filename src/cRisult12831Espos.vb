@@ -68,7 +68,7 @@ Public Class Risult12831EsposizioneCF
 End Class
 
 Public Class Ris12831EspCell
-    Inherits Ris12831EsposizioneGC
+    Inherits Ris12831EsposizioneCell
     Public Sub New(ByVal row As Row)
         MyBase.New(row)
     End Sub

@@ -370,6 +370,17 @@ Module mAllineamentoStrutture
         Call StToSg(arrStr, arrRit)
     End Sub
     ''' <summary>
+    ''' Inverse of SPLITStr: the values of arr joined into strRit, separated by d, each written with
+    ''' a decimal point ({20.5, 21} gives "20.5;21").
+    ''' </summary>
+    Public Sub JOINStr(ByVal arr() As Single, ByRef strRit As String, Optional d As String = ";")
+        Dim parti(arr.Length - 1) As String
+        For i As Integer = 0 To arr.Length - 1
+            parti(i) = ReplaceCommastr(CStr(arr(i)))
+        Next i
+        strRit = String.Join(d, parti)
+    End Sub
+    ''' <summary>
     ''' Converter a  ,  in  . giusto in LoadXml e SplitStr in opaccTrasp
     ''' </summary>
     ''' <param name="st"></param>

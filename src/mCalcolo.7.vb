@@ -49,7 +49,7 @@ Partial Module mCalcolo
         ' An angle is computed from distance and height only when both are non-zero. Otherwise the
         ' stored angle is used.
         If Lunghezza <> 0.0F And Altezza <> 0.0F Then
-            Angolo = mAngolo(Lunghezza, Altezza)
+            Angolo = CalcolaAngolo(Lunghezza, Altezza)
         Else
             Angolo = CSng(LoadNum(pElemento.FindChild("Ostruzioni|Angolo").Content))
         End If
@@ -58,7 +58,7 @@ Partial Module mCalcolo
         Lunghezza = CSng(LoadNum(pElemento.FindChild("Aggetti|Orizzontale_Distanza").Content))
         Altezza = CSng(LoadNum(pElemento.FindChild("Aggetti|Orizzontale_Profondita").Content))
         If Lunghezza <> 0.0F And Altezza <> 0.0F Then
-            Angolo = mAngolo(Lunghezza, Altezza)
+            Angolo = CalcolaAngolo(Lunghezza, Altezza)
         Else
             Angolo = CSng(LoadNum(pElemento.FindChild("Aggetti|Orizzontale_Angolo").Content))
         End If
@@ -67,7 +67,7 @@ Partial Module mCalcolo
         Lunghezza = CSng(LoadNum(pElemento.FindChild("Aggetti|Verticale_Distanza").Content))
         Altezza = CSng(LoadNum(pElemento.FindChild("Aggetti|Verticale_Profondita").Content))
         If Lunghezza <> 0.0F And Altezza <> 0.0F Then
-            Angolo = mAngolo(Lunghezza, Altezza)
+            Angolo = CalcolaAngolo(Lunghezza, Altezza)
         Else
             Angolo = CSng(LoadNum(pElemento.FindChild("Aggetti|Verticale_Angolo").Content))
         End If
@@ -608,6 +608,31 @@ Lcontinue:
             End If
         End With
         Exit Function
+    End Function
+
+    ''' <summary>
+    ''' Cooling days of month mese (one-based) in the building cooling season mCoolingP.ds, counted
+    ''' as the cooling code counts gg_attivazione and ds.ng: the start month gives the days after
+    ''' gOn, the end month gOff days, so the months add up to ds.ng. Outside the season, or with no
+    ''' season (mOn and mOff 0), 0.
+    ''' </summary>
+    Public Function fGiorniFunzionamentoMeseRaffrescamento(ByVal mese As Integer) As Integer
+
+        fGiorniFunzionamentoMeseRaffrescamento = 0
+
+        With mCoolingP.ds
+            If mese >= .mOn And mese <= .mOff Then
+                If mese = .mOn And mese = .mOff Then
+                    fGiorniFunzionamentoMeseRaffrescamento = .gOff - .gOn
+                ElseIf mese = .mOn Then
+                    fGiorniFunzionamentoMeseRaffrescamento = GGMese(mese - 1) - .gOn
+                ElseIf mese = .mOff Then
+                    fGiorniFunzionamentoMeseRaffrescamento = .gOff
+                Else
+                    fGiorniFunzionamentoMeseRaffrescamento = GGMese(mese - 1)
+                End If
+            End If
+        End With
     End Function
 
 End Module

@@ -168,7 +168,7 @@ Module mCarrier
             ' The angle comes from distance and depth when both are non-zero, otherwise from the
             ' given angle. An angle of 0 or less keeps the factor at 1.
             If aD <> 0.0 And i <> 0.0 Then
-                p = mAngolo(aD, i)
+                p = CalcolaAngolo(aD, i)
             Else
                 p = LoadNum(XMLValueFromPath(pElemento, "Aggetti|Orizzontale_Angolo"))
             End If
@@ -190,7 +190,7 @@ Module mCarrier
             aD = LoadNum(XMLValueFromPath(pElemento, "Aggetti|Verticale_Distanza"))
             i = LoadNum(XMLValueFromPath(pElemento, "Aggetti|Verticale_Profondita"))
             If aD <> 0.0 And i <> 0.0 Then
-                p = mAngolo(aD, i)
+                p = CalcolaAngolo(aD, i)
             Else
                 p = LoadNum(XMLValueFromPath(pElemento, "Aggetti|Verticale_Angolo"))
             End If
@@ -217,7 +217,7 @@ Module mCarrier
             aD = LoadNum(XMLValueFromPath(pElemento, "Ostruzioni|Distanza"))
             i = LoadNum(XMLValueFromPath(pElemento, "Ostruzioni|Altezza"))
             If aD <> 0.0 And i <> 0.0 Then
-                p = mAngolo(aD, i)
+                p = CalcolaAngolo(aD, i)
             Else
                 p = LoadNum(XMLValueFromPath(pElemento, "Ostruzioni|Angolo"))
             End If

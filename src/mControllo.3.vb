@@ -49,7 +49,7 @@ Partial Module mControllo
         ReDim Db(wc.Count - 1)
         ReDim Aderenza(wc.Count - 1)
         n = 0
-        For Each Str In wc
+        For Each Str As String In wc
             IstLayer = Split(Str, vbCrLf)
             r(n) = CSng(IstLayer(0))
             Sp(n) = CSng(IstLayer(1))
@@ -104,7 +104,7 @@ Partial Module mControllo
         ReDim Db(wc.Count - 1)
         ReDim Aderenza(wc.Count - 1)
         n = 0
-        For Each Str In wc
+        For Each Str As String In wc
             IstLayer = Split(Str, vbCrLf)
             r(n) = CSng(IstLayer(0))
             Sp(n) = CSng(IstLayer(1))

@@ -311,7 +311,7 @@ Partial Module mDML90
 		cApeEdific.NewChild("Eelpvout", ReplaceComma(APEEAP))
 		cApeEdific.NewChild("Eelpvexp", ReplaceComma(APEEAI))
 		cApeEdific.NewChild("Classe", ClApeC)
-		cNuovoMessaggio(Application_Messaggio.Messaggio, "Calcolo ape convenzionale eseguito!")
+		cNuovoMessaggio(EnumTipoMsg.attenzione, "Calcolo ape convenzionale eseguito!")
 		Return True
 	End Function
 

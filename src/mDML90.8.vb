@@ -341,6 +341,8 @@ Partial Module mDML90
             j = 5
         End If
         ReDim fattoreEsposizioneFw(11)
+        ' fw is the result array itself; fattoreEsposizioneFw(i) would read as a call.
+        Dim fw As Double() = fattoreEsposizioneFw
         Select Case numero_vetri
             Case 2
                 ReDim ka(5)
@@ -371,7 +373,7 @@ Partial Module mDML90
                         Case 11
                             ka = New Double() {0.982, 0.922, 0.862, 0.882, 0.901, 0.789}
                     End Select
-                    fattoreEsposizioneFw(i) = ka(j)
+                    fw(i) = ka(j)
                 Next
             Case 3
                 For i = 0 To 11
@@ -401,7 +403,7 @@ Partial Module mDML90
                         Case 11
                             ka = New Double() {0.977, 0.906, 0.834, 0.857, 0.88, 0.744}
                     End Select
-                    fattoreEsposizioneFw(i) = ka(j)
+                    fw(i) = ka(j)
                 Next
             Case Else
                 For i = 0 To 11
@@ -431,7 +433,7 @@ Partial Module mDML90
                         Case 11
                             ka = New Double() {0.987, 0.945, 0.903, 0.918, 0.932, 0.858}
                     End Select
-                    fattoreEsposizioneFw(i) = ka(j)
+                    fw(i) = ka(j)
                 Next
         End Select
     End Function

@@ -276,6 +276,52 @@ Module mDatiClimatici
         cDatiClimaticiInvernaleInterp = (d11 + d2) / 2
     End Function
 
+    ''' <summary>
+    ''' Value of the monthly series vArray over the heating days of the partial month mese
+    ''' (0-based). The daily values of the month come from the yearly interpolation between the
+    ''' mid-month values (cInterpolazione_GiorniAnno) and are returned in TPM, one per day (TPM(0) =
+    ''' day 1). With bAccensione (switch-on month) the result is their mean from day giorno to the
+    ''' month's end; otherwise (switch-off month) from day 1 to day giorno.
+    ''' </summary>
+    Public Function cInterpolazione_GiorniMese(ByVal vArray As Double(), ByVal mese As Integer, ByRef TPM As Single(), ByVal giorno As Integer, ByVal bAccensione As Boolean) As Double
+        Dim giorniAnno(364) As Double
+        Dim nGiorni As Integer = GGMese(mese)
+        Dim primo As Integer = DateSerial(2010, mese + 1, 1).DayOfYear - 1
+        Dim dalGiorno, alGiorno As Integer
+        Dim somma As Double = 0
+
+        mTrasmissione.cInterpolazione_GiorniAnno(giorniAnno, vArray)
+        ReDim TPM(nGiorni - 1)
+        For g As Integer = 0 To nGiorni - 1
+            TPM(g) = giorniAnno(primo + g)
+        Next
+
+        giorno = Math.Max(1, Math.Min(giorno, nGiorni))
+        If bAccensione Then
+            dalGiorno = giorno
+            alGiorno = nGiorni
+        Else
+            dalGiorno = 1
+            alGiorno = giorno
+        End If
+        For g As Integer = dalGiorno To alGiorno
+            somma += giorniAnno(primo + g - 1)
+        Next
+        Return somma / (alGiorno - dalGiorno + 1)
+    End Function
+
+    ''' <summary>
+    ''' Yearly mean of the monthly outdoor temperatures DClimatici.Tmae, rounded to 2 decimals as
+    ''' temperaturaEsternaMediaAnnuale is.
+    ''' </summary>
+    Public Function CalcoloTMediaStagionaleAnnua() As Double
+        Dim somma As Double = 0
+        For i As Integer = 0 To 11
+            somma += DClimatici.Tmae(i)
+        Next
+        Return Math.Round(somma / 12, 2)
+    End Function
+
     Public Function SetUpBinMensiliRiscaldamento() As Boolean
         Dim H As Double() = New Double(11) {}
         Dim T As Double() = New Double(11) {}

@@ -65,7 +65,7 @@ Module mDinamico
 
         Dim tmax, tmin, tmed As Double
 
-        For month = 1 To 12
+        For month As Integer = 1 To 12
 
             temp = New CDatiClimaD
 

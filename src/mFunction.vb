@@ -7,6 +7,8 @@ Imports IXDEZA.mTag
 
 Module mFunction
 
+    ' Parent of the element being edited, set by ModificaEsposizionePerFigli.
+    Private xElementi As Chilkat.Xml
 
     Private Sub InitGlobalStrings()
 
@@ -86,6 +88,22 @@ Module mFunction
             ' Example: V = {0, 10}, Z = {1, 3}, x = 5 gives 2.
             InterpLineare = Z(i - 1) + ((Z(i) - Z(i - 1)) * (x - V(i - 1)) / (V(i) - V(i - 1)))
         End If
+    End Function
+
+    ''' <summary>
+    ''' Interpolation in a table: Tabella(r, c) is the value at row key ArrX(r) and column key
+    ''' ArrY(c), with nx rows and ny columns, both key arrays ascending. Each column is interpolated
+    ''' on x, then the results on y, with InterpLineare, so outside the keys the end values hold.
+    ''' </summary>
+    Public Function IntTabellare(x As Single, y As Single, nx As Integer, ny As Integer, ArrX As Single(), ArrY As Single(), Tabella As Single(,)) As Single
+        Dim colonna(nx - 1), valoriY(ny - 1) As Single
+        For c As Integer = 0 To ny - 1
+            For r As Integer = 0 To nx - 1
+                colonna(r) = Tabella(r, c)
+            Next
+            valoriY(c) = InterpLineare(ArrX, colonna, nx - 1, x)
+        Next
+        Return InterpLineare(ArrY, valoriY, ny - 1, y)
     End Function
 
 

@@ -193,6 +193,18 @@ Module mFunctionXml
         xmlTmp = Nothing
     End Function
     ''' <summary>
+    ''' Zero-based position of xNode among its parent's children, counted over the siblings before
+    ''' it, as the child indexes of NewChildBefore and NewChildAfter count. Nothing gives -1.
+    ''' </summary>
+    Public Function XMLEnumerateChild(ByVal xNode As Xml) As Integer
+        Dim pos As Integer = -1
+        Do While xNode IsNot Nothing
+            pos += 1
+            xNode = xNode.PreviousSibling
+        Loop
+        Return pos
+    End Function
+    ''' <summary>
     ''' Sums every attribute, not just 12. Returns 0 when pXML is Nothing.
     ''' </summary>
     Public Function XMLSumArrayOfAttributes(ByRef pXML As Xml) As Double

@@ -13,8 +13,8 @@ Partial Module mGeneratori
     ''' </summary>
     Sub gPrecalcolatoBiomassa(ByVal xmlG As Chilkat.Xml, ByRef QgnOutH() As Double, ByRef QgnOutW() As Double, ByRef QAUxH() As Double, ByRef QAUxW() As Double, ByVal pOggetto As String, ByVal erif As Boolean, ByVal sguid As String)
         Dim gtG As New Chilkat.Xml()
-        Dim DatiGenCG As New DatiGeneratore
-        Dim RisultatoCG As New RisultatiGeneratori
+        Dim DatiGenCG As New mDatiCalcolo.DatiGeneratore
+        Dim RisultatoCG As New mDatiCalcolo.RisultatiGeneratori
         Dim codUtilizzo As Integer
         Dim i As Integer
         Dim Uteff As Double

@@ -1090,7 +1090,7 @@ Module mParametriClimatici
 
     End Function
 
-    Private Function Psat(ByVal Temperatura As Single) As Single
+    Friend Function Psat(ByVal Temperatura As Single) As Single
 
         ' Saturation pressure in Pa, over water from 0 °C and over ice below. Example: 20 °C gives
         ' about 2337 Pa.

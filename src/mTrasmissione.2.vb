@@ -134,7 +134,7 @@ Partial Module mTrasmissione
             ' Distance and height must both be nonzero to derive the angle. Otherwise the stored
             ' angle is used. A result of 0 or less means no obstruction.
             If Not dist = 0 And Not alt = 0 Then
-                ang = mAngolo(dist, alt)
+                ang = CalcolaAngolo(dist, alt)
             Else
                 ang = LoadNum(XMLValueFromPath(pOmbre, "Angolo"))
             End If
@@ -161,7 +161,7 @@ Partial Module mTrasmissione
             dist = LoadNum(XMLValueFromPath(pOmbre, "Orizzontale_Distanza"))
             alt = LoadNum(XMLValueFromPath(pOmbre, "Orizzontale_Profondita"))
             If Not dist = 0 And Not alt = 0 Then
-                ang = mAngolo(dist, alt)
+                ang = CalcolaAngolo(dist, alt)
             Else
                 ang = LoadNum(XMLValueFromPath(pOmbre, "Orizzontale_Angolo"))
             End If
@@ -188,7 +188,7 @@ Partial Module mTrasmissione
             dist = LoadNum(XMLValueFromPath(pOmbre, "Verticale_Distanza"))
             alt = LoadNum(XMLValueFromPath(pOmbre, "Verticale_Profondita"))
             If Not dist = 0 And Not alt = 0 Then
-                ang = mAngolo(dist, alt)
+                ang = CalcolaAngolo(dist, alt)
             Else
                 ang = LoadNum(XMLValueFromPath(pOmbre, "Verticale_Angolo"))
             End If

@@ -290,7 +290,7 @@ Partial Module mTrasmissione
         ' Otherwise the stored angle is used, and 0 leaves the factor at 1.
         If dx <> 0 And dy <> 0 Then
 
-            ObstrAngle = mAngolo(dx, dy)
+            ObstrAngle = CalcolaAngolo(dx, dy)
 
         Else
 
@@ -322,7 +322,7 @@ Partial Module mTrasmissione
 
         If dx <> 0 And dy <> 0 Then
 
-            AggAngle = mAngolo(dx, dy)
+            AggAngle = CalcolaAngolo(dx, dy)
 
         Else
 
@@ -352,7 +352,7 @@ Partial Module mTrasmissione
 
         If dx <> 0 And dy <> 0 Then
 
-            AggAngle = mAngolo(dx, dy)
+            AggAngle = CalcolaAngolo(dx, dy)
 
         Else
 

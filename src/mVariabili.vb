@@ -54,4 +54,20 @@ Module mVariabili
         MISTA
     End Enum
     Public TipoDistribuzioneIdx As TipoDistribuzioneER
+    ''' <summary>
+    ''' TipoElemento of the 12831 and Carrier panels: 1 building, 2 zone, 3 room.
+    ''' </summary>
+    Public Enum EnTipoElemento
+        bene = 1
+        zona = 2
+        ambiente = 3
+    End Enum
+    ''' <summary>
+    ''' ucMainRisult.tipoRisultati: 0 winter, 1 summer, 2 annual.
+    ''' </summary>
+    Public Enum eTipoInvEst
+        invernale = 0
+        estivo = 1
+        annuo = 2
+    End Enum
 End Module

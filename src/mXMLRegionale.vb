@@ -2201,7 +2201,7 @@ kSuperfici:
                         saceRevertFontiEnergeticheUtilizzate(pImmissione)
                         'inserisco le fonti energetiche sotto il sistema
                         If pImmissione.NumChildren > 0 Then
-                            XMLCopyChildrenTree(pImmissione, pImpianto)
+                            XMLCopyChildTree(pImmissione, pImpianto)
                         End If
                     End If
                 End If
@@ -2319,7 +2319,7 @@ kSuperfici:
 
                         'inserisco le fonti energetiche sotto il sistema
                         If pImmissione.NumChildren > 0 Then
-                            XMLCopyChildrenTree(pImmissione, pImpianto)
+                            XMLCopyChildTree(pImmissione, pImpianto)
                         End If
                     End If
                 End If
@@ -2399,7 +2399,7 @@ kSuperfici:
                     ' sistemazione dati
                     saceRevertFontiEnergeticheUtilizzate(pImmissione)
                     If pImmissione.NumChildren > 0 Then
-                        XMLCopyChildrenTree(pImmissione, pImpianto)
+                        XMLCopyChildTree(pImmissione, pImpianto)
                     End If
                 End If
             End If
@@ -2506,7 +2506,7 @@ kSuperfici:
 
                         'inserisco le fonti energetiche sotto il sistema
                         If pImmissione.NumChildren > 0 Then
-                            XMLCopyChildrenTree(pImmissione, pImpianto)
+                            XMLCopyChildTree(pImmissione, pImpianto)
                         End If
                     End If
                 End If
@@ -2559,7 +2559,7 @@ kSuperfici:
                         saceAddEnergiaElettrica(dEnergia, "92", k, vstrutturaConversioneER, pImmissione)
                     End If
                     'inserisco le fonti energetiche sotto il sistema
-                    XMLCopyChildrenTree(pImmissione, pImpianto)
+                    XMLCopyChildTree(pImmissione, pImpianto)
                 End If
             End If
             pImmissione.Clear()
@@ -2605,7 +2605,7 @@ kSuperfici:
                         saceAddEnergiaElettrica(dEnergia, "96", k, vstrutturaConversioneER, pImmissione)
                     End If
                     'inserisco le fonti energetiche sotto il sistema
-                    XMLCopyChildrenTree(pImmissione, pImpianto)
+                    XMLCopyChildTree(pImmissione, pImpianto)
                 End If
             End If
         End If

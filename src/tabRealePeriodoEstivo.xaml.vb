@@ -25,9 +25,8 @@ Partial Public Class ucRisultati
                 xmlRisultati = mFunctionXml.xmlResPEr.FindChild("Edificio_Riferimento_Standard")
         End Select
 
-        With mFunctionXml
             ' If xmlRisultati has no Edifici child, nothing below runs and no grid is touched.
-            xmlEdifici = .XMLPointerToPath(xmlRisultati, "Edifici")
+            xmlEdifici = mFunctionXml.XMLPointerToPath(xmlRisultati, "Edifici")
 
             If Not xmlEdifici Is Nothing Then
                 ' xmlEdifici now points at the one Edificio whose id equals guidEdif, no longer at
@@ -39,7 +38,7 @@ Partial Public Class ucRisultati
                 ' Rows are produced only when tipoSel is 1. With any other value, or when no
                 ' building matches, the method adds nothing to the grid.
                 If Not xmlEdifici Is Nothing AndAlso tipoSel = 1 Then
-                    xmlEdif = .XMLPointerToPath(xmlEdifici, "Scambi_Termici|Zone")
+                    xmlEdif = mFunctionXml.XMLPointerToPath(xmlEdifici, "Scambi_Termici|Zone")
 
                     If Not xmlEdif Is Nothing Then
                         Dim xmlMese As Chilkat.Xml
@@ -1115,7 +1114,7 @@ Partial Public Class ucRisultati
                                 ' Raffrescamento check of the heat-exchange branch, so the Qc rows
                                 ' appear only when that zone's heat-exchange cooling data also
                                 ' exists.
-                                xmlEdif = .XMLPointerToPath(xmlEdifici, "Energia_Termica_Utile_Effettiva")
+                                xmlEdif = mFunctionXml.XMLPointerToPath(xmlEdifici, "Energia_Termica_Utile_Effettiva")
 
                                 If Not xmlEdif Is Nothing Then
                                     ' Zones are matched on the "guid" attribute here, as in
@@ -1241,7 +1240,6 @@ Partial Public Class ucRisultati
             xmlEdifici = Nothing
 
 
-        End With
 
 
     End Sub

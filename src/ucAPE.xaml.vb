@@ -11,6 +11,11 @@ Partial Public Class ucAPE
 
     Public tipoElemento As Int32 = -1
     Public guidElemento As String
+    Public descrElemento As String
+    ' Read from the results or the stored certificate, written back under Dati_Aggiuntivi.
+    Private suACS, suIlluminazione, suTrasporto, suVentilazione, etaIlluminazione, ee_esportata As Double
+    Private epglnrenrifStandard As String
+    Private chkCombinatoER As Boolean
     Private bCarica As Boolean
     Dim xmlAPE As New Chilkat.Xml()
     Dim garraycombustibili() As String = {"energiaElettricaRete", "gasNaturale", "gpl", "carbone", "gasolioOlioCombustibile", "biomasseSolide", "biomasseLiquide", "biomasseGassose", "solareFotovoltaico", "solareTermico", "eolico", "teleriscaldamento", "teleraffrescamento", "altro"}

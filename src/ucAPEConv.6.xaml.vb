@@ -78,7 +78,7 @@ Partial Public Class ucAPEConv
             ' apriStampe still runs with it.
             Select Case idex
                 Case 0
-                    cosaStampo = eCosaStampo.ApeConv
+                    cosaStampo = tipo_Stampa.STAMPA_APE_CONV
             End Select
             apriStampe()
         End If

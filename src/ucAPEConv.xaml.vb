@@ -12,6 +12,11 @@ Partial Public Class ucAPEConv
 
     Public tipoElemento As Integer = -1
     Public guidElemento As String
+    Public descrElemento As String
+    ' Read from the results or the stored certificate, written back under Dati_Aggiuntivi.
+    Private suACS, suIlluminazione, suTrasporto, suVentilazione, etaIlluminazione, ee_esportata As Double
+    Private epglnrenrifStandard As String
+    Private chkCombinatoER As Boolean
 
     Private lstRiscaldamento As New ObservableCollection(Of cImpiantoConv)
     Private lstRaffrescamento As New ObservableCollection(Of cImpiantoConv)

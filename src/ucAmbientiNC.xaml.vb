@@ -215,7 +215,7 @@ Partial Public Class ucAmbientiNC
                     trasmittanza = LoadNum(XMLValueFromPath(xmlComp, "Dati_Componente|Output|Trasmittanza_Termica"))
                 ElseIf tipoComp = "Trasparente" Then
                     trasmittanza = LoadNum(XMLValueFromPath(xmlComp, "Dati_Componente|Output|Trasmittanza_Termica"))
-                ElseIf tipoComp = MACROCATEGORIA_COMP.PONTI_TERMICI Then
+                ElseIf tipoComp = STR_TC_PONTE_TERMICO Then
                     trasmittanza = LoadNum(XMLValueFromPath(xmlComp, "Dati_Componente|Output|Trasmittanza_Termica"))
                 End If
 
@@ -273,7 +273,7 @@ Partial Public Class ucAmbientiNC
                 txtCodiceStruttura.caricaNONClimatizzati("Opachi", 1)
             Case "Trasparente"
                 txtCodiceStruttura.caricaNONClimatizzati("Trasparenti", 1)
-            Case MACROCATEGORIA_COMP.PONTI_TERMICI
+            Case STR_TC_PONTE_TERMICO
                 txtCodiceStruttura.caricaNONClimatizzati("Ponti_Termici", 1)
         End Select
 

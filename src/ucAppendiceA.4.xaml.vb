@@ -2,6 +2,7 @@ Option Compare Text
 
 Imports System.Windows
 Imports System.Windows.Media
+Imports IXDEZA.MsgType
 
 Partial Public Class ucAppendiceA
     Inherits System.Windows.Controls.UserControl

@@ -4,10 +4,8 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Controls.Primitives
 
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class ucAppendiceA
     Inherits System.Windows.Controls.UserControl
-    Implements System.Windows.Markup.IComponentConnector
 
     Private Const INTERNO As String = "Interno"
     Private Const ESTERNO As String = "Esterno"
@@ -23,38 +21,7 @@ Partial Public Class ucAppendiceA
     ''' </summary>
     Private SceltaTubazione As Integer
 
-    Friend WithEvents grdAppA As Global.System.Windows.Controls.Grid
-    Friend WithEvents txtLunghezze As Global.System.Windows.Controls.TextBox
-    Friend WithEvents cboPosTubazioni As Global.System.Windows.Controls.ComboBox
-    Friend WithEvents txtPercentualeRec As Global.Xceed.Wpf.Toolkit.IntegerUpDown
-    Friend WithEvents chkRecupero As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents txtBtrx As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtLunghEq As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtTrasmEq As Global.System.Windows.Controls.TextBox
-    Friend WithEvents grdTempH2O As Global.System.Windows.Controls.Grid
-    Friend WithEvents cboTipoCalcolo As Global.System.Windows.Controls.ComboBox
-    Friend WithEvents TxtTAvg As Global.System.Windows.Controls.TextBox
-    Friend WithEvents gboxTempH2OCalc As Global.System.Windows.Controls.GroupBox
-    Friend WithEvents grdTempH2OCalc As Global.System.Windows.Controls.Grid
-    Friend WithEvents cboCircuito As Global.System.Windows.Controls.ComboBox
-    Friend WithEvents txtPortata As Global.System.Windows.Controls.TextBox
-    Friend WithEvents chkRegolazione As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents txtPotenzaTerminali As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtEsponenteCurva As Global.System.Windows.Controls.TextBox
-    Friend WithEvents btnEsponenteCurva As Global.System.Windows.Controls.Button
-    Friend WithEvents txtTempSetPoint As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtSaltoTermicoRif As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtMandataCostante As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtSaltoTermicoPrj As Global.System.Windows.Controls.TextBox
-    Friend WithEvents btnSaltoTermico As Global.System.Windows.Controls.Button
-    Friend WithEvents txtTMediaTeorica As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtSovratemperaturaMandata As Global.System.Windows.Controls.TextBox
-    Friend WithEvents btnT As Global.System.Windows.Controls.Button
-    Friend WithEvents chkValvolaMiscelatrice As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents txtTempValvola As Global.System.Windows.Controls.TextBox
-    Friend WithEvents btnTempValvola As Global.System.Windows.Controls.Button
 
-    Private _contentLoaded As Boolean
 
     Public Sub New()
         InitializeComponent()

@@ -606,6 +606,63 @@ Partial Public Class ucEdificioGenerale
         End If
     End Function
     ''' <summary>
+    ''' Every check runs, so all errors are reported together; highlights are reset first. The
+    ''' surfaces may be 0 ("Auto"), the combos must have a choice (both are stored as codes), and the
+    ''' 12831 data are checked when winter calculation is on, as SalvaXml writes them only then.
+    ''' </summary>
+    Private Function ValidateField() As Boolean
+        Dim bError As Boolean = False
+        Dim d As Double
+
+        ucMsg.CancellaMessaggi()
+        cboDestinazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboDestinazione.BorderThickness = New Thickness(1)
+        cboDistribuzione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboDistribuzione.BorderThickness = New Thickness(1)
+        txtVolume.Background = Brushes.White
+        txtSupUtile.Background = Brushes.White
+        txtSupExt.Background = Brushes.White
+
+        If cboDestinazione.SelectedIndex = -1 Then
+            ucMsg.NuovoMessaggio(0, "Inserire un valore per la categoria di destinazione d'uso!")
+            cboDestinazione.BorderBrush = Brushes.Salmon
+            cboDestinazione.BorderThickness = New Thickness(4)
+            bError = True
+        End If
+        If cboDistribuzione.SelectedIndex = -1 Then
+            ucMsg.NuovoMessaggio(0, "Inserire un valore per il tipo di distribuzione dell'edificio di riferimento!")
+            cboDistribuzione.BorderBrush = Brushes.Salmon
+            cboDistribuzione.BorderThickness = New Thickness(4)
+            bError = True
+        End If
+
+        d = LoadNum(txtVolume.Text)
+        If d < 0 Or d > 9999999 Then
+            ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il volume lordo dell'edificio!")
+            txtVolume.Background = Brushes.Salmon
+            bError = True
+        End If
+        d = LoadNum(txtSupUtile.Text)
+        If d < 0 Or d > 9999999 Then
+            ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la superficie utile dell'edificio!")
+            txtSupUtile.Background = Brushes.Salmon
+            bError = True
+        End If
+        d = LoadNum(txtSupExt.Text)
+        If d < 0 Or d > 9999999 Then
+            ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la superficie disperdente dell'edificio!")
+            txtSupExt.Background = Brushes.Salmon
+            bError = True
+        End If
+
+        If gCalcoloInvernale Then
+            uc12831.idxDestinazione = cboDestinazione.SelectedIndex
+            If Not uc12831.ValidateForm() Then bError = True
+        End If
+
+        Return Not bError
+    End Function
+    ''' <summary>
     ''' The modified flags are cleared last, because setting the combos and toggles above fires
     ''' handlers that set them.
     ''' </summary>

@@ -891,7 +891,7 @@ Partial Public Class ucMainDatiClimatici
                 ' Nothing.
                 If nodoprov Is Nothing Then
                     '
-                    ucMsg.NuovoMessaggio(eTipoMessaggio.Attenzione, "Attenzione: La provincia di " & el.GetAttrValue("z13") & " non è presente nelle province del prospetto 5 della UNI 10349")
+                    ucMsg.NuovoMessaggio(MsgType.Warning, "Attenzione: La provincia di " & el.GetAttrValue("z13") & " non è presente nelle province del prospetto 5 della UNI 10349")
                 End If
                 ucDcli.LeggiDatiClimatici(el, nodoclas, nodoprov)
                 GridCerca.Visibility = Visibility.Hidden

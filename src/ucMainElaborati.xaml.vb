@@ -39,13 +39,6 @@ Public Class ucMainElaborati
     Dim descrSelect As String = ""
     Dim figlioSel As String = ""
 
-    Friend WithEvents tvwEdifici As System.Windows.Controls.TreeView
-    Friend WithEvents btnAggFoto As System.Windows.Controls.Button
-    Friend WithEvents btnElimFoto As System.Windows.Controls.Button
-    Friend WithEvents labFile As System.Windows.Controls.Label
-    Friend WithEvents imgEdificio As System.Windows.Controls.Image
-    Friend WithEvents panElab As System.Windows.Controls.Grid
-
     ''' <summary>
     ''' The tree is filled before the photo so the building node exists when the photo is looked up.
     ''' </summary>

@@ -2,7 +2,6 @@ Option Compare Text
 
 Imports System.Windows
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated>
 Partial Public Class ucRaffDistribuzione
     Inherits System.Windows.Controls.UserControl
 

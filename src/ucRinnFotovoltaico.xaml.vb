@@ -929,7 +929,7 @@ Public Class ucRinnFotovoltaico
             ' module, system and result boxes instead.
             If cboOrigineDati.SelectedIndex = 0 Then
                 xmlTemp = xmlSolare.NewChild("Irradianza", Nothing)
-                mFunctionXMLCalc.XMLCopyChildrenTree(xmlCopy, xmlTemp)
+                mFunctionXml.XMLCopyChildTree(xmlCopy, xmlTemp)
 
                 xmlTemp = xmlSolare.NewChild("Energia_Elettrica_Prodotta", Nothing)
                 xmlTemp.AddAttribute(gMonthDesc(0), mFunctionXml.ReplaceComma(txtInsManGen.Text))
@@ -957,7 +957,7 @@ Public Class ucRinnFotovoltaico
                 xmlRinn.NewChild("Descrizione", cboGradoVentilazione.Text)
 
                 xmlTemp = xmlSolare.NewChild("Irradianza", Nothing)
-                mFunctionXMLCalc.XMLCopyChildrenTree(xmlCopy, xmlTemp)
+                mFunctionXml.XMLCopyChildTree(xmlCopy, xmlTemp)
 
                 xmlTemp = xmlSolare.NewChild("Sistema", Nothing)
                 xmlRinn = xmlTemp.NewChild("Potenza_Picco", Nothing)

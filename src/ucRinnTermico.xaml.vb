@@ -1594,7 +1594,7 @@ Public Class ucRinnTermico
                             xTmp = xEXISTS.NewChild("Irradianza", Nothing)
                             ' With manual origin, reflectance and obstructions are stored under
                             ' Irradianza, followed by the monthly Qsolout values.
-                            XMLCopyChildrenTree(xVal, xTmp)
+                            XMLCopyChildTree(xVal, xTmp)
 
                             xTmp = xEXISTS.NewChild("Qsolout", Nothing)
                             xTmp.AddAttribute(gMonthDesc(0), ReplaceComma(txtInsManGen.Text))
@@ -1659,7 +1659,7 @@ Public Class ucRinnTermico
 
                                 ' Y ends up holding IAM together with Riflettanza and Ostruzioni,
                                 ' which is where caricaDati reads all three from.
-                                XMLCopyChildrenTree(xVal, xTmp1)
+                                XMLCopyChildTree(xVal, xTmp1)
 
                             End If
                         End If

@@ -42,14 +42,6 @@ Partial Public Class ucRisultati
     ''' </summary>
     Private bCarica As Boolean = True
 
-    Friend WithEvents tabRisult As System.Windows.Controls.TabControl
-    Friend WithEvents tabRisultReale As System.Windows.Controls.TabItem
-    Friend WithEvents grdReale As C1.WPF.FlexGrid.C1FlexGrid
-    Friend WithEvents tabRisultRifer As System.Windows.Controls.TabItem
-    Friend WithEvents grdRif As C1.WPF.FlexGrid.C1FlexGrid
-    Friend WithEvents tabRisultStand As System.Windows.Controls.TabItem
-    Friend WithEvents grdRifStandard As C1.WPF.FlexGrid.C1FlexGrid
-
     Public Sub New()
 
         ' Chiamata richiesta dalla finestra di progettazione

@@ -81,6 +81,16 @@ Partial Public Class ucTrasmissione
         End If
     End Sub
 
+    ''' <summary>
+    ''' True when the selection may move: no element panel is open, its data are saved, or the user
+    ''' agrees to leave its unsaved changes. Every panel hosted in grdFiglio has a Public bSaved.
+    ''' </summary>
+    Private Function CheckCanChange() As Boolean
+        If ucEl Is Nothing OrElse ucEl.bSaved Then Return True
+        Return MsgBox("I dati dell'elemento selezionato non sono stati salvati." & vbCrLf & _
+                      "Si desidera continuare?", vbQuestion + vbYesNo, "IXDEZA") = vbYes
+    End Function
+
     Private Sub tvwAmbienti_SelectedItemChanged(sender As System.Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles tvwAmbienti.SelectedItemChanged
         If e.NewValue IsNot Nothing Then
 

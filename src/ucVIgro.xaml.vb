@@ -19,6 +19,10 @@ Public Class ucVIgro
     ''' check.
     ''' </summary>
     Public tipoComponente As Integer
+    ' Values of grafInterst.TipoGrafico (0 temperature, 1 pressures, 2 both) and TipoSpessore (0 real
+    ' thickness, 1 equivalent air thickness Sd) chosen by impostaGrafico.
+    Private Const Temperatura As Integer = 0, Pressione As Integer = 1, TempPress As Integer = 2
+    Private Const TipoSpKD As Integer = 0, TipoSpSD As Integer = 1
     ''' <summary>
     ''' Set by EsitoSuperficiale and saved as Positiva or Negativa.
     ''' </summary>

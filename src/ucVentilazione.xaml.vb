@@ -5,6 +5,7 @@ Imports System.Windows.Controls
 Imports System.Windows.Documents
 Imports System.Windows.Input
 Imports System.Windows.Media
+Imports IXDEZA.My.Enumeration
 
 ''' <summary>
 ''' Editor for the Ventilazione node of a zone or of a room. The caller sets xmlElemento and

@@ -113,7 +113,7 @@ Public Class wndCopiaElaborato
                 ' The current unit's section keeps its own attributes; only its children are
                 ' replaced by a copy of the selected ones.
                 xAPEorig.RemoveAllChildren()
-                XMLCopyChildrenTree(xAPASele, xAPEorig)
+                XMLCopyChildTree(xAPASele, xAPEorig)
             Else
                 ' Otherwise a full copy of the selected section is relabelled with the current
                 ' guid and description and appended under the same parent.

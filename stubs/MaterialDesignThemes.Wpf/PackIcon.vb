@@ -42,6 +42,8 @@ Namespace MaterialDesignThemes.Wpf
         DatabaseImport
         Delete
         Elevator
+        EmoticonHappy
+        EmoticonSad
         Equal
         Fan
         FanOff

@@ -90,6 +90,21 @@ Namespace C1.WPF.FlexGrid
             End Get
         End Property
 
+        ''' <summary>Each cell of the range as a single-cell range, row by row.</summary>
+        Public ReadOnly Property Cells As IEnumerable(Of CellRange)
+            Get
+                Dim l As New List(Of CellRange)
+                If IsValid Then
+                    For r = TopRow To BottomRow
+                        For c = LeftColumn To RightColumn
+                            l.Add(New CellRange(r, c))
+                        Next
+                    Next
+                End If
+                Return l
+            End Get
+        End Property
+
         Public Function Contains(row As Integer, column As Integer) As Boolean
             Return IsValid AndAlso row >= TopRow AndAlso row <= BottomRow AndAlso column >= LeftColumn AndAlso column <= RightColumn
         End Function

@@ -1,0 +1,790 @@
+' Stand-in for the ComponentOne FlexGrid for WPF: the grid control. The data model (rows, group rows,
+' columns, cell values, ItemsSource, selection, editing events, export) works; the drawing is a plain
+' WPF Grid of Borders filled by the CellFactory.
+Imports System.ComponentModel
+Imports System.Collections.Specialized
+Imports System.IO
+Imports System.Windows.Input
+
+Namespace C1.WPF.FlexGrid
+
+    ''' <summary>Base of the grid; holds the named cell styles set in XAML (FlexGrid.Styles).</summary>
+    Public Class FlexGrid
+        Inherits Control
+
+        Private ReadOnly _styles As New CellStyleCollection
+
+        Public ReadOnly Property Styles As CellStyleCollection
+            Get
+                Return _styles
+            End Get
+        End Property
+    End Class
+
+    Public Class C1FlexGrid
+        Inherits FlexGrid
+
+        Private ReadOnly _cells As GridPanel
+        Private ReadOnly _colHeaders As GridPanel
+        Private ReadOnly _rowHeaders As GridPanel
+        Private _itemsSource As IEnumerable
+        Private _view As ICollectionView
+        Private _cellFactory As CellFactory
+        Private _selection As CellRange = CellRange.Empty
+        Private _host As ScrollViewer
+        Private _dirty As Boolean = True
+        Private _editRange As CellRange = CellRange.Empty
+        Private _editor As Border
+        Private _editorCell As Border
+
+        Public Event SelectionChanging As EventHandler(Of CellRangeEventArgs)
+        Public Event SelectionChanged As EventHandler(Of CellRangeEventArgs)
+        Public Event BeginningEdit As EventHandler(Of CellEditEventArgs)
+        Public Event PrepareCellForEdit As EventHandler(Of CellEditEventArgs)
+        Public Event CellEditEnding As EventHandler(Of CellEditEventArgs)
+        Public Event CellEditEnded As EventHandler(Of CellEditEventArgs)
+        Public Event LoadedRows As EventHandler
+        Public Event ItemsSourceChanged As EventHandler
+
+        Public Sub New()
+            _cells = New GridPanel(Me, CellType.Cell, Nothing, Nothing)
+            _colHeaders = New GridPanel(Me, CellType.ColumnHeader, Nothing, _cells.Columns)
+            _rowHeaders = New GridPanel(Me, CellType.RowHeader, _cells.Rows, Nothing)
+            _colHeaders.Rows.Add(New Row())
+            _rowHeaders.Columns.Add(New Column() With {.Width = New GridLength(20)})
+            _host = New ScrollViewer() With {.HorizontalScrollBarVisibility = ScrollBarVisibility.Auto, .VerticalScrollBarVisibility = ScrollBarVisibility.Auto, .Focusable = False}
+            Dim stack As New StackPanel()
+            System.Windows.Controls.Grid.SetIsSharedSizeScope(stack, True)
+            stack.Children.Add(_colHeaders)
+            stack.Children.Add(_cells)
+            _host.Content = stack
+            AddVisualChild(_host)
+            Focusable = True
+        End Sub
+
+#Region "data model"
+
+        Public ReadOnly Property Rows As RowCollection
+            Get
+                Return _cells.Rows
+            End Get
+        End Property
+
+        Public ReadOnly Property Columns As ColumnCollection
+            Get
+                Return _cells.Columns
+            End Get
+        End Property
+
+        Public ReadOnly Property Cells As GridPanel
+            Get
+                Return _cells
+            End Get
+        End Property
+
+        Public ReadOnly Property ColumnHeaders As GridPanel
+            Get
+                Return _colHeaders
+            End Get
+        End Property
+
+        Public ReadOnly Property RowHeaders As GridPanel
+            Get
+                Return _rowHeaders
+            End Get
+        End Property
+
+        Default Public Property Item(row As Integer, column As Integer) As Object
+            Get
+                Return _cells(row, column)
+            End Get
+            Set(value As Object)
+                _cells(row, column) = value
+            End Set
+        End Property
+
+        Default Public Property Item(row As Integer, columnName As String) As Object
+            Get
+                Return _cells(row, columnName)
+            End Get
+            Set(value As Object)
+                _cells(row, columnName) = value
+            End Set
+        End Property
+
+        Default Public Property Item(row As Integer, column As Column) As Object
+            Get
+                Return _cells(row, column.Index)
+            End Get
+            Set(value As Object)
+                _cells(row, column.Index) = value
+            End Set
+        End Property
+
+        Public Property AutoGenerateColumns As Boolean = True
+
+        ''' <summary>
+        ''' The bound items. Rows are made from the items (group rows first where the view is grouped);
+        ''' columns are generated from the item properties when AutoGenerateColumns is set.
+        ''' </summary>
+        Public Property ItemsSource As IEnumerable
+            Get
+                Return _itemsSource
+            End Get
+            Set(value As IEnumerable)
+                If _view IsNot Nothing Then
+                    RemoveHandler _view.CollectionChanged, AddressOf OnViewChanged
+                End If
+                _itemsSource = value
+                _view = Nothing
+                If value IsNot Nothing Then
+                    _view = TryCast(value, ICollectionView)
+                    If _view Is Nothing Then _view = CollectionViewSource.GetDefaultView(value)
+                    If _view IsNot Nothing Then AddHandler _view.CollectionChanged, AddressOf OnViewChanged
+                End If
+                If AutoGenerateColumns Then GenerateColumns()
+                LoadRows()
+                RaiseEvent ItemsSourceChanged(Me, EventArgs.Empty)
+            End Set
+        End Property
+
+        Public ReadOnly Property CollectionView As ICollectionView
+            Get
+                Return _view
+            End Get
+        End Property
+
+        Private Sub OnViewChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
+            If AutoGenerateColumns AndAlso Columns.Count = 0 Then GenerateColumns()
+            LoadRows()
+        End Sub
+
+        Private Sub GenerateColumns()
+            Columns.Clear()
+            If _itemsSource Is Nothing Then Return
+            Dim props As PropertyDescriptorCollection = Nothing
+            Dim tl = TryCast(_itemsSource, ITypedList)
+            If tl IsNot Nothing Then
+                props = tl.GetItemProperties(Nothing)
+            Else
+                Dim first = _itemsSource.Cast(Of Object)().FirstOrDefault()
+                If first IsNot Nothing Then
+                    props = TypeDescriptor.GetProperties(first)
+                Else
+                    Dim et = ElementType(_itemsSource.GetType())
+                    If et IsNot Nothing Then props = TypeDescriptor.GetProperties(et)
+                End If
+            End If
+            If props Is Nothing Then Return
+            For Each pd As PropertyDescriptor In props
+                If Not pd.IsBrowsable Then Continue For
+                Dim c As New Column() With {.Binding = New Binding(pd.Name), .Header = pd.Name, .DataType = pd.PropertyType, .IsReadOnly = pd.IsReadOnly}
+                c.ColumnName = pd.Name
+                Columns.Add(c)
+            Next
+        End Sub
+
+        Private Shared Function ElementType(t As Type) As Type
+            For Each i In t.GetInterfaces().Concat({t})
+                If i.IsGenericType AndAlso i.GetGenericTypeDefinition() Is GetType(IEnumerable(Of )) Then Return i.GetGenericArguments()(0)
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>Rebuilds the rows from the items: one GroupRow per CollectionViewGroup (by level), one Row per item.</summary>
+        Private Sub LoadRows()
+            Rows.Clear()
+            If _view IsNot Nothing Then
+                If _view.Groups IsNot Nothing AndAlso _view.Groups.Count > 0 Then
+                    For Each g In _view.Groups
+                        AddGroup(TryCast(g, CollectionViewGroup), 0)
+                    Next
+                Else
+                    For Each it In _view
+                        Rows.Add(New Row(it))
+                    Next
+                End If
+            ElseIf _itemsSource IsNot Nothing Then
+                For Each it In _itemsSource
+                    Rows.Add(New Row(it))
+                Next
+            End If
+            Rows.UpdateCollapsed()
+            RaiseEvent LoadedRows(Me, EventArgs.Empty)
+        End Sub
+
+        Private Sub AddGroup(g As CollectionViewGroup, level As Integer)
+            If g Is Nothing Then Return
+            Dim gr As New GroupRow() With {.Level = level, .Group = g}
+            Rows.Add(gr)
+            If Columns.Count > 0 Then gr(0) = g.Name
+            For Each it In g.Items
+                Dim sg = TryCast(it, CollectionViewGroup)
+                If sg IsNot Nothing Then
+                    AddGroup(sg, level + 1)
+                Else
+                    Rows.Add(New Row(it))
+                End If
+            Next
+        End Sub
+
+        ''' <summary>Collapses every group row whose level is the given one or deeper; expands the outer ones.</summary>
+        Public Sub CollapseGroupsToLevel(level As Integer)
+            For Each r In Rows
+                Dim g = TryCast(r, GroupRow)
+                If g IsNot Nothing Then g.IsCollapsed = g.Level >= level
+            Next
+        End Sub
+
+        Public Property TreeIndent As Double = 16
+        Public Property FrozenColumns As Integer
+        Public Property FrozenRows As Integer
+        Public Property MinRowHeight As Double
+        Public Property IsReadOnly As Boolean
+        Public Property AllowEditing As Boolean = True
+        Public Property AllowMerging As AllowMerging
+        Public Property AllowSorting As Boolean = True
+        Public Property AllowResizing As AllowResizing = AllowResizing.Columns
+        Public Property AllowDragging As AllowDragging = AllowDragging.Columns
+        Public Property AllowAddNew As Boolean
+        Public Property AllowDelete As Boolean
+        Public Property HeadersVisibility As HeadersVisibility = HeadersVisibility.All
+        Public Property ShowSelectedHeaders As HeadersVisibility
+        Public Property GridLinesVisibility As GridLinesVisibility = GridLinesVisibility.All
+        Public Property ClipboardCopyMode As ClipboardCopyMode
+        Public Property CanUserResizeColumns As Boolean = True
+        Public Property CanDelete As Boolean
+        Public Property CanContextMenu As Boolean
+        Public Property CanUserAddRows As Boolean
+        Public Property CanUserFilter As Boolean
+        Public Property CanUserRemoveRows As Boolean
+        Public Property CanUserSort As Boolean
+
+        Public Property CellFactory As CellFactory
+            Get
+                If _cellFactory Is Nothing Then _cellFactory = New CellFactory()
+                Return _cellFactory
+            End Get
+            Set(value As CellFactory)
+                _cellFactory = value
+                Invalidate()
+            End Set
+        End Property
+
+#End Region
+
+#Region "selection"
+
+        Public Property SelectionMode As SelectionMode = SelectionMode.Cell
+
+        Public Property Selection As CellRange
+            Get
+                Return _selection
+            End Get
+            Set(value As CellRange)
+                [Select](value, False)
+            End Set
+        End Property
+
+        Public Sub [Select](row As Integer, column As Integer)
+            [Select](New CellRange(row, column), True)
+        End Sub
+
+        Public Sub [Select](rng As CellRange, scrollIntoView As Boolean)
+            If rng.Row = _selection.Row AndAlso rng.Column = _selection.Column AndAlso rng.Row2 = _selection.Row2 AndAlso rng.Column2 = _selection.Column2 Then Return
+            Dim e As New CellRangeEventArgs(_cells, rng)
+            RaiseEvent SelectionChanging(Me, e)
+            If e.Cancel Then Return
+            _selection = rng
+            Invalidate()
+            RaiseEvent SelectionChanged(Me, New CellRangeEventArgs(_cells, rng))
+        End Sub
+
+        Public Property SelectedIndex As Integer
+            Get
+                Return If(_selection.IsValid, _selection.Row, -1)
+            End Get
+            Set(value As Integer)
+                If value < 0 Then
+                    Selection = CellRange.Empty
+                Else
+                    Selection = New CellRange(value, Math.Max(0, _selection.Column))
+                End If
+            End Set
+        End Property
+
+        Public Property SelectedItem As Object
+            Get
+                Dim i = SelectedIndex
+                If i < 0 OrElse i >= Rows.Count Then Return Nothing
+                Return Rows(i).DataItem
+            End Get
+            Set(value As Object)
+                For i = 0 To Rows.Count - 1
+                    If Object.Equals(Rows(i).DataItem, value) Then
+                        SelectedIndex = i
+                        Return
+                    End If
+                Next
+                SelectedIndex = -1
+            End Set
+        End Property
+
+        ''' <summary>The rows and columns on screen; the stand-in shows every row.</summary>
+        Public ReadOnly Property ViewRange As CellRange
+            Get
+                Return New CellRange(0, 0, Rows.Count - 1, Columns.Count - 1)
+            End Get
+        End Property
+
+        Friend Function IsSelected(r As Integer, c As Integer) As Boolean
+            If Not _selection.IsValid Then Return False
+            Select Case SelectionMode
+                Case SelectionMode.None
+                    Return False
+                Case SelectionMode.Row, SelectionMode.RowRange, SelectionMode.ListBox
+                    Return r >= _selection.TopRow AndAlso r <= _selection.BottomRow
+                Case Else
+                    Return _selection.Contains(r, c)
+            End Select
+        End Function
+
+#End Region
+
+#Region "editing"
+
+        ''' <summary>Starts editing a cell: BeginningEdit (cancellable), then the editor, then PrepareCellForEdit.</summary>
+        Public Function StartEditing(row As Integer, column As Integer) As Boolean
+            If IsReadOnly OrElse Not AllowEditing Then Return False
+            If row < 0 OrElse row >= Rows.Count OrElse column < 0 OrElse column >= Columns.Count Then Return False
+            If Rows(row).IsReadOnly OrElse Columns(column).IsReadOnly Then Return False
+            FinishEditing(False)
+            Dim rng As New CellRange(row, column)
+            Dim e As New CellEditEventArgs(_cells, rng, Nothing)
+            RaiseEvent BeginningEdit(Me, e)
+            If e.Cancel Then Return False
+            _editRange = rng
+            _editor = CreateEditor(row, column)
+            RaiseEvent PrepareCellForEdit(Me, New CellEditEventArgs(_cells, rng, _editor))
+            ShowEditor()
+            Return True
+        End Function
+
+        Private Function CreateEditor(row As Integer, column As Integer) As Border
+            Dim col = Columns(column)
+            Dim bdr As New Border() With {.Background = Brushes.White, .BorderBrush = Brushes.SteelBlue, .BorderThickness = New Thickness(1)}
+            Dim value = Me.Item(row, column)
+            Dim cvc = TryCast(col.ValueConverter, ColumnValueConverter)
+            If cvc IsNot Nothing AndAlso cvc.Values.Count > 0 Then
+                Dim cb As New C1FlexComboBox() With {.IsEditable = Not cvc.Exclusive}
+                For Each v In cvc.Values
+                    cb.Items.Add(v)
+                Next
+                cb.Text = Global.C1.WPF.FlexGrid.Column.FormatValue(col, value)
+                bdr.Child = cb
+            ElseIf col.CellEditingTemplate IsNot Nothing AndAlso Rows(row).DataItem IsNot Nothing Then
+                Dim fe = TryCast(col.CellEditingTemplate.LoadContent(), FrameworkElement)
+                If fe IsNot Nothing Then fe.DataContext = Rows(row).DataItem
+                bdr.Child = fe
+            Else
+                Dim tb As New TextBox() With {.Text = If(value Is Nothing, "", value.ToString()), .BorderThickness = New Thickness(0)}
+                AddHandler tb.KeyDown, AddressOf OnEditorKeyDown
+                bdr.Child = tb
+            End If
+            AddHandler bdr.LostKeyboardFocus, AddressOf OnEditorLostFocus
+            Return bdr
+        End Function
+
+        Private Sub OnEditorKeyDown(sender As Object, e As KeyEventArgs)
+            If e.Key = Key.Enter Then
+                FinishEditing(False)
+                e.Handled = True
+            ElseIf e.Key = Key.Escape Then
+                FinishEditing(True)
+                e.Handled = True
+            End If
+        End Sub
+
+        Private Sub OnEditorLostFocus(sender As Object, e As KeyboardFocusChangedEventArgs)
+            If _editor IsNot Nothing AndAlso Not _editor.IsKeyboardFocusWithin Then FinishEditing(False)
+        End Sub
+
+        ''' <summary>Ends editing: CellEditEnding (cancellable), the value is written, then CellEditEnded.</summary>
+        Public Function FinishEditing(cancel As Boolean) As Boolean
+            If _editor Is Nothing Then Return True
+            Dim ed = _editor
+            Dim rng = _editRange
+            Dim e As New CellEditEventArgs(_cells, rng, ed) With {.CancelEdits = cancel}
+            RaiseEvent CellEditEnding(Me, e)
+            If e.Cancel Then Return False
+            _editor = Nothing
+            _editRange = CellRange.Empty
+            If Not e.CancelEdits Then
+                Dim col = Columns(rng.Column)
+                Dim tb = TryCast(ed.Child, TextBox)
+                Dim cb = TryCast(ed.Child, ComboBox)
+                Dim newValue As Object = Nothing
+                Dim has = True
+                If cb IsNot Nothing Then
+                    newValue = If(cb.SelectedItem, CObj(cb.Text))
+                ElseIf tb IsNot Nothing Then
+                    newValue = tb.Text
+                Else
+                    has = False
+                End If
+                If has Then
+                    If col.ValueConverter IsNot Nothing Then newValue = col.ValueConverter.ConvertBack(newValue, If(col.DataType, GetType(Object)), Nothing, Globalization.CultureInfo.CurrentCulture)
+                    Try
+                        Me.Item(rng.Row, rng.Column) = newValue
+                    Catch ex As FormatException
+                    Catch ex As InvalidCastException
+                    End Try
+                End If
+            End If
+            HideEditor(ed)
+            RaiseEvent CellEditEnded(Me, New CellEditEventArgs(_cells, rng, ed))
+            Return True
+        End Function
+
+        Public ReadOnly Property ActiveEditor As FrameworkElement
+            Get
+                Return _editor
+            End Get
+        End Property
+
+#End Region
+
+#Region "view (plain stand-in drawing)"
+
+        ''' <summary>Marks the view for a rebuild at the next layout pass.</summary>
+        Public Sub Invalidate()
+            _dirty = True
+            InvalidateMeasure()
+        End Sub
+
+        Public Sub Invalidate(rng As CellRange)
+            Invalidate()
+        End Sub
+
+        Protected Overrides ReadOnly Property VisualChildrenCount As Integer
+            Get
+                Return 1
+            End Get
+        End Property
+
+        Protected Overrides Function GetVisualChild(index As Integer) As Visual
+            Return _host
+        End Function
+
+        Protected Overrides Function MeasureOverride(constraint As Size) As Size
+            If _dirty Then Rebuild()
+            _host.Measure(constraint)
+            Return _host.DesiredSize
+        End Function
+
+        Protected Overrides Function ArrangeOverride(arrangeBounds As Size) As Size
+            _host.Arrange(New Rect(arrangeBounds))
+            Return arrangeBounds
+        End Function
+
+        ''' <summary>Refills the column header and cell panels; the cell panel's children sit at Grid.Row/Grid.Column = row/column index.</summary>
+        Private Sub Rebuild()
+            _dirty = False
+            _editorCell = Nothing
+            FillHeaders(_colHeaders, False)
+            FillCells(_cells, 0, Rows.Count - 1, False)
+            _colHeaders.Visibility = If((HeadersVisibility And HeadersVisibility.Column) <> 0, Visibility.Visible, Visibility.Collapsed)
+            _host.HorizontalScrollBarVisibility = If(Columns.Any(Function(c) c.Visible AndAlso c.Width.IsStar), ScrollBarVisibility.Disabled, ScrollBarVisibility.Auto)
+            If _editor IsNot Nothing AndAlso _editorCell IsNot Nothing Then
+                Dim p = TryCast(_editor.Parent, Panel)
+                If p IsNot Nothing Then p.Children.Remove(_editor)
+                System.Windows.Controls.Grid.SetRow(_editor, System.Windows.Controls.Grid.GetRow(_editorCell))
+                System.Windows.Controls.Grid.SetColumn(_editor, System.Windows.Controls.Grid.GetColumn(_editorCell))
+                _cells.Children.Add(_editor)
+                Dispatcher.BeginInvoke(Sub()
+                                           If _editor IsNot Nothing AndAlso _editor.Child IsNot Nothing Then _editor.Child.Focus()
+                                       End Sub)
+            End If
+        End Sub
+
+        Private Function VisibleColumns() As List(Of Integer)
+            Dim l As New List(Of Integer)
+            For c = 0 To Columns.Count - 1
+                If Columns(c).Visible Then l.Add(c)
+            Next
+            Return l
+        End Function
+
+        Private Sub AddColumnDefinitions(target As System.Windows.Controls.Grid, forPrint As Boolean)
+            target.ColumnDefinitions.Clear()
+            For c = 0 To Columns.Count - 1
+                Dim col = Columns(c)
+                Dim cd As New ColumnDefinition()
+                If Not col.Visible Then
+                    cd.Width = New GridLength(0)
+                Else
+                    Dim w = col.Width
+                    If w.IsStar AndAlso forPrint Then w = GridLength.Auto
+                    cd.Width = w
+                    If Not w.IsStar Then cd.SharedSizeGroup = "c" & c.ToString()
+                    If col.MinWidth > 0 Then cd.MinWidth = col.MinWidth
+                    If col.MaxWidth > 0 AndAlso Not Double.IsInfinity(col.MaxWidth) Then cd.MaxWidth = col.MaxWidth
+                End If
+                target.ColumnDefinitions.Add(cd)
+            Next
+        End Sub
+
+        Private Function HeaderText(hr As Integer, c As Integer) As String
+            Return Global.C1.WPF.FlexGrid.Column.FormatValue(Nothing, _colHeaders(hr, c))
+        End Function
+
+        Private Sub FillHeaders(target As System.Windows.Controls.Grid, forPrint As Boolean)
+            target.Children.Clear()
+            target.RowDefinitions.Clear()
+            AddColumnDefinitions(target, forPrint)
+            Dim merge = AllowMerging = AllowMerging.ColumnHeaders OrElse AllowMerging = AllowMerging.AllHeaders OrElse AllowMerging = AllowMerging.All
+            For hr = 0 To _colHeaders.Rows.Count - 1
+                Dim hrow = _colHeaders.Rows(hr)
+                If Not hrow.Visible Then
+                    target.RowDefinitions.Add(New RowDefinition() With {.Height = New GridLength(0)})
+                    Continue For
+                End If
+                target.RowDefinitions.Add(New RowDefinition() With {.Height = If(hrow.Height >= 0, New GridLength(hrow.Height), GridLength.Auto), .MinHeight = _colHeaders.Rows.DefaultSize})
+                Dim c = 0
+                While c < Columns.Count
+                    If Not Columns(c).Visible Then
+                        c += 1
+                        Continue While
+                    End If
+                    Dim span = 1
+                    If merge AndAlso hrow.AllowMerging Then
+                        Dim text = HeaderText(hr, c)
+                        While c + span < Columns.Count AndAlso Columns(c + span).Visible AndAlso HeaderText(hr, c + span) = text
+                            span += 1
+                        End While
+                    End If
+                    Dim bdr = CellFactory.CreateCell(Me, CellType.ColumnHeader, New CellRange(hr, c, hr, c + span - 1))
+                    bdr.SetValue(CellInfoProperty, New HitTestInfo(CellType.ColumnHeader, hr, c))
+                    If hrow.Background IsNot Nothing Then bdr.Background = hrow.Background
+                    System.Windows.Controls.Grid.SetRow(bdr, hr)
+                    System.Windows.Controls.Grid.SetColumn(bdr, c)
+                    System.Windows.Controls.Grid.SetColumnSpan(bdr, span)
+                    target.Children.Add(bdr)
+                    c += span
+                End While
+            Next
+        End Sub
+
+        Private Sub FillCells(target As System.Windows.Controls.Grid, r1 As Integer, r2 As Integer, forPrint As Boolean)
+            For Each old In target.Children.OfType(Of FrameworkElement)().ToList()
+                If old IsNot _editor Then CellFactory.DisposeCell(Me, CellType.Cell, old)
+            Next
+            target.Children.Clear()
+            target.RowDefinitions.Clear()
+            AddColumnDefinitions(target, forPrint)
+            For r = Math.Max(0, r1) To Math.Min(r2, Rows.Count - 1)
+                Dim row = Rows(r)
+                If Not row.Visible Then
+                    target.RowDefinitions.Add(New RowDefinition() With {.Height = New GridLength(0)})
+                    Continue For
+                End If
+                target.RowDefinitions.Add(New RowDefinition() With {.Height = New GridLength(Math.Max(row.ActualHeight, MinRowHeight))})
+                For c = 0 To Columns.Count - 1
+                    If Not Columns(c).Visible Then Continue For
+                    Dim bdr = CellFactory.CreateCell(Me, CellType.Cell, New CellRange(r, c))
+                    bdr.SetValue(CellInfoProperty, New HitTestInfo(CellType.Cell, r, c))
+                    System.Windows.Controls.Grid.SetRow(bdr, r - Math.Max(0, r1))
+                    System.Windows.Controls.Grid.SetColumn(bdr, c)
+                    If Not forPrint Then
+                        Dim rr = r, cc = c
+                        AddHandler bdr.MouseLeftButtonDown, Sub(s, e) OnCellMouseDown(rr, cc, e)
+                        If _editor IsNot Nothing AndAlso _editRange.Row = r AndAlso _editRange.Column = c Then _editorCell = bdr
+                    End If
+                    target.Children.Add(bdr)
+                Next
+            Next
+        End Sub
+
+        ''' <summary>A standalone copy of the column headers and the rows r1 to r2, for pages.</summary>
+        Private Function BuildPrintView(r1 As Integer, r2 As Integer) As StackPanel
+            Dim sp As New StackPanel() With {.Background = If(Background, Brushes.White), .HorizontalAlignment = HorizontalAlignment.Left, .VerticalAlignment = VerticalAlignment.Top}
+            System.Windows.Controls.Grid.SetIsSharedSizeScope(sp, True)
+            If (HeadersVisibility And HeadersVisibility.Column) <> 0 Then
+                Dim h As New System.Windows.Controls.Grid()
+                FillHeaders(h, True)
+                sp.Children.Add(h)
+            End If
+            Dim g As New System.Windows.Controls.Grid()
+            FillCells(g, r1, r2, True)
+            sp.Children.Add(g)
+            Return sp
+        End Function
+
+        Private Shared ReadOnly CellInfoProperty As DependencyProperty = DependencyProperty.RegisterAttached("CellInfo", GetType(Object), GetType(C1FlexGrid))
+
+        ''' <summary>The cell under a point (relative to the grid); Row and Column are -1 outside the cells.</summary>
+        Public Function HitTest(pt As Point) As HitTestInfo
+            Dim hit = TryCast(InputHitTest(pt), DependencyObject)
+            While hit IsNot Nothing
+                Dim info = TryCast(hit.ReadLocalValue(CellInfoProperty), HitTestInfo)
+                If info IsNot Nothing Then Return info
+                hit = If(TypeOf hit Is Visual, VisualTreeHelper.GetParent(hit), LogicalTreeHelper.GetParent(hit))
+            End While
+            Return New HitTestInfo(CellType.None, -1, -1)
+        End Function
+
+        Private Sub OnCellMouseDown(r As Integer, c As Integer, e As MouseButtonEventArgs)
+            Focus()
+            If e.ClickCount >= 2 Then
+                StartEditing(r, c)
+            ElseIf SelectionMode <> SelectionMode.None Then
+                [Select](r, c)
+            End If
+        End Sub
+
+        Private Sub ShowEditor()
+            Invalidate()
+        End Sub
+
+        Private Sub HideEditor(ed As Border)
+            Dim p = TryCast(ed.Parent, Panel)
+            If p IsNot Nothing Then p.Children.Remove(ed)
+            Invalidate()
+        End Sub
+
+        ''' <summary>
+        ''' The grid split into page visuals of the given size: whole rows per page, the column headers
+        ''' repeated on each. ActualSize keeps the natural size; the other modes are scaled by the caller.
+        ''' </summary>
+        Public Function GetPageImages(scaleMode As ScaleMode, pageSize As Size, maxPages As Integer) As List(Of FrameworkElement)
+            Dim pages As New List(Of FrameworkElement)
+            Dim probe = BuildPrintView(0, -1)
+            probe.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
+            Dim headerHeight = probe.DesiredSize.Height
+            Dim all = BuildPrintView(0, Rows.Count - 1)
+            all.Measure(New Size(Double.PositiveInfinity, Double.PositiveInfinity))
+            Dim scale = 1.0
+            If scaleMode <> ScaleMode.ActualSize AndAlso all.DesiredSize.Width > pageSize.Width Then scale = pageSize.Width / all.DesiredSize.Width
+            Dim avail = pageSize.Height / scale - headerHeight
+            If scaleMode = ScaleMode.SinglePage Then avail = Double.PositiveInfinity
+            Dim start = 0
+            While start < Rows.Count AndAlso (maxPages <= 0 OrElse pages.Count < maxPages)
+                Dim h = 0.0
+                Dim last = start
+                For r = start To Rows.Count - 1
+                    If Rows(r).Visible Then
+                        Dim rh = Math.Max(Rows(r).ActualHeight, MinRowHeight)
+                        If h + rh > avail AndAlso r > start Then Exit For
+                        h += rh
+                    End If
+                    last = r
+                Next
+                pages.Add(BuildPrintView(start, last))
+                start = last + 1
+            End While
+            If pages.Count = 0 Then pages.Add(probe)
+            Return pages
+        End Function
+
+        ''' <summary>Prints the page visuals to the given queue (or through the print dialog when none is set).</summary>
+        Public Sub Print(pp As PrintParameters)
+            If pp Is Nothing Then pp = New PrintParameters()
+            Dim queue = pp.PrintQueue
+            Dim ticket = pp.PrintTicket
+            Dim pageSize As New Size(816, 1056)
+            If queue Is Nothing Then
+                Dim dlg As New PrintDialog()
+                If dlg.ShowDialog() <> True Then Return
+                queue = dlg.PrintQueue
+                ticket = dlg.PrintTicket
+                pageSize = New Size(dlg.PrintableAreaWidth, dlg.PrintableAreaHeight)
+            ElseIf ticket IsNot Nothing AndAlso ticket.PageMediaSize IsNot Nothing AndAlso ticket.PageMediaSize.Width.HasValue Then
+                pageSize = New Size(ticket.PageMediaSize.Width.Value, ticket.PageMediaSize.Height.Value)
+                If ticket.PageOrientation = System.Printing.PageOrientation.Landscape Then pageSize = New Size(pageSize.Height, pageSize.Width)
+            End If
+            Dim m = pp.Margin
+            Dim content As New Size(Math.Max(1, pageSize.Width - m.Left - m.Right), Math.Max(1, pageSize.Height - m.Top - m.Bottom))
+            Dim doc As New System.Windows.Documents.FixedDocument()
+            For Each img In GetPageImages(pp.ScaleMode, content, pp.MaxPages)
+                Dim fp As New System.Windows.Documents.FixedPage() With {.Width = pageSize.Width, .Height = pageSize.Height}
+                Dim vb As New Viewbox() With {.Child = img, .Stretch = If(pp.ScaleMode = ScaleMode.ActualSize, Stretch.None, Stretch.Uniform), .Width = content.Width, .Height = content.Height, .VerticalAlignment = VerticalAlignment.Top}
+                System.Windows.Documents.FixedPage.SetLeft(vb, m.Left)
+                System.Windows.Documents.FixedPage.SetTop(vb, m.Top)
+                fp.Children.Add(vb)
+                Dim pc As New System.Windows.Documents.PageContent()
+                DirectCast(pc, System.Windows.Markup.IAddChild).AddChild(fp)
+                doc.Pages.Add(pc)
+            Next
+            Dim writer = System.Printing.PrintQueue.CreateXpsDocumentWriter(queue)
+            If ticket IsNot Nothing Then
+                writer.Write(doc, ticket)
+            Else
+                writer.Write(doc)
+            End If
+        End Sub
+
+#End Region
+
+#Region "export"
+
+        ''' <summary>Writes the grid as CSV, tab-separated text or an HTML table (which Excel opens).</summary>
+        Public Sub Save(s As Stream, format As FileFormat, options As SaveOptions)
+            Dim w As New StreamWriter(s, New Text.UTF8Encoding(True))
+            Dim currentView = (options And (SaveOptions.CurrentView Or SaveOptions.VisibleOnly)) <> 0
+            Dim cols = If(currentView, VisibleColumns(), Enumerable.Range(0, Columns.Count).ToList())
+            Dim lines As New List(Of List(Of String))
+            Dim header As New List(Of String)
+            For Each c In cols
+                header.Add(Column.FormatValue(Nothing, _colHeaders(_colHeaders.Rows.Count - 1, c)))
+            Next
+            lines.Add(header)
+            For r = 0 To Rows.Count - 1
+                If currentView AndAlso Not Rows(r).Visible Then Continue For
+                Dim l As New List(Of String)
+                For Each c In cols
+                    l.Add(Rows(r).GetDataFormatted(Columns(c)))
+                Next
+                lines.Add(l)
+            Next
+            Select Case format
+                Case FileFormat.Csv
+                    For Each l In lines
+                        w.WriteLine(String.Join(",", l.Select(Function(v) CsvField(v))))
+                    Next
+                Case FileFormat.Text
+                    For Each l In lines
+                        w.WriteLine(String.Join(vbTab, l))
+                    Next
+                Case Else
+                    w.WriteLine("<html><head><meta charset=""utf-8""></head><body><table border=""1"">")
+                    For i = 0 To lines.Count - 1
+                        Dim tag = If(i = 0, "th", "td")
+                        w.WriteLine("<tr>" & String.Concat(lines(i).Select(Function(v) "<" & tag & ">" & Net.WebUtility.HtmlEncode(v) & "</" & tag & ">")) & "</tr>")
+                    Next
+                    w.WriteLine("</table></body></html>")
+            End Select
+            w.Flush()
+            s.Flush()
+        End Sub
+
+        Public Sub Save(fileName As String, format As FileFormat, options As SaveOptions)
+            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
+                Save(fs, format, options)
+            End Using
+        End Sub
+
+        Public Sub Save(fileName As String, format As FileFormat)
+            Save(fileName, format, SaveOptions.None)
+        End Sub
+
+        Private Shared Function CsvField(v As String) As String
+            If v Is Nothing Then Return ""
+            If v.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then Return """" & v.Replace("""", """""") & """"
+            Return v
+        End Function
+
+#End Region
+
+    End Class
+
+End Namespace

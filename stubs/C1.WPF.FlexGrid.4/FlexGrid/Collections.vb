@@ -1,0 +1,234 @@
+' Stand-in for the ComponentOne FlexGrid for WPF: RowCollection, ColumnCollection and GridPanel
+' (the cells, column headers and row headers, each a block of rows and columns).
+Imports System.Collections.ObjectModel
+
+Namespace C1.WPF.FlexGrid
+
+    Public Class RowCollection
+        Inherits Collection(Of Row)
+
+        Private ReadOnly _panel As GridPanel
+
+        Friend Sub New(panel As GridPanel)
+            _panel = panel
+        End Sub
+
+        ''' <summary>Default row height in pixels.</summary>
+        Public Property DefaultSize As Double = 24
+        Public Property MinSize As Double
+        Public Property MaxSize As Double = Double.PositiveInfinity
+        Public Property Frozen As Integer
+
+        Protected Overrides Sub InsertItem(index As Integer, item As Row)
+            Attach(item)
+            MyBase.InsertItem(index, item)
+            Changed(TypeOf item Is GroupRow)
+        End Sub
+
+        Protected Overrides Sub SetItem(index As Integer, item As Row)
+            Detach(Me.Item(index))
+            Attach(item)
+            MyBase.SetItem(index, item)
+            Changed(True)
+        End Sub
+
+        Protected Overrides Sub RemoveItem(index As Integer)
+            Dim r = Me.Item(index)
+            MyBase.RemoveItem(index)
+            Detach(r)
+            Changed(True)
+        End Sub
+
+        Protected Overrides Sub ClearItems()
+            For Each r In Me
+                Detach(r)
+            Next
+            MyBase.ClearItems()
+            Changed(False)
+        End Sub
+
+        Private Sub Attach(r As Row)
+            r._panel = _panel
+            r._grid = _panel.Grid
+        End Sub
+
+        Private Sub Detach(r As Row)
+            r._panel = Nothing
+            r._grid = Nothing
+            r._collapsed = False
+        End Sub
+
+        Private Sub Changed(groups As Boolean)
+            If groups Then UpdateCollapsed()
+            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+        End Sub
+
+        ''' <summary>Hides the rows that lie under a collapsed group row.</summary>
+        Friend Sub UpdateCollapsed()
+            Dim open As New List(Of GroupRow)
+            For Each r In Me
+                Dim g = TryCast(r, GroupRow)
+                If g IsNot Nothing Then
+                    While open.Count > 0 AndAlso open(open.Count - 1).Level >= g.Level
+                        open.RemoveAt(open.Count - 1)
+                    End While
+                End If
+                r._collapsed = open.Any(Function(o) o.IsCollapsed)
+                If g IsNot Nothing Then open.Add(g)
+            Next
+        End Sub
+    End Class
+
+    Public Class ColumnCollection
+        Inherits Collection(Of Column)
+
+        Private ReadOnly _panel As GridPanel
+
+        Friend Sub New(panel As GridPanel)
+            _panel = panel
+        End Sub
+
+        ''' <summary>Default column width in pixels.</summary>
+        Public Property DefaultSize As Double = 100
+        Public Property MinSize As Double
+        Public Property MaxSize As Double = Double.PositiveInfinity
+        Public Property Frozen As Integer
+
+        ''' <summary>The column whose ColumnName (else Name) is the given name; Nothing if none.</summary>
+        Default Public Overloads ReadOnly Property Item(name As String) As Column
+            Get
+                Dim i = IndexOf(name)
+                If i < 0 Then Return Nothing
+                Return Me.Item(i)
+            End Get
+        End Property
+
+        Public Overloads Function IndexOf(name As String) As Integer
+            For i = 0 To Count - 1
+                If String.Equals(Me.Item(i).ColumnName, name, StringComparison.Ordinal) Then Return i
+            Next
+            For i = 0 To Count - 1
+                If String.Equals(Me.Item(i).ColumnName, name, StringComparison.OrdinalIgnoreCase) OrElse
+                   String.Equals(Me.Item(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return i
+            Next
+            Return -1
+        End Function
+
+        Public Overloads Function Contains(name As String) As Boolean
+            Return IndexOf(name) >= 0
+        End Function
+
+        Protected Overrides Sub InsertItem(index As Integer, item As Column)
+            item._panel = _panel
+            item._grid = _panel.Grid
+            MyBase.InsertItem(index, item)
+            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+        End Sub
+
+        Protected Overrides Sub SetItem(index As Integer, item As Column)
+            item._panel = _panel
+            item._grid = _panel.Grid
+            MyBase.SetItem(index, item)
+            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+        End Sub
+
+        Protected Overrides Sub RemoveItem(index As Integer)
+            Me.Item(index)._panel = Nothing
+            Me.Item(index)._grid = Nothing
+            MyBase.RemoveItem(index)
+            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+        End Sub
+
+        Protected Overrides Sub ClearItems()
+            For Each c In Me
+                c._panel = Nothing
+                c._grid = Nothing
+            Next
+            MyBase.ClearItems()
+            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' One block of the grid: the cells (the grid's own Rows and Columns), the column headers (own rows,
+    ''' the grid's columns) or the row headers (the grid's rows, own columns).
+    ''' </summary>
+    Public Class GridPanel
+        Inherits System.Windows.Controls.Grid
+
+        Private ReadOnly _grid As C1FlexGrid
+        Private ReadOnly _cellType As CellType
+        Private _rows As RowCollection
+        Private _columns As ColumnCollection
+
+        Friend Sub New(grid As C1FlexGrid, cellType As CellType, rows As RowCollection, columns As ColumnCollection)
+            _grid = grid
+            _cellType = cellType
+            _rows = If(rows, New RowCollection(Me))
+            _columns = If(columns, New ColumnCollection(Me))
+        End Sub
+
+        Friend Sub SetCollections(rows As RowCollection, columns As ColumnCollection)
+            If rows IsNot Nothing Then _rows = rows
+            If columns IsNot Nothing Then _columns = columns
+        End Sub
+
+        Public ReadOnly Property Grid As C1FlexGrid
+            Get
+                Return _grid
+            End Get
+        End Property
+
+        Public ReadOnly Property CellType As CellType
+            Get
+                Return _cellType
+            End Get
+        End Property
+
+        Public ReadOnly Property Rows As RowCollection
+            Get
+                Return _rows
+            End Get
+        End Property
+
+        Public ReadOnly Property Columns As ColumnCollection
+            Get
+                Return _columns
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Cell value. In the column headers, a header row without its own value shows the column's
+        ''' Header (the last header row); setting that row also sets the Header.
+        ''' </summary>
+        Default Public Property Item(row As Integer, column As Integer) As Object
+            Get
+                If _cellType = CellType.ColumnHeader Then
+                    Dim v = _rows(row).Item(column)
+                    If v Is Nothing AndAlso row = _rows.Count - 1 AndAlso column < _columns.Count Then
+                        Dim c = _columns(column)
+                        Return If(c.Header, c.ColumnName)
+                    End If
+                    Return v
+                End If
+                Return _rows(row).Item(column)
+            End Get
+            Set(value As Object)
+                _rows(row).Item(column) = value
+                If _cellType = CellType.ColumnHeader AndAlso row = _rows.Count - 1 AndAlso column < _columns.Count Then
+                    _columns(column).Header = value
+                End If
+            End Set
+        End Property
+
+        Default Public Property Item(row As Integer, columnName As String) As Object
+            Get
+                Return Me.Item(row, _columns.IndexOf(columnName))
+            End Get
+            Set(value As Object)
+                Me.Item(row, _columns.IndexOf(columnName)) = value
+            End Set
+        End Property
+    End Class
+
+End Namespace

@@ -1,0 +1,103 @@
+' Stand-in for the ComponentOne FlexGrid for WPF: the arguments of the grid's selection and editing events.
+Imports System.ComponentModel
+
+Namespace C1.WPF.FlexGrid
+
+    Public Class CellRangeEventArgs
+        Inherits CancelEventArgs
+
+        Private ReadOnly _panel As GridPanel
+        Private ReadOnly _range As CellRange
+
+        Public Sub New(panel As GridPanel, rng As CellRange)
+            _panel = panel
+            _range = rng
+        End Sub
+
+        Public ReadOnly Property Panel As GridPanel
+            Get
+                Return _panel
+            End Get
+        End Property
+
+        Public ReadOnly Property CellRange As CellRange
+            Get
+                Return _range
+            End Get
+        End Property
+
+        Public ReadOnly Property Row As Integer
+            Get
+                Return _range.Row
+            End Get
+        End Property
+
+        Public ReadOnly Property Column As Integer
+            Get
+                Return _range.Column
+            End Get
+        End Property
+    End Class
+
+    Public Class CellEditEventArgs
+        Inherits CellRangeEventArgs
+
+        Private ReadOnly _editor As FrameworkElement
+
+        Public Sub New(panel As GridPanel, rng As CellRange, editor As FrameworkElement)
+            MyBase.New(panel, rng)
+            _editor = editor
+        End Sub
+
+        ''' <summary>The element that hosts the editor (a Border whose Child is the editing control).</summary>
+        Public ReadOnly Property Editor As FrameworkElement
+            Get
+                Return _editor
+            End Get
+        End Property
+
+        ''' <summary>True when the edit is being cancelled (Escape) rather than committed.</summary>
+        Public Property CancelEdits As Boolean
+    End Class
+
+End Namespace
+
+Namespace C1.WPF.FlexGrid
+
+    ''' <summary>What lies under a point of the grid (C1FlexGrid.HitTest).</summary>
+    Public Class HitTestInfo
+        Private ReadOnly _cellType As CellType
+        Private ReadOnly _row, _column As Integer
+
+        Friend Sub New(cellType As CellType, row As Integer, column As Integer)
+            _cellType = cellType
+            _row = row
+            _column = column
+        End Sub
+
+        Public ReadOnly Property CellType As CellType
+            Get
+                Return _cellType
+            End Get
+        End Property
+
+        Public ReadOnly Property Row As Integer
+            Get
+                Return _row
+            End Get
+        End Property
+
+        Public ReadOnly Property Column As Integer
+            Get
+                Return _column
+            End Get
+        End Property
+
+        Public ReadOnly Property CellRange As CellRange
+            Get
+                Return New CellRange(_row, _column)
+            End Get
+        End Property
+    End Class
+
+End Namespace

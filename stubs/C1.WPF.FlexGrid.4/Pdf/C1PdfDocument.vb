@@ -1,0 +1,150 @@
+' Stand-in for the ComponentOne PDF library for WPF (C1.WPF.Pdf): a document of pages onto which WPF
+' elements are drawn; each element is rendered to a bitmap and the document is written with PDFsharp.
+Imports System.IO
+Imports System.Windows.Media.Imaging
+Imports PdfSharp.Drawing
+Imports PdfSharp.Pdf
+
+Namespace C1.WPF.Pdf
+
+    Public Enum PaperKind
+        Letter
+        Legal
+        A3
+        A4
+        A5
+    End Enum
+
+    Public Enum CompressionLevel
+        NoCompression
+        BestSpeed
+        DefaultCompression
+        BestCompression
+    End Enum
+
+    Public Class C1PdfDocument
+
+        Private Class Placed
+            Public Png As Byte()
+            Public Bounds As Rect
+        End Class
+
+        ''' <summary>Bitmaps are rendered at this many dots per inch (1 point = 1/72 inch).</summary>
+        Private Const RenderDpi As Double = 192
+        Private ReadOnly _pages As New List(Of List(Of Placed))
+        Private _paper As PaperKind
+        Private _landscape As Boolean
+
+        Public Sub New()
+            Me.New(PaperKind.Letter, False)
+        End Sub
+
+        Public Sub New(paperKind As PaperKind, landscape As Boolean)
+            _paper = paperKind
+            _landscape = landscape
+            _pages.Add(New List(Of Placed))
+        End Sub
+
+        Public Property Landscape As Boolean
+            Get
+                Return _landscape
+            End Get
+            Set(value As Boolean)
+                _landscape = value
+            End Set
+        End Property
+
+        Public Property PaperKind As PaperKind
+            Get
+                Return _paper
+            End Get
+            Set(value As PaperKind)
+                _paper = value
+            End Set
+        End Property
+
+        Public Property Compression As CompressionLevel = CompressionLevel.DefaultCompression
+
+        ''' <summary>The page area in points, origin at the top left.</summary>
+        Public ReadOnly Property PageRectangle As Rect
+            Get
+                Dim w, h As Double
+                Select Case _paper
+                    Case PaperKind.Legal : w = 612 : h = 1008
+                    Case PaperKind.A3 : w = 842 : h = 1191
+                    Case PaperKind.A4 : w = 595 : h = 842
+                    Case PaperKind.A5 : w = 420 : h = 595
+                    Case Else : w = 612 : h = 792
+                End Select
+                If _landscape Then Return New Rect(0, 0, h, w)
+                Return New Rect(0, 0, w, h)
+            End Get
+        End Property
+
+        ''' <summary>Zero-based index of the page being drawn.</summary>
+        Public ReadOnly Property CurrentPage As Integer
+            Get
+                Return _pages.Count - 1
+            End Get
+        End Property
+
+        Public Sub NewPage()
+            _pages.Add(New List(Of Placed))
+        End Sub
+
+        ''' <summary>Draws a laid-out element into the given rectangle of the current page.</summary>
+        Public Sub DrawElement(element As UIElement, rc As Rect)
+            Dim size = element.RenderSize
+            If size.Width <= 0 OrElse size.Height <= 0 Then size = rc.Size
+            Dim scale = RenderDpi / 96.0
+            Dim pw = Math.Max(1, CInt(Math.Ceiling(size.Width * scale)))
+            Dim ph = Math.Max(1, CInt(Math.Ceiling(size.Height * scale)))
+            Dim dv As New DrawingVisual()
+            Using dc = dv.RenderOpen()
+                dc.DrawRectangle(Brushes.White, Nothing, New Rect(size))
+                dc.DrawRectangle(New VisualBrush(element) With {.Stretch = Stretch.None, .AlignmentX = AlignmentX.Left, .AlignmentY = AlignmentY.Top}, Nothing, New Rect(size))
+            End Using
+            Dim bmp As New RenderTargetBitmap(pw, ph, RenderDpi, RenderDpi, PixelFormats.Pbgra32)
+            bmp.Render(dv)
+            Dim enc As New PngBitmapEncoder()
+            enc.Frames.Add(BitmapFrame.Create(bmp))
+            Using ms As New MemoryStream()
+                enc.Save(ms)
+                _pages(_pages.Count - 1).Add(New Placed() With {.Png = ms.ToArray(), .Bounds = rc})
+            End Using
+        End Sub
+
+        ''' <summary>Writes the document as PDF to the stream (left open).</summary>
+        Public Sub Save(stream As Stream)
+            Dim rc = PageRectangle
+            Dim streams As New List(Of MemoryStream)
+            Using doc As New PdfDocument()
+                doc.Options.CompressContentStreams = Compression <> CompressionLevel.NoCompression
+                doc.Options.NoCompression = Compression = CompressionLevel.NoCompression
+                For Each items In _pages
+                    Dim page = doc.AddPage()
+                    page.Width = XUnit.FromPoint(rc.Width)
+                    page.Height = XUnit.FromPoint(rc.Height)
+                    Using gfx = XGraphics.FromPdfPage(page)
+                        For Each it In items
+                            Dim ms As New MemoryStream(it.Png)
+                            streams.Add(ms)
+                            gfx.DrawImage(XImage.FromStream(ms), it.Bounds.X, it.Bounds.Y, it.Bounds.Width, it.Bounds.Height)
+                        Next
+                    End Using
+                Next
+                doc.Save(stream, False)
+            End Using
+            For Each s In streams
+                s.Dispose()
+            Next
+        End Sub
+
+        Public Sub Save(fileName As String)
+            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
+                Save(fs)
+            End Using
+        End Sub
+    End Class
+
+End Namespace

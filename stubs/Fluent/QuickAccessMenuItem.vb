@@ -1,0 +1,43 @@
+' Stand-in for Fluent.QuickAccessMenuItem: an entry of the quick access toolbar; its Target (the control it
+' puts on the toolbar) is shown while IsChecked is True.
+Imports System.Windows
+Imports System.Windows.Controls
+Imports System.Windows.Markup
+
+Namespace Fluent
+    <ContentProperty("Target")>
+    Public Class QuickAccessMenuItem
+        Inherits MenuItem
+
+        Public Shared ReadOnly TargetProperty As DependencyProperty =
+            DependencyProperty.Register("Target", GetType(Control), GetType(QuickAccessMenuItem),
+                                        New PropertyMetadata(Nothing, AddressOf OnTargetChanged))
+
+        Public Sub New()
+            Visibility = Visibility.Collapsed
+        End Sub
+
+        Public Property Target As Control
+            Get
+                Return CType(GetValue(TargetProperty), Control)
+            End Get
+            Set(value As Control)
+                SetValue(TargetProperty, value)
+            End Set
+        End Property
+
+        Private Shared Sub OnTargetChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
+            CType(d, QuickAccessMenuItem).Header = e.NewValue
+        End Sub
+
+        Protected Overrides Sub OnChecked(e As RoutedEventArgs)
+            MyBase.OnChecked(e)
+            Visibility = Visibility.Visible
+        End Sub
+
+        Protected Overrides Sub OnUnchecked(e As RoutedEventArgs)
+            MyBase.OnUnchecked(e)
+            Visibility = Visibility.Collapsed
+        End Sub
+    End Class
+End Namespace
