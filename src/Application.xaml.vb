@@ -2,6 +2,13 @@ Imports System.IO
 
 Class Application
 
+    ''' <summary>The program's assembly information, as My.Application.Info gives it.</summary>
+    Friend ReadOnly Property Info As ApplicationServices.AssemblyInfo
+        Get
+            Return New ApplicationServices.AssemblyInfo(GetType(Application).Assembly)
+        End Get
+    End Property
+
     ''' <summary>
     ''' The program's start: paths, settings, tables, the licence text, the licence, the splash
     ''' window, the lists and archive options, then the main window. MainWindow_Closing shuts the

@@ -24,17 +24,8 @@ Partial Public Class ucAPE
     ''' enforces no one-of-N choice. The same holds for optOggetto1 to optOggetto3 and
     ''' optMotivazione1 to optMotivazione6.
     ''' </summary>
-    Friend WithEvents optResidenziale As CheckBox
-    Friend WithEvents optNonResidenziale As CheckBox
     Friend WithEvents cmbProprieta As ComboBox
     Friend WithEvents lblDestUso As TextBlock
-    Friend WithEvents optOggetto1 As CheckBox
-    Friend WithEvents optOggetto2 As CheckBox
-    Friend WithEvents optMotivazione1 As CheckBox
-    Friend WithEvents optMotivazione2 As CheckBox
-    Friend WithEvents optMotivazione3 As CheckBox
-    Friend WithEvents optMotivazione4 As CheckBox
-    Friend WithEvents optMotivazione5 As CheckBox
     Friend WithEvents imgFoto As Image
     Friend WithEvents lblRegione As Label
     Friend WithEvents lblComune As Label

@@ -103,8 +103,8 @@ Module mAltro
     Public Sub CaricaMaterialiInClasse()
 
 
-        xmlRetino.LoadXmlFile("C:\ProgramData\Aldenex\IXDEZAnet\Tabelle\RetinoMateriali.xml")
-        xmlMateriali.LoadXmlFile("C:\ProgramData\Aldenex\IXDEZAnet\Tabelle\materiali.xml")
+        xmlRetino.LoadXmlFile(tablesPath & "RetinoMateriali.xml")
+        xmlMateriali.LoadXmlFile(tablesPath & "materiali.xml")
 
 
         ' Option Compare Text makes this test case-insensitive, so "false" and "False" both give

@@ -412,7 +412,7 @@ Fine:
         Dim latmin As Single, longmin As Single, latmax As Single, longmax As Single, pLong As Single, pLat As Single
         Dim S As String
         Dim xnCord As Xml = New Xml
-        xnCord.LoadXml(PercorsoTabelle & "\coordinate.xml")
+        xnCord.LoadXmlFile(PercorsoTabelle & "\coordinate.xml")
         Dim xnvoce As Xml
         ' Exit Function returns False here, so a missing province code stops the calculation.
         If xn.FindChild("Sigla") Is Nothing Then

@@ -92,6 +92,7 @@ Module mFunctionXml
     ''' vparam may be a pipe-separated path such as "Dati_Generali|Destinazione_Uso|Codice". Returns
     ''' Nothing, not "", when the start node or the path is missing.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function XMLValueFromPath(ByRef xmlPartenza As Xml, vparam As String) As String
         Dim xbufR As Xml
 

@@ -742,6 +742,15 @@ Partial Module mRiscaldamentoAcs
                                   ByRef Qlpp() As Double, ByRef Qrhpp() As Double, ByRef Qauxpp() As Double, ByRef Qauxrhpp() As Double)
         Dim x As Chilkat.Xml = XMLPointerToPath(xmlRA, "Circuito_Primario|Sottosistema")
         Dim Ql(11), Qrh(11), Qaux(11) As Double
+        ' la pompa di un circuito indicato come Circuito_Generazione di un generatore è già
+        ' contata negli ausiliari di quel generatore
+        Dim circuitiGeneratori As New List(Of String)
+        Dim xg As Chilkat.Xml = XMLPointerToPath(xmlRA, "Generazione|Sottosistema")
+        Do Until xg Is Nothing
+            Dim nomeCircuito As String = XMLValueFromPath(xg, "Circuito_Generazione")
+            If nomeCircuito <> "" AndAlso nomeCircuito <> "(assente)" Then circuitiGeneratori.Add(nomeCircuito)
+            xg = xg.NextSibling
+        Loop
         Dim ore() As Double
         Dim quota As Double
         Do Until x Is Nothing
@@ -754,7 +763,10 @@ Partial Module mRiscaldamentoAcs
                 If LoadNum(XMLValueFromPath(x, "Collegamento_Serbatoio_Generatore|Codice")) > 1 Then
                     wPerditeTubazioni(x, Tacqua, Tint, Pn, Qcarico, ore, oreH, Ql, Qrh)
                 End If
-                wAusiliariPompa(XMLPointerToPath(x, "Ausiliari|Ad_Acqua"), Qcarico, Pn, ore, Qaux)
+                Qaux = New Double(11) {}
+                If Not circuitiGeneratori.Contains(XMLValueFromPath(x, "Descrizione")) Then
+                    wAusiliariPompa(XMLPointerToPath(x, "Ausiliari|Ad_Acqua"), Qcarico, Pn, ore, Qaux)
+                End If
                 For m As Integer = 0 To 11
                     quota = 1
                     If uso = 3 AndAlso oreH(m) > 0 AndAlso rapp.Ph(m) + rapp.Pw(m) > 0 Then

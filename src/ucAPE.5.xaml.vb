@@ -6,10 +6,7 @@ Imports System.Windows.Media
 Partial Public Class ucAPE
     Inherits System.Windows.Controls.UserControl
 
-    Friend WithEvents optOggetto3 As System.Windows.Controls.CheckBox
     Friend WithEvents txtNumUnita As Xceed.Wpf.Toolkit.IntegerUpDown
-    Friend WithEvents optMotivazione6 As System.Windows.Controls.CheckBox
-    Friend WithEvents txtAltro As System.Windows.Controls.TextBox
     Friend WithEvents txtIndirizzo As System.Windows.Controls.TextBox
     Friend WithEvents txtPiano As System.Windows.Controls.TextBox
     Friend WithEvents txtInterno As System.Windows.Controls.TextBox

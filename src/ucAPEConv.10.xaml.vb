@@ -17,21 +17,6 @@ Imports System.Windows.Media.Effects
 Partial Public Class ucAPEConv
     Inherits System.Windows.Controls.UserControl
 
-    ''' <summary>
-    ''' Set before LoadComponent runs, so any later or re-entrant call to InitializeComponent
-    ''' returns without loading the XAML again.
-    ''' </summary>
-    Private _contentLoaded As Boolean
-
-    <System.Diagnostics.DebuggerNonUserCode()>
-    <System.CodeDom.Compiler.GeneratedCode("PresentationBuildTasks", "4.0.0.0")>
-    Public Sub InitializeComponent()
-        If Me._contentLoaded Then
-            Return
-        End If
-        Me._contentLoaded = True
-        System.Windows.Application.LoadComponent(DirectCast(Me, System.Windows.Controls.UserControl), New System.Uri("/IXDEZA;component/ucapeconv.xaml", System.UriKind.Relative))
-    End Sub
     Friend WithEvents lblEPRenT As System.Windows.Controls.Label
     Friend WithEvents lblEPnRenT As System.Windows.Controls.Label
     Friend WithEvents txtInfo As System.Windows.Controls.TextBox

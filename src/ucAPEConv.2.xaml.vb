@@ -9,12 +9,6 @@ Partial Public Class ucAPEConv
     Friend WithEvents cmbTipoCatasto As ComboBox
     Friend WithEvents cmbTipoCatastoCat1 As ComboBox
     Friend WithEvents cmbTipoCatastoCat2 As ComboBox
-    Friend WithEvents cmbFontiUm1 As ComboBox
-    Friend WithEvents cmbFontiUm2 As ComboBox
-    Friend WithEvents cmbFontiUm3 As ComboBox
-    Friend WithEvents cmbFontiUm4 As ComboBox
-    Friend WithEvents cmbFontiUm5 As ComboBox
-    Friend WithEvents cmbFontiUm6 As ComboBox
     Friend WithEvents cmbFontiUm7 As ComboBox
     Friend WithEvents cmbFontiUm8 As ComboBox
     Friend WithEvents cmbFontiUm9 As ComboBox
@@ -22,18 +16,6 @@ Partial Public Class ucAPEConv
     Friend WithEvents cmbFontiUm11 As ComboBox
     Friend WithEvents cmbFontiUm12 As ComboBox
     Friend WithEvents cmbFontiUm13 As ComboBox
-    Friend WithEvents cmbTipoImp6 As ComboBox
-    Friend WithEvents cmbVettore6 As ComboBox
-    Friend WithEvents cmbTipoImp7 As ComboBox
-    Friend WithEvents cmbVettore7 As ComboBox
-    Friend WithEvents cmbTipoImp8 As ComboBox
-    Friend WithEvents cmbVettore8 As ComboBox
-    Friend WithEvents cmbTipoImp9 As ComboBox
-    Friend WithEvents cmbVettore9 As ComboBox
-    Friend WithEvents cmbTipoImp10 As ComboBox
-    Friend WithEvents cmbVettore10 As ComboBox
-    Friend WithEvents cmbTipoImp11 As ComboBox
-    Friend WithEvents cmbVettore11 As ComboBox
     Friend WithEvents cmbTipoImp12 As ComboBox
     Friend WithEvents cmbVettore12 As ComboBox
     Friend WithEvents cmbSopralluoghi As ComboBox

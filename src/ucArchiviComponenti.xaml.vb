@@ -31,7 +31,7 @@ Public Class ucArchiviComponenti
             nomeXml = "Abaco11552.xml"
             destXml = tablesPath
             xmlAbaco11552.Clear()
-            xmlAbaco11552.LoadXml(destXml & nomeXml)
+            xmlAbaco11552.LoadXmlFile(destXml & nomeXml)
             xmlAbaco11552.UnzipTree()
             labTitolo.Content = "Archivio Base"
             labOpachi.Content = "Opachi (UNI/TR 11552)"
@@ -46,7 +46,7 @@ Public Class ucArchiviComponenti
             nomeXml = "StruttureUtenteNet.xml"
             destXml = datiUtentiPath
             xmlStrutture.Clear()
-            xmlStrutture.LoadXml(destXml & nomeXml)
+            xmlStrutture.LoadXmlFile(destXml & nomeXml)
             labTitolo.Content = "Archivio Utente"
             labOpachi.Content = "Opachi"
             grdMainCmp.RowDefinitions(3).Height = GridLength.Auto

@@ -30,7 +30,7 @@ Public Class ucArchiviGeneratori
             nomeXml = "Generatori.xml"
             destXml = tablesPath
             xmlGeneratori.Clear()
-            xmlGeneratori.LoadXml(destXml & nomeXml)
+            xmlGeneratori.LoadXmlFile(destXml & nomeXml)
             labTitolo.Content = "Archivio Base"
             colModify.Visible = False
             btnAggiungi.Visibility = Windows.Visibility.Hidden
@@ -44,7 +44,7 @@ Public Class ucArchiviGeneratori
             nomeXml = "GeneratoriUtenteNet.xml"
             destXml = datiUtentiPath
             xmlGeneratoriUtente.Clear()
-            xmlGeneratoriUtente.LoadXml(destXml & nomeXml)
+            xmlGeneratoriUtente.LoadXmlFile(destXml & nomeXml)
             labTitolo.Content = "Archivio Utente"
             btnAggiungi.Visibility = Windows.Visibility.Visible
             colModify.Visible = True
@@ -110,7 +110,7 @@ Public Class ucArchiviGeneratori
         grdUcGen.Visibility = Windows.Visibility.Hidden
         If AggiornaArchivioGeneratori(tipoArchivi) Then
             xmlGen.Clear()
-            xmlGen.LoadXml(destXml & nomeXml)
+            xmlGen.LoadXmlFile(destXml & nomeXml)
             caricaDati()
         Else
             MsgBox("Archivio non aggiornato.", MsgBoxStyle.Exclamation, "IXDEZA")

@@ -41,7 +41,7 @@ Public Class ucArchiviVettori
             destXml = tablesPath
 
             xmlVettoriEnergeticiArchivio.Clear()
-            xmlVettoriEnergeticiArchivio.LoadXml(destXml & nomeXml)
+            xmlVettoriEnergeticiArchivio.LoadXmlFile(destXml & nomeXml)
             ' When the tree is stored as CDATA it is compressed and has to be unzipped before its
             ' nodes are read.
             If xmlVettoriEnergeticiArchivio.Cdata Then xmlVettoriEnergeticiArchivio.UnzipTree()
@@ -58,7 +58,7 @@ Public Class ucArchiviVettori
             destXml = datiUtentiPath
 
             xmlVettoriEnergeticiUtente.Clear()
-            xmlVettoriEnergeticiUtente.LoadXml(destXml & nomeXml)
+            xmlVettoriEnergeticiUtente.LoadXmlFile(destXml & nomeXml)
             If xmlVettoriEnergeticiUtente.Cdata Then xmlVettoriEnergeticiUtente.UnzipTree()
 
             colModify.Visible = True
@@ -106,7 +106,7 @@ Public Class ucArchiviVettori
 
         If mFunctionXml.AggiornaArchivioVettori(tipoArchivi) Then 'aggiorno archivio vettori base
             xmlVettori.Clear()
-            xmlVettori.LoadXml(destXml & nomeXml)
+            xmlVettori.LoadXmlFile(destXml & nomeXml)
             caricaDati()
         Else
             MsgBox("Archivio non aggiornato.", MsgBoxStyle.Exclamation, "IXDEZA")

@@ -93,7 +93,7 @@ Public Class ucCarrierFabbricato
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txt As TextBox = DirectCast(sender, TextBox)
-            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale, 1, -1, CompareMethod.Text)
+            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
             Return
         Else
             e.Handled = True

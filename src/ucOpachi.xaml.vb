@@ -1049,10 +1049,10 @@ Public Class ucOpachi
                         Dim rett As New ucRetino
 
                         ' The wmf extension is swapped for jpg, so the jpg file must exist under
-                        ' immaginiPath.
+                        ' PercorsoImmagini.
                         p = p.Replace("wmf", "jpg")
 
-                        rett.CaricaImmagine(immaginiPath & p, bOrientamento)
+                        rett.CaricaImmagine(PercorsoImmagini & "\" & p, bOrientamento)
                         'fa il ridimensionamento in rapporto si spessore i-esimo con spessore dell'intero componente 
                         If bOrientamento = True Then
                             ' For example, layers of 0.02, 0.25 and 0.03 m (0.30 m in total) in a

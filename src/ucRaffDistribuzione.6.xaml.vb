@@ -3,6 +3,5 @@ Imports System.Windows.Markup
 
 Partial Public Class ucRaffDistribuzione
     Inherits System.Windows.Controls.UserControl
-    Implements IComponentConnector
 
 End Class

@@ -42,17 +42,10 @@ Partial Public Class ucRaffDistribuzione
     Friend WithEvents tabDati As System.Windows.Controls.TabControl
     Friend WithEvents panDati As System.Windows.Controls.StackPanel
     Friend WithEvents grdInizio As System.Windows.Controls.Grid
-    Friend WithEvents txtDescrizione As System.Windows.Controls.TextBox
-    Friend WithEvents cboTipoDistribuzione As System.Windows.Controls.ComboBox
-    Friend WithEvents cboMetodo As System.Windows.Controls.ComboBox
     Friend WithEvents cboNumPiani As System.Windows.Controls.ComboBox
     Friend WithEvents btnProspettoA16 As System.Windows.Controls.Button
     Friend WithEvents cboTipoRete As System.Windows.Controls.ComboBox
-    Friend WithEvents txtRendimentoProspetto As System.Windows.Controls.TextBox
-    Friend WithEvents txtRendimentoDistribuzione As System.Windows.Controls.TextBox
-    Friend WithEvents gboxCanali As System.Windows.Controls.GroupBox
     Friend WithEvents grdCanali As System.Windows.Controls.Grid
-    Friend WithEvents cboAmbiente As System.Windows.Controls.ComboBox
     Friend WithEvents grdTemperature As System.Windows.Controls.Grid
     Friend WithEvents txtTempGen As System.Windows.Controls.TextBox
     Friend WithEvents txtTempFeb As System.Windows.Controls.TextBox
@@ -66,63 +59,29 @@ Partial Public Class ucRaffDistribuzione
     Friend WithEvents txtTempOtt As System.Windows.Controls.TextBox
     Friend WithEvents txtTempNov As System.Windows.Controls.TextBox
     Friend WithEvents txtTempDic As System.Windows.Controls.TextBox
-    Friend WithEvents txtAssorbimento As System.Windows.Controls.TextBox
     Friend WithEvents btnProspCoeffAss As System.Windows.Controls.Button
-    Friend WithEvents txtBtrx As System.Windows.Controls.TextBox
     Friend WithEvents btnProspetto5 As System.Windows.Controls.Button
-    Friend WithEvents txtNumCanali As Xceed.Wpf.Toolkit.IntegerUpDown
     Friend WithEvents grdNumCanali As System.Windows.Controls.Grid
-    Friend WithEvents txtLungCanale1 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDIntCanale1 As System.Windows.Controls.TextBox
-    Friend WithEvents txtSpesCanale1 As System.Windows.Controls.TextBox
     Friend WithEvents txtDEstCanale1 As System.Windows.Controls.TextBox
-    Friend WithEvents cboOrigineCanale1 As System.Windows.Controls.ComboBox
     Friend WithEvents grdCondCanale1 As System.Windows.Controls.Grid
-    Friend WithEvents txtCondutCanale1 As System.Windows.Controls.TextBox
     Friend WithEvents btnProspCanale1 As System.Windows.Controls.Button
     Friend WithEvents txtTrasmCanale1 As System.Windows.Controls.TextBox
-    Friend WithEvents txtLungCanale2 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDIntCanale2 As System.Windows.Controls.TextBox
-    Friend WithEvents txtSpesCanale2 As System.Windows.Controls.TextBox
     Friend WithEvents txtDEstCanale2 As System.Windows.Controls.TextBox
-    Friend WithEvents cboOrigineCanale2 As System.Windows.Controls.ComboBox
     Friend WithEvents grdCondCanale2 As System.Windows.Controls.Grid
-    Friend WithEvents txtCondutCanale2 As System.Windows.Controls.TextBox
     Friend WithEvents btnProspCanale2 As System.Windows.Controls.Button
     Friend WithEvents txtTrasmCanale2 As System.Windows.Controls.TextBox
-    Friend WithEvents txtLungCanale3 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDIntCanale3 As System.Windows.Controls.TextBox
-    Friend WithEvents txtSpesCanale3 As System.Windows.Controls.TextBox
     Friend WithEvents txtDEstCanale3 As System.Windows.Controls.TextBox
-    Friend WithEvents cboOrigineCanale3 As System.Windows.Controls.ComboBox
     Friend WithEvents grdCondCanale3 As System.Windows.Controls.Grid
-    Friend WithEvents txtCondutCanale3 As System.Windows.Controls.TextBox
     Friend WithEvents btnProspCanale3 As System.Windows.Controls.Button
     Friend WithEvents txtTrasmCanale3 As System.Windows.Controls.TextBox
-    Friend WithEvents txtLungCanale4 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDIntCanale4 As System.Windows.Controls.TextBox
-    Friend WithEvents txtSpesCanale4 As System.Windows.Controls.TextBox
     Friend WithEvents txtDEstCanale4 As System.Windows.Controls.TextBox
-    Friend WithEvents cboOrigineCanale4 As System.Windows.Controls.ComboBox
     Friend WithEvents grdCondCanale4 As System.Windows.Controls.Grid
-    Friend WithEvents txtCondutCanale4 As System.Windows.Controls.TextBox
     Friend WithEvents btnProspCanale4 As System.Windows.Controls.Button
     Friend WithEvents txtTrasmCanale4 As System.Windows.Controls.TextBox
-    Friend WithEvents txtLungCanale5 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDIntCanale5 As System.Windows.Controls.TextBox
-    Friend WithEvents txtSpesCanale5 As System.Windows.Controls.TextBox
     Friend WithEvents txtDEstCanale5 As System.Windows.Controls.TextBox
-    Friend WithEvents cboOrigineCanale5 As System.Windows.Controls.ComboBox
     Friend WithEvents grdCondCanale5 As System.Windows.Controls.Grid
-    Friend WithEvents txtCondutCanale5 As System.Windows.Controls.TextBox
     Friend WithEvents btnProspCanale5 As System.Windows.Controls.Button
     Friend WithEvents txtTrasmCanale5 As System.Windows.Controls.TextBox
-    Friend WithEvents txtLunghezzaTotale As System.Windows.Controls.TextBox
-    Friend WithEvents cboCalcoloPer As System.Windows.Controls.ComboBox
-    Friend WithEvents txtTrasmittanzaLineare As System.Windows.Controls.TextBox
-    Friend WithEvents txtDiametroEq As System.Windows.Controls.TextBox
-    Friend WithEvents cboAltezza As System.Windows.Controls.ComboBox
-    Friend WithEvents txtTempMandata As System.Windows.Controls.TextBox
     Friend WithEvents btnTemperaturaMandata As System.Windows.Controls.Button
     Friend WithEvents gboxAusiliari As System.Windows.Controls.GroupBox
     Friend WithEvents grdAusiliariAcqua As System.Windows.Controls.Grid
@@ -130,10 +89,6 @@ Partial Public Class ucRaffDistribuzione
     Friend WithEvents txtWpo As System.Windows.Controls.TextBox
     Friend WithEvents cboVelocitaPompa As System.Windows.Controls.ComboBox
     Friend WithEvents grdAusiliariAria As System.Windows.Controls.Grid
-    Friend WithEvents txtWvn As System.Windows.Controls.TextBox
-    Friend WithEvents cboFunzionamentoVent As System.Windows.Controls.ComboBox
-    Friend WithEvents tabAppA As System.Windows.Controls.TabItem
-    Friend WithEvents ucAppA As ucAppendiceA
 
     Public Sub New()
         InitializeComponent()

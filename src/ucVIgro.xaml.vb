@@ -60,9 +60,9 @@ Public Class ucVIgro
     ''' carries it into WPF bindings, so StringFormat values such as N02 show a comma.
     ''' </summary>
     Private Sub ucVIgro_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo("it-IT")
-        Threading.Thread.CurrentThread.CurrentCulture = Threading.Thread.CurrentThread.CurrentUICulture
-        Me.Language = System.Windows.Markup.XmlLanguage.GetLanguage(Threading.Thread.CurrentThread.CurrentCulture.Name)
+        System.Threading.Thread.CurrentThread.CurrentUICulture = New System.Globalization.CultureInfo("it-IT")
+        System.Threading.Thread.CurrentThread.CurrentCulture = System.Threading.Thread.CurrentThread.CurrentUICulture
+        Me.Language = System.Windows.Markup.XmlLanguage.GetLanguage(System.Threading.Thread.CurrentThread.CurrentCulture.Name)
     End Sub
 
 

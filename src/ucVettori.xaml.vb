@@ -18,7 +18,7 @@ Public Class ucVettori
         Dim xnode As Xml
         Dim guid As String
         Dim i As Integer
-        xmlVettoriEnergeticiArchivio.LoadXml(tablesPath & "Vettori_Energetici.xml")
+        xmlVettoriEnergeticiArchivio.LoadXmlFile(tablesPath & "Vettori_Energetici.xml")
 
         Dim xnOur As Xml
         xnOur = XMLPointerToPath(xmlVettoriEnergeticiArchivio, "Vettore_Energetico")

@@ -5,6 +5,7 @@ Imports System.ComponentModel
 Imports System.Collections.Specialized
 Imports System.IO
 Imports System.Windows.Input
+Imports System.Windows.Documents
 
 Namespace C1.WPF.FlexGrid
 
@@ -33,6 +34,7 @@ Namespace C1.WPF.FlexGrid
         Private _selection As CellRange = CellRange.Empty
         Private _host As ScrollViewer
         Private _dirty As Boolean = True
+        Private _building As Boolean
         Private _editRange As CellRange = CellRange.Empty
         Private _editor As Border
         Private _editorCell As Border
@@ -42,9 +44,7 @@ Namespace C1.WPF.FlexGrid
         Public Event BeginningEdit As EventHandler(Of CellEditEventArgs)
         Public Event PrepareCellForEdit As EventHandler(Of CellEditEventArgs)
         Public Event CellEditEnding As EventHandler(Of CellEditEventArgs)
-        Public Event CellEditEnded As EventHandler(Of CellEditEventArgs)
-        Public Event LoadedRows As EventHandler
-        Public Event ItemsSourceChanged As EventHandler
+        Public Event SelectedItemChanged As EventHandler
 
         Public Sub New()
             _cells = New GridPanel(Me, CellType.Cell, Nothing, Nothing)
@@ -105,19 +105,10 @@ Namespace C1.WPF.FlexGrid
 
         Default Public Property Item(row As Integer, columnName As String) As Object
             Get
-                Return _cells(row, columnName)
+                Return Rows(row).Item(columnName)
             End Get
             Set(value As Object)
-                _cells(row, columnName) = value
-            End Set
-        End Property
-
-        Default Public Property Item(row As Integer, column As Column) As Object
-            Get
-                Return _cells(row, column.Index)
-            End Get
-            Set(value As Object)
-                _cells(row, column.Index) = value
+                Rows(row).Item(columnName) = value
             End Set
         End Property
 
@@ -125,7 +116,8 @@ Namespace C1.WPF.FlexGrid
 
         ''' <summary>
         ''' The bound items. Rows are made from the items (group rows first where the view is grouped);
-        ''' columns are generated from the item properties when AutoGenerateColumns is set.
+        ''' when AutoGenerateColumns is set and no columns were declared, columns come from the item properties.
+        ''' The row of the view's current item is selected.
         ''' </summary>
         Public Property ItemsSource As IEnumerable
             Get
@@ -143,23 +135,42 @@ Namespace C1.WPF.FlexGrid
                     If _view IsNot Nothing Then AddHandler _view.CollectionChanged, AddressOf OnViewChanged
                 End If
                 If AutoGenerateColumns Then GenerateColumns()
+                _selection = CellRange.Empty
                 LoadRows()
-                RaiseEvent ItemsSourceChanged(Me, EventArgs.Empty)
+                If _view IsNot Nothing AndAlso SelectionMode <> SelectionMode.None AndAlso _view.CurrentItem IsNot Nothing Then
+                    Dim i = RowOf(_view.CurrentItem)
+                    If i >= 0 Then [Select](New CellRange(i, 0), False)
+                End If
             End Set
         End Property
 
-        Public ReadOnly Property CollectionView As ICollectionView
-            Get
-                Return _view
-            End Get
-        End Property
+        Private Function RowOf(item As Object) As Integer
+            For i = 0 To Rows.Count - 1
+                If Object.Equals(Rows(i).DataItem, item) AndAlso Not TypeOf Rows(i) Is GroupRow Then Return i
+            Next
+            Return -1
+        End Function
 
+        ''' <summary>Keeps the rows in step with the items: single adds and removes in an ungrouped view move rows, anything else reloads.</summary>
         Private Sub OnViewChanged(sender As Object, e As NotifyCollectionChangedEventArgs)
             If AutoGenerateColumns AndAlso Columns.Count = 0 Then GenerateColumns()
-            LoadRows()
+            Dim grouped = _view IsNot Nothing AndAlso _view.Groups IsNot Nothing AndAlso _view.Groups.Count > 0
+            If Not grouped AndAlso e.Action = NotifyCollectionChangedAction.Add AndAlso e.NewItems IsNot Nothing AndAlso e.NewStartingIndex >= 0 AndAlso e.NewStartingIndex <= Rows.Count Then
+                For k = 0 To e.NewItems.Count - 1
+                    Rows.Insert(e.NewStartingIndex + k, New Row(e.NewItems(k)))
+                Next
+            ElseIf Not grouped AndAlso e.Action = NotifyCollectionChangedAction.Remove AndAlso e.OldItems IsNot Nothing AndAlso e.OldStartingIndex >= 0 AndAlso e.OldStartingIndex + e.OldItems.Count <= Rows.Count Then
+                For k = 1 To e.OldItems.Count
+                    Rows.RemoveAt(e.OldStartingIndex)
+                Next
+                If _selection.IsValid AndAlso _selection.Row >= Rows.Count Then _selection = CellRange.Empty
+            Else
+                LoadRows()
+            End If
         End Sub
 
         Private Sub GenerateColumns()
+            If Columns.Any(Function(c) Not c._generated) Then Return
             Columns.Clear()
             If _itemsSource Is Nothing Then Return
             Dim props As PropertyDescriptorCollection = Nothing
@@ -179,7 +190,7 @@ Namespace C1.WPF.FlexGrid
             For Each pd As PropertyDescriptor In props
                 If Not pd.IsBrowsable Then Continue For
                 Dim c As New Column() With {.Binding = New Binding(pd.Name), .Header = pd.Name, .DataType = pd.PropertyType, .IsReadOnly = pd.IsReadOnly}
-                c.ColumnName = pd.Name
+                c._generated = True
                 Columns.Add(c)
             Next
         End Sub
@@ -209,15 +220,12 @@ Namespace C1.WPF.FlexGrid
                     Rows.Add(New Row(it))
                 Next
             End If
-            Rows.UpdateCollapsed()
-            RaiseEvent LoadedRows(Me, EventArgs.Empty)
         End Sub
 
         Private Sub AddGroup(g As CollectionViewGroup, level As Integer)
             If g Is Nothing Then Return
             Dim gr As New GroupRow() With {.Level = level, .Group = g}
             Rows.Add(gr)
-            If Columns.Count > 0 Then gr(0) = g.Name
             For Each it In g.Items
                 Dim sg = TryCast(it, CollectionViewGroup)
                 If sg IsNot Nothing Then
@@ -238,10 +246,10 @@ Namespace C1.WPF.FlexGrid
 
         Public Property TreeIndent As Double = 16
         Public Property FrozenColumns As Integer
-        Public Property FrozenRows As Integer
         Public Property MinRowHeight As Double
         Public Property IsReadOnly As Boolean
         Public Property AllowEditing As Boolean = True
+        <TypeConverter(GetType(AllowMergingConverter))>
         Public Property AllowMerging As AllowMerging
         Public Property AllowSorting As Boolean = True
         Public Property AllowResizing As AllowResizing = AllowResizing.Columns
@@ -286,18 +294,16 @@ Namespace C1.WPF.FlexGrid
             End Set
         End Property
 
-        Public Sub [Select](row As Integer, column As Integer)
-            [Select](New CellRange(row, column), True)
-        End Sub
-
-        Public Sub [Select](rng As CellRange, scrollIntoView As Boolean)
+        Friend Sub [Select](rng As CellRange, scrollIntoView As Boolean)
             If rng.Row = _selection.Row AndAlso rng.Column = _selection.Column AndAlso rng.Row2 = _selection.Row2 AndAlso rng.Column2 = _selection.Column2 Then Return
-            Dim e As New CellRangeEventArgs(_cells, rng)
+            Dim e As New CellRangeEventArgs(rng)
             RaiseEvent SelectionChanging(Me, e)
             If e.Cancel Then Return
+            Dim oldRow = _selection.Row
             _selection = rng
             Invalidate()
-            RaiseEvent SelectionChanged(Me, New CellRangeEventArgs(_cells, rng))
+            RaiseEvent SelectionChanged(Me, New CellRangeEventArgs(rng))
+            If rng.Row <> oldRow Then RaiseEvent SelectedItemChanged(Me, EventArgs.Empty)
         End Sub
 
         Public Property SelectedIndex As Integer
@@ -321,7 +327,7 @@ Namespace C1.WPF.FlexGrid
             End Get
             Set(value As Object)
                 For i = 0 To Rows.Count - 1
-                    If Object.Equals(Rows(i).DataItem, value) Then
+                    If value IsNot Nothing AndAlso Object.Equals(Rows(i).DataItem, value) Then
                         SelectedIndex = i
                         Return
                     End If
@@ -353,20 +359,24 @@ Namespace C1.WPF.FlexGrid
 
 #Region "editing"
 
-        ''' <summary>Starts editing a cell: BeginningEdit (cancellable), then the editor, then PrepareCellForEdit.</summary>
-        Public Function StartEditing(row As Integer, column As Integer) As Boolean
+        ''' <summary>
+        ''' Starts editing a cell: the editor (a Border holding a TextBox, or a CheckBox for Boolean values) is
+        ''' made first, BeginningEdit may cancel, PrepareCellForEdit follows, then the editor is shown.
+        ''' </summary>
+        Friend Function StartEditing(row As Integer, column As Integer) As Boolean
             If IsReadOnly OrElse Not AllowEditing Then Return False
             If row < 0 OrElse row >= Rows.Count OrElse column < 0 OrElse column >= Columns.Count Then Return False
             If Rows(row).IsReadOnly OrElse Columns(column).IsReadOnly Then Return False
-            FinishEditing(False)
+            If Not FinishEditing(False) Then Return False
             Dim rng As New CellRange(row, column)
-            Dim e As New CellEditEventArgs(_cells, rng, Nothing)
+            Dim ed = CreateEditor(row, column)
+            Dim e As New CellEditEventArgs(rng, ed)
             RaiseEvent BeginningEdit(Me, e)
             If e.Cancel Then Return False
             _editRange = rng
-            _editor = CreateEditor(row, column)
-            RaiseEvent PrepareCellForEdit(Me, New CellEditEventArgs(_cells, rng, _editor))
-            ShowEditor()
+            _editor = ed
+            RaiseEvent PrepareCellForEdit(Me, New CellEditEventArgs(rng, ed))
+            Invalidate()
             Return True
         End Function
 
@@ -374,20 +384,14 @@ Namespace C1.WPF.FlexGrid
             Dim col = Columns(column)
             Dim bdr As New Border() With {.Background = Brushes.White, .BorderBrush = Brushes.SteelBlue, .BorderThickness = New Thickness(1)}
             Dim value = Me.Item(row, column)
-            Dim cvc = TryCast(col.ValueConverter, ColumnValueConverter)
-            If cvc IsNot Nothing AndAlso cvc.Values.Count > 0 Then
-                Dim cb As New C1FlexComboBox() With {.IsEditable = Not cvc.Exclusive}
-                For Each v In cvc.Values
-                    cb.Items.Add(v)
-                Next
-                cb.Text = Global.C1.WPF.FlexGrid.Column.FormatValue(col, value)
+            Dim t = If(col.DataType, BindingPath.GetPropertyType(Rows(row).DataItem, col.BoundPath))
+            If t Is Nothing AndAlso value IsNot Nothing Then t = value.GetType()
+            If t Is GetType(Boolean) OrElse t Is GetType(Boolean?) Then
+                Dim cb As New CheckBox() With {.IsChecked = If(value Is Nothing, CType(Nothing, Boolean?), CBool(value)), .VerticalAlignment = VerticalAlignment.Center, .HorizontalAlignment = HorizontalAlignment.Center}
+                AddHandler cb.KeyDown, AddressOf OnEditorKeyDown
                 bdr.Child = cb
-            ElseIf col.CellEditingTemplate IsNot Nothing AndAlso Rows(row).DataItem IsNot Nothing Then
-                Dim fe = TryCast(col.CellEditingTemplate.LoadContent(), FrameworkElement)
-                If fe IsNot Nothing Then fe.DataContext = Rows(row).DataItem
-                bdr.Child = fe
             Else
-                Dim tb As New TextBox() With {.Text = If(value Is Nothing, "", value.ToString()), .BorderThickness = New Thickness(0)}
+                Dim tb As New TextBox() With {.Text = If(value Is Nothing, "", Convert.ToString(value)), .BorderThickness = New Thickness(0)}
                 AddHandler tb.KeyDown, AddressOf OnEditorKeyDown
                 bdr.Child = tb
             End If
@@ -406,51 +410,43 @@ Namespace C1.WPF.FlexGrid
         End Sub
 
         Private Sub OnEditorLostFocus(sender As Object, e As KeyboardFocusChangedEventArgs)
-            If _editor IsNot Nothing AndAlso Not _editor.IsKeyboardFocusWithin Then FinishEditing(False)
+            If Not _building AndAlso _editor IsNot Nothing AndAlso Not _editor.IsKeyboardFocusWithin Then FinishEditing(False)
         End Sub
 
-        ''' <summary>Ends editing: CellEditEnding (cancellable), the value is written, then CellEditEnded.</summary>
-        Public Function FinishEditing(cancel As Boolean) As Boolean
+        ''' <summary>Ends editing: CellEditEnding may cancel (the editor stays), else the editor's value is written to the cell.</summary>
+        Friend Function FinishEditing(cancel As Boolean) As Boolean
             If _editor Is Nothing Then Return True
             Dim ed = _editor
             Dim rng = _editRange
-            Dim e As New CellEditEventArgs(_cells, rng, ed) With {.CancelEdits = cancel}
+            Dim e As New CellEditEventArgs(rng, ed) With {.CancelEdits = cancel}
             RaiseEvent CellEditEnding(Me, e)
             If e.Cancel Then Return False
             _editor = Nothing
             _editRange = CellRange.Empty
             If Not e.CancelEdits Then
-                Dim col = Columns(rng.Column)
-                Dim tb = TryCast(ed.Child, TextBox)
-                Dim cb = TryCast(ed.Child, ComboBox)
                 Dim newValue As Object = Nothing
                 Dim has = True
-                If cb IsNot Nothing Then
-                    newValue = If(cb.SelectedItem, CObj(cb.Text))
-                ElseIf tb IsNot Nothing Then
-                    newValue = tb.Text
+                If TypeOf ed.Child Is CheckBox Then
+                    newValue = DirectCast(ed.Child, CheckBox).IsChecked
+                ElseIf TypeOf ed.Child Is TextBox Then
+                    newValue = DirectCast(ed.Child, TextBox).Text
                 Else
                     has = False
                 End If
                 If has Then
-                    If col.ValueConverter IsNot Nothing Then newValue = col.ValueConverter.ConvertBack(newValue, If(col.DataType, GetType(Object)), Nothing, Globalization.CultureInfo.CurrentCulture)
                     Try
                         Me.Item(rng.Row, rng.Column) = newValue
                     Catch ex As FormatException
                     Catch ex As InvalidCastException
+                    Catch ex As OverflowException
                     End Try
                 End If
             End If
-            HideEditor(ed)
-            RaiseEvent CellEditEnded(Me, New CellEditEventArgs(_cells, rng, ed))
+            Dim p = TryCast(ed.Parent, Panel)
+            If p IsNot Nothing Then p.Children.Remove(ed)
+            Invalidate()
             Return True
         End Function
-
-        Public ReadOnly Property ActiveEditor As FrameworkElement
-            Get
-                Return _editor
-            End Get
-        End Property
 
 #End Region
 
@@ -458,12 +454,9 @@ Namespace C1.WPF.FlexGrid
 
         ''' <summary>Marks the view for a rebuild at the next layout pass.</summary>
         Public Sub Invalidate()
+            If _building Then Return
             _dirty = True
             InvalidateMeasure()
-        End Sub
-
-        Public Sub Invalidate(rng As CellRange)
-            Invalidate()
         End Sub
 
         Protected Overrides ReadOnly Property VisualChildrenCount As Integer
@@ -491,8 +484,13 @@ Namespace C1.WPF.FlexGrid
         Private Sub Rebuild()
             _dirty = False
             _editorCell = Nothing
-            FillHeaders(_colHeaders, False)
-            FillCells(_cells, 0, Rows.Count - 1, False)
+            _building = True
+            Try
+                FillHeaders(_colHeaders, False)
+                FillCells(_cells, 0, Rows.Count - 1, False)
+            Finally
+                _building = False
+            End Try
             _colHeaders.Visibility = If((HeadersVisibility And HeadersVisibility.Column) <> 0, Visibility.Visible, Visibility.Collapsed)
             _host.HorizontalScrollBarVisibility = If(Columns.Any(Function(c) c.Visible AndAlso c.Width.IsStar), ScrollBarVisibility.Disabled, ScrollBarVisibility.Auto)
             If _editor IsNot Nothing AndAlso _editorCell IsNot Nothing Then
@@ -609,6 +607,8 @@ Namespace C1.WPF.FlexGrid
         Private Function BuildPrintView(r1 As Integer, r2 As Integer) As StackPanel
             Dim sp As New StackPanel() With {.Background = If(Background, Brushes.White), .HorizontalAlignment = HorizontalAlignment.Left, .VerticalAlignment = VerticalAlignment.Top}
             System.Windows.Controls.Grid.SetIsSharedSizeScope(sp, True)
+            sp.SetValue(TextElement.FontSizeProperty, FontSize)
+            sp.SetValue(TextElement.FontFamilyProperty, FontFamily)
             If (HeadersVisibility And HeadersVisibility.Column) <> 0 Then
                 Dim h As New System.Windows.Controls.Grid()
                 FillHeaders(h, True)
@@ -638,18 +638,8 @@ Namespace C1.WPF.FlexGrid
             If e.ClickCount >= 2 Then
                 StartEditing(r, c)
             ElseIf SelectionMode <> SelectionMode.None Then
-                [Select](r, c)
+                [Select](New CellRange(r, c), True)
             End If
-        End Sub
-
-        Private Sub ShowEditor()
-            Invalidate()
-        End Sub
-
-        Private Sub HideEditor(ed As Border)
-            Dim p = TryCast(ed.Parent, Panel)
-            If p IsNot Nothing Then p.Children.Remove(ed)
-            Invalidate()
         End Sub
 
         ''' <summary>
@@ -666,7 +656,6 @@ Namespace C1.WPF.FlexGrid
             Dim scale = 1.0
             If scaleMode <> ScaleMode.ActualSize AndAlso all.DesiredSize.Width > pageSize.Width Then scale = pageSize.Width / all.DesiredSize.Width
             Dim avail = pageSize.Height / scale - headerHeight
-            If scaleMode = ScaleMode.SinglePage Then avail = Double.PositiveInfinity
             Dim start = 0
             While start < Rows.Count AndAlso (maxPages <= 0 OrElse pages.Count < maxPages)
                 Dim h = 0.0
@@ -730,7 +719,7 @@ Namespace C1.WPF.FlexGrid
         ''' <summary>Writes the grid as CSV, tab-separated text or an HTML table (which Excel opens).</summary>
         Public Sub Save(s As Stream, format As FileFormat, options As SaveOptions)
             Dim w As New StreamWriter(s, New Text.UTF8Encoding(True))
-            Dim currentView = (options And (SaveOptions.CurrentView Or SaveOptions.VisibleOnly)) <> 0
+            Dim currentView = (options And SaveOptions.CurrentView) <> 0
             Dim cols = If(currentView, VisibleColumns(), Enumerable.Range(0, Columns.Count).ToList())
             Dim lines As New List(Of List(Of String))
             Dim header As New List(Of String)
@@ -765,16 +754,6 @@ Namespace C1.WPF.FlexGrid
             End Select
             w.Flush()
             s.Flush()
-        End Sub
-
-        Public Sub Save(fileName As String, format As FileFormat, options As SaveOptions)
-            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
-                Save(fs, format, options)
-            End Using
-        End Sub
-
-        Public Sub Save(fileName As String, format As FileFormat)
-            Save(fileName, format, SaveOptions.None)
         End Sub
 
         Private Shared Function CsvField(v As String) As String

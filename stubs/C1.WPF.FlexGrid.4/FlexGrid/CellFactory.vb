@@ -58,7 +58,7 @@ Namespace C1.WPF.FlexGrid
                     Return
                 End If
             End If
-            bdr.Child = New TextBlock() With {.Text = row.GetDataFormatted(col), .VerticalAlignment = col.VerticalAlignment, .HorizontalAlignment = col.HorizontalAlignment, .TextWrapping = TextWrapping.NoWrap}
+            bdr.Child = New TextBlock() With {.Text = row.GetDataFormatted(col), .VerticalAlignment = VerticalAlignment.Center, .HorizontalAlignment = col.HorizontalAlignment, .TextWrapping = TextWrapping.NoWrap}
         End Sub
 
         ''' <summary>The content of a column header cell: its text.</summary>

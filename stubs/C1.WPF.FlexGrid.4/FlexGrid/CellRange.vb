@@ -12,7 +12,7 @@ Namespace C1.WPF.FlexGrid
             _r1 = row : _c1 = column : _r2 = row2 : _c2 = column2
         End Sub
 
-        Public Shared ReadOnly Property Empty As CellRange
+        Friend Shared ReadOnly Property Empty As CellRange
             Get
                 Return New CellRange(-1, -1)
             End Get
@@ -81,12 +81,6 @@ Namespace C1.WPF.FlexGrid
         Public ReadOnly Property IsValid As Boolean
             Get
                 Return _r1 > -1 AndAlso _c1 > -1 AndAlso _r2 > -1 AndAlso _c2 > -1
-            End Get
-        End Property
-
-        Public ReadOnly Property IsSingleCell As Boolean
-            Get
-                Return IsValid AndAlso _r1 = _r2 AndAlso _c1 = _c2
             End Get
         End Property
 

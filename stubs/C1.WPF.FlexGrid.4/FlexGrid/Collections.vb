@@ -13,30 +13,29 @@ Namespace C1.WPF.FlexGrid
             _panel = panel
         End Sub
 
+        Private _collapseDirty As Boolean
+
         ''' <summary>Default row height in pixels.</summary>
-        Public Property DefaultSize As Double = 24
-        Public Property MinSize As Double
-        Public Property MaxSize As Double = Double.PositiveInfinity
-        Public Property Frozen As Integer
+        Friend Property DefaultSize As Double = 24
 
         Protected Overrides Sub InsertItem(index As Integer, item As Row)
             Attach(item)
             MyBase.InsertItem(index, item)
-            Changed(TypeOf item Is GroupRow)
+            Changed()
         End Sub
 
         Protected Overrides Sub SetItem(index As Integer, item As Row)
             Detach(Me.Item(index))
             Attach(item)
             MyBase.SetItem(index, item)
-            Changed(True)
+            Changed()
         End Sub
 
         Protected Overrides Sub RemoveItem(index As Integer)
             Dim r = Me.Item(index)
             MyBase.RemoveItem(index)
             Detach(r)
-            Changed(True)
+            Changed()
         End Sub
 
         Protected Overrides Sub ClearItems()
@@ -44,27 +43,42 @@ Namespace C1.WPF.FlexGrid
                 Detach(r)
             Next
             MyBase.ClearItems()
-            Changed(False)
+            Changed()
         End Sub
 
         Private Sub Attach(r As Row)
             r._panel = _panel
             r._grid = _panel.Grid
+            r.Hook()
+            _panel.EnsureColumns(r.StoredColumnCount)
         End Sub
 
         Private Sub Detach(r As Row)
+            r.Unhook()
             r._panel = Nothing
             r._grid = Nothing
             r._collapsed = False
         End Sub
 
-        Private Sub Changed(groups As Boolean)
-            If groups Then UpdateCollapsed()
+        Private Sub Changed()
+            _collapseDirty = True
             If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
         End Sub
 
+        ''' <summary>Group levels or collapse states changed: recompute which rows lie in collapsed groups when next asked.</summary>
+        Friend Sub GroupsChanged()
+            _collapseDirty = True
+        End Sub
+
+        Friend Sub EnsureCollapsed()
+            If _collapseDirty Then
+                _collapseDirty = False
+                UpdateCollapsed()
+            End If
+        End Sub
+
         ''' <summary>Hides the rows that lie under a collapsed group row.</summary>
-        Friend Sub UpdateCollapsed()
+        Private Sub UpdateCollapsed()
             Dim open As New List(Of GroupRow)
             For Each r In Me
                 Dim g = TryCast(r, GroupRow)
@@ -88,12 +102,6 @@ Namespace C1.WPF.FlexGrid
             _panel = panel
         End Sub
 
-        ''' <summary>Default column width in pixels.</summary>
-        Public Property DefaultSize As Double = 100
-        Public Property MinSize As Double
-        Public Property MaxSize As Double = Double.PositiveInfinity
-        Public Property Frozen As Integer
-
         ''' <summary>The column whose ColumnName (else Name) is the given name; Nothing if none.</summary>
         Default Public Overloads ReadOnly Property Item(name As String) As Column
             Get
@@ -103,7 +111,7 @@ Namespace C1.WPF.FlexGrid
             End Get
         End Property
 
-        Public Overloads Function IndexOf(name As String) As Integer
+        Friend Overloads Function IndexOf(name As String) As Integer
             For i = 0 To Count - 1
                 If String.Equals(Me.Item(i).ColumnName, name, StringComparison.Ordinal) Then Return i
             Next
@@ -112,10 +120,6 @@ Namespace C1.WPF.FlexGrid
                    String.Equals(Me.Item(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return i
             Next
             Return -1
-        End Function
-
-        Public Overloads Function Contains(name As String) As Boolean
-            Return IndexOf(name) >= 0
         End Function
 
         Protected Overrides Sub InsertItem(index As Integer, item As Column)
@@ -168,16 +172,18 @@ Namespace C1.WPF.FlexGrid
             _columns = If(columns, New ColumnCollection(Me))
         End Sub
 
-        Friend Sub SetCollections(rows As RowCollection, columns As ColumnCollection)
-            If rows IsNot Nothing Then _rows = rows
-            If columns IsNot Nothing Then _columns = columns
-        End Sub
-
         Public ReadOnly Property Grid As C1FlexGrid
             Get
                 Return _grid
             End Get
         End Property
+
+        ''' <summary>Values written by index past the last column get plain columns, so the grid shows them.</summary>
+        Friend Sub EnsureColumns(count As Integer)
+            While _columns.Count < count
+                _columns.Add(New Column())
+            End While
+        End Sub
 
         Public ReadOnly Property CellType As CellType
             Get
@@ -221,14 +227,6 @@ Namespace C1.WPF.FlexGrid
             End Set
         End Property
 
-        Default Public Property Item(row As Integer, columnName As String) As Object
-            Get
-                Return Me.Item(row, _columns.IndexOf(columnName))
-            End Get
-            Set(value As Object)
-                Me.Item(row, _columns.IndexOf(columnName)) = value
-            End Set
-        End Property
     End Class
 
 End Namespace

@@ -1,4 +1,6 @@
 ' Stand-in for the ComponentOne FlexGrid for WPF: the enumerations the program and its .xaml files name.
+Imports System.ComponentModel
+Imports System.Globalization
 Namespace C1.WPF.FlexGrid
 
     Public Enum CellType
@@ -12,13 +14,11 @@ Namespace C1.WPF.FlexGrid
     Public Enum ScaleMode
         ActualSize
         PageWidth
-        SinglePage
     End Enum
 
     Public Enum FileFormat
         Csv
         Text
-        Html
         ExcelHtml
     End Enum
 
@@ -26,8 +26,6 @@ Namespace C1.WPF.FlexGrid
     Public Enum SaveOptions
         None = 0
         CurrentView = 1
-        VisibleOnly = 2
-        Formatted = 4
     End Enum
 
     Public Enum AllowMerging
@@ -38,6 +36,24 @@ Namespace C1.WPF.FlexGrid
         AllHeaders
         All
     End Enum
+
+    ''' <summary>Reads AllowMerging from XAML text: a member name, or True (All) / False (None).</summary>
+    Public Class AllowMergingConverter
+        Inherits EnumConverter
+
+        Public Sub New()
+            MyBase.New(GetType(AllowMerging))
+        End Sub
+
+        Public Overrides Function ConvertFrom(context As ITypeDescriptorContext, culture As CultureInfo, value As Object) As Object
+            Dim s = TryCast(value, String)
+            If s IsNot Nothing Then
+                If String.Equals(s.Trim(), "True", StringComparison.OrdinalIgnoreCase) Then Return AllowMerging.All
+                If String.Equals(s.Trim(), "False", StringComparison.OrdinalIgnoreCase) Then Return AllowMerging.None
+            End If
+            Return MyBase.ConvertFrom(context, culture, value)
+        End Function
+    End Class
 
     Public Enum AllowDragging
         None

@@ -6,25 +6,11 @@ Namespace C1.WPF.FlexGrid
     Public Class CellRangeEventArgs
         Inherits CancelEventArgs
 
-        Private ReadOnly _panel As GridPanel
         Private ReadOnly _range As CellRange
 
-        Public Sub New(panel As GridPanel, rng As CellRange)
-            _panel = panel
+        Friend Sub New(rng As CellRange)
             _range = rng
         End Sub
-
-        Public ReadOnly Property Panel As GridPanel
-            Get
-                Return _panel
-            End Get
-        End Property
-
-        Public ReadOnly Property CellRange As CellRange
-            Get
-                Return _range
-            End Get
-        End Property
 
         Public ReadOnly Property Row As Integer
             Get
@@ -44,8 +30,8 @@ Namespace C1.WPF.FlexGrid
 
         Private ReadOnly _editor As FrameworkElement
 
-        Public Sub New(panel As GridPanel, rng As CellRange, editor As FrameworkElement)
-            MyBase.New(panel, rng)
+        Friend Sub New(rng As CellRange, editor As FrameworkElement)
+            MyBase.New(rng)
             _editor = editor
         End Sub
 
@@ -57,7 +43,7 @@ Namespace C1.WPF.FlexGrid
         End Property
 
         ''' <summary>True when the edit is being cancelled (Escape) rather than committed.</summary>
-        Public Property CancelEdits As Boolean
+        Friend Property CancelEdits As Boolean
     End Class
 
 End Namespace
@@ -75,7 +61,7 @@ Namespace C1.WPF.FlexGrid
             _column = column
         End Sub
 
-        Public ReadOnly Property CellType As CellType
+        Friend ReadOnly Property CellType As CellType
             Get
                 Return _cellType
             End Get
@@ -90,12 +76,6 @@ Namespace C1.WPF.FlexGrid
         Public ReadOnly Property Column As Integer
             Get
                 Return _column
-            End Get
-        End Property
-
-        Public ReadOnly Property CellRange As CellRange
-            Get
-                Return New CellRange(_row, _column)
             End Get
         End Property
     End Class

@@ -12,8 +12,8 @@ Namespace C1.WPF.FlexGrid
         Public Property Foreground As Brush
         Public Property BorderBrush As Brush
         Public Property BorderThickness As Thickness
-        Public Property FontWeight As FontWeight?
-        Public Property FontSize As Double?
+        Public Property FontWeight As FontWeight = FontWeights.Normal
+        Public Property FontSize As Double
     End Class
 
     Public Class CellStyleCollection
@@ -36,25 +36,7 @@ Namespace C1.WPF.FlexGrid
         Private _dictionary As IDictionary
         Private ReadOnly _values As New List(Of Object)
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(values As ICollection, exclusive As Boolean)
-            SetSource(values, exclusive)
-        End Sub
-
-        Public Sub New(dictionary As IDictionary)
-            SetSource(dictionary)
-        End Sub
-
-        Public Property Exclusive As Boolean
-
-        ''' <summary>The values the editor offers (the list, or the dictionary's texts).</summary>
-        Public ReadOnly Property Values As IList
-            Get
-                Return _values
-            End Get
-        End Property
+        Private _exclusive As Boolean
 
         Public Sub SetSource(values As ICollection, exclusive As Boolean)
             _dictionary = Nothing
@@ -64,7 +46,7 @@ Namespace C1.WPF.FlexGrid
                     _values.Add(v)
                 Next
             End If
-            Me.Exclusive = exclusive
+            _exclusive = exclusive
         End Sub
 
         Public Sub SetSource(dictionary As IDictionary)
@@ -75,7 +57,7 @@ Namespace C1.WPF.FlexGrid
                     _values.Add(v)
                 Next
             End If
-            Exclusive = True
+            _exclusive = True
         End Sub
 
         Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert

@@ -74,7 +74,6 @@ Namespace C1.WPF.FlexGrid
         Public Property IsReadOnly As Boolean
         Public Property AllowMerging As Boolean
         Public Property AllowResizing As Boolean = True
-        Public Property AllowDragging As Boolean = True
         Public Property Tag As Object
 
         Public MustOverride ReadOnly Property Index As Integer
@@ -108,10 +107,28 @@ Namespace C1.WPF.FlexGrid
                 Return _dataItem
             End Get
             Set(value As Object)
+                Dim attached = _panel IsNot Nothing
+                If attached Then Unhook()
                 _dataItem = value
+                If attached Then Hook()
                 Changed()
             End Set
         End Property
+
+        ''' <summary>Item property changes redraw the grid (while the row is in one).</summary>
+        Friend Sub Hook()
+            Dim npc = TryCast(_dataItem, INotifyPropertyChanged)
+            If npc IsNot Nothing Then AddHandler npc.PropertyChanged, AddressOf OnItemChanged
+        End Sub
+
+        Friend Sub Unhook()
+            Dim npc = TryCast(_dataItem, INotifyPropertyChanged)
+            If npc IsNot Nothing Then RemoveHandler npc.PropertyChanged, AddressOf OnItemChanged
+        End Sub
+
+        Private Sub OnItemChanged(sender As Object, e As PropertyChangedEventArgs)
+            Changed()
+        End Sub
 
         ''' <summary>Row height in pixels; a negative value means the grid's default.</summary>
         Public Property Height As Double
@@ -141,6 +158,7 @@ Namespace C1.WPF.FlexGrid
 
         Friend Overrides ReadOnly Property CollapsedByGroup As Boolean
             Get
+                If _panel IsNot Nothing Then _panel.Rows.EnsureCollapsed()
                 Return _collapsed
             End Get
         End Property
@@ -162,6 +180,7 @@ Namespace C1.WPF.FlexGrid
                 Else
                     If col IsNot Nothing Then value = col.CoerceCellValue(value)
                     _values(column) = value
+                    If col Is Nothing AndAlso _panel IsNot Nothing Then _panel.EnsureColumns(column + 1)
                 End If
                 Changed()
             End Set
@@ -176,23 +195,17 @@ Namespace C1.WPF.FlexGrid
             End Set
         End Property
 
-        Default Public Property Item(column As Column) As Object
+        ''' <summary>How many columns the values stored in this row need.</summary>
+        Friend ReadOnly Property StoredColumnCount As Integer
             Get
-                Return Me.Item(column.Index)
+                Return If(_values.Count = 0, 0, _values.Keys.Max() + 1)
             End Get
-            Set(value As Object)
-                Me.Item(column.Index) = value
-            End Set
         End Property
 
         ''' <summary>The cell value as the grid shows it: the column's Format applied.</summary>
-        Public Function GetDataFormatted(column As Column) As String
+        Friend Function GetDataFormatted(column As Column) As String
             Dim v = Me.Item(column.Index)
             Return Global.C1.WPF.FlexGrid.Column.FormatValue(column, v)
-        End Function
-
-        Public Function GetDataRaw(column As Column) As Object
-            Return Me.Item(column.Index)
         End Function
 
         Private Function ColumnAt(index As Integer) As Column
@@ -232,6 +245,7 @@ Namespace C1.WPF.FlexGrid
             End Get
             Set(value As Integer)
                 _level = value
+                If _panel IsNot Nothing Then _panel.Rows.GroupsChanged()
                 Changed()
             End Set
         End Property
@@ -245,7 +259,7 @@ Namespace C1.WPF.FlexGrid
             Set(value As Boolean)
                 If _isCollapsed <> value Then
                     _isCollapsed = value
-                    If _panel IsNot Nothing Then _panel.Rows.UpdateCollapsed()
+                    If _panel IsNot Nothing Then _panel.Rows.GroupsChanged()
                     Changed()
                 End If
             End Set
@@ -264,7 +278,7 @@ Namespace C1.WPF.FlexGrid
         End Property
 
         ''' <summary>The rows of this group: from the next row to the next group of the same or an outer level.</summary>
-        Public Function GetCellRange() As CellRange
+        Friend Function GetCellRange() As CellRange
             Dim i = Index
             Dim last = i
             If _panel IsNot Nothing Then
@@ -357,12 +371,10 @@ Namespace C1.WPF.FlexGrid
 
         Public Property Name As String
         Public Property Format As String
-        Public Property DataType As Type
-        Public Property ValueConverter As IValueConverter
+        Friend Property DataType As Type
+        Friend _generated As Boolean
         Public Property CellTemplate As DataTemplate
-        Public Property CellEditingTemplate As DataTemplate
         Public Property HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left
-        Public Property VerticalAlignment As VerticalAlignment = VerticalAlignment.Center
         Public Property AllowSorting As Boolean = True
         Public Property MinWidth As Double
         Public Property MaxWidth As Double = Double.PositiveInfinity
@@ -375,15 +387,6 @@ Namespace C1.WPF.FlexGrid
                 _width = value
                 Changed()
             End Set
-        End Property
-
-        ''' <summary>Width in pixels: the fixed width, else the grid's default column width.</summary>
-        Public ReadOnly Property ActualWidth As Double
-            Get
-                If _width.IsAbsolute Then Return _width.Value
-                If _panel IsNot Nothing Then Return _panel.Columns.DefaultSize
-                Return 100
-            End Get
         End Property
 
         Public Overrides ReadOnly Property Index As Integer
@@ -405,10 +408,6 @@ Namespace C1.WPF.FlexGrid
 
         Friend Shared Function FormatValue(col As Column, v As Object) As String
             If v Is Nothing OrElse TypeOf v Is DBNull Then Return ""
-            If col IsNot Nothing AndAlso col.ValueConverter IsNot Nothing Then
-                Dim cv = col.ValueConverter.Convert(v, GetType(String), Nothing, Globalization.CultureInfo.CurrentCulture)
-                Return If(cv Is Nothing, "", cv.ToString())
-            End If
             If col IsNot Nothing AndAlso Not String.IsNullOrEmpty(col.Format) AndAlso TypeOf v Is IFormattable Then
                 Return DirectCast(v, IFormattable).ToString(col.Format, Globalization.CultureInfo.CurrentCulture)
             End If

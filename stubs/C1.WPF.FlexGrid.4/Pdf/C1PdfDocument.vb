@@ -54,15 +54,6 @@ Namespace C1.WPF.Pdf
             End Set
         End Property
 
-        Public Property PaperKind As PaperKind
-            Get
-                Return _paper
-            End Get
-            Set(value As PaperKind)
-                _paper = value
-            End Set
-        End Property
-
         Public Property Compression As CompressionLevel = CompressionLevel.DefaultCompression
 
         ''' <summary>The page area in points, origin at the top left.</summary>
@@ -99,15 +90,19 @@ Namespace C1.WPF.Pdf
             Dim scale = RenderDpi / 96.0
             Dim pw = Math.Max(1, CInt(Math.Ceiling(size.Width * scale)))
             Dim ph = Math.Max(1, CInt(Math.Ceiling(size.Height * scale)))
-            Dim dv As New DrawingVisual()
-            Using dc = dv.RenderOpen()
-                dc.DrawRectangle(Brushes.White, Nothing, New Rect(size))
-                dc.DrawRectangle(New VisualBrush(element) With {.Stretch = Stretch.None, .AlignmentX = AlignmentX.Left, .AlignmentY = AlignmentY.Top}, Nothing, New Rect(size))
+            ' The element is drawn at its offset in its parent, so the bitmap covers the offset too and is cropped.
+            Dim offset = VisualTreeHelper.GetOffset(element)
+            Dim ox = Math.Max(0, CInt(Math.Floor(offset.X * scale)))
+            Dim oy = Math.Max(0, CInt(Math.Floor(offset.Y * scale)))
+            Dim bmp As New RenderTargetBitmap(ox + pw, oy + ph, RenderDpi, RenderDpi, PixelFormats.Pbgra32)
+            Dim back As New DrawingVisual()
+            Using dc = back.RenderOpen()
+                dc.DrawRectangle(Brushes.White, Nothing, New Rect(0, 0, (ox + pw) / scale, (oy + ph) / scale))
             End Using
-            Dim bmp As New RenderTargetBitmap(pw, ph, RenderDpi, RenderDpi, PixelFormats.Pbgra32)
-            bmp.Render(dv)
+            bmp.Render(back)
+            bmp.Render(element)
             Dim enc As New PngBitmapEncoder()
-            enc.Frames.Add(BitmapFrame.Create(bmp))
+            enc.Frames.Add(BitmapFrame.Create(New CroppedBitmap(bmp, New Int32Rect(ox, oy, pw, ph))))
             Using ms As New MemoryStream()
                 enc.Save(ms)
                 _pages(_pages.Count - 1).Add(New Placed() With {.Png = ms.ToArray(), .Bounds = rc})
@@ -138,12 +133,6 @@ Namespace C1.WPF.Pdf
             For Each s In streams
                 s.Dispose()
             Next
-        End Sub
-
-        Public Sub Save(fileName As String)
-            Using fs As New FileStream(fileName, FileMode.Create, FileAccess.Write)
-                Save(fs)
-            End Using
         End Sub
     End Class
 

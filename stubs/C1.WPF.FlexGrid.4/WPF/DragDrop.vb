@@ -38,9 +38,8 @@ Namespace C1.WPF
             End Get
         End Property
 
-        Public Property Effect As DragDropEffect
-        Public Property Cancel As Boolean
-        Public Property Handled As Boolean
+        Friend Property Effect As DragDropEffect
+        Friend Property Cancel As Boolean
 
         ''' <summary>The pointer position relative to the given element.</summary>
         Public Function GetPosition(relativeTo As UIElement) As Point
@@ -108,12 +107,6 @@ Namespace C1.WPF
         Public Sub ClearTargets()
             For Each t In _targets.ToList()
                 RegisterDropTarget(t, False)
-            Next
-        End Sub
-
-        Public Sub ClearSources()
-            For Each s In _sources.Keys.ToList()
-                RegisterDragSource(s, DragDropEffect.None, ModifierKeys.None, False)
             Next
         End Sub
 
