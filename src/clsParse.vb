@@ -6,7 +6,8 @@ Imports System.Globalization
 ''' Evaluates the formula a user types in a numeric field (areas, lengths): numbers joined by
 ''' + - * / with parentheses and unary signs, for example "2,5*(3+1.2)-0,4". Both "." and ","
 ''' are read as the decimal mark, since the callers turn either into separatoreDecimale first;
-''' spaces are ignored. A blank or malformed formula gives 0, which the callers' checks reject.
+''' spaces are ignored. A blank or malformed formula, or a division by zero, gives 0, which the
+''' callers' checks reject.
 ''' </summary>
 Public Class clsParse
 
@@ -21,6 +22,8 @@ Public Class clsParse
             Dim valore As Double = Espressione()
             ' Anything left over, such as "2)3" or "4x", makes the whole formula invalid.
             If _pos < _testo.Length Then Return 0
+            ' A division by zero is as unusable as a malformed formula.
+            If Double.IsInfinity(valore) OrElse Double.IsNaN(valore) Then Return 0
             Return valore
         Catch ex As FormatException
             Return 0

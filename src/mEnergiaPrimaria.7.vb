@@ -388,8 +388,8 @@ Partial Module mEnergiaPrimaria
         ' bilancio energetico: energia primaria e produzione elettrica in sito [kWh]
         Dim Eelpvout, Eelpvexp As Double
         For m As Integer = 0 To 11
-            Eelpvout += enel.EELOut(m)
-            Eelpvexp += enel.EELPVExp(m)
+            If enel.EELOut IsNot Nothing Then Eelpvout += enel.EELOut(m)
+            If enel.EELPVExp IsNot Nothing Then Eelpvexp += enel.EELPVExp(m)
         Next
         gl.CE_QPdel = Math.Round(QPnren, 4)
         gl.CE_EPglren = gl.Epren

@@ -130,7 +130,10 @@ Partial Module mRiscaldamentoAcs
         Dim guidZ As String
         Dim autonomo As Boolean
 
-        If pImpianto Is Nothing Then Return False
+        If pImpianto Is Nothing Then
+            cNuovoMessaggio(0, "Edificio non definito: fabbisogno di energia termica per riscaldamento non calcolabile. L'elaborazione viene interrotta.")
+            Return False
+        End If
 
         If pOggetto = "Zona" Then
             PotenzaTerminaliT = 0
@@ -428,7 +431,10 @@ Partial Module mRiscaldamentoAcs
         Dim generazione As Chilkat.Xml
         Dim guidZ As String
 
-        If pImpianto Is Nothing Then Return False
+        If pImpianto Is Nothing Then
+            cNuovoMessaggio(0, "Edificio non definito: sottosistema di generazione non calcolabile. L'elaborazione viene interrotta.")
+            Return False
+        End If
         If pOggetto = "Zona" Then
             iz = XMLPointerToPath(pImpianto, "Zone|Zona")
         Else

@@ -310,7 +310,10 @@ Partial Module mRiscaldamentoAcs
         Dim SommaQ As Double
 
         mainCalcoloImpiantoACS = False
-        If pImpianto Is Nothing Then Exit Function
+        If pImpianto Is Nothing Then
+            cNuovoMessaggio(0, "Edificio non definito: impianto di acqua calda sanitaria non calcolabile. L'elaborazione viene interrotta.")
+            Exit Function
+        End If
 
         Dim bEdificio As Boolean = (XMLValueFromPath(pImpianto, "Dati_Generali|Fabbisogno_ACS") = "True")
         If bEdificio Then

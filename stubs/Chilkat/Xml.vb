@@ -1,8 +1,9 @@
 ' Stand-in for the Chilkat library: Chilkat.Xml, the program's XML document model.
 ' An Xml object is a handle on one node of a tree: several handles may point into the same tree and
 ' a change made through one is seen through the others. Tags and attribute names are kept literally
-' (no namespace processing, "xsl:variable" is a tag like any other). Text is read and written with
-' System.Xml (XmlTextReader); the tree itself is a plain node list so that nodes move freely between trees.
+' (no namespace processing, "xsl:variable" is a tag like any other). Text is read by a small lenient parser
+' (names XML forbids but the library accepts, like "06", load) and written by Write; the tree itself is a
+' plain node list so that nodes move freely between trees.
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Text
@@ -131,52 +132,156 @@ Namespace Chilkat
 
         ' ---- text form ----
 
-        Friend Shared Function Parse(r As Global.System.Xml.XmlTextReader) As Nodo
-            r.Namespaces = False
-            r.DtdProcessing = Global.System.Xml.DtdProcessing.Ignore
-            r.XmlResolver = Nothing
-            r.WhitespaceHandling = Global.System.Xml.WhitespaceHandling.All
+        ''' <summary>Lenient parser: a tag or attribute name is any run of characters up to whitespace, "/", ">" (and "=" for
+        ''' attributes), so names like "06" load; comments, PIs and DOCTYPE are skipped. Nothing on bad input.</summary>
+        Friend Shared Function Parse(s As String) As Nodo
             Dim root As Nodo = Nothing
             Dim cur As Nodo = Nothing
             Dim enc As String = Nothing
-            Do While r.Read()
-                Select Case r.NodeType
-                    Case Global.System.Xml.XmlNodeType.XmlDeclaration
-                        enc = r.GetAttribute("encoding")
-                    Case Global.System.Xml.XmlNodeType.Element
-                        Dim e As New Nodo(r.Name)
-                        Dim empty = r.IsEmptyElement
-                        Do While r.MoveToNextAttribute()
-                            e.ANames.Add(r.Name)
-                            e.AValues.Add(r.Value)
-                        Loop
-                        r.MoveToElement()
-                        If cur Is Nothing Then
-                            If root IsNot Nothing Then Exit Do
-                            root = e
-                        Else
-                            ' whitespace before the first child is layout, not content
-                            If cur.Kids.Count = 0 AndAlso cur.Text.Trim() = "" Then cur.Text = ""
-                            cur.Kids.Add(e)
-                            e.Parent = cur
-                            e.Pos = cur.Kids.Count - 1
-                        End If
-                        If Not empty Then cur = e
-                    Case Global.System.Xml.XmlNodeType.Text
-                        If cur IsNot Nothing Then cur.Text &= r.Value
-                    Case Global.System.Xml.XmlNodeType.CDATA
-                        If cur IsNot Nothing Then
-                            cur.Text &= r.Value
-                            cur.IsCdata = True
-                        End If
-                    Case Global.System.Xml.XmlNodeType.Whitespace, Global.System.Xml.XmlNodeType.SignificantWhitespace
-                        If cur IsNot Nothing AndAlso cur.Kids.Count = 0 Then cur.Text &= r.Value
-                    Case Global.System.Xml.XmlNodeType.EndElement
-                        If cur IsNot Nothing Then cur = cur.Parent
-                End Select
+            Dim i = If(s.Length > 0 AndAlso s(0) = ChrW(&HFEFF), 1, 0), j As Integer
+            Do While i < s.Length
+                If s(i) <> "<"c Then
+                    j = s.IndexOf("<"c, i)
+                    If j < 0 Then j = s.Length
+                    Dim raw = s.Substring(i, j - i)
+                    i = j
+                    If raw.Trim(Ws) = "" Then
+                        ' whitespace before the first child is kept, after it it's layout
+                        If cur IsNot Nothing AndAlso cur.Kids.Count = 0 Then cur.Text &= raw
+                    Else
+                        If cur Is Nothing Then Return Nothing
+                        Dim t = Decode(raw, False)
+                        If t Is Nothing Then Return Nothing
+                        cur.Text &= t
+                    End If
+                ElseIf String.CompareOrdinal(s, i, "<!--", 0, 4) = 0 Then
+                    j = s.IndexOf("-->", i + 4, StringComparison.Ordinal)
+                    If j < 0 Then Return Nothing
+                    i = j + 3
+                ElseIf String.CompareOrdinal(s, i, "<![CDATA[", 0, 9) = 0 Then
+                    j = s.IndexOf("]]>", i + 9, StringComparison.Ordinal)
+                    If j < 0 OrElse cur Is Nothing Then Return Nothing
+                    cur.Text &= s.Substring(i + 9, j - i - 9)
+                    cur.IsCdata = True
+                    i = j + 3
+                ElseIf String.CompareOrdinal(s, i, "<?", 0, 2) = 0 Then
+                    j = s.IndexOf("?>", i + 2, StringComparison.Ordinal)
+                    If j < 0 Then Return Nothing
+                    Dim m = Regex.Match(s.Substring(i, j - i), "^<\?xml\s.*?\bencoding\s*=\s*[""']([^""']*)[""']", RegexOptions.Singleline)
+                    If m.Success AndAlso root Is Nothing Then enc = m.Groups(1).Value
+                    i = j + 2
+                ElseIf String.CompareOrdinal(s, i, "<!", 0, 2) = 0 Then
+                    ' <!DOCTYPE ...> with an optional [internal subset]
+                    Dim depth = 0
+                    j = i + 2
+                    Do While j < s.Length AndAlso Not (s(j) = ">"c AndAlso depth = 0)
+                        If s(j) = "["c Then depth += 1
+                        If s(j) = "]"c Then depth -= 1
+                        j += 1
+                    Loop
+                    If j >= s.Length Then Return Nothing
+                    i = j + 1
+                ElseIf String.CompareOrdinal(s, i, "</", 0, 2) = 0 Then
+                    j = s.IndexOf(">"c, i)
+                    If j < 0 OrElse cur Is Nothing OrElse s.Substring(i + 2, j - i - 2).TrimEnd(Ws) <> cur.Tag Then Return Nothing
+                    cur = cur.Parent
+                    i = j + 1
+                Else
+                    Dim e As New Nodo(ReadName(s, i + 1, j))
+                    If e.Tag = "" Then Return Nothing
+                    Do
+                        j = SkipWs(s, j)
+                        If j >= s.Length Then Return Nothing
+                        If s(j) = ">"c OrElse String.CompareOrdinal(s, j, "/>", 0, 2) = 0 Then Exit Do
+                        Dim an = ReadName(s, j, j)
+                        j = SkipWs(s, j)
+                        If an = "" OrElse j >= s.Length OrElse s(j) <> "="c Then Return Nothing
+                        j += 1
+                        j = SkipWs(s, j)
+                        If j >= s.Length OrElse (s(j) <> """"c AndAlso s(j) <> "'"c) Then Return Nothing
+                        Dim q = s.IndexOf(s(j), j + 1)
+                        If q < 0 OrElse e.AttrIndex(an) >= 0 Then Return Nothing
+                        Dim av = s.Substring(j + 1, q - j - 1)
+                        If av.Contains("<") Then Return Nothing
+                        av = Decode(av, True)
+                        If av Is Nothing Then Return Nothing
+                        e.ANames.Add(an)
+                        e.AValues.Add(av)
+                        j = q + 1
+                    Loop
+                    Dim empty = s(j) = "/"c
+                    i = j + If(empty, 2, 1)
+                    If cur Is Nothing Then
+                        If root IsNot Nothing Then Return Nothing
+                        root = e
+                    Else
+                        ' whitespace before the first child is layout, not content
+                        If cur.Kids.Count = 0 AndAlso cur.Text.Trim() = "" Then cur.Text = ""
+                        cur.Kids.Add(e)
+                        e.Parent = cur
+                        e.Pos = cur.Kids.Count - 1
+                    End If
+                    If Not empty Then cur = e
+                End If
             Loop
-            If root IsNot Nothing AndAlso Not String.IsNullOrEmpty(enc) Then root.Enc = enc
+            If root Is Nothing OrElse cur IsNot Nothing Then Return Nothing
+            If Not String.IsNullOrEmpty(enc) Then root.Enc = enc
             Return root
+        End Function
+        Private Shared ReadOnly Ws As Char() = {" "c, ChrW(9), ChrW(13), ChrW(10)}
+
+        Private Shared Function SkipWs(s As String, j As Integer) As Integer
+            Do While j < s.Length AndAlso Array.IndexOf(Ws, s(j)) >= 0
+                j += 1
+            Loop
+            Return j
+        End Function
+
+        ''' <summary>Name from i up to whitespace, "/", ">" or "="; j is set to the position after it.</summary>
+        Private Shared Function ReadName(s As String, i As Integer, ByRef j As Integer) As String
+            j = i
+            Do While j < s.Length AndAlso Array.IndexOf(Ws, s(j)) < 0 AndAlso "/>=".IndexOf(s(j)) < 0
+                j += 1
+            Loop
+            Return s.Substring(i, j - i)
+        End Function
+
+        ''' <summary>Decodes the 5 standard entities and &amp;#..; / &amp;#x..;. An unknown entity is dropped from text
+        ''' and kept as written in an attribute; Nothing when a reference is broken.</summary>
+        Private Shared Function Decode(s As String, attr As Boolean) As String
+            If s.IndexOf("&"c) < 0 Then Return s
+            Dim sb As New StringBuilder(s.Length)
+            Dim i = 0
+            Do While i < s.Length
+                Dim a = s.IndexOf("&"c, i)
+                If a < 0 Then Return sb.Append(s, i, s.Length - i).ToString()
+                Dim b = s.IndexOf(";"c, a)
+                If b < 0 Then Return Nothing
+                sb.Append(s, i, a - i)
+                Dim nm = s.Substring(a + 1, b - a - 1)
+                Select Case nm
+                    Case "lt" : sb.Append("<"c)
+                    Case "gt" : sb.Append(">"c)
+                    Case "amp" : sb.Append("&"c)
+                    Case "quot" : sb.Append(""""c)
+                    Case "apos" : sb.Append("'"c)
+                    Case Else
+                        Dim v As Integer
+                        If nm.StartsWith("#x") Then
+                            If Not Integer.TryParse(nm.Substring(2), Globalization.NumberStyles.AllowHexSpecifier, Nothing, v) Then Return Nothing
+                            sb.Append(Char.ConvertFromUtf32(v))
+                        ElseIf nm.StartsWith("#") Then
+                            If Not Integer.TryParse(nm.Substring(1), Globalization.NumberStyles.None, Nothing, v) Then Return Nothing
+                            sb.Append(Char.ConvertFromUtf32(v))
+                        ElseIf nm = "" OrElse nm.IndexOfAny(Ws) >= 0 OrElse nm.Contains("&") Then
+                            Return Nothing
+                        ElseIf attr Then
+                            sb.Append("&"c).Append(nm).Append(";"c)
+                        End If
+                End Select
+                i = b + 1
+            Loop
+            Return sb.ToString()
         End Function
 
         Private Shared Function Esc(s As String, attr As Boolean) As String
@@ -717,9 +822,7 @@ Namespace Chilkat
         Public Function LoadXml(xmlText As String) As Boolean
             If String.IsNullOrEmpty(xmlText) Then Return False
             Try
-                Using r As New Global.System.Xml.XmlTextReader(New StringReader(xmlText))
-                    Return MoveTo(Nodo.Parse(r))
-                End Using
+                Return MoveTo(Nodo.Parse(xmlText))
             Catch ex As Exception
                 Return False
             End Try
@@ -729,8 +832,16 @@ Namespace Chilkat
         Public Function LoadXmlFile(path As String) As Boolean
             Try
                 If Not File.Exists(path) Then Return False
-                Using fs = File.OpenRead(path), r As New Global.System.Xml.XmlTextReader(fs)
-                    Return MoveTo(Nodo.Parse(r))
+                ' the declared encoding (utf-8 when none or not a single-byte one); a BOM, stripped, wins
+                Dim b = File.ReadAllBytes(path)
+                Dim m = Regex.Match(System.Text.Encoding.GetEncoding(28591).GetString(b, 0, Math.Min(b.Length, 200)), "^[^<]*<\?xml\s[^>]*?\bencoding\s*=\s*[""']([^""']+)")
+                Dim enc As System.Text.Encoding = New UTF8Encoding(False)
+                Try
+                    If m.Success AndAlso System.Text.Encoding.GetEncoding(m.Groups(1).Value).IsSingleByte Then enc = System.Text.Encoding.GetEncoding(m.Groups(1).Value)
+                Catch ex As ArgumentException
+                End Try
+                Using rd As New StreamReader(New MemoryStream(b), enc, True)
+                    Return MoveTo(Nodo.Parse(rd.ReadToEnd()))
                 End Using
             Catch ex As Exception
                 Return False
@@ -798,9 +909,8 @@ Namespace Chilkat
                 Using z As New DeflateStream(New MemoryStream(data), CompressionMode.Decompress), rd As New StreamReader(z, System.Text.Encoding.UTF8)
                     s = rd.ReadToEnd()
                 End Using
-                Using r As New Global.System.Xml.XmlTextReader(New StringReader("<z>" & s & "</z>"))
-                    wrapper = Nodo.Parse(r)
-                End Using
+                wrapper = Nodo.Parse("<z>" & s & "</z>")
+                If wrapper Is Nothing Then Return False
             Catch ex As Exception
                 Return False
             End Try

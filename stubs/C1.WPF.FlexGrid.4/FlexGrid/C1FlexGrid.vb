@@ -475,6 +475,11 @@ Namespace C1.WPF.FlexGrid
             Return _host.DesiredSize
         End Function
 
+        Protected Overrides Sub OnRender(dc As DrawingContext)
+            Dim t = BorderThickness.Left
+            dc.DrawRectangle(Background, If(BorderBrush IsNot Nothing AndAlso t > 0, New Pen(BorderBrush, t), Nothing), New Rect(RenderSize))
+        End Sub
+
         Protected Overrides Function ArrangeOverride(arrangeBounds As Size) As Size
             _host.Arrange(New Rect(arrangeBounds))
             Return arrangeBounds

@@ -27,37 +27,20 @@ Namespace C1.WPF.FlexGrid
     End Class
 
     ''' <summary>
-    ''' Maps stored cell values to display text: either a plain list of allowed values or a dictionary
-    ''' from stored key to text. Exclusive means only the listed values are accepted.
+    ''' Maps stored cell values to display text: a dictionary from stored key to text; with a plain
+    ''' list of allowed values the values show as themselves.
     ''' </summary>
     Public Class ColumnValueConverter
         Implements IValueConverter
 
         Private _dictionary As IDictionary
-        Private ReadOnly _values As New List(Of Object)
-
-        Private _exclusive As Boolean
 
         Public Sub SetSource(values As ICollection, exclusive As Boolean)
             _dictionary = Nothing
-            _values.Clear()
-            If values IsNot Nothing Then
-                For Each v In values
-                    _values.Add(v)
-                Next
-            End If
-            _exclusive = exclusive
         End Sub
 
         Public Sub SetSource(dictionary As IDictionary)
             _dictionary = dictionary
-            _values.Clear()
-            If dictionary IsNot Nothing Then
-                For Each v In dictionary.Values
-                    _values.Add(v)
-                Next
-            End If
-            _exclusive = True
         End Sub
 
         Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
