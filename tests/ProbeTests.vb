@@ -1,7 +1,8 @@
 Public Class ProbeTests
     <Fact>
     Public Sub Probe()
-        Assert.Equal(28, IXDEZA.mFunctionCalc1.GGMese(1))
+        IXDEZA.common.separatoreDecimale = ","
+        Assert.Equal(12.5, IXDEZA.mGlobalFunctions.LoadNum("12,5%"))
         Dim x As New Chilkat.Xml
         x.Tag = "a"
         x.NewChild("b", "1")

@@ -57,9 +57,11 @@ Namespace C1.WPF
         End Class
 
         Private Const DataFormat As String = "C1.WPF.C1DragDropManager.Source"
-        Private ReadOnly _sources As New Dictionary(Of UIElement, SourceInfo)
-        Private ReadOnly _targets As New List(Of UIElement)
-        Private ReadOnly _marker As New Border() With {.Height = 2, .Background = Brushes.Black}
+        ' Keyed by Object so that creating a manager (the program holds two in shared fields)
+        ' loads no WPF type before an element is registered.
+        Private ReadOnly _sources As New Dictionary(Of Object, Object)
+        Private ReadOnly _targets As New List(Of Object)
+        Private _marker As Border
 
         Public Event DragStart As EventHandler(Of DragDropEventArgs)
         Public Event DragDrop As EventHandler(Of DragDropEventArgs)
@@ -67,6 +69,8 @@ Namespace C1.WPF
         ''' <summary>The element that marks the drop position.</summary>
         Public ReadOnly Property TargetMarker As Border
             Get
+                ' Made on first use, so a manager held in a shared field creates no element early.
+                If _marker Is Nothing Then _marker = New Border() With {.Height = 2, .Background = Brushes.Black}
                 Return _marker
             End Get
         End Property
@@ -105,7 +109,7 @@ Namespace C1.WPF
         End Sub
 
         Public Sub ClearTargets()
-            For Each t In _targets.ToList()
+            For Each t As UIElement In _targets.ToList()
                 RegisterDropTarget(t, False)
             Next
         End Sub
