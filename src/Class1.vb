@@ -87,6 +87,7 @@ Public Class Class1
         Next
         common.generateXML()
         extractPath = Path.GetTempPath & "MC\"
+        Directory.CreateDirectory(extractPath)
         xmlProgetto.SaveXml(extractPath & "\Progetto.xml")
     End Sub
 

@@ -134,12 +134,11 @@ Partial Public Class MainWindow
         Dim msgExit As MessageBoxResult
 
         msgExit = checkSave()
+        If msgExit = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgExit)
 
         ' checkSave gives Yes, No or Cancel. Only Cancel keeps the window open, and then nothing
         ' is saved, including the window settings.
         If msgExit <> MessageBoxResult.Cancel Then
-
-            If msgExit = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgExit)
 
             'recupera le dimensioni della finestra
             windLeft = Convert.ToInt32(Me.Left) * 15
@@ -354,9 +353,9 @@ Partial Public Class MainWindow
         Dim msgReturn As MessageBoxResult
 
         msgReturn = checkSave()
+        If msgReturn = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgReturn)
 
         If msgReturn <> MessageBoxResult.Cancel Then
-            If msgReturn = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgReturn)
             Dim ucGeneraleNew As New ucGenerale
 
             tipoFiglioPagIniziale = 1
@@ -432,9 +431,9 @@ Partial Public Class MainWindow
         Dim msgReturn As MessageBoxResult
 
         msgReturn = checkSave()
+        If msgReturn = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgReturn)
 
         If msgReturn <> MessageBoxResult.Cancel Then
-            If msgReturn = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgReturn)
             newfile = apriDocumento()
 
             If Not String.IsNullOrEmpty(newfile) Then
@@ -469,9 +468,9 @@ Partial Public Class MainWindow
             Dim msgReturn As MessageBoxResult
 
             msgReturn = checkSave()
+            If msgReturn = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgReturn)
 
             If msgReturn <> MessageBoxResult.Cancel Then
-                If msgReturn = MessageBoxResult.Yes Then salvataggioDopoDomanda(msgReturn)
 
                 projPath = recentFiles(idxFile)
                 gDocumentName = Path.GetFileNameWithoutExtension(projPath)
@@ -588,12 +587,10 @@ Partial Public Class MainWindow
     End Sub
 
     ''' <summary>
-    ''' Unlike closing the window, this path calls no checkSave and stores no window or panel sizes
-    ''' before shutting down.
+    ''' Closes the window: MainWindow_Closing asks to save, stores the settings and shuts down.
     ''' </summary>
     Private Sub butExit_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles butExit.Click
-        salvaImpostazioni()
-        Application.Current.Shutdown()
+        Me.Close()
 
     End Sub
 
@@ -800,7 +797,9 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub ribTab2GroupUtilButSostituzione_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ribTab2GroupUtilButSostituzione.Click
-
+        Dim wSostituzione As New frmSostituzioneStruttura
+        wSostituzione.Owner = Me
+        wSostituzione.ShowDialog()
     End Sub
 
     Private Sub ribTab2GroupEdificioButGenerale_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ribTab2GroupEdificioButGenerale.Click

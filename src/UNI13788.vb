@@ -295,7 +295,7 @@ Public Class UNI13788
             wcMat(b).codice = matInfo(0)
             wcMat(b).desc = matInfo(1)
             wcMat(b).d = LoadNum(matInfo(2))
-            wcMat(b).Mu = Val(matInfo(3))
+            wcMat(b).Mu = LoadNum(matInfo(3))
 
             If wcMat(b).Mu = 0 Then
                 MsgBox("Il materiale " & Trim(wcMat(b).codice) & " non è correttamente definito. Indicare  in Tabelle ->Materiali un valore di permeabilità oppure di resistenza al vapore acqueo maggiore di zero.", MsgBoxStyle.Critical, "IXDEZA")

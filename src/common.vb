@@ -952,6 +952,9 @@ Module common
     End Sub
 
     Public Sub initGlobalStrings()
+        ' The separators of the culture MainWindow has just set, for LoadNum and ReplaceComma.
+        separatoreDecimale = Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator
+        separatoreMigliaia = Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
 
         gArrayZonaGeografica = {"Italia settentrionale transpadana", "Italia settentrionale cispadana", "Italia centrale e meridionale", "Sicilia", "Sardegna"}
         Dim i As Integer
@@ -1813,12 +1816,6 @@ Module common
         End If
         xmlOpzioni.SaveXml(datiUtentiPath & "Opzioni.xml")
         If xmlOpzioni.FindChild("Archivi|Auto_Update").Content = "True" Then bAuto = True Else bAuto = False
-        If xmlOpzioni.FindChild("Archivi|Archivi_Materiali").Content = "True" Then
-        End If
-        If xmlOpzioni.FindChild("Archivi|Archivi_Componenti").Content = "True" Then
-        End If
-        If xmlOpzioni.FindChild("Archivi|Archivi_Vettori").Content = "True" Then
-        End If
 
         'Controlla se l'archivio è piu aggiornato quello che c'è nell'utente.
         'Nel caso scarica quello nuovo e salva il precedente nella cartella dell'utente
@@ -1950,8 +1947,7 @@ Module common
         'Crea l'archivio delle strutture premendo il tasto salva progetto
         If Not xmlStrutturePRJ Is Nothing Then
             xn = New Chilkat.Xml
-            xmlStrutturePRJ.SaveXml(extractPath & "Strutture.xml")
-            xn.LoadXmlFile(extractPath & "Strutture.xml")
+            xn.LoadXml(xmlStrutturePRJ.GetXml)
             'genero sull'xml del progetto la sequenza strutture
             xnS = xmlProgetto.FindChild("Strutture")
             If Not xnS Is Nothing Then xnS.RemoveAllChildren()
@@ -1974,7 +1970,7 @@ Module common
         outFile.InitialDirectory = projectsPath
         outFile.Filter = "MasterClima File Net (*.mcfx)|*.mcfx"
 
-        If 1 = outFile.ShowDialog() Then
+        If outFile.ShowDialog() = True Then
             gChanged = False
 
             projPath = outFile.FileName
@@ -2122,7 +2118,7 @@ Module common
             xmlPrj.SaveXml(fName)
             Exit Sub
         ElseIf Right(LCase(fName), 4) = ".mcf" Then
-            If (MsgBox("Il progetto ha un formato obsoleto. Salvare nel nuovo formato mcfx?", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok) Then fName = fName & "x"
+            If (MsgBox("Il progetto ha un formato obsoleto. Salvare nel nuovo formato mcfx?", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok) Then fName = fName & "x" : projPath = fName
         End If
 
         ' nuova gestione compression files
@@ -2135,7 +2131,7 @@ Module common
             zip.AddEntry("RisultatiP", xmlResP.GetXml, mySecureEncoding)
             zip.AddEntry("RisultatiER", xmlResPEr.GetXml, mySecureEncoding)
             zip.AddEntry("Res12831", xml12831.GetXml, mySecureEncoding)
-            zip.AddEntry("ResCarrier", xmlCarrier.GetXml, mySecureEncoding)
+            zip.AddEntry("ResCarrier", xmlCarrierPrj.GetXml, mySecureEncoding)
             zip.AddEntry("APE_Stampa", xmlAPEStampa.GetXml, mySecureEncoding)
             zip.AddEntry("AQE_Stampa", xmlAQEStampa.GetXml, mySecureEncoding)
             zip.AddEntry("ApeConvenzionale", xmlAPEConvStampa.GetXml, mySecureEncoding)
@@ -2154,7 +2150,7 @@ Module common
         inFile.CheckFileExists = True
         inFile.CheckPathExists = True
 
-        If 1 = inFile.ShowDialog() Then
+        If inFile.ShowDialog() = True Then
             f = inFile.FileName
             gDocumentName = System.IO.Path.GetFileNameWithoutExtension(inFile.SafeFileName)
             gDocumentPath = inFile.FileName

@@ -347,6 +347,7 @@ Public Class frmCalc
         ' button is not enabled from here.
         If regularPROVersion Then
             Mouse.OverrideCursor = Cursors.Wait
+            VerificaTrasmittanza(XMLPointerToPath(xmlOUT, "Calcolo_11300|Edifici|Edificio"))
             cTrasmittanzaMediaEmiliaRomagna(pXmlProgetto.FindChild("Edifici").FirstChild)
             lblCalcoloTMedia.Visibility = Windows.Visibility.Visible
 
@@ -386,6 +387,8 @@ Public Class frmCalc
     ''' case the run counts as unfinished.
     ''' </summary>
     Private Sub btnFine_Click(sender As Object, e As RoutedEventArgs) Handles btnFine.Click
+        ' Step-by-step runs show their messages here; the background run has already shown them.
+        mostraErrori()
         ' The XML held in memory is released before the window closes.
         AzzeraMemoriaXml()
         Close()
@@ -762,7 +765,7 @@ Public Class frmCalc
         CreaXMLRes()
     End Sub
     ''' <summary>
-    ''' Unlike the manual TMedia button, the background run also calls VerificaTrasmittanza on the
+    ''' Like the manual TMedia button, this calls VerificaTrasmittanza on the
     ''' Calcolo_11300|Edifici|Edificio node of xmlOUT. That is why it runs after Scrivi11300Click.
     ''' </summary>
     Private Sub CalcoloTMediaClick()

@@ -225,6 +225,30 @@ Public Class frmSostituzioneStruttura
     Private Sub frmSostituzioneStruttura_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
         CaricaListaComponentiDiProgetto()
     End Sub
+
+    ''' <summary>
+    ''' Every element of the buildings built on the source structure (Codice_Struttura) takes the
+    ''' code of the selected target; Allinea dati or the calculation then reads the target's data.
+    ''' </summary>
+    Private Sub btnSostituisci_Click(sender As Object, e As RoutedEventArgs) Handles btnSostituisci.Click
+        Dim sOld As String = Me.lstComponenti.SelectedValue
+        Dim sNew As String = Me.lstComponentiNew.SelectedValue
+        Dim nSostituiti As Integer = 0
+        If sOld = "" Or sNew = "" Or sOld = sNew Then Exit Sub
+        Dim xmlE As Chilkat.Xml = XMLPointerToPath(xmlProgetto, "Edifici")
+        Dim xmlC As Chilkat.Xml = xmlE.SearchForContent(xmlE, "Codice_Struttura", sOld)
+        Do Until xmlC Is Nothing
+            xmlC.Content = sNew
+            nSostituiti += 1
+            xmlC = xmlE.SearchForContent(xmlC, "Codice_Struttura", sOld)
+        Loop
+        If nSostituiti > 0 Then gChanged = True
+        MsgBox("Elementi sostituiti: " & nSostituiti, MsgBoxStyle.Information)
+    End Sub
+
+    Private Sub btnChiudi_Click(sender As Object, e As RoutedEventArgs) Handles btnChiudi.Click
+        Me.Close()
+    End Sub
 #End Region
 
 End Class

@@ -206,7 +206,7 @@ Partial Module mCalcolo
                                         ' counts in Opachi below.
                                         If (LoadNum(XMLValueFromPath(puntaxElemento, "Origine_Dei_Dati|Codice")) = 1) Then
                                             CodiceStruttura = XMLValueFromPath(puntaxElemento, "Codice_Struttura")
-                                            xmlSearch = xmlStrutturePRJ.GetChildWithAttr("Struttura", "id", CodiceStruttura)
+                                            xmlSearch = xmlStrutturePRJ.SearchForAttribute(xmlStrutturePRJ, "Struttura", "id", CodiceStruttura)
                                             Dim giacitura As Double
                                             If Not xmlSearch Is Nothing Then
                                                 ' Component type 4 goes to floor only with special

@@ -200,6 +200,8 @@ Module mCalcolo12831
                         End If
                     End If
                     '
+                    ' each zone starts again from the building temperature
+                    tiEdificio = LoadNum(XMLValueFromPath(ptrEdificio, "Dati_Generali|Dati_12831|Temperatura|Valore"))
                     spx = XMLValueFromPath(ptrZona, "Dati_Generali|Dati_Personalizzati")
                     '
                     If spx = "True" Then

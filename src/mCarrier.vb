@@ -1100,6 +1100,7 @@ fineCalcolo:
 
             For i = 0 To orCur.NumChildren - 1
                 ce = orCur.GetChild(i)
+                o1 = i
                 n(o1) = ce.GetAttrValue("id")
                 ce = ce.FindChild(mese(MeseRif - 1))
 

@@ -159,7 +159,7 @@ Partial Module mDML90
 
             '    caso Raffrescamento di riferimento (Energy_Demand_Limit)
             For im As Integer = 0 To 11
-                rifco = fGiorniFunzionamentoMeseRaffrescamento(im) * 24
+                rifco = fGiorniFunzionamentoMeseRaffrescamento(im + 1) * 24
 
                 np(im) = rifco
             Next

@@ -465,7 +465,7 @@ Partial Module mDML90
         Dim FER_potenza As Boolean = IIf(XMLValueFromPath(xmlprogetto_id_generale, "Potenza") = "True", True, False)
         Dim FER_pannelli As Boolean = IIf(XMLValueFromPath(xmlprogetto_id_generale, "Pannelli") = "True", True, False)
 
-        Dim verificaFERglobale As Boolean
+        Dim verificaFERglobale As Boolean = True
         Dim zona As Chilkat.Xml
         Dim srcIdGuidZona As String
         Dim aa As Chilkat.Xml
@@ -552,11 +552,12 @@ Partial Module mDML90
         'scorro tutte le zone del edificio
 
         xml_edificio_progetto = mCreaXMLRes.xmlOUT.FindChild("Calcolo_11300|Edifici|Edificio|EP|Zona")
-        ' verificaFERglobale is only ever cleared inside this loop, never set back to True, so a
-        ' negative result for the building or an earlier zone carries into every later zone's
-        ' Verifica and EZero.
+        ' Each zone starts from the building's result, so a negative building result carries into
+        ' every zone's Verifica and EZero.
+        Dim verificaFEREdificio As Boolean = verificaFERglobale
         While Not xml_edificio_progetto Is Nothing
             If xml_edificio_progetto.Tag = "Zona" Then
+                verificaFERglobale = verificaFEREdificio
                 srcIdGuidZona = xml_edificio_progetto.GetAttrValue("guid")
                 zona = xmlzero1.NewChild("Zona", "")
                 zona.AddAttribute("guid", srcIdGuidZona)

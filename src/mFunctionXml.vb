@@ -639,7 +639,7 @@ Module mFunctionXml
     End Sub
     ''' <summary>
     ''' Config is rebuilt from scratch each time, and the separators recorded are those of the
-    ''' current culture. xmlLicense must contain Software|UserName.
+    ''' current culture.
     ''' </summary>
     Public Sub xml_write_config(ByRef xmlP As Chilkat.Xml)
         Dim xN As Chilkat.Xml
@@ -655,7 +655,7 @@ Module mFunctionXml
         xN.NewChild("DB_Version", "3.1")
         xN.NewChild("Number-Grouping-Separator", System.Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator)
         xN.NewChild("Decimal-Separator", System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator)
-        xN.NewChild("UserName", xmlLicense.FindChild("Software|UserName").Content)
+        xN.NewChild("UserName", XMLValueFromPath(xmlLicense, "Software|UserName"))
         ' Now is stored as text in the current culture's date format.
         xN.NewChild("TimeStamp", Now)
         xN.NewChild("Certificato_Software", CERTIFICATO_SOFTWARE)
@@ -677,9 +677,11 @@ Module mFunctionXml
 
         Dim sGuid As String
 
+        ' The list of professionals (xmlProfessionisti) holds one node per GUID: there a new GUID adds a
+        ' node, without the question and without taking over the first one.
         If dati.guid = "" Then
             bSostituisci = True
-        Else
+        ElseIf xmlP IsNot xmlProfessionisti Then
             xN = XMLPointerToPath(xmlP, "Dati_Progettista")
             If Not xN Is Nothing Then
                 If Not xN.GetAttrValue("GUID") Is Nothing Then
@@ -706,7 +708,7 @@ Module mFunctionXml
             xN = XMLPointerToPath(xmlP, "Dati_Progettista")
         Else
             xN = xmlP.GetChildWithAttr("Dati_Progettista", "GUID", dati.guid)
-            If xN Is Nothing Then
+            If xN Is Nothing AndAlso xmlP IsNot xmlProfessionisti Then
                 xN = XMLPointerToPath(xmlP, "Dati_Progettista")
             End If
         End If
@@ -1241,8 +1243,7 @@ Module mFunctionXml
 
     End Sub
     ''' <summary>
-    ''' Same ordering for xmlAQEStampa. Entries are still looked up by the APE_Stampa tag, so AQE
-    ''' entries only survive under that tag.
+    ''' Same ordering for xmlAQEStampa, whose entries are AQE_Stampa.
     ''' </summary>
     Public Sub RiordinaXmlAQE()
         Dim xmAqeStampaZone As New Chilkat.Xml
@@ -1261,7 +1262,7 @@ Module mFunctionXml
             If xbPunto.GetAttrValue("guid") <> ACSMassaH2O Then
                 sguidE = xbPunto.GetAttrValue("guid")
                 tmp = xbPunto.GetAttrValue("id")
-                xmAqeStampaEdifici.AddChildTree(xmAqeStampaZone.GetChildWithAttr("APE_Stampa", "guid", sguidE))
+                xmAqeStampaEdifici.AddChildTree(xmAqeStampaZone.GetChildWithAttr("AQE_Stampa", "guid", sguidE))
 
                 If Not regularPROVersion Then Exit While
 
@@ -1270,7 +1271,7 @@ Module mFunctionXml
                     If XMLValueFromPath(xbZone, "Dati_Generali|Classificazione") = "True" Then
                         sguidZ = xbZone.GetAttrValue("guid")
                         tmp = xbZone.GetAttrValue("id")
-                        xmAqeStampaEdifici.AddChildTree(xmAqeStampaZone.GetChildWithAttr("APE_Stampa", "guid", sguidZ))
+                        xmAqeStampaEdifici.AddChildTree(xmAqeStampaZone.GetChildWithAttr("AQE_Stampa", "guid", sguidZ))
                     End If
                     xbZone = xbZone.NextSibling()
                 End While
@@ -1536,6 +1537,16 @@ Module mFunctionXml
     End Function
 
     ''' <summary>
+    ''' Address of the archive service, ending with "/": the Archivi|Server entry of Opzioni.xml,
+    ''' or the public service when the entry is missing.
+    ''' </summary>
+    Public Function urlArchivi() As String
+        Dim sUrl As String = XMLValueFromPath(xmlOpzioni, "Archivi|Server")
+        If sUrl = "" Then sUrl = "https://archivi.example/mc/"
+        Return sUrl
+    End Function
+
+    ''' <summary>
     ''' tipo 2 fetches the user's own archive into datiUtentiPath, keyed by their encoded e-mail.
     ''' Any other value fetches the shared archive into tablesPath. True means the download
     ''' succeeded; the load result is not checked. The three functions below follow the same
@@ -1558,7 +1569,7 @@ Module mFunctionXml
             lpath = tablesPath
         End If
         userEmail = Cripta(userEmail)
-        bBuf = scaricaFileDaResponse("https://archivi.example/mc/Componenti/Esporta.aspx?usr=" & userEmail, fileName, lpath)
+        bBuf = scaricaFileDaResponse(urlArchivi() & "Componenti/Esporta.aspx?usr=" & userEmail, fileName, lpath)
 
         If bBuf Then
             If tipo = 2 Then
@@ -1589,7 +1600,7 @@ Module mFunctionXml
         Dim urlSource As String
         b = False
         ' The URL already carries a query, so usr is appended with &.
-        urlSource = "https://archivi.example/mc/Generatori/Esporta.aspx?id=0"
+        urlSource = urlArchivi() & "Generatori/Esporta.aspx?id=0"
         If tipo = 2 Then
             userEmail = getMail()
             fileName = "GeneratoriUtenteNet.xml"
@@ -1638,7 +1649,7 @@ Module mFunctionXml
             lpath = tablesPath
         End If
         userEmail = Cripta(userEmail)
-        bBuf = scaricaFileDaResponse("https://archivi.example/mc/Materiali/Esporta.aspx?usr=" & userEmail, fileName, lpath)
+        bBuf = scaricaFileDaResponse(urlArchivi() & "Materiali/Esporta.aspx?usr=" & userEmail, fileName, lpath)
         If bBuf Then
             If tipo = 2 Then
                 xmlMaterialiUtente.Clear()
@@ -1677,7 +1688,7 @@ Module mFunctionXml
             lpath = tablesPath
         End If
         userEmail = Cripta(userEmail)
-        bBuf = scaricaFileDaResponse("https://archivi.example/mc/Vettori/Esporta.aspx?usr=" & userEmail, fileName, lpath)
+        bBuf = scaricaFileDaResponse(urlArchivi() & "Vettori/Esporta.aspx?usr=" & userEmail, fileName, lpath)
 
         If bBuf Then
             If tipo = 2 Then

@@ -83,10 +83,10 @@ Module mVersioni
             xml12831.Encoding = "UTF-8"
             xml12831.LoadXmlFile(vPath & "Res12831")
 
-            xmlCarrier = Nothing
-            xmlCarrier = New Chilkat.Xml
-            xmlCarrier.Encoding = "UTF-8"
-            xmlCarrier.LoadXmlFile(vPath & "ResCarrier")
+            xmlCarrierPrj = Nothing
+            xmlCarrierPrj = New Chilkat.Xml
+            xmlCarrierPrj.Encoding = "UTF-8"
+            xmlCarrierPrj.LoadXmlFile(vPath & "ResCarrier")
 
             If xmlProgetto Is Nothing Then
                 MsgBox("Progetto non compatibile", MsgBoxStyle.Critical)

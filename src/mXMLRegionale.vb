@@ -765,7 +765,7 @@ Module mXMLRegionale
                 xmlBase.FindChild("info").FindChild("versione").Content = "12.00"
 
                 pSezione = xmlBase.FindChild("datiAttestato")
-                pSezione.NewChildBefore(0, "codiceISTATRegione", "06")
+                pSezione.NewChildBefore(0, "codiceISTATRegione", Right("00" & codiceRegione, 2))
                 xmlBase.FindChild("datiAttestato").FindChild("codiceIdentificativo").Content = "0"
                 'riduco informazioni miglioramento a 255 caratteri
                 pSezione = XMLPointerToPath(xmlBase, "informazioniMiglioramento")

@@ -466,10 +466,12 @@ Module m_UNI13788
 
         Dim ndM As Integer
         Select Case M
-            Case 1, 2, 5, 7, 8, 10, 12
+            Case 1, 3, 5, 7, 8, 10, 12
                 ndM = 31
-            Case 3, 4, 6, 9, 11
+            Case 4, 6, 9, 11
                 ndM = 30
+            Case 2
+                ndM = 28
         End Select
 
         calcolaD0 = 4.8E-09 * ndM * 60 * 60

@@ -80,7 +80,8 @@ Public Class registrazioneWnd
     End Sub
 
     Private Sub regButClose_Click(sender As Object, e As RoutedEventArgs) Handles regButClose.Click
-
+        ' Closing registers nothing: ShowDialog returns False and no licence file is written.
+        DialogResult = False
     End Sub
 
 

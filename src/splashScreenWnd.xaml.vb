@@ -12,7 +12,8 @@ Public Class splashScreenWnd
 
         labTitolo.Content = "IXDEZA ver. " & version & strLicense
 
-        labUtente.Text = xmlLicense.FindChild("Software").GetChildContent("Name")
+        ' Without a registered licence there is no Software node and no name to show.
+        If xmlLicense.FindChild("Software") IsNot Nothing Then labUtente.Text = xmlLicense.FindChild("Software").GetChildContent("Name")
 
         If Not bDaProgramma Then
             Me.Height = 495

@@ -185,7 +185,7 @@ Partial Public Class ucAppendiceA
             ' n still holds the transmittance here. Assigning n to another field between the check
             ' and this call would spread the wrong value.
             If ret = False Then
-                AssegnaCostanteAdArray(n, appA.calcTrasm.kappa.ToArray)
+                AssegnaCostanteAdArray(n, appA.calcTrasm.kappa)
             End If
         End If
         ' The length is required in every mode, in (0, 999999].

@@ -1514,7 +1514,7 @@ Public Class ucCapacitaTermica
 
     Function IsStrutturaPavimento(ByVal idStruttura As String) As Boolean
         IsStrutturaPavimento = False
-        Dim xn0 As Chilkat.Xml
+        Dim xn0 As Chilkat.Xml = xmlStrutturePRJ.SearchForAttribute(xmlStrutturePRJ, "Struttura", "id", UCase(idStruttura))
         If LoadNum(XMLValueFromPath(xn0, "Tipo_Di_Componente|Codice")) = 4 AndAlso getCodiceComponenteSpeciale(xn0) = 1 Then
             Return True
         End If

@@ -18,9 +18,6 @@ Public Class ucComp
 
 #End Region
 
-    Private Sub ucComp_Loaded(sender As Object, e As RoutedEventArgs) Handles MyBase.Loaded
-    End Sub
-
     Private Sub btnApri_Click(sender As Object, e As RoutedEventArgs) Handles btnApri.Click
         ' The button toggles the popup. A second click closes it without reloading.
         If popComponenti.IsOpen Then

@@ -343,13 +343,13 @@ Public Class ucMainComponenti
                                 xntmp.AddChildTree(xnsend)
                                 xntmp.ZipTree()
                                 xntmp.SaveXml(strImp)
-                                If uploadFileXml("https://componenti.example/mc/Componenti/Importa.aspx?op=exp", strImp) Then
+                                If uploadFileXml(urlArchivi() & "Componenti/Importa.aspx?op=exp", strImp) Then
                                     Dim strMail As String = Cripta(getMail)
                                     ' After a successful upload, the user archive is downloaded
                                     ' again and reloaded into xmlStrutture. If that download
                                     ' fails, the old archive stays loaded and completion is still
                                     ' reported.
-                                    If scaricaFileDaResponse("https://componenti.example/mc/Componenti/Esporta.aspx?usr=" & strMail, "StruttureUtenteNet.xml", datiUtentiPath) Then
+                                    If scaricaFileDaResponse(urlArchivi() & "Componenti/Esporta.aspx?usr=" & strMail, "StruttureUtenteNet.xml", datiUtentiPath) Then
                                         xmlStrutture.Clear()
                                         xmlStrutture.LoadXmlFile(datiUtentiPath & "StruttureUtenteNet.xml")
                                     End If

@@ -5,10 +5,6 @@ Imports System.Windows
 Imports C1.WPF.FlexGrid
 
 Public Class ucMessaggi
-	Private Sub ucMessaggi_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-
-	End Sub
-
 	Public Sub CancellaMessaggi()
 		itemsMsg.Clear()
 		' The grid stays empty until NuovoMessaggio sets ItemsSource again.

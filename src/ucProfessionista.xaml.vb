@@ -633,6 +633,7 @@ Public Class ucProfessionista
 
         With profesAttivo
 
+            .guid = guidProfes
             .codice = txtCodice.Text.Trim
 
             ' ** SOGGETTO CERTIFICATORE

@@ -73,7 +73,7 @@ Public Class ucRiepilogo
         Dim strTmp As String = "I dati si riferiscono all'ultima elaborazione del: "
         ' Without a loaded project nothing is loaded, and the date label keeps its previous text.
         If Not xmlPrj Is Nothing Then
-            labData.Content = strTmp & XMLValueFromPath(xmlPrj, "Output|Data_Elaborazione")
+            labData.Content = strTmp & XMLValueFromPath(xmlResP, "Data_Elaborazione")
 
             popolaCombo()
             m_bAPE = (common.ambitoDiIntervento = eIntervento.APE)

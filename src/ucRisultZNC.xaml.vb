@@ -11,14 +11,14 @@ Public Class ucRisultZNC
 
     Private Sub ucRisultZNC_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
-        ' The grid stays hidden unless the project has an "Output" node, so a project with no
-        ' results shows only an empty panel.
+        ' The grid stays hidden unless the results exist, so a project with no results shows only
+        ' an empty panel.
         grdZNC.Visibility = Windows.Visibility.Hidden
 
         If xmlPrj IsNot Nothing Then
             ' xmlPrj is shared project state, so the panel reads whatever results are current when
             ' it loads.
-            xmlRisultati = XMLPointerToPath(xmlPrj, "Output")
+            xmlRisultati = xmlResP
             If xmlRisultati IsNot Nothing Then
 
                 labData.Content = xmlRisultati.GetChildContent("Data_Elaborazione")

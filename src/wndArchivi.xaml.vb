@@ -78,7 +78,7 @@ Public Class wndArchivi
             If isM Then
                 '-------- Update Materiali --------
                 Sfile = common.datiUtentiPath & "MaterialiUtente.xml"
-                Dim ret = uploadFileXml("https://aldenex.example/mc/Materiali/Importa.aspx?typ=" & tipoUp, Sfile)
+                Dim ret = uploadFileXml(urlArchivi() & "Materiali/Importa.aspx?typ=" & tipoUp, Sfile)
                 If ret Then
                     ' The flag is set and Opzioni.xml saved right after each successful upload, so
                     ' an earlier success stays recorded even if a later upload fails.
@@ -94,7 +94,7 @@ Public Class wndArchivi
             If isC Then
                 '-------- Update Componenti --------
                 Sfile = common.datiUtentiPath & "Strutture.xml"
-                Dim ret = uploadFileXml("https://aldenex.example/mc/Componenti/Importa.aspx?typ=" & tipoUp, Sfile)
+                Dim ret = uploadFileXml(urlArchivi() & "Componenti/Importa.aspx?typ=" & tipoUp, Sfile)
                 If ret Then
                     If Not xUpdte Is Nothing Then xUpdte.UpdateChildContent("Archivi_Componenti", "True")
                     xmlOpzioni.SaveXml(common.datiUtentiPath & "Opzioni.xml")
@@ -106,7 +106,7 @@ Public Class wndArchivi
             If isV Then
                 '-------- Update VettoriEnergetici --------
                 Sfile = common.datiUtentiPath & "Vettori_Energetici.xml"
-                Dim ret = uploadFileXml("https://aldenex.example/mc/Vettori/Importa.aspx?typ=" & tipoUp, Sfile)
+                Dim ret = uploadFileXml(urlArchivi() & "Vettori/Importa.aspx?typ=" & tipoUp, Sfile)
                 If ret Then
                     If Not xUpdte Is Nothing Then xUpdte.UpdateChildContent("Archivi_Vettori", "True")
                     xmlOpzioni.SaveXml(common.datiUtentiPath & "Opzioni.xml")

@@ -305,7 +305,7 @@ Public Class wndOpzioni
 			If bMt Then
 				pathArhivio = datiUtentiPath & "MaterialiUtente.xml"
 
-				If uploadFileXml("https://archivi.example/mc/Materiali/Importa.aspx?typ=" & typUpdate, pathArhivio) Then
+				If uploadFileXml(urlArchivi() & "Materiali/Importa.aspx?typ=" & typUpdate, pathArhivio) Then
 					If xmlPointer IsNot Nothing Then xmlPointer.UpdateChildContent("Archivi_Materiali", "True")
 					' Opzioni.xml is saved after each successful upload, so a later failure does
 					' not lose the flags set by earlier uploads.
@@ -319,7 +319,7 @@ Public Class wndOpzioni
 			If bCp Then
 				pathArhivio = datiUtentiPath & "Strutture.xml"
 
-				If uploadFileXml("https://archivi.example/mc/Componenti/Importa.aspx?typ=" & typUpdate, pathArhivio) Then
+				If uploadFileXml(urlArchivi() & "Componenti/Importa.aspx?typ=" & typUpdate, pathArhivio) Then
 					' Once published, the components box is disabled for the rest of this window's
 					' life.
 					optSalvaChkCmp.IsEnabled = False
@@ -334,7 +334,7 @@ Public Class wndOpzioni
 			If bVt Then
 				pathArhivio = datiUtentiPath & "Vettori_Energetici.xml"
 
-				If uploadFileXml("https://archivi.example/mc/Vettori/Importa.aspx?typ=" & typUpdate, pathArhivio) Then
+				If uploadFileXml(urlArchivi() & "Vettori/Importa.aspx?typ=" & typUpdate, pathArhivio) Then
 					optSalvaChkVet.IsEnabled = False
 					If xmlPointer IsNot Nothing Then xmlPointer.UpdateChildContent("Archivi_Vettori", "True")
 					xmlOpzioni.SaveXml(datiUtentiPath & "Opzioni.xml")

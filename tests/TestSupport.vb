@@ -1,5 +1,8 @@
 Imports System.IO
 
+' The program keeps its state in shared globals (paths, loaded tables), so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Where the tests find the data the program ships (src/Dati, src/DatiUtente).</summary>
 Friend Module TestSupport
 

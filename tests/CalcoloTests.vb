@@ -1,0 +1,190 @@
+Imports System.Reflection
+Imports IXDEZA
+
+' The calculation modules keep their state in shared fields (mCalcolo.DatiC, DClimatici, dsinv...),
+' which every test class here sets: the tests of the assembly run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Rules computed along the calculation job (issue 15: Calcola -> frmCalc -> Calcolo11300 ->
+''' reference buildings -> requirement checks), each through the program's own function on data
+''' made for the test. The job itself runs in WPF windows (frmCalc) and can't run here.
+''' </summary>
+Public Class CalcoloTests
+
+    Shared Sub New()
+        common.separatoreDecimale = ","
+        common.separatoreMigliaia = Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
+    End Sub
+
+    Private Shared Function Nodo(testo As String) As Chilkat.Xml
+        Dim x As New Chilkat.Xml
+        x.LoadXml(testo)
+        Return x
+    End Function
+
+    ''' <summary>Calls a Private routine of a program module.</summary>
+    Private Shared Function Privata(modulo As String, nome As String, ParamArray args() As Object) As Object
+        Dim t = GetType(common).Assembly.GetType("IXDEZA." & modulo)
+        Return t.GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
+    End Function
+
+    Private Shared Sub StagioneE()
+        mCalcolo.dsinv.gOn = 15 : mCalcolo.dsinv.mOn = 10
+        mCalcolo.dsinv.gOff = 15 : mCalcolo.dsinv.mOff = 4
+    End Sub
+
+    <Fact>
+    Public Sub Trasmittanza_ParetiAStratiResistenzeInSerie()
+        ' laterizio 0.25 m (λ 0.5, ρ 800), intercapedine 0.03 m data per conduttanza 5 W/(m² K), EPS 0.10 m (λ 0.04, ρ 20)
+        Dim s As New mAllineamentoStrutture.StrutturaOpacoInput With {
+            .codice = {"M1", "M2", "M3"}, .spess = {0.25, 0.03, 0.1}, .massa = {800, 1.2F, 20},
+            .condutti = {0.5, 0, 0.04}, .condutza = {0, 5, 0}, .capter = {840, 1008, 1450},
+            .Intonaco = {False, False, False}, .resistenza = {0, 0, 0}, .rsi = 0.13, .rse = 0.04}
+        Dim r As New mAllineamentoStrutture.RisultatiOpaco
+        mAllineamentoStrutture.CalcoloOpachi(s, r)
+        ' UNI EN ISO 6946: R = Rsi + Σ d/λ + 1/C + Rse = 0.13 + 0.25/0.5 + 1/5 + 0.10/0.04 + 0.04 = 3.37 m² K/W
+        Assert.Equal(3.37F, r.ResistenzaTot, 4)
+        ' U = 1/R = 0.29674 -> 0.297 W/(m² K)
+        Assert.Equal(0.297F, r.trasmittanza)
+        ' massa superficiale Σ ρ·d = 200 + 0.036 + 2 = 202.036 kg/m²; spessore 0.38 m
+        Assert.Equal(202.036F, r.MassaSup, 3)
+        Assert.Equal(0.38, r.SpessoreTot, 5)
+    End Sub
+
+    <Fact>
+    Public Sub ApportiSolari_FinestraConSchermaturaMobileEComponenteOpaco()
+        For i = 0 To 11
+            common.gMonthDesc(i) = Choose(i + 1, "gen", "feb", "mar", "apr", "mag", "giu", "lug", "ago", "set", "ott", "nov", "dic")
+        Next
+        Dim el = "<Ambiente_confinante><Codice>1</Codice></Ambiente_confinante>"
+        Dim edificio = Nodo("<Edificio><Zone><Zona><Ambienti><Ambiente><Elementi><Esterno>" &
+            "<Elemento>" & el & "<Tipo_Di_Componente><Codice>1</Codice></Tipo_Di_Componente><Fattore_assorbimento_solare>0.6</Fattore_assorbimento_solare>" &
+            "<Trasmittanza_Termica>0.3</Trasmittanza_Termica><Valore><Riscaldamento>10</Riscaldamento><Raffrescamento>10</Raffrescamento></Valore></Elemento>" &
+            "<Elemento>" & el & "<Tipo_Di_Componente><Codice>2</Codice></Tipo_Di_Componente><Esposizione><Descrizione>Sud</Descrizione></Esposizione>" &
+            "<Trasmittanza_Energia_Solare><Ggl>0.67</Ggl></Trasmittanza_Energia_Solare><Schermatura_Permanente><Fglsh>0.5</Fglsh></Schermatura_Permanente>" &
+            "<Schermatura_Mobile><Stato>True</Stato></Schermatura_Mobile><Valore><Riscaldamento>2</Riscaldamento><Raffrescamento>2</Raffrescamento></Valore>" &
+            "<Superficie_Vetro_Totale><Riscaldamento>1.6</Riscaldamento><Raffrescamento>1.6</Raffrescamento></Superficie_Vetro_Totale>" &
+            "<Emissivita_Superficie_Esterna>0.837</Emissivita_Superficie_Esterna></Elemento>" &
+            "</Esterno></Elementi></Ambiente></Ambienti></Zona></Zone></Edificio>")
+
+        Assert.True(CBool(Privata("mDML90", "CalcoloAsol", edificio, False)))
+
+        ' opaco (UNI/TS 11300-1): Asol = α·Rse·U·A = 0.6·0.04·0.3·10 = 0.072 m²
+        Dim opaco = edificio.FindChild("Zone|Zona|Ambienti|Ambiente|Elementi|Esterno|Elemento")
+        Assert.Equal(0.072, mGlobalFunctions.LoadNum(opaco.FindChild("Invernale|Asol").Content), 5)
+        ' finestra: Asol = Fsh,gl·ggl·(1 - FF)·Aw; ggl = Fw·ggl,n (Fw vetro doppio a sud), FF = 1 - 1.6/2 = 0.2,
+        ' Fsh,gl = (1 - fsh,with)·ggl + fsh,with·ggl+sh)/ggl con ggl+sh = 0.5·ggl: (1 - fsh,with) + 0.5·fsh,with
+        ' gennaio: Fw 0.978, fsh,with 0.81 -> 0.595·0.65526·0.8·2 = 0.62381; luglio: Fw 0.766, fsh,with 0.62 -> 0.69·0.51322·1.6 = 0.56659
+        Dim vetro = opaco.NextSibling
+        Assert.Equal(0.2, mGlobalFunctions.LoadNum(vetro.FindChild("Ff").Content), 6)
+        Assert.Equal(0.62381, mGlobalFunctions.LoadNum(vetro.FindChild("Invernale|Asol").GetAttrValue("gen")), 5)
+        Assert.Equal(0.56659, mGlobalFunctions.LoadNum(vetro.FindChild("Estivo|Asol").GetAttrValue("lug")), 5)
+    End Sub
+
+    <Fact>
+    Public Sub FattoreUtilizzazioneApporti_PerRapportoApportiDispersioni()
+        Dim z As New mDatiCalcolo
+        ' gennaio γ = Qgn/Qht = 500/1000 con τ = 30 h; febbraio γ = 1; marzo apporti negativi (γ = -0.5)
+        z.Qd(0) = 800 : z.Qve(0) = 200 : z.Qint(0) = 300 : z.QsolTR(0) = 200 : z.Tau(0) = 30
+        z.Qd(1) = 1000 : z.Qint(1) = 1000 : z.Tau(1) = 30
+        z.Qd(2) = 1000 : z.Qint(2) = -500 : z.Tau(2) = 30
+        Privata("mTrasmissione", "wetagnH", z)
+        ' UNI/TS 11300-1 (UNI EN ISO 13790 12.2.1.1): a = 1 + τ/15 = 3; η = (1 - γ^a)/(1 - γ^(a+1)) = 0.875/0.9375
+        Assert.Equal(0.5F, z.gamma(0))
+        Assert.Equal(0.9333F, z.EtaGn(0))
+        ' γ = 1: η = a/(a + 1) = 0.75; γ < 0: η = 1/γ
+        Assert.Equal(0.75F, z.EtaGn(1))
+        Assert.Equal(-2.0F, z.EtaGn(2))
+    End Sub
+
+    <Fact>
+    Public Sub StagioneRiscaldamentoZona_GiorniConTemperaturaEsternaSottoLaLimite()
+        Dim Te = New Double() {2, 4, 8, 14, 22, 24, 26, 26, 22, 14, 8, 4}
+        Dim z As New mDatiCalcolo
+        For m = 0 To 11
+            mCalcolo.DClimaticiH.Tmae(m) = Te(m)
+            Dim Ht = 100 * 0.0864 * mFunctionCalc1.GGMese(m)   ' H·t [MJ/K]
+            z.Htradj(m) = 100
+            z.Qd(m) = Ht * (20 - Te(m))   ' dispersioni con θi = 20 °C
+            z.Qint(m) = Ht * 2            ' apporti interni pari a 2 K di salto
+            z.EtaGn(m) = 1
+        Next
+        mCalcolo.cLimitiFunzionamentoZona(z)
+        ' UNI/TS 11300-1 10.1: θlim = θi - ηgn·Qgn/(H·t) = 20 - 2 = 18 °C; riscaldamento nei giorni con θe < θlim,
+        ' θe giornaliera interpolata linearmente tra i valori del 15 di ogni mese.
+        ' primavera, 15/4 (14) -> 15/5 (22), 30 giorni: 14 + 8·k/30 < 18 per k <= 14 -> ultimo giorno il 29/4
+        ' autunno, 15/9 (22) -> 15/10 (14), 30 giorni: 22 - 8·k/30 < 18 per k >= 16 -> primo giorno l'1/10
+        Assert.Equal({29, 4, 1, 10}, {z.ds.gOff, z.ds.mOff, z.ds.gOn, z.ds.mOn})
+        ' 1/1 - 29/4: 119 giorni; 1/10 - 31/12: 92 giorni
+        Assert.Equal(211, z.ds.ng)
+    End Sub
+
+    <Fact>
+    Public Sub Generazione_EnergiaInIngressoDalRendimentoEConversioneInEnergiaPrimaria()
+        mCalcolo.DatiC = New cDatiCalc
+        StagioneE()
+        Dim gen = Nodo("<Generazione><Sottosistema guid=""g1""><Tipo><Codice>8</Codice></Tipo><Utilizzo><Codice>2</Codice></Utilizzo>" &
+            "<Rendimento_Stagionale>90</Rendimento_Stagionale><Potenza_Termica_Nominale>0</Potenza_Termica_Nominale><Circuito_Generazione></Circuito_Generazione>" &
+            "<Vettore_Energetico><Tipo_Combustibile><Codice>1</Codice><Descrizione>Gas naturale</Descrizione><id192>1</id192></Tipo_Combustibile>" &
+            "<Fattore_Conversione_Energia_Primaria>1.05</Fattore_Conversione_Energia_Primaria><Fattore_Conversione_Energia_Primaria_Rinnovabile>0</Fattore_Conversione_Energia_Primaria_Rinnovabile>" &
+            "<Fattore_Emissione_CO2_Eq>0.1969</Fattore_Emissione_CO2_Eq><Unita_Misura>Sm3</Unita_Misura><Potere_Calorifico_Inferiore>9.45</Potere_Calorifico_Inferiore>" &
+            "</Vettore_Energetico></Sottosistema></Generazione>")
+        Dim QH(11), QW(11), auxH(11), auxW(11) As Double
+        QH(0) = 900000
+
+        Assert.True(mGeneratori.calcoloGruppoTermico(QH, QW, gen, auxH, auxW, "Impianto", Nothing, ""))
+
+        Dim g = mCalcolo.DatiC.IRisc.gt.Gen("g1")
+        ' UNI/TS 11300-2: Qgn,l = Qgn,out·(1 - ηgn)/ηgn = 900000·0.1/0.9 = 100000 Wh; Qgn,in = 1000000 Wh
+        Assert.Equal({100000.0, 1000000.0}, {g.GenGen.Qgnlt(0), g.Qgnin(0)})
+        ' DM 26/06/2015: QP,nren = Qdel·fP,nren (gas naturale 1.05) = 1050000 Wh, QP,ren = 0;
+        ' CO2 = 0.1969 kg/kWh·1000 kWh = 196.9 kg; consumo 1000000/9450 Wh/Sm³ = 105.820 Sm³
+        Assert.Equal({1050000.0, 0.0, 1050000.0}, {g.QPdel(0), g.QPren(0), g.QPtot(0)})
+        Assert.Equal(196.9, g.CO2emdel(0), 5)
+        Assert.Equal(105.82, g.Combustibile_Consumo(0), 3)
+        ' la richiesta coperta viene tolta a quella lasciata ai generatori successivi
+        Assert.Equal(0.0, QH(0))
+    End Sub
+
+    <Fact>
+    Public Sub RequisitiMinimi_HtSuperficieDisperdenteEAreaSolareEstiva()
+        mFunctionXml.xmlTabelle_DM_RequisitiMinimi.LoadXmlFile(TabelleDir() & "DM_Requisiti_minimi.xml")
+        Dim progetto = mFunctionXml.xmlProgetto
+        Try
+            ' nuova costruzione, residenziale, S/V 0.8, zona E: H'T = 180/400 = 0.45 < 0.50;
+            ' Asol,est/Asup,utile = (7 + 5)/400 = 0.030 <= 0.030 (DM 26/06/2015 App. A tab. 10 e 11)
+            Dim v = Verifiche(1, 0.8, 180, 0)
+            Assert.Equal({"0.45", "0.5", "Positiva"}, Esito(v, "VerificaH1T"))
+            Assert.Equal({"0.03", "0.03", "Positiva"}, Esito(v, "Verifica_ASolEst"))
+            ' riqualificazione (codice 2): limite per sola zona climatica 0.65; H'T = 280/400 = 0.70 non è inferiore;
+            ' terziario (destinazione 3): limite 0.040
+            v = Verifiche(2, 0.8, 280, 3)
+            Assert.Equal({"0.7", "0.65", "Negativa"}, Esito(v, "VerificaH1T"))
+            Assert.Equal({"0.03", "0.04", "Positiva"}, Esito(v, "Verifica_ASolEst"))
+        Finally
+            mFunctionXml.xmlProgetto = progetto
+        End Try
+    End Sub
+
+    Private Shared Function Verifiche(intervento As Integer, sv As Double, ht As Double, destinazione As Integer) As Chilkat.Xml
+        mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Ambito_Intervento><Codice>" & intervento & "</Codice></Ambito_Intervento></Dati_Generali></Progetto>")
+        Dim ris = Nodo("<Output><Scambi_Termici><Zone><Zona guid=""z1"" ApeConvenzionale=""False""><Apporti_Solari>" &
+            "<Elemento><Asol>7</Asol></Elemento><Elemento><Asol>5</Asol></Elemento></Apporti_Solari>" &
+            "<Riscaldamento><Ht>" & ht & "</Ht><Superficie>400</Superficie></Riscaldamento></Zona></Zone></Scambi_Termici>" &
+            "<EP><Zona_Climatica>E</Zona_Climatica><Edificio><Riscaldamento><Rapporto_SV>" & sv.ToString(Globalization.CultureInfo.InvariantCulture) & "</Rapporto_SV></Riscaldamento>" &
+            "<Destinazione_Uso><Codice>" & destinazione & "</Codice></Destinazione_Uso><Raffrescamento><Suc>400</Suc></Raffrescamento></Edificio></EP>" &
+            "<Dati_Dimensionali><Superficie_Disperdente><Impianto/></Superficie_Disperdente><Superficie_Utile><Impianto><Suh>400</Suh></Impianto></Superficie_Utile></Dati_Dimensionali></Output>")
+        Dim out As New Chilkat.Xml
+        out.Tag = "Edificio"
+        mDML90.CalcoloAltriParametriPerVerifiche(ris, out, False, "Edificio", "", Nodo("<Progetto><Edifici><Edificio><Zone/></Edificio></Edifici></Progetto>"))
+        Return out.FindChild("Altre_Verifiche")
+    End Function
+
+    Private Shared Function Esito(v As Chilkat.Xml, verifica As String) As String()
+        Dim x = v.FindChild(verifica)
+        Dim n = Function(t As String) mGlobalFunctions.LoadNum(x.GetChildContent(t)).ToString("0.####", Globalization.CultureInfo.InvariantCulture)
+        Return {n("Valore"), n("Limite"), x.GetChildContent("Verifica")}
+    End Function
+
+End Class

@@ -1,0 +1,358 @@
+Imports System.IO
+Imports System.Reflection
+Imports IXDEZA
+
+''' <summary>
+''' Rules of the heating/hot-water chain (issue 10), the shared calculation helpers (issue 11), the
+''' shipped tables (issue 13) and the climate job (issue 14), through the program's own functions.
+''' </summary>
+Public Class RegoleTests
+
+    Shared Sub New()
+        common.separatoreDecimale = ","
+    End Sub
+
+    Private Shared Function Nodo(testo As String) As Chilkat.Xml
+        Dim x As New Chilkat.Xml
+        x.LoadXml(testo)
+        Return x
+    End Function
+
+    ''' <summary>Calls a Private routine of a program module (its own calling code).</summary>
+    Private Shared Function Privata(modulo As String, nome As String, ParamArray args() As Object) As Object
+        Dim t = GetType(common).Assembly.GetType("IXDEZA." & modulo)
+        Return t.GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
+    End Function
+
+    ''' <summary>Stagione di riscaldamento della zona E (DPR 412/93): 15 ottobre - 15 aprile.</summary>
+    Private Shared Sub StagioneE()
+        mCalcolo.dsinv.gOn = 15 : mCalcolo.dsinv.mOn = 10
+        mCalcolo.dsinv.gOff = 15 : mCalcolo.dsinv.mOff = 4
+    End Sub
+
+    ''' <summary>The program's table load (common.initXMLTabelle) on the shipped files.</summary>
+    Private Shared Sub CaricaTabelle()
+        Dim utente = Path.Combine(Path.GetTempPath(), "regole-utente-" & Guid.NewGuid().ToString("N")) & "/"
+        Directory.CreateDirectory(utente)
+        For Each f In Directory.GetFiles(Path.Combine(SrcDir(), "DatiUtente"))
+            File.Copy(f, utente & Path.GetFileName(f))
+        Next
+        common.tablesPath = TabelleDir()
+        common.datiUtentiPath = utente
+        common.initXMLTabelle()
+    End Sub
+
+#Region "Issue 10: riscaldamento e ACS"
+
+    <Fact>
+    Public Sub ImpiantoACS_FabbisognoPerditeErogazioneERichiestaAllImpiantoComune()
+        mCalcolo.DatiC = New cDatiCalc
+        mCalcolo.DatiC.ZoneT.Add("z1", New Fzone)
+        StagioneE()
+        Dim edificio = Nodo("<Edificio guid=""e1""><Zone><Zona guid=""z1""><Descrizione>Z1</Descrizione>" &
+            "<Acqua_Calda_Sanitaria><Fabbisogno_ACS><Zona><Vw>200</Vw></Zona></Fabbisogno_ACS></Acqua_Calda_Sanitaria>" &
+            "<Impianto><Acqua_Calda_Sanitaria><Erogazione><Rendimento_Erogazione>0.95</Rendimento_Erogazione></Erogazione></Acqua_Calda_Sanitaria></Impianto>" &
+            "</Zona></Zone></Edificio>")
+
+        Assert.True(mRiscaldamentoAcs.mainCalcoloImpiantoACS(edificio))
+
+        ' UNI/TS 11300-2: QW = ρ·c·Vw·(θer - θ0)·G = 1000 kg/m³ · 1.162 Wh/(kg K) · 0.2 m³ · (40 - 15) K · 31 d
+        '   = 180110 Wh (febbraio, 28 d: 162680); perdite di erogazione QW·(1 - η)/η con η 0.95 = 9479
+        Dim acs = mCalcolo.DatiC.ZoneT("z1").FabbACS
+        Assert.Equal(180110, acs.QhW(0))
+        Assert.Equal(162680, acs.QhW(1))
+        Assert.Equal(9479, acs.QlWer(0))
+        Assert.Equal(189589, acs.Qgnout(0))
+        ' nessun fabbisogno di riscaldamento: la quota della zona è tutta ACS
+        Assert.Equal(1, mCalcolo.DatiC.ZoneT("z1").RappFabb.Pw(0))
+        ' la zona non è autonoma: la sua richiesta diventa il fabbisogno dell'impianto comune
+        Assert.Equal(189589, mCalcolo.DatiC.IACS.QhW(0))
+        Assert.Equal(189589, mCalcolo.DatiC.IACS.Qgnout(0))
+    End Sub
+
+    <Fact>
+    Public Sub RecuperoDocce_EfficienzaPerQuotaDiErogatoriRiduceIlFabbisogno()
+        Dim fabb = Nodo("<Zona><Vw>100</Vw><Recupero_Da_Docce><Presente>True</Presente><Efficienza>0.4</Efficienza>" &
+            "<Numero_Docce_ConRecupero>2</Numero_Docce_ConRecupero><Numero_Docce_Totali>3</Numero_Docce_Totali>" &
+            "<Numero_Vasche>1</Numero_Vasche></Recupero_Da_Docce></Zona>")
+        ' 0.4 di efficienza su 2 erogatori dei 4 (3 docce + 1 vasca): 0.4 · 2/4 = 0.2
+        Dim rec = mRiscaldamentoAcs.calcoloRecuperodocce(fabb)
+        Assert.Equal(0.2F, rec)
+        Dim Q() As Double = Nothing
+        mRiscaldamentoAcs.calcoloFabbisognoACS(100, Q, rec)
+        ' 1000 · 1.162 · 0.1 · 25 · 31 = 90055 Wh, meno il 20 % recuperato = 72044
+        Assert.Equal(72044, Q(0))
+
+        fabb.FindChild("Recupero_Da_Docce|Presente").Content = "False"
+        Assert.Equal(0.0F, mRiscaldamentoAcs.calcoloRecuperodocce(fabb))
+    End Sub
+
+    <Fact>
+    Public Sub EnergiaUtile_FabbisognoSuiGiorniDellaStagioneMenoPerditeACSRecuperate()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        StagioneE()
+        For Each m In {0, 3, 6}
+            z.ScambiH.QndWh(m) = 300000 : z.ScambiH.Qnd_effWh(m) = 300000
+        Next
+        z.FabbACS.tQwrhZ(3) = 10000
+        Dim edificio = Nodo("<Edificio><Zone><Zona guid=""z1"" /></Zone></Edificio>")
+
+        Assert.True(mRiscaldamentoAcs.cFabbisognoEnergiaUtile(edificio))
+
+        ' gennaio tutto in stagione; aprile 15 giorni su 30: 300000 · 15/30 = 150000; luglio fuori stagione
+        Assert.Equal(300000, z.ScambiH.Q(0))
+        Assert.Equal(150000, z.ScambiH.Q(3))
+        Assert.Equal(0, z.ScambiH.Q(6))
+        ' le perdite ACS recuperate riducono il fabbisogno di riscaldamento: 150000 - 10000
+        Assert.Equal(140000, z.ScambiH.Q1(3))
+        Assert.Equal(140000, z.ScambiH.QIdronico(3))
+    End Sub
+
+    <Fact>
+    Public Sub FabbisognoRiscaldamento_PerditeEmissioneRegolazioneDistribuzioneInSerie()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        StagioneE()
+        z.ScambiH.QIdronico(0) = 100000
+        Dim edificio = Nodo("<Edificio><Zone><Zona guid=""z1""><Impianto><Riscaldamento>" &
+            "<Emissione_Regolazione><Sottosistema><Volume>100</Volume>" &
+            "<Emissione><Rendimento_Emissione>0.9</Rendimento_Emissione></Emissione>" &
+            "<Regolazione><Rendimento_Regolazione>0.95</Rendimento_Regolazione></Regolazione></Sottosistema></Emissione_Regolazione>" &
+            "<Distribuzione><Zona><Rendimento_Distribuzione><Metodo_Di_Calcolo><Codice>3</Codice></Metodo_Di_Calcolo>" &
+            "<Inserimento_Manuale><Riscaldamento>0.95</Riscaldamento></Inserimento_Manuale></Rendimento_Distribuzione></Zona></Distribuzione>" &
+            "</Riscaldamento></Impianto></Zona></Zone></Edificio>")
+
+        Assert.True(mRiscaldamentoAcs.mainCalcoloFabbisognoRiscaldamento(edificio, "Zona"))
+
+        ' UNI/TS 11300-2, sottosistemi in serie: Ql,e = Qh(1-ηe)/ηe = 11111; Ql,rg = (Qh+Ql,e)(1-ηrg)/ηrg = 5848;
+        ' Ql,d = 116959·(1-ηd)/ηd = 6156; Qgn,out = 123115 ≈ Qh/(ηe·ηrg·ηd) = 100000/0.81225
+        Dim r = z.FabbRisc
+        Assert.Equal(11111, r.Qle(0))
+        Assert.Equal(5848, r.Qlrg(0))
+        Assert.Equal(6156, r.Qld(0))
+        Assert.Equal(123115, r.Qgnout(0))
+        ' zona servita dall'impianto comune
+        Assert.Equal(123115, mCalcolo.DatiC.IRisc.Qh(0))
+    End Sub
+
+    <Fact>
+    Public Sub RapportoFabbisogno_QuoteRiscaldamentoEACSSecondoIlServizio()
+        Dim H(11), W(11) As Double
+        Dim pH(11), pW(11) As Single
+        H(0) = 300 : W(0) = 100 : W(1) = 50
+        ' servizio combinato: pH = QH/(QH+QW) = 300/400, pW = 1 - pH; mese senza richiesta 0/0
+        mRiscaldamentoAcs.wRapportoFabbisogno(H, W, pH, pW, 3)
+        Assert.Equal({0.75F, 0.25F, 0.0F, 1.0F, 0.0F, 0.0F}, {pH(0), pW(0), pH(1), pW(1), pH(2), pW(2)})
+        ' solo ACS (1) e solo riscaldamento (2)
+        mRiscaldamentoAcs.wRapportoFabbisogno(H, W, pH, pW, 1)
+        Assert.Equal({0.0F, 1.0F}, {pH(0), pW(0)})
+        mRiscaldamentoAcs.wRapportoFabbisogno(H, W, pH, pW, 2)
+        Assert.Equal({1.0F, 0.0F, 0.0F}, {pH(0), pW(0), pW(1)})
+    End Sub
+
+    <Fact>
+    Public Sub TemperatureAcqua_RegolazioneClimaticaSegueIlFattoreDiCarico()
+        Dim t As New mDatiCalcolo.TpTemperatureAcqua
+        Dim x = Nodo("<Riscaldamento><Origine_Dei_Dati><Codice>1</Codice></Origine_Dei_Dati><Tipo_Regolazione><Codice>1</Codice></Tipo_Regolazione>" &
+            "<Esponente_Curva_Caratteristica>1.3</Esponente_Curva_Caratteristica><Temperatura_Mandata_Progetto>70</Temperatura_Mandata_Progetto>" &
+            "<Temperatura_Ritorno_Progetto>50</Temperatura_Ritorno_Progetto><Potenza_Termica_Unita_Terminali>10</Potenza_Termica_Unita_Terminali>" &
+            "<Temperatura_Ambiente_Progetto>20</Temperatura_Ambiente_Progetto></Riscaldamento>")
+        Dim ore(11), Q(11) As Double
+        For m = 0 To 11 : ore(m) = 744 : Next
+        Q(0) = 0.5 * 10000 * 744   ' FC = 0.5
+        Q(1) = 10000 * 744         ' FC = 1
+
+        mRiscaldamentoAcs.wTemperatureAcquaRiscaldamento(t, x, Q, ore)
+
+        ' θm = θi + (θm,des - θi)·FC^(1/n) = 20 + 40·0.5^(1/1.3) = 43.4697; Δθ = 20·FC: 48.47 / 38.47
+        Assert.Equal({48.47F, 38.47F}, {t.TempMandataPint(0), t.TempRitornoPint(0)})
+        ' pieno carico: valori di progetto; carico nullo: temperatura ambiente
+        Assert.Equal({70.0F, 50.0F, 20.0F, 20.0F}, {t.TempMandataPint(1), t.TempRitornoPint(1), t.TempMandataPint(2), t.TempRitornoPint(2)})
+    End Sub
+
+    <Fact>
+    Public Sub LimitiDPR412_PeriodoDiAccensioneDellaZonaClimatica()
+        ' DPR 412/93 art. 9, zona E: dal 15 ottobre al 15 aprile, 17+30+31+31+28+31+15 = 183 giorni
+        Assert.True(mEnergiaPrimaria.cLimitiFunzionamentoDPR412(Nothing, "E"))
+        Dim ds = mCalcolo.mHeatingP412.ds
+        Assert.Equal({15, 10, 15, 4, 183}, {ds.gOn, ds.mOn, ds.gOff, ds.mOff, ds.ng})
+        Assert.False(mEnergiaPrimaria.cLimitiFunzionamentoDPR412(Nothing, "X"))
+    End Sub
+
+    <Fact>
+    Public Sub RecuperoCondensazione_CaloreLatenteDelVaporeCondensato()
+        Dim pn(11), pmin(11), pint(11) As Double
+        Dim ritorno(11) As Double
+        ritorno(0) = 30
+        ' generatore monostadio (tipo 0), fumi a 30 + 10 = 40 °C saturi, O2 3 %, aria comburente secca;
+        ' metano: 8.52 Nm³ di fumi secchi e 9.52 di aria stechiometrici, 1.6 kg d'acqua, Hi 9.45 kWh per Nm³
+        Privata("mProceduraAnalitica", "calcolaFattoreRecupero", 0, 24.0, 8.0, 0, ritorno, ritorno, ritorno,
+                10.0, 3.0, 10.0, 3.0, 8.52, 1.6, 9.52, Nothing, 0.0, 100.0, 9.45, pn, pmin, pint)
+        ' Vfl = 8.52·20.94/(20.94-3) = 9.9447; x(40 °C sat.) = pv/(p-pv)·18.015/22.414 = 0.06309 kg/Nm³
+        ' condensa 1.6 - 9.9447·0.06309 = 0.97258 kg; r = (2501 - 2.361·40)/3600 = 0.66849 kWh/kg
+        ' recupero = 0.97258·0.66849/9.45 = 6.88 % di Hi; monostadio: stesso valore a Pmin e Pint
+        Assert.Equal(6.88, pn(0), 2)
+        Assert.Equal(pn(0), pmin(0))
+        Assert.Equal(pn(0), pint(0))
+    End Sub
+
+#End Region
+
+#Region "Issue 11: funzioni di calcolo comuni"
+
+    <Fact>
+    Public Sub GiorniDelMese_GiorniDiRiscaldamentoPerMeseESommaDellaStagione()
+        StagioneE()
+        Dim gg(11) As Double
+        For m = 0 To 11 : gg(m) = mCalcolo.fGiorniFunzionamentoMeseRiscaldamento(m) : Next
+        ' mesi pieni con i giorni del calendario (febbraio 28), ottobre dal 15 (17 giorni), aprile fino al 15
+        Assert.Equal(New Double() {31, 28, 31, 15, 0, 0, 0, 0, 0, 17, 30, 31}, gg)
+        ' somma sull'intervallo 0..11: i 183 giorni del DPR 412 per la zona E
+        Assert.Equal(183, mFunctionCalc1.SumRange(gg, 0, 12))
+        Assert.Equal(31, mFunctionCalc1.SumRange(gg, 11, 1))
+    End Sub
+
+    <Fact>
+    Public Sub MesiParziali_ValoreMedioSoloSuiGiorniInStagione()
+        StagioneE()
+        ' valori a metà mese; marzo = aprile e ottobre = novembre: i giorni in stagione di aprile (1-15) e di
+        ' ottobre (15-31) stanno tra due valori uguali, quelli fuori stagione salgono verso maggio / scendono da settembre
+        Dim T = New Double() {2, 3, 8, 8, 16, 20, 24, 24, 19, 11, 11, 4}
+        For m = 0 To 11 : mCalcolo.DClimatici.Tmae(m) = T(m) : Next
+
+        Assert.True(mDatiClimatici.CaricaDatiClimatici1())
+
+        Assert.Equal(8, mCalcolo.DClimaticiH.Tmae(3), 6)
+        Assert.Equal(11, mCalcolo.DClimaticiH.Tmae(9), 6)
+        ' mesi interi copiati
+        Assert.Equal(2, mCalcolo.DClimaticiH.Tmae(0))
+        Assert.Equal(16, mCalcolo.DClimaticiH.Tmae(4))
+    End Sub
+
+    <Fact>
+    Public Sub InterpolazioneTabellare_FattoreLuceDiurnaPerLatitudineEMese()
+        mCalcolo.DClimatici.platitudine = 42
+        Dim fd(11) As Double
+        ' penetrazione luce diurna 1, controllo di presenza (Fm 0.2), illuminamento 1: niu = 1.2425 - 0.0117·42 = 0.7511
+        Privata("mIlluminazione", "CalcoloFDMEse", 1, 1, 1, fd)
+        ' tabella tra le righe 38° e 46°: gennaio (0.65 + 0.49)/2 = 0.57, giugno (1.17 + 1.41)/2 = 1.29
+        ' FD = 1 - niu·Fm·f: 1 - 0.7511·0.2·0.57 = 0.9143746; 1 - 0.7511·0.2·1.29 = 0.8062162
+        Assert.Equal(0.9143746, fd(0), 5)
+        Assert.Equal(0.8062162, fd(5), 5)
+    End Sub
+
+    <Fact>
+    Public Sub Angolo_OstruzioneDaDistanzaEAltezza()
+        mCalcolo.DClimaticiH.Tmae(0) = 5
+        mCalcolo.DClimatici.Pve(0) = 800
+        Dim el = Nodo("<Elemento><Riscaldamento>True</Riscaldamento><Valore><Riscaldamento>1</Riscaldamento></Valore><Rse>1</Rse>" &
+            "<Trasmittanza_Termica>1</Trasmittanza_Termica><Fr>1</Fr><Ostruzioni><Distanza>0</Distanza><Altezza>1</Altezza></Ostruzioni></Elemento>")
+        Dim libero(11), ostruito(11) As Double
+        Privata("mTrasmissione", "extraFlussoRadiazioneVoltaCelesteElemento", el, libero, New Double(11) {})
+        el.FindChild("Ostruzioni|Distanza").Content = "1.7320508"
+        Privata("mTrasmissione", "extraFlussoRadiazioneVoltaCelesteElemento", el, ostruito, New Double(11) {})
+        ' atan(1/√3) = 30°: il fattore di ostruzione della riga 30° è 0.52
+        Assert.Equal(0.52, ostruito(0) / libero(0), 4)
+    End Sub
+
+#End Region
+
+#Region "Issue 13: tabelle distribuite"
+
+    <Fact>
+    Public Sub LocalitaDiRiferimento_Latitudine()
+        CaricaTabelle()
+        Assert.Equal(41.9, mParametriClimatici.latitudineLocalitaRiferimento("Roma"), 6)
+        Assert.Equal(45.47, mParametriClimatici.latitudineLocalitaRiferimento("Milano"), 6)
+        Assert.Equal(0, mParametriClimatici.latitudineLocalitaRiferimento("Atlantide"))
+    End Sub
+
+    <Fact>
+    Public Sub FattoriOmbreggiatura_PerMeseAngoloEsposizioneInterpolatiSullaLatitudine()
+        CaricaTabelle()
+        Assert.True(mDatiClimatici.SetUpFattoriOmbreggiatura(41))
+        ' fhor di ottobre (UNI/TS 11300-1 prospetto D.10), ostruzione 40°: S 0.35 a 40° N e 0.22 a 42° N -> 0.285;
+        ' E/O 0.33 e 0.34 -> 0.335; SE/SO = media di S ed E/O = 0.31
+        Dim f = mCalcolo.DClimatici.mFhor
+        Assert.Equal(0.285F, f(9, 4, 0))
+        Assert.Equal(0.335F, f(9, 4, 1))
+        Assert.Equal(0.31F, f(9, 4, 4))
+        ' riga 0°: nessuna ostruzione
+        Assert.Equal(1.0F, f(9, 0, 0))
+    End Sub
+
+    <Fact>
+    Public Sub TrasmittanzeEdificioDiRiferimento_ZonaE()
+        CaricaTabelle()
+        Dim progetto = mFunctionXml.xmlProgetto
+        Try
+            mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Verifica_Trasmittanza_Termica><Descrizione>Nuova costruzione</Descrizione>" &
+                "</Verifica_Trasmittanza_Termica></Dati_Generali></Progetto>")
+            mCalcolo.DClimatici.pZonaClimatica = "E"
+            mDML90.CaricaTrasmittanze("2015")
+            mDML90.CaricaTrasmittanze2019()
+        Finally
+            mFunctionXml.xmlProgetto = progetto
+        End Try
+        ' DM 26/06/2015, App. A tab. 1-4 (edificio di riferimento), zona E: 2015 / 2019-2021
+        Assert.Equal({0.3, 0.25, 0.3, 1.8}, {mDML90.TLimite2015.T_VE, mDML90.TLimite2015.T_SE, mDML90.TLimite2015.T_PAV, mDML90.TLimite2015.T_FIN})
+        Assert.Equal({0.26, 0.22, 0.26, 1.4}, {mDML90.TLimite2019.T_VE, mDML90.TLimite2019.T_SE, mDML90.TLimite2019.T_PAV, mDML90.TLimite2019.T_FIN})
+    End Sub
+
+    <Fact>
+    Public Sub ConduttivitaVetro_SoloMaterialiDellaCategoriaVetri()
+        CaricaTabelle()
+        Dim c As Single
+        ' vetro sodo-calcico, UNI EN ISO 10456: λ = 1.00 W/(m K)
+        Assert.True(mControllo.ConduttivitaDaCodiceVetro("VET001", c))
+        Assert.Equal(1.0F, c)
+        Assert.Equal("Vetri", mFunctionXml.recuperaCategoriaMat("VET"))
+        ' un materiale di altra categoria non dà conduttività
+        Assert.False(mControllo.ConduttivitaDaCodiceVetro("ARI001", c))
+    End Sub
+
+    <Fact>
+    Public Sub VettoreEnergetico_FattoriDiConversioneDellEnergiaElettrica()
+        CaricaTabelle()
+        Dim progetto = mFunctionXml.xmlVettoriEnergeticiProgetto
+        Dim dest As New Chilkat.Xml
+        Try
+            mFunctionXml.xmlVettoriEnergeticiProgetto = mFunctionXml.xmlVettoriEnergeticiArchivio
+            mFunctionXml.xml_write_xVettoreEnergetico("Energia elettrica da rete", dest)
+        Finally
+            mFunctionXml.xmlVettoriEnergeticiProgetto = progetto
+        End Try
+        Dim fpnren, fpren, co2, pci As Single
+        Dim descr As String = Nothing
+        mRiscaldamentoAcs.wLeggiDatiVettoreEnergetico(dest.FindChild("Vettore_Energetico"), fpnren, fpren, co2, pci, descr)
+        ' DM 26/06/2015 All. 1 tab. 1: energia elettrica da rete fP,nren 1.95, fP,ren 0.47
+        Assert.Equal({1.95F, 0.47F, 0.4332F}, {fpnren, fpren, co2})
+        Assert.Equal("Energia elettrica da rete", descr)
+    End Sub
+
+#End Region
+
+#Region "Issue 14: dati climatici"
+
+    <Fact>
+    Public Sub PressioneDiSaturazione_SuAcquaESuGhiaccio()
+        ' 610.5·e^(17.269·20/(237.3+20)) = 2337 Pa; sotto 0 °C su ghiaccio: 610.5·e^(21.875·(-5)/(265.5-5)) = 401.2 Pa
+        Assert.Equal(2337, mParametriClimatici.Psat(20), 0)
+        Assert.Equal(401.2, mParametriClimatici.Psat(-5), 1)
+    End Sub
+
+    <Fact>
+    Public Sub DurataRiscaldamento_DatePerZonaClimatica()
+        ' DPR 412/93 art. 9
+        Assert.True(mParametriClimatici.calcoloDurataRiscaldamento("E"))
+        Assert.Equal({"15/10", "15/04"}, {mCalcolo.DClimatici.accensione, mCalcolo.DClimatici.spegnimento})
+        mParametriClimatici.calcoloDurataRiscaldamento("A")
+        Assert.Equal({"01/12", "15/03"}, {mCalcolo.DClimatici.accensione, mCalcolo.DClimatici.spegnimento})
+    End Sub
+
+#End Region
+
+End Class
