@@ -99,13 +99,13 @@ Partial Module mCalcolo
 
         If pAngolo >= angoliF(3) Then
             For i = 0 To 11
-                pFfin(i) = mFfin(i, 3, ptrEsposizione)
+                pFfin(i) = DClimatici.mFfin(i, 3, ptrEsposizione)
             Next
             Exit Sub
         End If
         For i = 0 To 11
             For j = 0 To 3
-                fattoriF(j) = mFfin(i, j, ptrEsposizione)
+                fattoriF(j) = DClimatici.mFfin(i, j, ptrEsposizione)
             Next
             ' An angle of 37.5 lies midway between the 30 and 45 rows.
             pFfin(i) = CSng(Math.Round(InterpLineare(angoliF, fattoriF, 3, pAngolo), 3))
@@ -138,13 +138,13 @@ Partial Module mCalcolo
 
         If pAngolo >= angoliF(3) Then
             For i = 0 To 11
-                pFov(i) = mFov(i, 3, ptrEsposizione)
+                pFov(i) = DClimatici.mFov(i, 3, ptrEsposizione)
             Next
             Exit Sub
         End If
         For i = 0 To 11
             For j = 0 To 3
-                fattoriF(j) = mFov(i, j, ptrEsposizione)
+                fattoriF(j) = DClimatici.mFov(i, j, ptrEsposizione)
             Next
             pFov(i) = CSng(Math.Round(InterpLineare(angoliF, fattoriF, 3, pAngolo), 3))
         Next
@@ -178,13 +178,13 @@ Partial Module mCalcolo
 
         If pAngolo >= angoliF(4) Then
             For i = 0 To 11
-                pFhor(i) = mFhor(i, 4, ptrEsposizione)
+                pFhor(i) = DClimatici.mFhor(i, 4, ptrEsposizione)
             Next
             Exit Sub
         End If
         For i = 0 To 11
             For j = 1 To 4
-                fattoriF(j) = mFhor(i, j, ptrEsposizione)
+                fattoriF(j) = DClimatici.mFhor(i, j, ptrEsposizione)
             Next
             pFhor(i) = CSng(Math.Round(InterpLineare(angoliF, fattoriF, 4, pAngolo), 3))
         Next

@@ -35,7 +35,7 @@ Partial Module mTrasmissione
             End If
             '
             For I = 1 To subNumDay - 1
-                vi(I) = vi(0) + (vi(subNumDay - 1) - vi(0)) / (subNumDay + 1) * (I + 1)
+                vi(I) = vi(0) + (vi(subNumDay - 1) - vi(0)) / subNumDay * I
             Next
             day += 1
             ArrayDest(day) = ArraySrc(mese - 1)
