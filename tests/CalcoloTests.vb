@@ -1,10 +1,6 @@
 Imports System.Reflection
 Imports IXDEZA
 
-' The calculation modules keep their state in shared fields (mCalcolo.DatiC, DClimatici, dsinv...),
-' which every test class here sets: the tests of the assembly run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' Rules computed along the calculation job (issue 15: Calcola -> frmCalc -> Calcolo11300 ->
 ''' reference buildings -> requirement checks), each through the program's own function on data
@@ -74,7 +70,7 @@ Public Class CalcoloTests
         Dim opaco = edificio.FindChild("Zone|Zona|Ambienti|Ambiente|Elementi|Esterno|Elemento")
         Assert.Equal(0.072, mGlobalFunctions.LoadNum(opaco.FindChild("Invernale|Asol").Content), 5)
         ' finestra: Asol = Fsh,gl·ggl·(1 - FF)·Aw; ggl = Fw·ggl,n (Fw vetro doppio a sud), FF = 1 - 1.6/2 = 0.2,
-        ' Fsh,gl = (1 - fsh,with)·ggl + fsh,with·ggl+sh)/ggl con ggl+sh = 0.5·ggl: (1 - fsh,with) + 0.5·fsh,with
+        ' Fsh,gl = ((1 - fsh,with)·ggl + fsh,with·ggl+sh)/ggl con ggl+sh = 0.5·ggl: (1 - fsh,with) + 0.5·fsh,with
         ' gennaio: Fw 0.978, fsh,with 0.81 -> 0.595·0.65526·0.8·2 = 0.62381; luglio: Fw 0.766, fsh,with 0.62 -> 0.69·0.51322·1.6 = 0.56659
         Dim vetro = opaco.NextSibling
         Assert.Equal(0.2, mGlobalFunctions.LoadNum(vetro.FindChild("Ff").Content), 6)

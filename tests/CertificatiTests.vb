@@ -110,13 +110,19 @@ Public Class CertificatiTests
     End Function
 
     <Fact>
-    Public Sub Marche_ApeRidottoValidoSchemaV12()
+    Public Sub Sicilia_DocumentoEstesoValidoSchemaCompleto()
         Dim x = Certificato()
-        Chiama("applicaFiltroRegionale", x, 11, 0)
+        Chiama("applicaFiltroRegionale", x, 19, 0)
         Assert.Equal("codiceISTATRegione", x.FindChild("datiAttestato").FirstChild().Tag)
-        Assert.Equal("11", x.FindChild("datiAttestato|codiceISTATRegione").Content)
-        Assert.NotNull(x.FindChild("prestazioneImpianti|gasolio"))
-        Assert.Null(Errori("APEx2015_v12.xsd", x))
+        Assert.Equal("19", x.FindChild("datiAttestato|codiceISTATRegione").Content)
+        Assert.Equal("0", x.FindChild("datiAttestato|codiceIdentificativo").Content)
+        Assert.Equal("true", x.FindChild("sopralluogoObbligatorio").Content)     ' 1/0 flags become xs:boolean
+        ' The document salvaXMLRegionale builds for the "_esteso" regions, with the calculation data.
+        Dim doc As New Chilkat.Xml
+        doc.Tag = "documento"
+        doc.InsertChildTreeAfter(0, x)
+        Chiama("appendDatiCalcoloV12", doc, "")
+        Assert.Null(Errori("APEx2015_[completo]_(v5).xml", doc))
     End Sub
 
     <Fact>
@@ -139,13 +145,32 @@ Public Class CertificatiTests
     End Sub
 
     <Fact>
-    Public Sub CertificatoSenzaElementoObbligatorio_Respinto()
+    Public Sub Marche_CertificatoSenzaElementoObbligatorio_Respinto()
         Dim x = Certificato()
         Chiama("applicaFiltroRegionale", x, 11, 0)
+        Assert.NotNull(x.FindChild("prestazioneImpianti|gasolio"))
+        Assert.Null(Errori("APEx2015_v12.xsd", x))
         x.FindChild("datiFabbricato|rapportoSV").RemoveFromTree()
         Dim e = Errori("APEx2015_v12.xsd", x)
         Assert.NotNull(e)
         Assert.Contains(e, Function(r) r.tipo = 1 AndAlso r.messaggio.Contains("rapportoSV"))
+    End Sub
+
+    <Fact>
+    Public Sub AQE_CopiaDa_RiordinaInOrdineDiProgetto()
+        ' ucAQE.CopiaDa first reorders the saved AQE_Stampa certificates: building, then its classified zones;
+        ' a certificate of an element no longer in the project is dropped.
+        Dim pro = common.regularPROVersion
+        common.regularPROVersion = True
+        mFunctionXml.xmlProgetto = Carica("<Progetto><Edifici><Edificio guid=""e1""><Zone><Zona guid=""z1""><Dati_Generali>" &
+            "<Classificazione>True</Classificazione></Dati_Generali></Zona></Zone></Edificio></Edifici></Progetto>")
+        mFunctionXml.xmlAQEStampa = Carica("<Elaborati><AQE_Stampa guid=""z1""><aqe2015 /></AQE_Stampa>" &
+            "<AQE_Stampa guid=""vecchio""><aqe2015 /></AQE_Stampa><AQE_Stampa guid=""e1""><aqe2015 /></AQE_Stampa></Elaborati>")
+        mFunctionXml.RiordinaXmlAQE()
+        common.regularPROVersion = pro
+        Assert.Equal(2, mFunctionXml.xmlAQEStampa.NumChildren)
+        Assert.Equal("e1", mFunctionXml.xmlAQEStampa.GetChild(0).GetAttrValue("guid"))
+        Assert.Equal("z1", mFunctionXml.xmlAQEStampa.GetChild(1).GetAttrValue("guid"))
     End Sub
 
 End Class

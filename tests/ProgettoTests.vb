@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Reflection
-Imports System.Text
 Imports IXDEZA
 
 ''' <summary>
@@ -28,16 +27,6 @@ Public Class ProgettoTests
         Return x
     End Function
 
-    <Fact>
-    Public Sub Probe_newDocument()
-        mFunctionXml.xmlPrj = Doc("MasterClima", "Progetto", "")
-        mFunctionXml.xmlStrutturePRJ = mFunctionXml.xmlPrj.FindChild("Progetto").NewChild("Strutture", "")
-        mFunctionXml.xmlStrutturePRJ.NewChild("Opachi", "").NewChild("Struttura", "").AddAttribute("id", "M1")
-        Dim ex2 = Assert.ThrowsAny(Of Exception)(Sub() common.generateXML())
-        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() common.newDocument())
-        Assert.Fail("PROBE newDocument: " & ex.GetType().Name & " " & ex.Message & " | " & ex.InnerException?.Message & " | " & ex.StackTrace)
-    End Sub
-
     ''' <summary>Save writes the eight entries Open extracts, each holding the document it came from.</summary>
     <Fact>
     Public Sub Salva_ScriveLeVociCheApriRilegge()
@@ -50,7 +39,7 @@ Public Class ProgettoTests
         mFunctionXml.xmlResP = Doc("Output", "EP", "101,5")
         mFunctionXml.xmlResPEr = Doc("Output", "EP", "88,2")
         mFunctionXml.xml12831 = Doc("Output", "Phi", "4200")
-        mFunctionXml.xmlCarrier = Doc("Output", "Phi", "3100")
+        mFunctionXml.xmlCarrierPrj = Doc("Output", "Phi", "3100")
         mFunctionXml.xmlAPEStampa = Doc("Elaborati", "APE", "A4")
         mFunctionXml.xmlAQEStampa = Doc("Elaborati", "AQE", "B")
         mFunctionXml.xmlAPEConvStampa = Doc("Elaborati", "APE", "conv")
@@ -63,7 +52,7 @@ Public Class ProgettoTests
         End Using
         Dim attesi As New Dictionary(Of String, Chilkat.Xml) From {
             {"Masterclima", prj}, {"RisultatiP", mFunctionXml.xmlResP}, {"RisultatiER", mFunctionXml.xmlResPEr},
-            {"Res12831", mFunctionXml.xml12831}, {"ResCarrier", mFunctionXml.xmlCarrier}, {"APE_Stampa", mFunctionXml.xmlAPEStampa},
+            {"Res12831", mFunctionXml.xml12831}, {"ResCarrier", mFunctionXml.xmlCarrierPrj}, {"APE_Stampa", mFunctionXml.xmlAPEStampa},
             {"AQE_Stampa", mFunctionXml.xmlAQEStampa}, {"ApeConvenzionale", mFunctionXml.xmlAPEConvStampa}}
         For Each voce In attesi
             Dim letto As New Chilkat.Xml
@@ -92,6 +81,7 @@ Public Class ProgettoTests
     ''' </summary>
     <Fact>
     Public Sub Apri_VecchioProgetto_RaggruppaLeStrutture()
+        Dim separatori = (common.separatoreDecimale, common.separatoreMigliaia)
         common.initGlobalStrings() ' the separators, as the main window sets them before any project opens
         Dim s As New Chilkat.Xml
         s.Tag = "Strutture"
@@ -102,7 +92,11 @@ Public Class ProgettoTests
             x.NewChild("Tipo_Di_Componente", "").NewChild("Codice", "5")
             x.NewChild("Dati_Componente", "").NewChild("Trasmittanza_Termica", "").NewChild("Valore", "2")
         Next
-        Assert.True(CBool(Privato(GetType(mVersioni), "TrasformaXML", s)))
+        Try
+            Assert.True(CBool(Privato(GetType(mVersioni), "TrasformaXML", s)))
+        Finally
+            common.separatoreDecimale = separatori.Item1 : common.separatoreMigliaia = separatori.Item2
+        End Try
 
         Dim ids = Function(gruppo As String) String.Join(",", Enumerable.Range(0, s.FindChild(gruppo).NumChildren).Select(Function(i) s.FindChild(gruppo).GetChild(i).GetAttrValue("id")))
         Assert.Equal(4, s.NumChildren)
@@ -135,9 +129,10 @@ Public Class ProgettoTests
         Next
         Privato(GetType(mVersioni), "TrasformaXMLElementi", p)
 
-        Dim conta = Function(amb As Integer, gruppo As String) ambienti.GetChild(amb).FindChild("Elementi|" & gruppo).NumChildren
-        Assert.Equal({1, 0, 0, 1, 0}, {"Esterno", "Non_Climatizzato", "Climatizzato", "Terreno", "Serra_Solare"}.Select(Function(g) conta(0, g)).ToArray())
-        Assert.Equal({0, 1, 0, 0, 0}, {"Esterno", "Non_Climatizzato", "Climatizzato", "Terreno", "Serra_Solare"}.Select(Function(g) conta(1, g)).ToArray())
+        Dim conta = Function(amb As Integer) {"Esterno", "Non_Climatizzato", "Climatizzato", "Terreno", "Serra_Solare"}.
+            Select(Function(g) ambienti.GetChild(amb).FindChild("Elementi|" & g).NumChildren).ToArray()
+        Assert.Equal({1, 0, 0, 1, 0}, conta(0))
+        Assert.Equal({0, 1, 0, 0, 0}, conta(1))
     End Sub
 
 End Class
