@@ -396,10 +396,11 @@ Public Class ucCapacitaTermica
             'cancella dalla la capacita termica tutti gli elementi identificati con "auto: True"
             tmp = XMLPointerToPath(xnz, "Capacita_Termica|Elemento")
             Do Until tmp Is Nothing
+                Dim tmpDopo As Chilkat.Xml = tmp.NextSibling()
                 If XMLValueFromPath(tmp, "Auto") = "True" Then
                     tmp.RemoveFromTree()
                 End If
-                tmp = tmp.NextSibling()
+                tmp = tmpDopo
             Loop
             'esegue la trasformazione scrivendo gli elementi trovati nel nodo seguente
             Dim xncta As Chilkat.Xml = XMLPointerToPath(xnz, "Capacita_Termica")
@@ -1443,6 +1444,7 @@ Public Class ucCapacitaTermica
         If xmlCapacita IsNot Nothing Then
             xn0 = xmlCapacita.FirstChild
             Do Until xn0 Is Nothing
+                Dim xn0Dopo As Chilkat.Xml = xn0.NextSibling()
                 'controlla se è automatica
                 If xn0.HasChildWithTag("Auto") Then
                     If LoadBool(xn0.GetChildContent("Auto")) Then
@@ -1450,7 +1452,7 @@ Public Class ucCapacitaTermica
                         xn0.RemoveFromTree()
                     End If
                 End If
-                xn0 = xn0.NextSibling()
+                xn0 = xn0Dopo
             Loop
             xn0 = Nothing
         End If
