@@ -13,23 +13,6 @@ Public Class CalcoloTests
         common.separatoreMigliaia = Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
     End Sub
 
-    Private Shared Function Nodo(testo As String) As Chilkat.Xml
-        Dim x As New Chilkat.Xml
-        x.LoadXml(testo)
-        Return x
-    End Function
-
-    ''' <summary>Calls a Private routine of a program module.</summary>
-    Private Shared Function Privata(modulo As String, nome As String, ParamArray args() As Object) As Object
-        Dim t = GetType(common).Assembly.GetType("IXDEZA." & modulo)
-        Return t.GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
-    End Function
-
-    Private Shared Sub StagioneE()
-        mCalcolo.dsinv.gOn = 15 : mCalcolo.dsinv.mOn = 10
-        mCalcolo.dsinv.gOff = 15 : mCalcolo.dsinv.mOff = 4
-    End Sub
-
     <Fact>
     Public Sub Trasmittanza_ParetiAStratiResistenzeInSerie()
         ' laterizio 0.25 m (λ 0.5, ρ 800), intercapedine 0.03 m data per conduttanza 5 W/(m² K), EPS 0.10 m (λ 0.04, ρ 20)

@@ -12,24 +12,6 @@ Public Class RegoleTests
         common.separatoreDecimale = ","
     End Sub
 
-    Private Shared Function Nodo(testo As String) As Chilkat.Xml
-        Dim x As New Chilkat.Xml
-        x.LoadXml(testo)
-        Return x
-    End Function
-
-    ''' <summary>Calls a Private routine of a program module (its own calling code).</summary>
-    Private Shared Function Privata(modulo As String, nome As String, ParamArray args() As Object) As Object
-        Dim t = GetType(common).Assembly.GetType("IXDEZA." & modulo)
-        Return t.GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
-    End Function
-
-    ''' <summary>Stagione di riscaldamento della zona E (DPR 412/93): 15 ottobre - 15 aprile.</summary>
-    Private Shared Sub StagioneE()
-        mCalcolo.dsinv.gOn = 15 : mCalcolo.dsinv.mOn = 10
-        mCalcolo.dsinv.gOff = 15 : mCalcolo.dsinv.mOff = 4
-    End Sub
-
     ''' <summary>The program's table load (common.initXMLTabelle) on the shipped files.</summary>
     Private Shared Sub CaricaTabelle()
         Dim utente = Path.Combine(Path.GetTempPath(), "regole-utente-" & Guid.NewGuid().ToString("N")) & "/"
