@@ -15,14 +15,8 @@ Partial Module mDML90
         Dim eta As Double
         Dim xRend As Chilkat.Xml
 
+        azzeraSottosistemiACS(rAcs)
         With rAcs
-            .QlWer = New Double(11) {} : .Etaer = New Double(11) {}
-            .QlWd = New Double(11) {} : .QrhWd = New Double(11) {} : .ETaD = New Double(11) {}
-            .Qauxd = New Double(11) {} : .Qauxdlrh = New Double(11) {}
-            .Qlws = New Double(11) {} : .Qrhws = New Double(11) {} : .EtaS = New Double(11) {}
-            .Qldpp = New Double(11) {} : .Qrhdpp = New Double(11) {}
-            .Qauxdpp = New Double(11) {} : .Qauxdlrhpp = New Double(11) {}
-            .Qgnout = New Double(11) {} : .tQwrhZ = New Double(11) {}
             For m As Integer = 0 To 11
                 .Etaer(m) = 1 : .ETaD(m) = 1 : .EtaS(m) = 1
             Next

@@ -277,7 +277,7 @@ Partial Module mEnergiaPrimaria
 
         ' acqua calda sanitaria
         Dim presenteW As Boolean = (XMLValueFromPath(xServ, "Acqua_Calda_Sanitaria|Presente") = "True")
-        If XMLPointerToPath(xmlIn, "Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Superficie_Utile") IsNot Nothing AndAlso presenteW Then
+        If XMLPointerToPath(xServ, "Acqua_Calda_Sanitaria|Superficie_Utile") IsNot Nothing AndAlso presenteW Then
             ' wProcACS scrive in DatiC.ZoneT(guid).EPcalc o in DatiC.IEPcalc, cioè in ep
             wProcACS(xmlIn, xmlIn, True, sezione, guid)
         Else
@@ -387,10 +387,8 @@ Partial Module mEnergiaPrimaria
 
         ' bilancio energetico: energia primaria e produzione elettrica in sito [kWh]
         Dim Eelpvout, Eelpvexp As Double
-        For m As Integer = 0 To 11
-            If enel.EELOut IsNot Nothing Then Eelpvout += enel.EELOut(m)
-            If enel.EELPVExp IsNot Nothing Then Eelpvexp += enel.EELPVExp(m)
-        Next
+        If enel.EELOut IsNot Nothing Then Eelpvout = SumRange(enel.EELOut, 0, 12)
+        If enel.EELPVExp IsNot Nothing Then Eelpvexp = SumRange(enel.EELPVExp, 0, 12)
         gl.CE_QPdel = Math.Round(QPnren, 4)
         gl.CE_EPglren = gl.Epren
         gl.CE_Qren = Math.Round(Qren, 4)
@@ -421,18 +419,10 @@ Partial Module mEnergiaPrimaria
     ''' </summary>
     Private Sub wIndicatoriServizio(ByVal s As servizio, ByVal epS As EPGlobale, ByVal SU As Double)
         Dim Q As Double = epS.Qt
-        If Q = 0 AndAlso epS.Q IsNot Nothing Then
-            For m As Integer = 0 To 11
-                Q += epS.Q(m)
-            Next
-        End If
+        If Q = 0 AndAlso epS.Q IsNot Nothing Then Q = SumRange(epS.Q, 0, 12)
         Dim Qeff As Double = If(epS.Qteff > 0, epS.Qteff, Q)
         Dim Qesp As Double = 0
-        If epS.QP_Eres IsNot Nothing Then
-            For m As Integer = 0 To 11
-                Qesp += epS.QP_Eres(m)
-            Next
-        End If
+        If epS.QP_Eres IsNot Nothing Then Qesp = SumRange(epS.QP_Eres, 0, 12)
         Q = Math.Round(Q / 1000, 4)
         Qeff = Math.Round(Qeff / 1000, 4)
         Dim QPnren As Double = Math.Round(epS.QNrenT / 1000, 4)

@@ -156,12 +156,8 @@ Partial Module mRiscaldamentoAcs
                 z.ScambiH.QBiomassa = New Double(11) {}
 
                 tRisc.Qh = New Double(11) {}
-                tRisc.gamma = New Single(11) {}
-                tRisc.EtaGn = New Single(11) {}
                 For m As Integer = 0 To 11
                     tRisc.Qh(m) = z.ScambiH.QIdronico(m)
-                    tRisc.gamma(m) = CSng(z.ScambiH.gamma(m))
-                    tRisc.EtaGn(m) = CSng(z.ScambiH.EtaGn(m))
                     z.FabbRisc.Qh(m) = tRisc.Qh(m)
                     z.FabbRisc.Qh1(m) = tRisc.Qh(m)
                 Next
@@ -225,8 +221,7 @@ Partial Module mRiscaldamentoAcs
             .Qls = New Double(11) {} : .Qlrhs = New Double(11) {}
             .Qlpp = New Double(11) {} : .Qlrhpp = New Double(11) {}
             .Qauxpp = New Double(11) {} : .Qauxrhpp = New Double(11) {}
-            .QlH = New Double(11) {} : .EtaH = New Single(11) {} : .QgnOut = New Double(11) {}
-            .CaricoTermico = 0
+            .QlH = New Double(11) {} : .QgnOut = New Double(11) {}
             .PotenzaTerminali = 0
         End With
 
@@ -297,7 +292,6 @@ Partial Module mRiscaldamentoAcs
             Next
             xER = xER.NextSibling
         Loop
-        tRisc.CaricoTermico = tRisc.PotenzaTerminali
 
         For m = 0 To 11
             Dim Qh As Double = fMax(0, tRisc.Qh(m))
@@ -369,14 +363,11 @@ Partial Module mRiscaldamentoAcs
                            tRisc.Qls(m) - tRisc.Qlrhs(m) +
                            tRisc.Qlpp(m) - tRisc.Qlrhpp(m) - tRisc.Qauxrhpp(m)
             tRisc.Qhr(m) = fMax(0, tRisc.Qh(m)) + tRisc.QlH(m)
-            Qhr(m) = tRisc.Qhr(m)
-            tRisc.EtaH(m) = 1
-            If tRisc.Qhr(m) > 0 Then tRisc.EtaH(m) = CSng(Math.Round(fMax(0, tRisc.Qh(m)) / tRisc.Qhr(m), 4))
             tRisc.QgnOut(m) = Math.Round(fMax(0, tRisc.Qhr(m)), 0)
         Next
 
         With fR
-            .CaricoTermico = tRisc.CaricoTermico
+            .CaricoTermico = tRisc.PotenzaTerminali
             .PotenzaTerminali = tRisc.PotenzaTerminali
             .Qle = tRisc.Qle
             .Ne = New Single(11) {}

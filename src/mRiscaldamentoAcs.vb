@@ -44,7 +44,7 @@ Partial Module mRiscaldamentoAcs
 
     ''' <summary>
     ''' Fabbisogno termico lordo (utile più perdite dei sottosistemi) dell'ultimo oggetto
-    ''' calcolato [Wh].
+    ''' calcolato dall'edificio di riferimento (mDML90) [Wh].
     ''' </summary>
     Public Qhr(11) As Double
 
@@ -135,7 +135,8 @@ Partial Module mRiscaldamentoAcs
         Dim xOgg As Chilkat.Xml = xmlImpianto.GetParent()
         If xOgg Is Nothing Then Return 0
         Const percorso As String = "Dati_Generali|Temperatura_Interna|Riscaldamento|Temperatura"
-        If XMLPointerToPath(xOgg, percorso) IsNot Nothing Then Return LoadNum(XMLValueFromPath(xOgg, percorso))
+        Dim valore As String = XMLValueFromPath(xOgg, percorso)
+        If valore IsNot Nothing Then Return LoadNum(valore)
         Dim somma As Double = 0
         Dim n As Integer = 0
         Dim xz As Chilkat.Xml = XMLPointerToPath(xOgg, "Zone|Zona")
@@ -307,7 +308,6 @@ Partial Module mRiscaldamentoAcs
         Dim recDocce As Single
         Dim nZone As Integer
         Dim ImpAutonomoW, ImpAutonomoH As Boolean
-        Dim SommaQ As Double
 
         mainCalcoloImpiantoACS = False
         If pImpianto Is Nothing Then
@@ -365,13 +365,7 @@ Partial Module mRiscaldamentoAcs
 
                 ' quote di fabbisogno della zona
                 zona.RappFabb.Qw(m) = FabbTermico(m)
-                SommaQ = zona.RappFabb.Qh(m) + FabbTermico(m)
-                zona.RappFabb.Ph(m) = 0
-                zona.RappFabb.Pw(m) = 0
-                If SommaQ > 0 Then
-                    zona.RappFabb.Ph(m) = Math.Round(zona.RappFabb.Qh(m) / SommaQ, 5)
-                    zona.RappFabb.Pw(m) = Math.Round(1 - zona.RappFabb.Ph(m), 5)
-                End If
+                quoteFabbisogno(zona.RappFabb, m, zona.RappFabb.Qh(m), FabbTermico(m))
                 If Not ImpAutonomoH Then SommaPh(m) += zona.RappFabb.Qh(m)
                 If Not ImpAutonomoW Then SommaPw(m) += FabbTermico(m)
             Next
@@ -385,13 +379,7 @@ Partial Module mRiscaldamentoAcs
         For m As Integer = 0 To 11
             DatiC.IRappFabb.Qh(m) = SommaPh(m)
             DatiC.IRappFabb.Qw(m) = Math.Round(SommaPw(m), 0)
-            DatiC.IRappFabb.Ph(m) = 0
-            DatiC.IRappFabb.Pw(m) = 0
-            SommaQ = SommaPh(m) + SommaPw(m)
-            If SommaQ > 0 Then
-                DatiC.IRappFabb.Ph(m) = Math.Round(SommaPh(m) / SommaQ, 5)
-                DatiC.IRappFabb.Pw(m) = Math.Round(1 - DatiC.IRappFabb.Ph(m), 5)
-            End If
+            quoteFabbisogno(DatiC.IRappFabb, m, SommaPh(m), SommaPw(m))
         Next
 
         With DatiC.IACS
@@ -428,6 +416,20 @@ Partial Module mRiscaldamentoAcs
     End Function
 
     ''' <summary>
+    ''' Quote del mese m di riscaldamento PH = Qh / (Qh + Qw) e di acqua calda sanitaria PW = 1 - PH
+    ''' in rapp; entrambe 0 se non c'è richiesta.
+    ''' </summary>
+    Private Sub quoteFabbisogno(ByVal rapp As RapportoFabbisogno, ByVal m As Integer, ByVal Qh As Double, ByVal Qw As Double)
+        Dim somma As Double = Qh + Qw
+        rapp.Ph(m) = 0
+        rapp.Pw(m) = 0
+        If somma > 0 Then
+            rapp.Ph(m) = Math.Round(Qh / somma, 5)
+            rapp.Pw(m) = Math.Round(1 - rapp.Ph(m), 5)
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Sottosistemi ACS di una zona (bZona) o dell'impianto: erogazione e distribuzione
     ''' (Impianto|Acqua_Calda_Sanitaria), accumulo e circuito primario al servizio dell'ACS
     ''' (Impianto|Riscaldamento_ACS). Qgnout = QhW + QlWer + QlWd + QlWs + Qldpp; le perdite
@@ -445,15 +447,7 @@ Partial Module mRiscaldamentoAcs
         Dim eta As Double
         Dim Ter As Double = LoadNum(ACSTempErogazione)
 
-        With rAcs
-            .QlWer = New Double(11) {} : .Etaer = New Double(11) {}
-            .QlWd = New Double(11) {} : .QrhWd = New Double(11) {} : .ETaD = New Double(11) {}
-            .Qauxd = New Double(11) {} : .Qauxdlrh = New Double(11) {}
-            .Qlws = New Double(11) {} : .Qrhws = New Double(11) {} : .EtaS = New Double(11) {}
-            .Qldpp = New Double(11) {} : .Qrhdpp = New Double(11) {}
-            .Qauxdpp = New Double(11) {} : .Qauxdlrhpp = New Double(11) {}
-            .Qgnout = New Double(11) {} : .tQwrhZ = New Double(11) {}
-        End With
+        azzeraSottosistemiACS(rAcs)
 
         Dim xAcs As Chilkat.Xml = XMLPointerToPath(xmlImp, "Acqua_Calda_Sanitaria")
 
@@ -526,6 +520,22 @@ Partial Module mRiscaldamentoAcs
             rAcs.Pw(m) = rapp.Pw(m)
             If bZona AndAlso Not rAcs.Impianto_Autonomo Then QhWImpianto(m) += rAcs.Qgnout(m)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Nuovi vettori mensili (a zero) delle perdite, dei rendimenti e della richiesta alla
+    ''' generazione dei sottosistemi ACS di rAcs; li usa anche l'edificio di riferimento (mDML90).
+    ''' </summary>
+    Public Sub azzeraSottosistemiACS(ByVal rAcs As FAcs)
+        With rAcs
+            .QlWer = New Double(11) {} : .Etaer = New Double(11) {}
+            .QlWd = New Double(11) {} : .QrhWd = New Double(11) {} : .ETaD = New Double(11) {}
+            .Qauxd = New Double(11) {} : .Qauxdlrh = New Double(11) {}
+            .Qlws = New Double(11) {} : .Qrhws = New Double(11) {} : .EtaS = New Double(11) {}
+            .Qldpp = New Double(11) {} : .Qrhdpp = New Double(11) {}
+            .Qauxdpp = New Double(11) {} : .Qauxdlrhpp = New Double(11) {}
+            .Qgnout = New Double(11) {} : .tQwrhZ = New Double(11) {}
+        End With
     End Sub
 
 #End Region
@@ -720,12 +730,7 @@ Partial Module mRiscaldamentoAcs
                 Dim recuperabile As Boolean = (XMLValueFromPath(x, "In_Ambiente_Non_Risc") <> "True")
                 ore = If(uso = 2, oreH, oreW)
                 For m As Integer = 0 To 11
-                    quota = 1
-                    If uso = 3 AndAlso oreH(m) > 0 AndAlso rapp.Ph(m) + rapp.Pw(m) > 0 Then
-                        quota = If(servizio = 1, rapp.Pw(m), rapp.Ph(m))
-                    ElseIf uso = 3 AndAlso servizio = 2 Then
-                        quota = 0
-                    End If
+                    quota = quotaServizio(uso, servizio, rapp, oreH, m)
                     Dim q As Double = Math.Round(fMax(0, perditaOraria) * ore(m) * quota, 0)
                     Qls(m) += q
                     If recuperabile AndAlso ore(m) > 0 Then Qrhs(m) += Math.Round(q * fMin(1, oreH(m) / ore(m)), 0)
@@ -734,6 +739,17 @@ Partial Module mRiscaldamentoAcs
             x = x.NextSibling
         Loop
     End Sub
+
+    ''' <summary>
+    ''' Quota del mese che spetta al servizio richiesto (1 ACS, 2 riscaldamento) di un accumulo o
+    ''' circuito primario con Utilizzo uso: 1 se dedicato; se combinato (uso 3) PW o PH nei mesi di
+    ''' riscaldamento con quote definite, altrimenti tutto all'ACS.
+    ''' </summary>
+    Private Function quotaServizio(ByVal uso As Integer, ByVal servizio As Integer, ByVal rapp As RapportoFabbisogno, ByVal oreH() As Double, ByVal m As Integer) As Double
+        If uso = 3 AndAlso oreH(m) > 0 AndAlso rapp.Ph(m) + rapp.Pw(m) > 0 Then Return If(servizio = 1, rapp.Pw(m), rapp.Ph(m))
+        If uso = 3 AndAlso servizio = 2 Then Return 0
+        Return 1
+    End Function
 
     ''' <summary>
     ''' Circuiti primari (Riscaldamento_ACS|Circuito_Primario|Sottosistema) al servizio richiesto:
@@ -771,12 +787,7 @@ Partial Module mRiscaldamentoAcs
                     wAusiliariPompa(XMLPointerToPath(x, "Ausiliari|Ad_Acqua"), Qcarico, Pn, ore, Qaux)
                 End If
                 For m As Integer = 0 To 11
-                    quota = 1
-                    If uso = 3 AndAlso oreH(m) > 0 AndAlso rapp.Ph(m) + rapp.Pw(m) > 0 Then
-                        quota = If(servizio = 1, rapp.Pw(m), rapp.Ph(m))
-                    ElseIf uso = 3 AndAlso servizio = 2 Then
-                        quota = 0
-                    End If
+                    quota = quotaServizio(uso, servizio, rapp, oreH, m)
                     Qlpp(m) += Math.Round(Ql(m) * quota, 0)
                     Qrhpp(m) += Math.Round(Qrh(m) * quota, 0)
                     Qauxpp(m) += Math.Round(Qaux(m) * quota, 0)

@@ -44,10 +44,11 @@ Partial Public Class ucRisultati
             Return
         End If
         Dim xNode As Chilkat.Xml = nodoEdificio("Acqua_Calda_Sanitaria")
-        If xNode IsNot Nothing AndAlso xNode.FindChild("Vw") IsNot Nothing Then
+        Dim sVw As String = mFunctionXml.XMLValueFromPath(xNode, "Vw")
+        If sVw IsNot Nothing Then
             ' Vw is a single daily volume in l/G, shown in m³/G with three decimals as in the zone.
             Dim riga As Row = nuovaRiga(grd, idx, "Volume dell'acqua richiesta", "V<sub>W</sub>", "[" & "m" & ChrW(179) & "/G" & "]")
-            riga(4) = (LoadNum(xNode.FindChild("Vw").Content) / 1000).ToString("N03")
+            riga(4) = (LoadNum(sVw) / 1000).ToString("N03")
             idx += 1
         End If
         rigaMesi(grd, idx, xNode, "Qhw", "Fabbisogno di energia termica per la produzione di acqua calda sanitaria", "Q<sub>W</sub>")
@@ -196,14 +197,14 @@ Partial Public Class ucRisultati
     ''' unrounded sum as yearly total. Nothing is added when the node or the child is missing.
     ''' </summary>
     Private Sub rigaMesi(ByVal grd As C1FlexGrid, ByRef idx As Integer, ByVal xNode As Chilkat.Xml, ByVal sTag As String, ByVal sDescr As String, ByVal sSimbolo As String)
-        If xNode Is Nothing Then Return
-        Dim x As Chilkat.Xml = xNode.FindChild(sTag)
+        Dim x As Chilkat.Xml = mFunctionXml.XMLPointerToPath(xNode, sTag)
         If x Is Nothing Then Return
         Dim riga As Row = nuovaRiga(grd, idx, sDescr, sSimbolo, "[Wh]")
         Dim tot As Double = 0
         For i As Integer = 0 To 11
-            tot += LoadNum(x.GetAttributeValue(i))
-            riga(5 + i) = LoadNum(x.GetAttributeValue(i)).ToString("N00")
+            Dim v As Double = LoadNum(x.GetAttributeValue(i))
+            tot += v
+            riga(5 + i) = v.ToString("N00")
         Next
         riga(4) = tot.ToString("N00")
         idx += 1
