@@ -3,6 +3,4 @@ Imports System.Windows.Markup
 
 <Assembly: XmlnsDefinition("http://schemas.componentone.com/winfx/2006/xaml", "C1.WPF")>
 <Assembly: XmlnsDefinition("http://schemas.componentone.com/winfx/2006/xaml", "C1.WPF.FlexGrid")>
-<Assembly: XmlnsDefinition("http://schemas.componentone.com/winfx/2006/xaml/flexgrid", "C1.WPF.FlexGrid")>
-<Assembly: XmlnsDefinition("http://schemas.componentone.com/winfx/2006/xaml/input", "C1.WPF")>
 <Assembly: XmlnsPrefix("http://schemas.componentone.com/winfx/2006/xaml", "c1")>

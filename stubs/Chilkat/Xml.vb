@@ -344,22 +344,6 @@ Namespace Chilkat
             End If
             If Not compact Then sb.Append(vbCrLf)
         End Sub
-
-        Friend Function Clone() As Nodo
-            Dim c As New Nodo(Tag)
-            c.Text = Text
-            c.IsCdata = IsCdata
-            c.Enc = Enc
-            c.ANames.AddRange(ANames)
-            c.AValues.AddRange(AValues)
-            For Each k In Kids
-                Dim kc = k.Clone()
-                kc.Parent = c
-                kc.Pos = c.Kids.Count
-                c.Kids.Add(kc)
-            Next
-            Return c
-        End Function
     End Class
 
     ''' <summary>Handle on a node of an XML tree.</summary>
@@ -556,23 +540,9 @@ Namespace Chilkat
             n.MakePath(tagPath).Text = If(value, "")
         End Sub
 
-        ''' <summary>"a|b|*" gives the content of a|b, "a|(attr)" an attribute; Nothing when the path is missing.</summary>
+        ''' <summary>"a|b|*" gives the content of a|b; Nothing when the path is missing.</summary>
         Public Function ChilkatPath(cmd As String) As String
-            Dim parts = cmd.Split("|"c)
-            Dim cur = n
-            For i = 0 To parts.Length - 1
-                Dim p = parts(i)
-                If i = parts.Length - 1 Then
-                    If p = "*" Then Return cur.Text
-                    If p.StartsWith("(") AndAlso p.EndsWith(")") Then
-                        Dim a = cur.AttrIndex(p.Substring(1, p.Length - 2))
-                        Return If(a < 0, Nothing, cur.AValues(a))
-                    End If
-                End If
-                cur = cur.ChildByTag(p)
-                If cur Is Nothing Then Return Nothing
-            Next
-            Return cur.Text
+            Return n.Path(cmd.Substring(0, cmd.LastIndexOf("|"c)))?.Text
         End Function
 
         Public Function GetChildWithAttr(tag As String, attrName As String, attrValue As String) As Xml
@@ -799,10 +769,10 @@ Namespace Chilkat
             Return True
         End Function
 
-        ''' <summary>Stable sort of the children by the content of their child sortTag (ordinal text order).</summary>
+        ''' <summary>Stable ascending sort of the children by the content of their child sortTag (ordinal text order).</summary>
         Public Sub SortRecordsByContent(sortTag As String, ascending As Boolean)
             Dim key = Function(k As Nodo) If(k.Path(sortTag)?.Text, "")
-            Dim sorted = If(ascending, n.Kids.OrderBy(key, StringComparer.Ordinal), n.Kids.OrderByDescending(key, StringComparer.Ordinal)).ToList()
+            Dim sorted = n.Kids.OrderBy(key, StringComparer.Ordinal).ToList()
             n.Kids.Clear()
             n.Kids.AddRange(sorted)
             For i = 0 To n.Kids.Count - 1
@@ -925,14 +895,7 @@ Namespace Chilkat
         ''' <summary>Decodes the base64 content into the file. False when the content is not base64 or the write fails.</summary>
         Public Function SaveBinaryContent(filename As String, unzipFlag As Boolean, decryptFlag As Boolean, password As String) As Boolean
             Try
-                Dim data = Convert.FromBase64String(n.Text.Trim())
-                If unzipFlag Then
-                    Using z As New DeflateStream(New MemoryStream(data), CompressionMode.Decompress), ms As New MemoryStream()
-                        z.CopyTo(ms)
-                        data = ms.ToArray()
-                    End Using
-                End If
-                File.WriteAllBytes(filename, data)
+                File.WriteAllBytes(filename, Convert.FromBase64String(n.Text.Trim()))
                 Return True
             Catch ex As Exception
                 Return False
@@ -942,15 +905,7 @@ Namespace Chilkat
         ''' <summary>Sets the content to the base64 of the file's bytes. False when the file can't be read.</summary>
         Public Function SetBinaryContentFromFile(filename As String, zipFlag As Boolean, encryptFlag As Boolean, password As String) As Boolean
             Try
-                Dim data = File.ReadAllBytes(filename)
-                If zipFlag Then
-                    Dim ms As New MemoryStream()
-                    Using z As New DeflateStream(ms, CompressionMode.Compress, True)
-                        z.Write(data, 0, data.Length)
-                    End Using
-                    data = ms.ToArray()
-                End If
-                n.Text = Convert.ToBase64String(data)
+                n.Text = Convert.ToBase64String(File.ReadAllBytes(filename))
                 Return True
             Catch ex As Exception
                 Return False

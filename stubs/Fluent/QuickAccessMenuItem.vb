@@ -1,5 +1,5 @@
-' Stand-in for Fluent.QuickAccessMenuItem: an entry of the quick access toolbar; its Target (the control it
-' puts on the toolbar) is shown while IsChecked is True.
+' Stand-in for Fluent.QuickAccessMenuItem: an entry of the quick access toolbar holding its Target (the control it
+' puts on the toolbar); hidden, as the program checks none.
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Markup
@@ -28,16 +28,6 @@ Namespace Fluent
 
         Private Shared Sub OnTargetChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
             CType(d, QuickAccessMenuItem).Header = e.NewValue
-        End Sub
-
-        Protected Overrides Sub OnChecked(e As RoutedEventArgs)
-            MyBase.OnChecked(e)
-            Visibility = Visibility.Visible
-        End Sub
-
-        Protected Overrides Sub OnUnchecked(e As RoutedEventArgs)
-            MyBase.OnUnchecked(e)
-            Visibility = Visibility.Collapsed
         End Sub
     End Class
 End Namespace

@@ -2,6 +2,4 @@
 Imports System.Windows.Markup
 
 <Assembly: XmlnsDefinition("http://metro.mahapps.com/winfx/xaml/controls", "MahApps.Metro.Controls")>
-<Assembly: XmlnsDefinition("http://metro.mahapps.com/winfx/xaml/controls", "MahApps.Metro.Converters")>
-<Assembly: XmlnsDefinition("http://metro.mahapps.com/winfx/xaml/shared", "MahApps.Metro.Converters")>
 <Assembly: XmlnsPrefix("http://metro.mahapps.com/winfx/xaml/controls", "mah")>

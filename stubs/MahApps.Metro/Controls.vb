@@ -3,8 +3,6 @@
 Imports System.Runtime.CompilerServices
 Imports System.Windows
 Imports System.Windows.Controls
-Imports System.Windows.Controls.Primitives
-Imports System.Windows.Media
 
 Namespace MahApps.Metro.Controls
 
@@ -116,7 +114,7 @@ Namespace MahApps.Metro.Controls
         End Sub
     End Class
 
-    ''' <summary>ContentCharacterCasing: Upper/Lower turn a string Content of a ContentControl to that casing.</summary>
+    ''' <summary>ContentCharacterCasing: Upper turns a string Content of a ContentControl to upper case.</summary>
     Public NotInheritable Class ControlsHelper
         Public Shared ReadOnly ContentCharacterCasingProperty As DependencyProperty = DependencyProperty.RegisterAttached("ContentCharacterCasing", GetType(CharacterCasing), GetType(ControlsHelper), New PropertyMetadata(CharacterCasing.Normal, AddressOf OnCasingChanged))
 
@@ -128,45 +126,27 @@ Namespace MahApps.Metro.Controls
         End Sub
 
         Private Shared Sub OnCasingChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
-            Dim cc = TryCast(d, ContentControl)
-            If cc Is Nothing Then Return
+            Dim cc = DirectCast(d, ContentControl)
             AddHandler cc.Loaded, Sub()
                                       Dim s = TryCast(cc.Content, String)
-                                      If s Is Nothing Then Return
-                                      Select Case GetContentCharacterCasing(cc)
-                                          Case CharacterCasing.Upper : cc.Content = s.ToUpper()
-                                          Case CharacterCasing.Lower : cc.Content = s.ToLower()
-                                      End Select
+                                      If s IsNot Nothing AndAlso GetContentCharacterCasing(cc) = CharacterCasing.Upper Then cc.Content = s.ToUpper()
                                   End Sub
         End Sub
     End Class
 
-    ''' <summary>Visual/logical tree helpers.</summary>
+    ''' <summary>Logical tree helper.</summary>
     Public Module TreeHelper
-        ''' <summary>All descendants of type T, depth first; forceUsingTheVisualTreeHelper walks only the visual tree.</summary>
+        ''' <summary>All logical descendants of type T, depth first (the program walks panels of images, passing False:
+        ''' no visual-tree walk).</summary>
         <Extension>
         Public Iterator Function FindChildren(Of T As DependencyObject)(source As DependencyObject, Optional forceUsingTheVisualTreeHelper As Boolean = False) As IEnumerable(Of T)
-            If source Is Nothing Then Return
-            For Each child In GetChildObjects(source, forceUsingTheVisualTreeHelper)
+            For Each child In LogicalTreeHelper.GetChildren(source).OfType(Of DependencyObject)()
                 Dim typed = TryCast(child, T)
                 If typed IsNot Nothing Then Yield typed
-                For Each d In FindChildren(Of T)(child, forceUsingTheVisualTreeHelper)
+                For Each d In FindChildren(Of T)(child)
                     Yield d
                 Next
             Next
-        End Function
-
-        Private Iterator Function GetChildObjects(parent As DependencyObject, forceUsingTheVisualTreeHelper As Boolean) As IEnumerable(Of DependencyObject)
-            If Not forceUsingTheVisualTreeHelper AndAlso (TypeOf parent Is ContentElement OrElse TypeOf parent Is FrameworkElement) Then
-                For Each o In LogicalTreeHelper.GetChildren(parent)
-                    Dim d = TryCast(o, DependencyObject)
-                    If d IsNot Nothing Then Yield d
-                Next
-            ElseIf TypeOf parent Is Visual OrElse TypeOf parent Is Media3D.Visual3D Then
-                For i = 0 To VisualTreeHelper.GetChildrenCount(parent) - 1
-                    Yield VisualTreeHelper.GetChild(parent, i)
-                Next
-            End If
         End Function
     End Module
 

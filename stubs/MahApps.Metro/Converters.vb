@@ -1,9 +1,7 @@
-' Stand-in for MahApps.Metro.Converters: GrayColorConverter and BitmapToImageSourceConverter.
+' Stand-in for MahApps.Metro.Converters: GrayColorConverter and BitmapToImageSourceConverter (a resource only).
 Imports System.Globalization
-Imports System.IO
 Imports System.Windows.Data
 Imports System.Windows.Media.Effects
-Imports System.Windows.Media.Imaging
 
 Namespace MahApps.Metro.Converters
 
@@ -24,28 +22,8 @@ Namespace MahApps.Metro.Converters
         End Function
     End Class
 
-    ''' <summary>System.Drawing image → WPF ImageSource (other image sources pass through).</summary>
+    ''' <summary>Declared as a resource by the program's markup; no binding uses it.</summary>
     Public Class BitmapToImageSourceConverter
-        Implements IValueConverter
-
-        Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-            Dim img = TryCast(value, System.Drawing.Image)
-            If img Is Nothing Then Return value
-            Dim ms As New MemoryStream()
-            img.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
-            ms.Position = 0
-            Dim bi As New BitmapImage()
-            bi.BeginInit()
-            bi.CacheOption = BitmapCacheOption.OnLoad
-            bi.StreamSource = ms
-            bi.EndInit()
-            bi.Freeze()
-            Return bi
-        End Function
-
-        Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-            Return Binding.DoNothing
-        End Function
     End Class
 
 End Namespace

@@ -18,10 +18,6 @@ Namespace MaterialDesignThemes.Wpf
     Public Enum ShadowDepth
         Depth0
         Depth1
-        Depth2
-        Depth3
-        Depth4
-        Depth5
     End Enum
 
     Public NotInheritable Class ShadowAssist

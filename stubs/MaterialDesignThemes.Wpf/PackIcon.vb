@@ -129,14 +129,6 @@ Namespace MaterialDesignThemes.Wpf
     Public Class PackIconExtension
         Inherits MarkupExtension
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(kind As PackIconKind)
-            Me.Kind = kind
-        End Sub
-
-        <ConstructorArgument("kind")>
         Public Property Kind As PackIconKind
         Public Property Size As Double?
 

@@ -2,6 +2,5 @@
 Imports System.Windows.Markup
 
 <Assembly: XmlnsDefinition("http://schemas.xceed.com/wpf/xaml/toolkit", "Xceed.Wpf.Toolkit")>
-<Assembly: XmlnsDefinition("http://schemas.xceed.com/wpf/xaml/toolkit", "Xceed.Wpf.Toolkit.Primitives")>
 <Assembly: XmlnsDefinition("http://schemas.microsoft.com/wpf/2008/toolkit", "Xceed.Wpf.Toolkit")>
 <Assembly: XmlnsPrefix("http://schemas.xceed.com/wpf/xaml/toolkit", "xctk")>

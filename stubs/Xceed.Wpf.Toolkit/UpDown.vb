@@ -17,7 +17,7 @@ Namespace Xceed.Wpf.Toolkit.Primitives
         Public Shared ReadOnly IncrementProperty As DependencyProperty = DependencyProperty.Register("Increment", GetType(T?), GetType(UpDownBase(Of T)), New PropertyMetadata(Nothing))
         Public Shared ReadOnly DefaultValueProperty As DependencyProperty = DependencyProperty.Register("DefaultValue", GetType(T?), GetType(UpDownBase(Of T)), New PropertyMetadata(Nothing))
         Public Shared ReadOnly FormatStringProperty As DependencyProperty = DependencyProperty.Register("FormatString", GetType(String), GetType(UpDownBase(Of T)), New PropertyMetadata(String.Empty, AddressOf OnFormatChanged))
-        Public Shared ReadOnly AllowTextInputProperty As DependencyProperty = DependencyProperty.Register("AllowTextInput", GetType(Boolean), GetType(UpDownBase(Of T)), New PropertyMetadata(True, AddressOf OnAllowTextInputChanged))
+        Public Shared ReadOnly AllowTextInputProperty As DependencyProperty = DependencyProperty.Register("AllowTextInput", GetType(Boolean), GetType(UpDownBase(Of T)), New PropertyMetadata(True))
         Public Shared ReadOnly OrientationProperty As DependencyProperty = DependencyProperty.Register("Orientation", GetType(Orientation), GetType(UpDownBase(Of T)), New PropertyMetadata(Orientation.Vertical))
         Public Shared ReadOnly ValueChangedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("ValueChanged", RoutingStrategy.Bubble, GetType(RoutedPropertyChangedEventHandler(Of Object)), GetType(UpDownBase(Of T)))
 
@@ -115,10 +115,6 @@ Namespace Xceed.Wpf.Toolkit.Primitives
 
         Private Shared Sub OnFormatChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
             DirectCast(d, UpDownBase(Of T)).WriteText()
-        End Sub
-
-        Private Shared Sub OnAllowTextInputChanged(d As DependencyObject, e As DependencyPropertyChangedEventArgs)
-            DirectCast(d, UpDownBase(Of T)).IsReadOnly = Not CBool(e.NewValue)
         End Sub
 
         ' Value → Text.

@@ -51,7 +51,7 @@ Namespace C1.WPF.FlexGrid
             _colHeaders = New GridPanel(Me, CellType.ColumnHeader, Nothing, _cells.Columns)
             _rowHeaders = New GridPanel(Me, CellType.RowHeader, _cells.Rows, Nothing)
             _colHeaders.Rows.Add(New Row())
-            _rowHeaders.Columns.Add(New Column() With {.Width = New GridLength(20)})
+            _rowHeaders.Columns.Add(New Column())
             _host = New ScrollViewer() With {.HorizontalScrollBarVisibility = ScrollBarVisibility.Auto, .VerticalScrollBarVisibility = ScrollBarVisibility.Auto, .Focusable = False}
             Dim stack As New StackPanel()
             System.Windows.Controls.Grid.SetIsSharedSizeScope(stack, True)
@@ -94,24 +94,6 @@ Namespace C1.WPF.FlexGrid
             End Get
         End Property
 
-        Default Public Property Item(row As Integer, column As Integer) As Object
-            Get
-                Return _cells(row, column)
-            End Get
-            Set(value As Object)
-                _cells(row, column) = value
-            End Set
-        End Property
-
-        Default Public Property Item(row As Integer, columnName As String) As Object
-            Get
-                Return Rows(row).Item(columnName)
-            End Get
-            Set(value As Object)
-                Rows(row).Item(columnName) = value
-            End Set
-        End Property
-
         Public Property AutoGenerateColumns As Boolean = True
 
         ''' <summary>
@@ -139,7 +121,7 @@ Namespace C1.WPF.FlexGrid
                 LoadRows()
                 If _view IsNot Nothing AndAlso SelectionMode <> SelectionMode.None AndAlso _view.CurrentItem IsNot Nothing Then
                     Dim i = RowOf(_view.CurrentItem)
-                    If i >= 0 Then [Select](New CellRange(i, 0), False)
+                    If i >= 0 Then [Select](New CellRange(i, 0))
                 End If
             End Set
         End Property
@@ -174,17 +156,12 @@ Namespace C1.WPF.FlexGrid
             Columns.Clear()
             If _itemsSource Is Nothing Then Return
             Dim props As PropertyDescriptorCollection = Nothing
-            Dim tl = TryCast(_itemsSource, ITypedList)
-            If tl IsNot Nothing Then
-                props = tl.GetItemProperties(Nothing)
+            Dim first = _itemsSource.Cast(Of Object)().FirstOrDefault()
+            If first IsNot Nothing Then
+                props = TypeDescriptor.GetProperties(first)
             Else
-                Dim first = _itemsSource.Cast(Of Object)().FirstOrDefault()
-                If first IsNot Nothing Then
-                    props = TypeDescriptor.GetProperties(first)
-                Else
-                    Dim et = ElementType(_itemsSource.GetType())
-                    If et IsNot Nothing Then props = TypeDescriptor.GetProperties(et)
-                End If
+                Dim et = ElementType(_itemsSource.GetType())
+                If et IsNot Nothing Then props = TypeDescriptor.GetProperties(et)
             End If
             If props Is Nothing Then Return
             For Each pd As PropertyDescriptor In props
@@ -205,18 +182,13 @@ Namespace C1.WPF.FlexGrid
         ''' <summary>Rebuilds the rows from the items: one GroupRow per CollectionViewGroup (by level), one Row per item.</summary>
         Private Sub LoadRows()
             Rows.Clear()
-            If _view IsNot Nothing Then
-                If _view.Groups IsNot Nothing AndAlso _view.Groups.Count > 0 Then
-                    For Each g In _view.Groups
-                        AddGroup(TryCast(g, CollectionViewGroup), 0)
-                    Next
-                Else
-                    For Each it In _view
-                        Rows.Add(New Row(it))
-                    Next
-                End If
-            ElseIf _itemsSource IsNot Nothing Then
-                For Each it In _itemsSource
+            If _view Is Nothing Then Return
+            If _view.Groups IsNot Nothing AndAlso _view.Groups.Count > 0 Then
+                For Each g In _view.Groups
+                    AddGroup(TryCast(g, CollectionViewGroup), 0)
+                Next
+            Else
+                For Each it In _view
                     Rows.Add(New Row(it))
                 Next
             End If
@@ -251,16 +223,16 @@ Namespace C1.WPF.FlexGrid
         Public Property AllowEditing As Boolean = True
         <TypeConverter(GetType(AllowMergingConverter))>
         Public Property AllowMerging As AllowMerging
-        Public Property AllowSorting As Boolean = True
-        Public Property AllowResizing As AllowResizing = AllowResizing.Columns
-        Public Property AllowDragging As AllowDragging = AllowDragging.Columns
+        Public Property AllowSorting As Boolean
+        Public Property AllowResizing As AllowResizing
+        Public Property AllowDragging As AllowDragging
         Public Property AllowAddNew As Boolean
         Public Property AllowDelete As Boolean
-        Public Property HeadersVisibility As HeadersVisibility = HeadersVisibility.All
+        Public Property HeadersVisibility As HeadersVisibility
         Public Property ShowSelectedHeaders As HeadersVisibility
-        Public Property GridLinesVisibility As GridLinesVisibility = GridLinesVisibility.All
+        Public Property GridLinesVisibility As GridLinesVisibility
         Public Property ClipboardCopyMode As ClipboardCopyMode
-        Public Property CanUserResizeColumns As Boolean = True
+        Public Property CanUserResizeColumns As Boolean
         Public Property CanDelete As Boolean
         Public Property CanContextMenu As Boolean
         Public Property CanUserAddRows As Boolean
@@ -290,11 +262,11 @@ Namespace C1.WPF.FlexGrid
                 Return _selection
             End Get
             Set(value As CellRange)
-                [Select](value, False)
+                [Select](value)
             End Set
         End Property
 
-        Friend Sub [Select](rng As CellRange, scrollIntoView As Boolean)
+        Friend Sub [Select](rng As CellRange)
             If rng.Row = _selection.Row AndAlso rng.Column = _selection.Column AndAlso rng.Row2 = _selection.Row2 AndAlso rng.Column2 = _selection.Column2 Then Return
             Dim e As New CellRangeEventArgs(rng)
             RaiseEvent SelectionChanging(Me, e)
@@ -363,27 +335,26 @@ Namespace C1.WPF.FlexGrid
         ''' Starts editing a cell: the editor (a Border holding a TextBox, or a CheckBox for Boolean values) is
         ''' made first, BeginningEdit may cancel, PrepareCellForEdit follows, then the editor is shown.
         ''' </summary>
-        Friend Function StartEditing(row As Integer, column As Integer) As Boolean
-            If IsReadOnly OrElse Not AllowEditing Then Return False
-            If row < 0 OrElse row >= Rows.Count OrElse column < 0 OrElse column >= Columns.Count Then Return False
-            If Rows(row).IsReadOnly OrElse Columns(column).IsReadOnly Then Return False
-            If Not FinishEditing(False) Then Return False
+        Private Sub StartEditing(row As Integer, column As Integer)
+            If IsReadOnly OrElse Not AllowEditing Then Return
+            If row < 0 OrElse row >= Rows.Count OrElse column < 0 OrElse column >= Columns.Count Then Return
+            If Rows(row).IsReadOnly OrElse Columns(column).IsReadOnly Then Return
+            If Not FinishEditing(False) Then Return
             Dim rng As New CellRange(row, column)
             Dim ed = CreateEditor(row, column)
             Dim e As New CellEditEventArgs(rng, ed)
             RaiseEvent BeginningEdit(Me, e)
-            If e.Cancel Then Return False
+            If e.Cancel Then Return
             _editRange = rng
             _editor = ed
             RaiseEvent PrepareCellForEdit(Me, New CellEditEventArgs(rng, ed))
             Invalidate()
-            Return True
-        End Function
+        End Sub
 
         Private Function CreateEditor(row As Integer, column As Integer) As Border
             Dim col = Columns(column)
             Dim bdr As New Border() With {.Background = Brushes.White, .BorderBrush = Brushes.SteelBlue, .BorderThickness = New Thickness(1)}
-            Dim value = Me.Item(row, column)
+            Dim value = _cells(row, column)
             Dim t = If(col.DataType, BindingPath.GetPropertyType(Rows(row).DataItem, col.BoundPath))
             If t Is Nothing AndAlso value IsNot Nothing Then t = value.GetType()
             If t Is GetType(Boolean) OrElse t Is GetType(Boolean?) Then
@@ -414,33 +385,28 @@ Namespace C1.WPF.FlexGrid
         End Sub
 
         ''' <summary>Ends editing: CellEditEnding may cancel (the editor stays), else the editor's value is written to the cell.</summary>
-        Friend Function FinishEditing(cancel As Boolean) As Boolean
+        Private Function FinishEditing(cancel As Boolean) As Boolean
             If _editor Is Nothing Then Return True
             Dim ed = _editor
             Dim rng = _editRange
-            Dim e As New CellEditEventArgs(rng, ed) With {.CancelEdits = cancel}
+            Dim e As New CellEditEventArgs(rng, ed)
             RaiseEvent CellEditEnding(Me, e)
             If e.Cancel Then Return False
             _editor = Nothing
             _editRange = CellRange.Empty
-            If Not e.CancelEdits Then
-                Dim newValue As Object = Nothing
-                Dim has = True
+            If Not cancel Then
+                Dim newValue As Object
                 If TypeOf ed.Child Is CheckBox Then
                     newValue = DirectCast(ed.Child, CheckBox).IsChecked
-                ElseIf TypeOf ed.Child Is TextBox Then
-                    newValue = DirectCast(ed.Child, TextBox).Text
                 Else
-                    has = False
+                    newValue = DirectCast(ed.Child, TextBox).Text
                 End If
-                If has Then
-                    Try
-                        Me.Item(rng.Row, rng.Column) = newValue
-                    Catch ex As FormatException
-                    Catch ex As InvalidCastException
-                    Catch ex As OverflowException
-                    End Try
-                End If
+                Try
+                    _cells(rng.Row, rng.Column) = newValue
+                Catch ex As FormatException
+                Catch ex As InvalidCastException
+                Catch ex As OverflowException
+                End Try
             End If
             Dim p = TryCast(ed.Parent, Panel)
             If p IsNot Nothing Then p.Children.Remove(ed)
@@ -496,7 +462,6 @@ Namespace C1.WPF.FlexGrid
             Finally
                 _building = False
             End Try
-            _colHeaders.Visibility = If((HeadersVisibility And HeadersVisibility.Column) <> 0, Visibility.Visible, Visibility.Collapsed)
             _host.HorizontalScrollBarVisibility = If(Columns.Any(Function(c) c.Visible AndAlso c.Width.IsStar), ScrollBarVisibility.Disabled, ScrollBarVisibility.Auto)
             If _editor IsNot Nothing AndAlso _editorCell IsNot Nothing Then
                 Dim p = TryCast(_editor.Parent, Panel)
@@ -545,7 +510,7 @@ Namespace C1.WPF.FlexGrid
             target.Children.Clear()
             target.RowDefinitions.Clear()
             AddColumnDefinitions(target, forPrint)
-            Dim merge = AllowMerging = AllowMerging.ColumnHeaders OrElse AllowMerging = AllowMerging.AllHeaders OrElse AllowMerging = AllowMerging.All
+            Dim merge = AllowMerging = AllowMerging.ColumnHeaders OrElse AllowMerging = AllowMerging.All
             For hr = 0 To _colHeaders.Rows.Count - 1
                 Dim hrow = _colHeaders.Rows(hr)
                 If Not hrow.Visible Then
@@ -567,7 +532,7 @@ Namespace C1.WPF.FlexGrid
                         End While
                     End If
                     Dim bdr = CellFactory.CreateCell(Me, CellType.ColumnHeader, New CellRange(hr, c, hr, c + span - 1))
-                    bdr.SetValue(CellInfoProperty, New HitTestInfo(CellType.ColumnHeader, hr, c))
+                    bdr.SetValue(CellInfoProperty, New HitTestInfo(hr))
                     If hrow.Background IsNot Nothing Then bdr.Background = hrow.Background
                     System.Windows.Controls.Grid.SetRow(bdr, hr)
                     System.Windows.Controls.Grid.SetColumn(bdr, c)
@@ -595,7 +560,7 @@ Namespace C1.WPF.FlexGrid
                 For c = 0 To Columns.Count - 1
                     If Not Columns(c).Visible Then Continue For
                     Dim bdr = CellFactory.CreateCell(Me, CellType.Cell, New CellRange(r, c))
-                    bdr.SetValue(CellInfoProperty, New HitTestInfo(CellType.Cell, r, c))
+                    bdr.SetValue(CellInfoProperty, New HitTestInfo(r))
                     System.Windows.Controls.Grid.SetRow(bdr, r - Math.Max(0, r1))
                     System.Windows.Controls.Grid.SetColumn(bdr, c)
                     If Not forPrint Then
@@ -614,11 +579,9 @@ Namespace C1.WPF.FlexGrid
             System.Windows.Controls.Grid.SetIsSharedSizeScope(sp, True)
             sp.SetValue(TextElement.FontSizeProperty, FontSize)
             sp.SetValue(TextElement.FontFamilyProperty, FontFamily)
-            If (HeadersVisibility And HeadersVisibility.Column) <> 0 Then
-                Dim h As New System.Windows.Controls.Grid()
-                FillHeaders(h, True)
-                sp.Children.Add(h)
-            End If
+            Dim h As New System.Windows.Controls.Grid()
+            FillHeaders(h, True)
+            sp.Children.Add(h)
             Dim g As New System.Windows.Controls.Grid()
             FillCells(g, r1, r2, True)
             sp.Children.Add(g)
@@ -627,7 +590,7 @@ Namespace C1.WPF.FlexGrid
 
         Private Shared ReadOnly CellInfoProperty As DependencyProperty = DependencyProperty.RegisterAttached("CellInfo", GetType(Object), GetType(C1FlexGrid))
 
-        ''' <summary>The cell under a point (relative to the grid); Row and Column are -1 outside the cells.</summary>
+        ''' <summary>The cell under a point (relative to the grid); Row is -1 outside the cells.</summary>
         Public Function HitTest(pt As Point) As HitTestInfo
             Dim hit = TryCast(InputHitTest(pt), DependencyObject)
             While hit IsNot Nothing
@@ -635,7 +598,7 @@ Namespace C1.WPF.FlexGrid
                 If info IsNot Nothing Then Return info
                 hit = If(TypeOf hit Is Visual, VisualTreeHelper.GetParent(hit), LogicalTreeHelper.GetParent(hit))
             End While
-            Return New HitTestInfo(CellType.None, -1, -1)
+            Return New HitTestInfo(-1)
         End Function
 
         Private Sub OnCellMouseDown(r As Integer, c As Integer, e As MouseButtonEventArgs)
@@ -643,7 +606,7 @@ Namespace C1.WPF.FlexGrid
             If e.ClickCount >= 2 Then
                 StartEditing(r, c)
             ElseIf SelectionMode <> SelectionMode.None Then
-                [Select](New CellRange(r, c), True)
+                [Select](New CellRange(r, c))
             End If
         End Sub
 
@@ -680,19 +643,11 @@ Namespace C1.WPF.FlexGrid
             Return pages
         End Function
 
-        ''' <summary>Prints the page visuals to the given queue (or through the print dialog when none is set).</summary>
+        ''' <summary>Prints the page visuals to the given queue.</summary>
         Public Sub Print(pp As PrintParameters)
-            If pp Is Nothing Then pp = New PrintParameters()
-            Dim queue = pp.PrintQueue
             Dim ticket = pp.PrintTicket
             Dim pageSize As New Size(816, 1056)
-            If queue Is Nothing Then
-                Dim dlg As New PrintDialog()
-                If dlg.ShowDialog() <> True Then Return
-                queue = dlg.PrintQueue
-                ticket = dlg.PrintTicket
-                pageSize = New Size(dlg.PrintableAreaWidth, dlg.PrintableAreaHeight)
-            ElseIf ticket IsNot Nothing AndAlso ticket.PageMediaSize IsNot Nothing AndAlso ticket.PageMediaSize.Width.HasValue Then
+            If ticket IsNot Nothing AndAlso ticket.PageMediaSize IsNot Nothing AndAlso ticket.PageMediaSize.Width.HasValue Then
                 pageSize = New Size(ticket.PageMediaSize.Width.Value, ticket.PageMediaSize.Height.Value)
                 If ticket.PageOrientation = System.Printing.PageOrientation.Landscape Then pageSize = New Size(pageSize.Height, pageSize.Width)
             End If
@@ -709,7 +664,7 @@ Namespace C1.WPF.FlexGrid
                 DirectCast(pc, System.Windows.Markup.IAddChild).AddChild(fp)
                 doc.Pages.Add(pc)
             Next
-            Dim writer = System.Printing.PrintQueue.CreateXpsDocumentWriter(queue)
+            Dim writer = System.Printing.PrintQueue.CreateXpsDocumentWriter(pp.PrintQueue)
             If ticket IsNot Nothing Then
                 writer.Write(doc, ticket)
             Else

@@ -9,7 +9,7 @@ Namespace C1.WPF.FlexGrid
         Private Shared ReadOnly _selectionBrush As Brush = New SolidColorBrush(Color.FromRgb(&HCC, &HE4, &HF7))
 
         ''' <summary>Makes the cell: a Border, its content, its styles.</summary>
-        Public Overridable Function CreateCell(grid As C1FlexGrid, cellType As CellType, rng As CellRange) As Border
+        Friend Function CreateCell(grid As C1FlexGrid, cellType As CellType, rng As CellRange) As Border
             Dim bdr As New Border() With {.BorderBrush = _gridLineBrush, .Padding = New Thickness(2, 0, 2, 0)}
             If cellType = CellType.ColumnHeader Then
                 CreateColumnHeaderContent(grid, bdr, rng)
@@ -62,15 +62,14 @@ Namespace C1.WPF.FlexGrid
         End Sub
 
         ''' <summary>The content of a column header cell: its text.</summary>
-        Public Overridable Sub CreateColumnHeaderContent(grid As C1FlexGrid, bdr As Border, rng As CellRange)
+        Private Sub CreateColumnHeaderContent(grid As C1FlexGrid, bdr As Border, rng As CellRange)
             Dim text = Column.FormatValue(Nothing, grid.ColumnHeaders(rng.Row, rng.Column))
             bdr.Child = New TextBlock() With {.Text = text, .VerticalAlignment = VerticalAlignment.Center, .HorizontalAlignment = HorizontalAlignment.Center, .TextWrapping = TextWrapping.Wrap, .FontWeight = FontWeights.SemiBold}
         End Sub
 
         ''' <summary>Colours, font weight, grid lines and the selection highlight of a cell.</summary>
         Public Overridable Sub ApplyCellStyles(grid As C1FlexGrid, cellType As CellType, rng As CellRange, bdr As Border)
-            Dim lines = grid.GridLinesVisibility
-            bdr.BorderThickness = New Thickness(0, 0, If((lines And GridLinesVisibility.Vertical) <> 0, 1, 0), If((lines And GridLinesVisibility.Horizontal) <> 0, 1, 0))
+            bdr.BorderThickness = New Thickness(0, 0, 1, 1)
             Dim tb = TryCast(bdr.Child, TextBlock)
             If cellType = CellType.ColumnHeader Then
                 Dim hs = grid.Styles("HeaderStyle")
@@ -78,7 +77,6 @@ Namespace C1.WPF.FlexGrid
                 If tb IsNot Nothing AndAlso hs IsNot Nothing AndAlso hs.Foreground IsNot Nothing Then tb.Foreground = hs.Foreground
                 Return
             End If
-            If cellType <> CellType.Cell Then Return
             Dim row = grid.Rows(rng.Row)
             Dim col = grid.Columns(rng.Column)
             Dim bg = If(row.Background, col.Background)

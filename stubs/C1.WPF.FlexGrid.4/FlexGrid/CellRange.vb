@@ -18,40 +18,28 @@ Namespace C1.WPF.FlexGrid
             End Get
         End Property
 
-        Public Property Row As Integer
+        Public ReadOnly Property Row As Integer
             Get
                 Return _r1
             End Get
-            Set(value As Integer)
-                _r1 = value
-            End Set
         End Property
 
-        Public Property Column As Integer
+        Public ReadOnly Property Column As Integer
             Get
                 Return _c1
             End Get
-            Set(value As Integer)
-                _c1 = value
-            End Set
         End Property
 
-        Public Property Row2 As Integer
+        Public ReadOnly Property Row2 As Integer
             Get
                 Return _r2
             End Get
-            Set(value As Integer)
-                _r2 = value
-            End Set
         End Property
 
-        Public Property Column2 As Integer
+        Public ReadOnly Property Column2 As Integer
             Get
                 Return _c2
             End Get
-            Set(value As Integer)
-                _c2 = value
-            End Set
         End Property
 
         Public ReadOnly Property TopRow As Integer
@@ -101,10 +89,6 @@ Namespace C1.WPF.FlexGrid
 
         Public Function Contains(row As Integer, column As Integer) As Boolean
             Return IsValid AndAlso row >= TopRow AndAlso row <= BottomRow AndAlso column >= LeftColumn AndAlso column <= RightColumn
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return String.Format("({0},{1})-({2},{3})", _r1, _c1, _r2, _c2)
         End Function
     End Structure
 

@@ -24,13 +24,6 @@ Namespace C1.WPF.FlexGrid
             Changed()
         End Sub
 
-        Protected Overrides Sub SetItem(index As Integer, item As Row)
-            Detach(Me.Item(index))
-            Attach(item)
-            MyBase.SetItem(index, item)
-            Changed()
-        End Sub
-
         Protected Overrides Sub RemoveItem(index As Integer)
             Dim r = Me.Item(index)
             MyBase.RemoveItem(index)
@@ -62,7 +55,7 @@ Namespace C1.WPF.FlexGrid
 
         Private Sub Changed()
             _collapseDirty = True
-            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+            _panel.Grid.Invalidate()
         End Sub
 
         ''' <summary>Group levels or collapse states changed: recompute which rows lie in collapsed groups when next asked.</summary>
@@ -102,45 +95,18 @@ Namespace C1.WPF.FlexGrid
             _panel = panel
         End Sub
 
-        ''' <summary>The column whose ColumnName (else Name) is the given name; Nothing if none.</summary>
-        Default Public Overloads ReadOnly Property Item(name As String) As Column
-            Get
-                Dim i = IndexOf(name)
-                If i < 0 Then Return Nothing
-                Return Me.Item(i)
-            End Get
-        End Property
-
-        Friend Overloads Function IndexOf(name As String) As Integer
-            For i = 0 To Count - 1
-                If String.Equals(Me.Item(i).ColumnName, name, StringComparison.Ordinal) Then Return i
-            Next
-            For i = 0 To Count - 1
-                If String.Equals(Me.Item(i).ColumnName, name, StringComparison.OrdinalIgnoreCase) OrElse
-                   String.Equals(Me.Item(i).Name, name, StringComparison.OrdinalIgnoreCase) Then Return i
-            Next
-            Return -1
-        End Function
-
         Protected Overrides Sub InsertItem(index As Integer, item As Column)
             item._panel = _panel
             item._grid = _panel.Grid
             MyBase.InsertItem(index, item)
-            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
-        End Sub
-
-        Protected Overrides Sub SetItem(index As Integer, item As Column)
-            item._panel = _panel
-            item._grid = _panel.Grid
-            MyBase.SetItem(index, item)
-            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+            _panel.Grid.Invalidate()
         End Sub
 
         Protected Overrides Sub RemoveItem(index As Integer)
             Me.Item(index)._panel = Nothing
             Me.Item(index)._grid = Nothing
             MyBase.RemoveItem(index)
-            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+            _panel.Grid.Invalidate()
         End Sub
 
         Protected Overrides Sub ClearItems()
@@ -149,7 +115,7 @@ Namespace C1.WPF.FlexGrid
                 c._grid = Nothing
             Next
             MyBase.ClearItems()
-            If _panel.Grid IsNot Nothing Then _panel.Grid.Invalidate()
+            _panel.Grid.Invalidate()
         End Sub
     End Class
 
@@ -184,12 +150,6 @@ Namespace C1.WPF.FlexGrid
                 _columns.Add(New Column())
             End While
         End Sub
-
-        Public ReadOnly Property CellType As CellType
-            Get
-                Return _cellType
-            End Get
-        End Property
 
         Public ReadOnly Property Rows As RowCollection
             Get

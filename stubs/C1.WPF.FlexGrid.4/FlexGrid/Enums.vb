@@ -4,11 +4,9 @@ Imports System.Globalization
 Namespace C1.WPF.FlexGrid
 
     Public Enum CellType
-        None
         Cell
         ColumnHeader
         RowHeader
-        TopLeft
     End Enum
 
     Public Enum ScaleMode
@@ -30,14 +28,11 @@ Namespace C1.WPF.FlexGrid
 
     Public Enum AllowMerging
         None
-        Cells
         ColumnHeaders
-        RowHeaders
-        AllHeaders
         All
     End Enum
 
-    ''' <summary>Reads AllowMerging from XAML text: a member name, or True (All) / False (None).</summary>
+    ''' <summary>Reads AllowMerging from XAML text: True (All) or a member name.</summary>
     Public Class AllowMergingConverter
         Inherits EnumConverter
 
@@ -49,7 +44,6 @@ Namespace C1.WPF.FlexGrid
             Dim s = TryCast(value, String)
             If s IsNot Nothing Then
                 If String.Equals(s.Trim(), "True", StringComparison.OrdinalIgnoreCase) Then Return AllowMerging.All
-                If String.Equals(s.Trim(), "False", StringComparison.OrdinalIgnoreCase) Then Return AllowMerging.None
             End If
             Return MyBase.ConvertFrom(context, culture, value)
         End Function
@@ -57,14 +51,10 @@ Namespace C1.WPF.FlexGrid
 
     Public Enum AllowDragging
         None
-        Columns
-        Rows
-        Both
     End Enum
 
     Public Enum AllowResizing
         None
-        Columns
         Rows
         Both
     End Enum
@@ -72,30 +62,24 @@ Namespace C1.WPF.FlexGrid
     Public Enum SelectionMode
         None
         Cell
-        CellRange
         Row
         RowRange
         ListBox
     End Enum
 
     Public Enum HeadersVisibility
-        None = 0
-        Column = 1
-        Row = 2
-        All = 3
+        None
+        Column
+        All
     End Enum
 
     Public Enum GridLinesVisibility
-        None = 0
-        Horizontal = 1
-        Vertical = 2
-        All = 3
+        All
     End Enum
 
     Public Enum ClipboardCopyMode
         None
         ExcludeColumnHeaders
-        IncludeColumnHeaders
     End Enum
 
 End Namespace

@@ -41,9 +41,6 @@ Namespace C1.WPF.FlexGrid
                 Return _editor
             End Get
         End Property
-
-        ''' <summary>True when the edit is being cancelled (Escape) rather than committed.</summary>
-        Friend Property CancelEdits As Boolean
     End Class
 
 End Namespace
@@ -52,30 +49,15 @@ Namespace C1.WPF.FlexGrid
 
     ''' <summary>What lies under a point of the grid (C1FlexGrid.HitTest).</summary>
     Public Class HitTestInfo
-        Private ReadOnly _cellType As CellType
-        Private ReadOnly _row, _column As Integer
+        Private ReadOnly _row As Integer
 
-        Friend Sub New(cellType As CellType, row As Integer, column As Integer)
-            _cellType = cellType
+        Friend Sub New(row As Integer)
             _row = row
-            _column = column
         End Sub
-
-        Friend ReadOnly Property CellType As CellType
-            Get
-                Return _cellType
-            End Get
-        End Property
 
         Public ReadOnly Property Row As Integer
             Get
                 Return _row
-            End Get
-        End Property
-
-        Public ReadOnly Property Column As Integer
-            Get
-                Return _column
             End Get
         End Property
     End Class

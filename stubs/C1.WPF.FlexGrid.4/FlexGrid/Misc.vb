@@ -1,7 +1,6 @@
-' Stand-in for the ComponentOne FlexGrid for WPF: named cell styles, the value converter with a list
-' of values, the combo box editor and the print parameters.
+' Stand-in for the ComponentOne FlexGrid for WPF: named cell styles, the value converter's base, the
+' combo box editor and the print parameters.
 Imports System.Collections.ObjectModel
-Imports System.Globalization
 
 Namespace C1.WPF.FlexGrid
 
@@ -10,10 +9,8 @@ Namespace C1.WPF.FlexGrid
         Public Property Name As String
         Public Property Background As Brush
         Public Property Foreground As Brush
-        Public Property BorderBrush As Brush
         Public Property BorderThickness As Thickness
-        Public Property FontWeight As FontWeight = FontWeights.Normal
-        Public Property FontSize As Double
+        Public Property FontWeight As FontWeight
     End Class
 
     Public Class CellStyleCollection
@@ -27,39 +24,15 @@ Namespace C1.WPF.FlexGrid
     End Class
 
     ''' <summary>
-    ''' Maps stored cell values to display text: a dictionary from stored key to text; with a plain
-    ''' list of allowed values the values show as themselves.
+    ''' Base of the program's column value converters, which hand it their list of values; nothing in the
+    ''' program binds through them, so the lists are not kept.
     ''' </summary>
     Public Class ColumnValueConverter
-        Implements IValueConverter
-
-        Private _dictionary As IDictionary
-
         Public Sub SetSource(values As ICollection, exclusive As Boolean)
-            _dictionary = Nothing
         End Sub
 
         Public Sub SetSource(dictionary As IDictionary)
-            _dictionary = dictionary
         End Sub
-
-        Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-            If _dictionary IsNot Nothing AndAlso value IsNot Nothing Then
-                For Each k In _dictionary.Keys
-                    If Object.Equals(k, value) OrElse String.Equals(System.Convert.ToString(k, CultureInfo.InvariantCulture), System.Convert.ToString(value, CultureInfo.InvariantCulture)) Then Return _dictionary(k)
-                Next
-            End If
-            Return value
-        End Function
-
-        Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.ConvertBack
-            If _dictionary IsNot Nothing Then
-                For Each k In _dictionary.Keys
-                    If Object.Equals(_dictionary(k), value) OrElse String.Equals(System.Convert.ToString(_dictionary(k)), System.Convert.ToString(value)) Then Return k
-                Next
-            End If
-            Return value
-        End Function
     End Class
 
     ''' <summary>The grid's drop-down cell editor.</summary>
@@ -75,9 +48,9 @@ Namespace C1.WPF.FlexGrid
     End Class
 
     Public Class PrintParameters
-        Public Property Margin As Thickness = New Thickness(96)
-        Public Property ScaleMode As ScaleMode = ScaleMode.PageWidth
-        Public Property MaxPages As Integer = 20
+        Public Property Margin As Thickness
+        Public Property ScaleMode As ScaleMode
+        Public Property MaxPages As Integer
         Public Property ShowPrintPreview As Boolean
         Public Property PrintQueue As System.Printing.PrintQueue
         Public Property PrintTicket As System.Printing.PrintTicket

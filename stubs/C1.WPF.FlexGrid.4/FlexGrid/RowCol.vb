@@ -73,7 +73,7 @@ Namespace C1.WPF.FlexGrid
 
         Public Property IsReadOnly As Boolean
         Public Property AllowMerging As Boolean
-        Public Property AllowResizing As Boolean = True
+        Public Property AllowResizing As Boolean
         Public Property Tag As Object
 
         Public MustOverride ReadOnly Property Index As Integer
@@ -186,15 +186,6 @@ Namespace C1.WPF.FlexGrid
             End Set
         End Property
 
-        Default Public Property Item(columnName As String) As Object
-            Get
-                Return Me.Item(ColumnIndex(columnName))
-            End Get
-            Set(value As Object)
-                Me.Item(ColumnIndex(columnName)) = value
-            End Set
-        End Property
-
         ''' <summary>How many columns the values stored in this row need.</summary>
         Friend ReadOnly Property StoredColumnCount As Integer
             Get
@@ -209,23 +200,8 @@ Namespace C1.WPF.FlexGrid
         End Function
 
         Private Function ColumnAt(index As Integer) As Column
-            Dim cols = OwnerColumns()
-            If cols Is Nothing OrElse index < 0 OrElse index >= cols.Count Then Return Nothing
-            Return cols(index)
-        End Function
-
-        Private Function ColumnIndex(name As String) As Integer
-            Dim cols = OwnerColumns()
-            If cols Is Nothing Then Throw New InvalidOperationException("The row is not in a grid.")
-            Dim c = cols(name)
-            If c Is Nothing Then Throw New ArgumentException("No column named '" & name & "'.")
-            Return c.Index
-        End Function
-
-        Private Function OwnerColumns() As ColumnCollection
-            If _panel IsNot Nothing Then Return _panel.Columns
-            If _grid IsNot Nothing Then Return _grid.Columns
-            Return Nothing
+            If _panel Is Nothing OrElse index < 0 OrElse index >= _panel.Columns.Count Then Return Nothing
+            Return _panel.Columns(index)
         End Function
     End Class
 
@@ -235,9 +211,6 @@ Namespace C1.WPF.FlexGrid
 
         Private _level As Integer
         Private _isCollapsed As Boolean
-
-        Public Sub New()
-        End Sub
 
         Public Property Level As Integer
             Get
@@ -277,31 +250,21 @@ Namespace C1.WPF.FlexGrid
             End Get
         End Property
 
-        ''' <summary>The rows of this group: from the next row to the next group of the same or an outer level.</summary>
-        Friend Function GetCellRange() As CellRange
-            Dim i = Index
-            Dim last = i
-            If _panel IsNot Nothing Then
-                Dim rows = _panel.Rows
-                For j = i + 1 To rows.Count - 1
-                    Dim g = TryCast(rows(j), GroupRow)
-                    If g IsNot Nothing AndAlso g.Level <= _level Then Exit For
-                    last = j
-                Next
-            End If
-            Return New CellRange(i, 0, last, Math.Max(0, If(_panel Is Nothing, 0, _panel.Columns.Count - 1)))
-        End Function
-
-        ''' <summary>The data items of the group: the CollectionViewGroup's items, else the items of the rows under it.</summary>
+        ''' <summary>The data items of the group: the CollectionViewGroup's items, else the items of the rows
+        ''' under it (up to the next group of the same or an outer level).</summary>
         Public Function GetDataItems() As IEnumerable
             Dim list As New List(Of Object)
             If Group IsNot Nothing Then
                 AddGroupItems(Group, list)
             ElseIf _panel IsNot Nothing Then
-                Dim rng = GetCellRange()
-                For j = rng.TopRow + 1 To rng.BottomRow
-                    Dim r = _panel.Rows(j)
-                    If Not TypeOf r Is GroupRow AndAlso r.DataItem IsNot Nothing Then list.Add(r.DataItem)
+                Dim rows = _panel.Rows
+                For j = Index + 1 To rows.Count - 1
+                    Dim g = TryCast(rows(j), GroupRow)
+                    If g IsNot Nothing Then
+                        If g.Level <= _level Then Exit For
+                    ElseIf rows(j).DataItem IsNot Nothing Then
+                        list.Add(rows(j).DataItem)
+                    End If
                 Next
             End If
             Return list
@@ -327,9 +290,6 @@ Namespace C1.WPF.FlexGrid
         Private _columnName As String
         Private _width As GridLength = GridLength.Auto
         Private _header As Object
-
-        Public Sub New()
-        End Sub
 
         Public Property Binding As Binding
             Get
@@ -375,7 +335,7 @@ Namespace C1.WPF.FlexGrid
         Friend _generated As Boolean
         Public Property CellTemplate As DataTemplate
         Public Property HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left
-        Public Property AllowSorting As Boolean = True
+        Public Property AllowSorting As Boolean
         Public Property MinWidth As Double
         Public Property MaxWidth As Double = Double.PositiveInfinity
 

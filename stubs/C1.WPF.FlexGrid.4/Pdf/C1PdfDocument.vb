@@ -9,17 +9,11 @@ Namespace C1.WPF.Pdf
 
     Public Enum PaperKind
         Letter
-        Legal
-        A3
-        A4
-        A5
     End Enum
 
     Public Enum CompressionLevel
         NoCompression
-        BestSpeed
         DefaultCompression
-        BestCompression
     End Enum
 
     Public Class C1PdfDocument
@@ -31,44 +25,24 @@ Namespace C1.WPF.Pdf
 
         ''' <summary>Bitmaps are rendered at this many dots per inch (1 point = 1/72 inch).</summary>
         Private Const RenderDpi As Double = 192
-        Private ReadOnly _pages As New List(Of List(Of Placed))
-        Private _paper As PaperKind
-        Private _landscape As Boolean
+        Private ReadOnly _pages As New List(Of List(Of Placed)) From {New List(Of Placed)}
 
         Public Sub New()
-            Me.New(PaperKind.Letter, False)
         End Sub
 
         Public Sub New(paperKind As PaperKind, landscape As Boolean)
-            _paper = paperKind
-            _landscape = landscape
-            _pages.Add(New List(Of Placed))
+            Me.Landscape = landscape
         End Sub
 
         Public Property Landscape As Boolean
-            Get
-                Return _landscape
-            End Get
-            Set(value As Boolean)
-                _landscape = value
-            End Set
-        End Property
 
         Public Property Compression As CompressionLevel = CompressionLevel.DefaultCompression
 
-        ''' <summary>The page area in points, origin at the top left.</summary>
+        ''' <summary>The page area in points (Letter), origin at the top left.</summary>
         Public ReadOnly Property PageRectangle As Rect
             Get
-                Dim w, h As Double
-                Select Case _paper
-                    Case PaperKind.Legal : w = 612 : h = 1008
-                    Case PaperKind.A3 : w = 842 : h = 1191
-                    Case PaperKind.A4 : w = 595 : h = 842
-                    Case PaperKind.A5 : w = 420 : h = 595
-                    Case Else : w = 612 : h = 792
-                End Select
-                If _landscape Then Return New Rect(0, 0, h, w)
-                Return New Rect(0, 0, w, h)
+                If Landscape Then Return New Rect(0, 0, 792, 612)
+                Return New Rect(0, 0, 612, 792)
             End Get
         End Property
 

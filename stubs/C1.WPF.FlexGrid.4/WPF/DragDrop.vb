@@ -4,12 +4,9 @@ Imports System.Windows.Input
 
 Namespace C1.WPF
 
-    <Flags>
     Public Enum DragDropEffect
-        None = 0
-        Move = 1
-        Copy = 2
-        Link = 4
+        None
+        Move
     End Enum
 
     Public Class DragDropEventArgs
@@ -19,10 +16,9 @@ Namespace C1.WPF
         Private ReadOnly _target As UIElement
         Private ReadOnly _position As Func(Of IInputElement, Point)
 
-        Friend Sub New(source As UIElement, target As UIElement, effect As DragDropEffect, position As Func(Of IInputElement, Point))
+        Friend Sub New(source As UIElement, target As UIElement, position As Func(Of IInputElement, Point))
             _source = source
             _target = target
-            Me.Effect = effect
             _position = position
         End Sub
 
@@ -38,12 +34,8 @@ Namespace C1.WPF
             End Get
         End Property
 
-        Friend Property Effect As DragDropEffect
-        Friend Property Cancel As Boolean
-
         ''' <summary>The pointer position relative to the given element.</summary>
         Public Function GetPosition(relativeTo As UIElement) As Point
-            If _position Is Nothing Then Return New Point()
             Return _position(relativeTo)
         End Function
     End Class
@@ -51,8 +43,6 @@ Namespace C1.WPF
     Public Class C1DragDropManager
 
         Private Class SourceInfo
-            Public Effect As DragDropEffect
-            Public Modifiers As ModifierKeys
             Public Start As Point?
         End Class
 
@@ -70,14 +60,13 @@ Namespace C1.WPF
         Public ReadOnly Property TargetMarker As Border
             Get
                 ' Made on first use, so a manager held in a shared field creates no element early.
-                If _marker Is Nothing Then _marker = New Border() With {.Height = 2, .Background = Brushes.Black}
+                If _marker Is Nothing Then _marker = New Border()
                 Return _marker
             End Get
         End Property
 
         ''' <summary>Registers (or, with DragDropEffect.None, unregisters) an element as a drag source.</summary>
         Public Sub RegisterDragSource(source As UIElement, effect As DragDropEffect, modifiers As ModifierKeys, showMarker As Boolean)
-            If source Is Nothing Then Return
             If effect = DragDropEffect.None Then
                 If _sources.Remove(source) Then
                     RemoveHandler source.PreviewMouseLeftButtonDown, AddressOf OnSourceDown
@@ -89,12 +78,11 @@ Namespace C1.WPF
                 AddHandler source.PreviewMouseLeftButtonDown, AddressOf OnSourceDown
                 AddHandler source.PreviewMouseMove, AddressOf OnSourceMove
             End If
-            _sources(source) = New SourceInfo() With {.Effect = effect, .Modifiers = modifiers}
+            _sources(source) = New SourceInfo()
         End Sub
 
         ''' <summary>Registers (True) or unregisters (False) an element as a drop target.</summary>
         Public Sub RegisterDropTarget(target As UIElement, register As Boolean)
-            If target Is Nothing Then Return
             If register Then
                 If Not _targets.Contains(target) Then
                     _targets.Add(target)
@@ -127,16 +115,13 @@ Namespace C1.WPF
                 info.Start = Nothing
                 Return
             End If
-            If (Keyboard.Modifiers And info.Modifiers) <> info.Modifiers Then Return
             Dim p = e.GetPosition(Nothing)
             If Math.Abs(p.X - info.Start.Value.X) < SystemParameters.MinimumHorizontalDragDistance AndAlso
                Math.Abs(p.Y - info.Start.Value.Y) < SystemParameters.MinimumVerticalDragDistance Then Return
             info.Start = Nothing
-            Dim args As New DragDropEventArgs(src, Nothing, info.Effect, Function(el) Mouse.GetPosition(el))
-            RaiseEvent DragStart(Me, args)
-            If args.Cancel Then Return
+            RaiseEvent DragStart(Me, New DragDropEventArgs(src, Nothing, Function(el) Mouse.GetPosition(el)))
             Dim data As New DataObject(DataFormat, src)
-            System.Windows.DragDrop.DoDragDrop(src, data, ToWpf(info.Effect))
+            System.Windows.DragDrop.DoDragDrop(src, data, DragDropEffects.Move)
         End Sub
 
         Private Sub OnTargetDragOver(sender As Object, e As DragEventArgs)
@@ -149,20 +134,9 @@ Namespace C1.WPF
         Private Sub OnTargetDrop(sender As Object, e As DragEventArgs)
             If Not e.Data.GetDataPresent(DataFormat) Then Return
             Dim src = TryCast(e.Data.GetData(DataFormat), UIElement)
-            Dim info As SourceInfo = Nothing
-            Dim effect = If(src IsNot Nothing AndAlso _sources.TryGetValue(src, info), info.Effect, DragDropEffect.Move)
-            Dim args As New DragDropEventArgs(src, DirectCast(sender, UIElement), effect, Function(el) e.GetPosition(el))
-            RaiseEvent DragDrop(Me, args)
+            RaiseEvent DragDrop(Me, New DragDropEventArgs(src, DirectCast(sender, UIElement), Function(el) e.GetPosition(el)))
             e.Handled = True
         End Sub
-
-        Private Shared Function ToWpf(effect As DragDropEffect) As DragDropEffects
-            Dim r = DragDropEffects.None
-            If (effect And DragDropEffect.Move) <> 0 Then r = r Or DragDropEffects.Move
-            If (effect And DragDropEffect.Copy) <> 0 Then r = r Or DragDropEffects.Copy
-            If (effect And DragDropEffect.Link) <> 0 Then r = r Or DragDropEffects.Link
-            Return r
-        End Function
     End Class
 
 End Namespace
