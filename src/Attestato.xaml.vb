@@ -12,29 +12,11 @@ Partial Public Class ucAPE
     ''' instance. Friend makes the fields reachable from any code in the assembly, so renaming one
     ''' or changing its type can break code outside this file.
     ''' </summary>
-    Friend WithEvents lblProvincia As Label
-    Friend WithEvents lblDichiarazioneCodice As Label
-    Friend WithEvents lblIstat As Label
-    Friend WithEvents lblGG As Label
-    Friend WithEvents lblDestUsoIndex As Label
-    Friend WithEvents lblEphndlim As Label
-    Friend WithEvents lblepglnrif As Label
     ''' <summary>
     ''' These are CheckBox, not RadioButton, so each can be checked on its own; the control type
     ''' enforces no one-of-N choice. The same holds for optOggetto1 to optOggetto3 and
     ''' optMotivazione1 to optMotivazione6.
     ''' </summary>
-    Friend WithEvents cmbProprieta As ComboBox
-    Friend WithEvents lblDestUso As TextBlock
-    Friend WithEvents imgFoto As Image
-    Friend WithEvents lblRegione As Label
-    Friend WithEvents lblComune As Label
-    Friend WithEvents lblZona As Label
-    Friend WithEvents lblSURisc As Label
-    Friend WithEvents TxtSuRaff As TextBox
-    Friend WithEvents lblVRisc As Label
-    Friend WithEvents txtVolumeRaff As TextBox
-    Friend WithEvents cmbTipoCatasto As ComboBox
 
 #End Region
 

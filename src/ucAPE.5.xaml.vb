@@ -6,48 +6,6 @@ Imports System.Windows.Media
 Partial Public Class ucAPE
     Inherits System.Windows.Controls.UserControl
 
-    Friend WithEvents txtNumUnita As Xceed.Wpf.Toolkit.IntegerUpDown
-    Friend WithEvents txtIndirizzo As System.Windows.Controls.TextBox
-    Friend WithEvents txtPiano As System.Windows.Controls.TextBox
-    Friend WithEvents txtInterno As System.Windows.Controls.TextBox
-    Friend WithEvents txtLatGis As System.Windows.Controls.TextBox
-    Friend WithEvents txtLongGIS As System.Windows.Controls.TextBox
-    Friend WithEvents txtCAP As System.Windows.Controls.TextBox
-    Friend WithEvents txtAnno As System.Windows.Controls.TextBox
-    Friend WithEvents txtComune As Xceed.Wpf.Toolkit.WatermarkTextBox
-    Friend WithEvents txtSezione As System.Windows.Controls.TextBox
-    Friend WithEvents txtfoglio As System.Windows.Controls.TextBox
-    Friend WithEvents txtParticella As System.Windows.Controls.TextBox
-    Friend WithEvents cmbRen1 As System.Windows.Controls.ComboBox
-    Friend WithEvents txtRen1 As System.Windows.Controls.TextBox
-    Friend WithEvents cmbRacc1 As System.Windows.Controls.ComboBox
-    Friend WithEvents txtTempo1 As System.Windows.Controls.TextBox
-    Friend WithEvents cmbClasseRen1 As System.Windows.Controls.ComboBox
-    Friend WithEvents txtEpglnrenRacc1 As System.Windows.Controls.TextBox
-    Friend WithEvents cmbClasseRen7 As System.Windows.Controls.ComboBox
-    Friend WithEvents txtEpglRacc As System.Windows.Controls.TextBox
-    Friend WithEvents cmbTipoImp1 As System.Windows.Controls.ComboBox
-    Friend WithEvents txtAnnoInst1 As System.Windows.Controls.TextBox
-    Friend WithEvents cmbVettore1 As System.Windows.Controls.ComboBox
-    Friend WithEvents cmbTipoImp3 As System.Windows.Controls.ComboBox
-    Friend WithEvents lblEPRenC As System.Windows.Controls.Label
-    Friend WithEvents lblEPnRenC As System.Windows.Controls.Label
-    Friend WithEvents cmbTipoImp5 As System.Windows.Controls.ComboBox
-    Friend WithEvents lblEpRenW As System.Windows.Controls.Label
-    Friend WithEvents lblEPnRenW As System.Windows.Controls.Label
-    Friend WithEvents cmbTipoImp9 As System.Windows.Controls.ComboBox
-    Friend WithEvents lblEpRenVent As System.Windows.Controls.Label
-    Friend WithEvents lblEPnRenVent As System.Windows.Controls.Label
-    Friend WithEvents cmbTipoImp10 As System.Windows.Controls.ComboBox
-    Friend WithEvents lblEpRenIll As System.Windows.Controls.Label
-    Friend WithEvents lblEPnRenIll As System.Windows.Controls.Label
-    Friend WithEvents cmbTipoImp11 As System.Windows.Controls.ComboBox
-    Friend WithEvents lblEPRenT As System.Windows.Controls.Label
-    Friend WithEvents lblEPnRenT As System.Windows.Controls.Label
-    Friend WithEvents cmbSopralluoghi As System.Windows.Controls.ComboBox
-    Friend WithEvents txtDataSopral As System.Windows.Controls.DatePicker
-    Friend WithEvents txtData As System.Windows.Controls.DatePicker
-    Friend WithEvents txtValidita As System.Windows.Controls.DatePicker
 
     ''' <summary>
     ''' Returns True when at least one check failed and False when the form can be saved. Every

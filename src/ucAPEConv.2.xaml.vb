@@ -5,22 +5,6 @@ Imports C1.WPF.FlexGrid
 Partial Public Class ucAPEConv
     Inherits UserControl
 
-    Friend WithEvents txtAltro As ComboBox
-    Friend WithEvents cmbTipoCatasto As ComboBox
-    Friend WithEvents cmbTipoCatastoCat1 As ComboBox
-    Friend WithEvents cmbTipoCatastoCat2 As ComboBox
-    Friend WithEvents cmbFontiUm7 As ComboBox
-    Friend WithEvents cmbFontiUm8 As ComboBox
-    Friend WithEvents cmbFontiUm9 As ComboBox
-    Friend WithEvents cmbFontiUm10 As ComboBox
-    Friend WithEvents cmbFontiUm11 As ComboBox
-    Friend WithEvents cmbFontiUm12 As ComboBox
-    Friend WithEvents cmbFontiUm13 As ComboBox
-    Friend WithEvents cmbTipoImp12 As ComboBox
-    Friend WithEvents cmbVettore12 As ComboBox
-    Friend WithEvents cmbSopralluoghi As ComboBox
-    Friend WithEvents cmbSoftware As ComboBox
-    Friend WithEvents cmbSemplificato As ComboBox
 
 #Region "METODI"
     ''' <summary>

@@ -13,18 +13,6 @@ Imports IXDEZA.mFunctionXml
 Partial Public Class ucAPEConv
     Inherits System.Windows.Controls.UserControl
 
-    Friend WithEvents txtNumUnita As Xceed.Wpf.Toolkit.IntegerUpDown
-    Friend WithEvents optMotivazione6 As System.Windows.Controls.CheckBox
-    Friend WithEvents txtIndirizzo As System.Windows.Controls.TextBox
-    Friend WithEvents txtPiano As System.Windows.Controls.TextBox
-    Friend WithEvents txtInterno As System.Windows.Controls.TextBox
-    Friend WithEvents txtLatGis As System.Windows.Controls.TextBox
-    Friend WithEvents txtLongGIS As System.Windows.Controls.TextBox
-    Friend WithEvents txtCAP As System.Windows.Controls.TextBox
-    Friend WithEvents txtAnno As System.Windows.Controls.TextBox
-    Friend WithEvents txtComune As Xceed.Wpf.Toolkit.WatermarkTextBox
-    Friend WithEvents txtDataSopral As System.Windows.Controls.DatePicker
-    Friend WithEvents txtData As System.Windows.Controls.DatePicker
 
     ''' <summary>
     ''' Returns True when at least one check failed, so True means the form is not ready. Every

@@ -13,52 +13,6 @@ Imports System.Windows.Forms.DataVisualization.Charting
 Partial Public Class ucAPEConv
     Inherits System.Windows.Controls.UserControl
 
-    Friend WithEvents lblProvincia As Global.System.Windows.Controls.Label
-    Friend WithEvents lblDichiarazioneCodice As Global.System.Windows.Controls.Label
-    Friend WithEvents lblIstat As Global.System.Windows.Controls.Label
-    Friend WithEvents lblGG As Global.System.Windows.Controls.Label
-    Friend WithEvents lblDestUsoIndex As Global.System.Windows.Controls.Label
-    Friend WithEvents lblEphndlim As Global.System.Windows.Controls.Label
-    Friend WithEvents lblepglnrif As Global.System.Windows.Controls.Label
-    Friend WithEvents optResidenziale As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents optNonResidenziale As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents lblDestUso As Global.System.Windows.Controls.TextBlock
-    Friend WithEvents optMotivazione1 As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents optMotivazione2 As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents optMotivazione3 As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents optMotivazione4 As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents optMotivazione5 As Global.System.Windows.Controls.CheckBox
-    Friend WithEvents imgFoto As Global.System.Windows.Controls.Image
-    Friend WithEvents lblRegione As Global.System.Windows.Controls.Label
-    Friend WithEvents lblComune As Global.System.Windows.Controls.Label
-    Friend WithEvents lblZona As Global.System.Windows.Controls.Label
-    Friend WithEvents lblSURisc As Global.System.Windows.Controls.Label
-    Friend WithEvents TxtSuRaff As Global.System.Windows.Controls.TextBox
-    Friend WithEvents lblVRisc As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtVolumeRaff As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtSezione As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtfoglio As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtParticella As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda1 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda2 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda3 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda4 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda5 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda6 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda7 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtda8 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub1 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub2 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub3 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub4 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub5 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub6 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub7 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub8 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub9 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub10 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub11 As Global.System.Windows.Controls.TextBox
-    Friend WithEvents txtAltriSub12 As Global.System.Windows.Controls.TextBox
 
     Public Sub Stampa(ByVal idex As Integer)
 

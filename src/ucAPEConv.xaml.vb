@@ -42,12 +42,6 @@ Partial Public Class ucAPEConv
                   "teleraffrescamento",
                   "altro"}
 
-    Friend WithEvents optOggetto1 As CheckBox
-    Friend WithEvents optOggetto2 As CheckBox
-    Friend WithEvents optOggetto3 As CheckBox
-    Friend WithEvents grdRiscaldamento As C1FlexGrid
-    Friend WithEvents grdRaffrescamento As C1FlexGrid
-    Friend WithEvents grdAcs As C1FlexGrid
 
     Public Sub New()
         InitializeComponent()

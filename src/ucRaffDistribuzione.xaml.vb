@@ -29,66 +29,6 @@ Partial Public Class ucRaffDistribuzione
 
     Dim bCarica As Boolean
 
-    Friend WithEvents btnAggiungiAria As System.Windows.Controls.Button
-    Friend WithEvents btnDuplicaAria As System.Windows.Controls.Button
-    Friend WithEvents btnEliminaAria As System.Windows.Controls.Button
-    Friend WithEvents btnAzzeraAria As System.Windows.Controls.Button
-    Friend WithEvents lstAria As System.Windows.Controls.ListBox
-    Friend WithEvents btnAggiungiAcqua As System.Windows.Controls.Button
-    Friend WithEvents btnDuplicaAcqua As System.Windows.Controls.Button
-    Friend WithEvents btnEliminaAcqua As System.Windows.Controls.Button
-    Friend WithEvents btnAzzeraAcqua As System.Windows.Controls.Button
-    Friend WithEvents lstAcqua As System.Windows.Controls.ListBox
-    Friend WithEvents tabDati As System.Windows.Controls.TabControl
-    Friend WithEvents panDati As System.Windows.Controls.StackPanel
-    Friend WithEvents grdInizio As System.Windows.Controls.Grid
-    Friend WithEvents cboNumPiani As System.Windows.Controls.ComboBox
-    Friend WithEvents btnProspettoA16 As System.Windows.Controls.Button
-    Friend WithEvents cboTipoRete As System.Windows.Controls.ComboBox
-    Friend WithEvents grdCanali As System.Windows.Controls.Grid
-    Friend WithEvents grdTemperature As System.Windows.Controls.Grid
-    Friend WithEvents txtTempGen As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempFeb As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempMar As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempApr As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempMag As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempGiu As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempLug As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempAgo As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempSet As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempOtt As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempNov As System.Windows.Controls.TextBox
-    Friend WithEvents txtTempDic As System.Windows.Controls.TextBox
-    Friend WithEvents btnProspCoeffAss As System.Windows.Controls.Button
-    Friend WithEvents btnProspetto5 As System.Windows.Controls.Button
-    Friend WithEvents grdNumCanali As System.Windows.Controls.Grid
-    Friend WithEvents txtDEstCanale1 As System.Windows.Controls.TextBox
-    Friend WithEvents grdCondCanale1 As System.Windows.Controls.Grid
-    Friend WithEvents btnProspCanale1 As System.Windows.Controls.Button
-    Friend WithEvents txtTrasmCanale1 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDEstCanale2 As System.Windows.Controls.TextBox
-    Friend WithEvents grdCondCanale2 As System.Windows.Controls.Grid
-    Friend WithEvents btnProspCanale2 As System.Windows.Controls.Button
-    Friend WithEvents txtTrasmCanale2 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDEstCanale3 As System.Windows.Controls.TextBox
-    Friend WithEvents grdCondCanale3 As System.Windows.Controls.Grid
-    Friend WithEvents btnProspCanale3 As System.Windows.Controls.Button
-    Friend WithEvents txtTrasmCanale3 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDEstCanale4 As System.Windows.Controls.TextBox
-    Friend WithEvents grdCondCanale4 As System.Windows.Controls.Grid
-    Friend WithEvents btnProspCanale4 As System.Windows.Controls.Button
-    Friend WithEvents txtTrasmCanale4 As System.Windows.Controls.TextBox
-    Friend WithEvents txtDEstCanale5 As System.Windows.Controls.TextBox
-    Friend WithEvents grdCondCanale5 As System.Windows.Controls.Grid
-    Friend WithEvents btnProspCanale5 As System.Windows.Controls.Button
-    Friend WithEvents txtTrasmCanale5 As System.Windows.Controls.TextBox
-    Friend WithEvents btnTemperaturaMandata As System.Windows.Controls.Button
-    Friend WithEvents gboxAusiliari As System.Windows.Controls.GroupBox
-    Friend WithEvents grdAusiliariAcqua As System.Windows.Controls.Grid
-    Friend WithEvents chkPompe As System.Windows.Controls.CheckBox
-    Friend WithEvents txtWpo As System.Windows.Controls.TextBox
-    Friend WithEvents cboVelocitaPompa As System.Windows.Controls.ComboBox
-    Friend WithEvents grdAusiliariAria As System.Windows.Controls.Grid
 
     Public Sub New()
         InitializeComponent()

@@ -332,7 +332,8 @@ Namespace C1.WPF.FlexGrid
 #Region "editing"
 
         ''' <summary>
-        ''' Starts editing a cell: the editor (a Border holding a TextBox, or a CheckBox for Boolean values) is
+        ''' Starts editing a cell: the editor (a Border holding a TextBox, a CheckBox for Boolean values, or a
+        ''' C1FlexComboBox for a column whose ValueConverter is a ColumnValueConverter) is
         ''' made first, BeginningEdit may cancel, PrepareCellForEdit follows, then the editor is shown.
         ''' </summary>
         Private Sub StartEditing(row As Integer, column As Integer)
@@ -357,7 +358,14 @@ Namespace C1.WPF.FlexGrid
             Dim value = _cells(row, column)
             Dim t = If(col.DataType, BindingPath.GetPropertyType(Rows(row).DataItem, col.BoundPath))
             If t Is Nothing AndAlso value IsNot Nothing Then t = value.GetType()
-            If t Is GetType(Boolean) OrElse t Is GetType(Boolean?) Then
+            Dim cvc = TryCast(col.ValueConverter, ColumnValueConverter)
+            If cvc IsNot Nothing AndAlso cvc.Values IsNot Nothing Then
+                Dim cmb As New C1FlexComboBox() With {.ItemsSource = cvc.Values, .IsEditable = Not cvc.Exclusive}
+                cmb.SelectedItem = cvc.Convert(value, GetType(Object), Nothing, Globalization.CultureInfo.CurrentCulture)
+                If cmb.SelectedItem Is Nothing AndAlso value IsNot Nothing Then cmb.Text = Convert.ToString(value)
+                AddHandler cmb.KeyDown, AddressOf OnEditorKeyDown
+                bdr.Child = cmb
+            ElseIf t Is GetType(Boolean) OrElse t Is GetType(Boolean?) Then
                 Dim cb As New CheckBox() With {.IsChecked = If(value Is Nothing, CType(Nothing, Boolean?), CBool(value)), .VerticalAlignment = VerticalAlignment.Center, .HorizontalAlignment = HorizontalAlignment.Center}
                 AddHandler cb.KeyDown, AddressOf OnEditorKeyDown
                 bdr.Child = cb
@@ -396,7 +404,10 @@ Namespace C1.WPF.FlexGrid
             _editRange = CellRange.Empty
             If Not cancel Then
                 Dim newValue As Object
-                If TypeOf ed.Child Is CheckBox Then
+                Dim cmb = TryCast(ed.Child, C1FlexComboBox)
+                If cmb IsNot Nothing Then
+                    newValue = Columns(rng.Column).ValueConverter.ConvertBack(If(cmb.SelectedItem, cmb.Text), GetType(Object), Nothing, Globalization.CultureInfo.CurrentCulture)
+                ElseIf TypeOf ed.Child Is CheckBox Then
                     newValue = DirectCast(ed.Child, CheckBox).IsChecked
                 Else
                     newValue = DirectCast(ed.Child, TextBox).Text

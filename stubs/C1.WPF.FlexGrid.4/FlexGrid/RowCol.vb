@@ -196,6 +196,7 @@ Namespace C1.WPF.FlexGrid
         ''' <summary>The cell value as the grid shows it: the column's Format applied.</summary>
         Friend Function GetDataFormatted(column As Column) As String
             Dim v = Me.Item(column.Index)
+            If column.ValueConverter IsNot Nothing Then v = column.ValueConverter.Convert(v, GetType(String), Nothing, Globalization.CultureInfo.CurrentCulture)
             Return Global.C1.WPF.FlexGrid.Column.FormatValue(column, v)
         End Function
 
@@ -334,6 +335,8 @@ Namespace C1.WPF.FlexGrid
         Friend Property DataType As Type
         Friend _generated As Boolean
         Public Property CellTemplate As DataTemplate
+        ''' <summary>Converts the bound values for display; a ColumnValueConverter also gives the editor its list.</summary>
+        Public Property ValueConverter As IValueConverter
         Public Property HorizontalAlignment As HorizontalAlignment = HorizontalAlignment.Left
         Public Property AllowSorting As Boolean
         Public Property MinWidth As Double
