@@ -4,22 +4,6 @@ Imports Xceed.Wpf.Toolkit
 Partial Public Class ucAPE
     Inherits UserControl
 
-#Region "Controlli"
-
-    ''' <summary>
-    ''' Every control here is Friend WithEvents. WithEvents is what lets Handles clauses bind to
-    ''' these fields, and assigning a new instance to one moves its Handles handlers to that
-    ''' instance. Friend makes the fields reachable from any code in the assembly, so renaming one
-    ''' or changing its type can break code outside this file.
-    ''' </summary>
-    ''' <summary>
-    ''' These are CheckBox, not RadioButton, so each can be checked on its own; the control type
-    ''' enforces no one-of-N choice. The same holds for optOggetto1 to optOggetto3 and
-    ''' optMotivazione1 to optMotivazione6.
-    ''' </summary>
-
-#End Region
-
 #Region "Generale"
 
     ''' <summary>

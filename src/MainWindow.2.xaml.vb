@@ -41,22 +41,4 @@ Partial Public Class MainWindow
 
 #End Region
 
-    ''' <summary>
-    ''' These fields are WithEvents, so any Handles clauses on them are attached when the field is
-    ''' assigned. If a field is pointed at another object, the handlers move to that object, and
-    ''' assigning Nothing detaches them. Through IComponentConnector, the XAML connection step
-    ''' assigns these fields, so each name must match an element in the markup.
-    ''' </summary>
-    ''' <summary>
-    ''' WPF control types are written with their full namespace because System.Windows.Forms and
-    ''' Fluent are also imported, and a bare Button or Label would be ambiguous. The recent-file
-    ''' list has ten fixed slots here and ten more in recentFileP1 to recentFileP10, so showing more
-    ''' entries needs new fields as well as new markup.
-    ''' </summary>
-    ''' <summary>
-    ''' The project's own summary control is declared with its full namespace, and as WithEvents so
-    ''' its events can be handled here the same way as the ribbon buttons.
-    ''' </summary>
-
-
 End Class

@@ -3,5 +3,6 @@ Imports System.Windows.Markup
 
 Partial Public Class ucRaffDistribuzione
     Inherits System.Windows.Controls.UserControl
+    Implements IComponentConnector
 
 End Class

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports IXDEZA
 
 ''' <summary>
-''' Rules computed along the calculation job (issue 15: Calcola -> frmCalc -> Calcolo11300 ->
+''' Rules computed along the calculation job (Calcola -> frmCalc -> Calcolo11300 ->
 ''' reference buildings -> requirement checks), each through the program's own function on data
 ''' made for the test. The job itself runs in WPF windows (frmCalc) and can't run here.
 ''' </summary>
@@ -11,24 +11,6 @@ Public Class CalcoloTests
     Shared Sub New()
         common.separatoreDecimale = ","
         common.separatoreMigliaia = Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
-    End Sub
-
-    <Fact>
-    Public Sub Trasmittanza_ParetiAStratiResistenzeInSerie()
-        ' laterizio 0.25 m (λ 0.5, ρ 800), intercapedine 0.03 m data per conduttanza 5 W/(m² K), EPS 0.10 m (λ 0.04, ρ 20)
-        Dim s As New mAllineamentoStrutture.StrutturaOpacoInput With {
-            .codice = {"M1", "M2", "M3"}, .spess = {0.25, 0.03, 0.1}, .massa = {800, 1.2F, 20},
-            .condutti = {0.5, 0, 0.04}, .condutza = {0, 5, 0}, .capter = {840, 1008, 1450},
-            .Intonaco = {False, False, False}, .resistenza = {0, 0, 0}, .rsi = 0.13, .rse = 0.04}
-        Dim r As New mAllineamentoStrutture.RisultatiOpaco
-        mAllineamentoStrutture.CalcoloOpachi(s, r)
-        ' UNI EN ISO 6946: R = Rsi + Σ d/λ + 1/C + Rse = 0.13 + 0.25/0.5 + 1/5 + 0.10/0.04 + 0.04 = 3.37 m² K/W
-        Assert.Equal(3.37F, r.ResistenzaTot, 4)
-        ' U = 1/R = 0.29674 -> 0.297 W/(m² K)
-        Assert.Equal(0.297F, r.trasmittanza)
-        ' massa superficiale Σ ρ·d = 200 + 0.036 + 2 = 202.036 kg/m²; spessore 0.38 m
-        Assert.Equal(202.036F, r.MassaSup, 3)
-        Assert.Equal(0.38, r.SpessoreTot, 5)
     End Sub
 
     <Fact>

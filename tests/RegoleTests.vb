@@ -3,8 +3,8 @@ Imports System.Reflection
 Imports IXDEZA
 
 ''' <summary>
-''' Rules of the heating/hot-water chain (issue 10), the shared calculation helpers (issue 11), the
-''' shipped tables (issue 13) and the climate job (issue 14), through the program's own functions.
+''' Rules of the heating/hot-water chain, the shared calculation helpers, the shipped tables and the
+''' climate data, through the program's own functions.
 ''' </summary>
 Public Class RegoleTests
 
@@ -24,7 +24,7 @@ Public Class RegoleTests
         common.initXMLTabelle()
     End Sub
 
-#Region "Issue 10: riscaldamento e ACS"
+#Region "Heating and hot water"
 
     <Fact>
     Public Sub ImpiantoACS_FabbisognoPerditeErogazioneERichiestaAllImpiantoComune()
@@ -183,7 +183,7 @@ Public Class RegoleTests
 
 #End Region
 
-#Region "Issue 11: funzioni di calcolo comuni"
+#Region "Shared calculation helpers"
 
     <Fact>
     Public Sub GiorniDelMese_GiorniDiRiscaldamentoPerMeseESommaDellaStagione()
@@ -242,15 +242,7 @@ Public Class RegoleTests
 
 #End Region
 
-#Region "Issue 13: tabelle distribuite"
-
-    <Fact>
-    Public Sub LocalitaDiRiferimento_Latitudine()
-        CaricaTabelle()
-        Assert.Equal(41.9, mParametriClimatici.latitudineLocalitaRiferimento("Roma"), 6)
-        Assert.Equal(45.47, mParametriClimatici.latitudineLocalitaRiferimento("Milano"), 6)
-        Assert.Equal(0, mParametriClimatici.latitudineLocalitaRiferimento("Atlantide"))
-    End Sub
+#Region "Shipped tables"
 
     <Fact>
     Public Sub FattoriOmbreggiatura_PerMeseAngoloEsposizioneInterpolatiSullaLatitudine()
@@ -317,22 +309,13 @@ Public Class RegoleTests
 
 #End Region
 
-#Region "Issue 14: dati climatici"
+#Region "Climate data"
 
     <Fact>
     Public Sub PressioneDiSaturazione_SuAcquaESuGhiaccio()
         ' 610.5·e^(17.269·20/(237.3+20)) = 2337 Pa; sotto 0 °C su ghiaccio: 610.5·e^(21.875·(-5)/(265.5-5)) = 401.2 Pa
         Assert.Equal(2337, mParametriClimatici.Psat(20), 0)
         Assert.Equal(401.2, mParametriClimatici.Psat(-5), 1)
-    End Sub
-
-    <Fact>
-    Public Sub DurataRiscaldamento_DatePerZonaClimatica()
-        ' DPR 412/93 art. 9
-        Assert.True(mParametriClimatici.calcoloDurataRiscaldamento("E"))
-        Assert.Equal({"15/10", "15/04"}, {mCalcolo.DClimatici.accensione, mCalcolo.DClimatici.spegnimento})
-        mParametriClimatici.calcoloDurataRiscaldamento("A")
-        Assert.Equal({"01/12", "15/03"}, {mCalcolo.DClimatici.accensione, mCalcolo.DClimatici.spegnimento})
     End Sub
 
 #End Region

@@ -46,7 +46,7 @@ Public Class StampeTests
             IXDEZA.common.NProcessoStampe = 0
         End Try
 
-        Dim x = XDocument.Load(Path.Combine(d, "\Progetto1.xml")).Root
+        Dim x = XDocument.Load(d & "/\Progetto1.xml").Root
         Dim nomi = Function(e As XElement) String.Join(",", e.Elements().Select(Function(c) c.Attribute("n").Value))
         Assert.Equal("mur1,mur2,fin,pt,pav", nomi(x.Element("Progetto").Element("Strutture")))
         Assert.Equal("est1,est2,cli,ter", nomi(x.Descendants("Ambiente").Single().Element("Elementi")))
@@ -61,7 +61,7 @@ Public Class StampeTests
     <Fact>
     Public Sub SalvataggioStampe_SostituisceLeStampePersonalizzate()
         Dim d = Cartella()
-        File.WriteAllText(Path.Combine(d, "\Stampe.xml"),
+        File.WriteAllText(d & "/\Stampe.xml",
             "<?xml version=""1.0"" encoding=""utf-8""?><Stampe><Stampe_Personalizzate><Layout n=""nuovo""/></Stampe_Personalizzate></Stampe>")
         Dim prj As New Chilkat.Xml
         prj.LoadXml("<Masterclima><Progetto/><Stampe_Personalizzate><Layout n=""vecchio""/></Stampe_Personalizzate></Masterclima>")
