@@ -38,7 +38,7 @@ Public Class ucRinnFotovoltaico
         If wndGeneratori.ShowDialog Then
             If wndGeneratori.generatoreSel IsNot Nothing Then
                 Dim codice As String = wndGeneratori.generatoreSel.Codice
-                Dim strUrl As String = "https://catalogo.example/mc/Generatori/Esporta.aspx?id=1&codice=" + codice
+                Dim strUrl As String = urlArchivi() & "Generatori/Esporta.aspx?id=1&codice=" + codice
                 Dim strFile As String = codice & ".xml"
                 ' Downloads go in an MC folder under the user's temp path, created on first use.
                 Dim filelocaltest As String = IO.Path.GetTempPath & "MC\"
@@ -47,7 +47,7 @@ Public Class ucRinnFotovoltaico
                 End If
                 If mFunctionXml.scaricaFile(strUrl, filelocaltest & strFile) Then
                     Dim xmlWeb As New Chilkat.Xml
-                    xmlWeb.LoadXml(filelocaltest & strFile)
+                    xmlWeb.LoadXmlFile(filelocaltest & strFile)
                     ' A CDATA body is unzipped before reading. A document without children leaves
                     ' the form untouched.
                     If xmlWeb.Cdata Then

@@ -262,7 +262,7 @@ Public Class ucRinnTermico
                 elemTmp.bAcs = False
 
 
-                Dim fileXML As String = "https://generatori.example/mc/Generatori/Esporta.aspx?id=1&codice=" & oGMC
+                Dim fileXML As String = urlArchivi() & "Generatori/Esporta.aspx?id=1&codice=" & oGMC
                 ' The downloaded file is named after the catalogue code and lives in an MC folder
                 ' under the user temp path.
                 Dim fileXMLN As String = oGMC & ".xml"

@@ -169,7 +169,7 @@ Public Class ucRiscAcsGeneratore
                 End Select
                 genNew.bRisc = False
                 genNew.bAcs = False
-                Dim url As String = "https://catalogo-generatori.example/mc/Generatori/Esporta.aspx?id=1&codice=" & sCodice
+                Dim url As String = urlArchivi() & "Generatori/Esporta.aspx?id=1&codice=" & sCodice
                 Dim fileName As String = sCodice & ".xml"
                 Dim sDir As String = Path.GetTempPath & "MC\"
                 If Not Directory.Exists(sDir) Then

@@ -623,7 +623,8 @@ Namespace C1.WPF.FlexGrid
 
         ''' <summary>
         ''' The grid split into page visuals of the given size: whole rows per page, the column headers
-        ''' repeated on each. ActualSize keeps the natural size; the other modes are scaled by the caller.
+        ''' repeated on each, at the top left. ActualSize keeps the natural size; the other modes fit
+        ''' a wider grid to the page width.
         ''' </summary>
         Public Function GetPageImages(scaleMode As ScaleMode, pageSize As Size, maxPages As Integer) As List(Of FrameworkElement)
             Dim pages As New List(Of FrameworkElement)
@@ -647,11 +648,17 @@ Namespace C1.WPF.FlexGrid
                     End If
                     last = r
                 Next
-                pages.Add(BuildPrintView(start, last))
+                pages.Add(Pagina(BuildPrintView(start, last), pageSize, scale))
                 start = last + 1
             End While
-            If pages.Count = 0 Then pages.Add(probe)
+            If pages.Count = 0 Then pages.Add(Pagina(probe, pageSize, scale))
             Return pages
+        End Function
+
+        ''' <summary>A page-sized element with the view, scaled, at its top left.</summary>
+        Private Shared Function Pagina(view As StackPanel, pageSize As Size, scale As Double) As FrameworkElement
+            view.LayoutTransform = New ScaleTransform(scale, scale)
+            Return New Border() With {.Width = pageSize.Width, .Height = pageSize.Height, .Child = view}
         End Function
 
         ''' <summary>Prints the page visuals to the given queue.</summary>
