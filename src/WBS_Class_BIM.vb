@@ -57,6 +57,10 @@ Public Class EdificioFabbricato : Implements INotifyPropertyChanged
             End If
         End Set
     End Property
+    ' Parameterless, so the vmMainImpianto resource in Application.xaml can be created.
+    Sub New()
+        Me.New("")
+    End Sub
     Sub New(ByVal name As String)
         Me.Nome = name
         Me.Zone = New ObservableCollection(Of ZonaFabbricato)

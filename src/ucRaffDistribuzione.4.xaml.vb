@@ -308,7 +308,8 @@ Partial Public Class ucRaffDistribuzione
                 End If
 
                 ' Condizione surriscaldamento 2
-                If cboAmbiente.SelectedIndex <> 1 Then
+                ' Asked only where the height row is shown and saved: indices 0 and 1.
+                If cboAmbiente.SelectedIndex <= 1 Then
                     If cboAltezza.SelectedIndex = -1 Then
                         ucMsg.NuovoMessaggio(0, "Indicare l' Altezza del locale!")
                         cboAltezza.BorderBrush = Brushes.Salmon

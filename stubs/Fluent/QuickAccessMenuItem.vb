@@ -1,7 +1,8 @@
 ' Stand-in for Fluent.QuickAccessMenuItem: an entry of the quick access toolbar holding its Target (the control it
-' puts on the toolbar); hidden, as the program checks none.
+' puts on the toolbar); shown while checked, as the real toolbar shows the checked items.
 Imports System.Windows
 Imports System.Windows.Controls
+Imports System.Windows.Data
 Imports System.Windows.Markup
 
 Namespace Fluent
@@ -14,7 +15,7 @@ Namespace Fluent
                                         New PropertyMetadata(Nothing, AddressOf OnTargetChanged))
 
         Public Sub New()
-            Visibility = Visibility.Collapsed
+            SetBinding(VisibilityProperty, New Binding("IsChecked") With {.RelativeSource = RelativeSource.Self, .Converter = New BooleanToVisibilityConverter()})
         End Sub
 
         Public Property Target As Control
