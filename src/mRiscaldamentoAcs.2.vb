@@ -156,8 +156,10 @@ Partial Module mRiscaldamentoAcs
                 z.ScambiH.QBiomassa = New Double(11) {}
 
                 tRisc.Qh = New Double(11) {}
+                tRisc.gamma = New Single(11) {} : tRisc.EtaGn = New Single(11) {}
                 For m As Integer = 0 To 11
                     tRisc.Qh(m) = z.ScambiH.QIdronico(m)
+                    tRisc.gamma(m) = CSng(z.ScambiH.gamma(m)) : tRisc.EtaGn(m) = CSng(z.ScambiH.EtaGn(m))
                     z.FabbRisc.Qh(m) = tRisc.Qh(m)
                     z.FabbRisc.Qh1(m) = tRisc.Qh(m)
                 Next
@@ -182,6 +184,20 @@ Partial Module mRiscaldamentoAcs
             tRisc.Qh = New Double(11) {}
             For m As Integer = 0 To 11
                 tRisc.Qh(m) = fMax(0, DatiC.IRisc.Qh(m))
+            Next
+            ' gains/losses ratio and utilisation factor of the zones served, weighted on their need
+            tRisc.gamma = New Single(11) {} : tRisc.EtaGn = New Single(11) {}
+            Dim peso(11) As Double
+            For Each z As Fzone In DatiC.ZoneT.Values
+                If z.FabbRisc.Impianto_Autonomo Then Continue For
+                For m As Integer = 0 To 11
+                    peso(m) += z.FabbRisc.Qh(m)
+                    tRisc.gamma(m) += CSng(z.ScambiH.gamma(m) * z.FabbRisc.Qh(m))
+                    tRisc.EtaGn(m) += CSng(z.ScambiH.EtaGn(m) * z.FabbRisc.Qh(m))
+                Next
+            Next
+            For m As Integer = 0 To 11
+                If peso(m) > 0 Then tRisc.gamma(m) = CSng(tRisc.gamma(m) / peso(m)) : tRisc.EtaGn(m) = CSng(tRisc.EtaGn(m) / peso(m))
             Next
             Dim nessuno(11) As Double
             cFabbisognoTermicoRiscaldamento(XMLPointerToPath(pImpianto, "Impianto"), nessuno, False, "", False)
@@ -271,6 +287,23 @@ Partial Module mRiscaldamentoAcs
             Dim etaE As Double = LoadNum(XMLValueFromPath(xER, "Emissione|Rendimento_Emissione"))
             Dim etaRg As Double = LoadNum(XMLValueFromPath(xER, "Regolazione|Rendimento_Regolazione"))
             Dim Pte As Double = LoadNum(XMLValueFromPath(xER, "Potenza_Totale_Terminali"))
+            ' not typed: from the table, on the mean load of the subsystem [W/m³]
+            If etaE <= 0 Then
+                Dim vol As Double = LoadNum(XMLValueFromPath(xER, "Volume"))
+                Dim Qa As Double = 0, oreA As Double = 0
+                For m = 0 To 11
+                    Qa += fMax(0, tRisc.Qh(m)) * quota
+                    oreA += oreH(m)
+                Next
+                Dim carico As Double = 0
+                If LoadNum(XMLValueFromPath(xER, "Emissione|Carico_Termico|Origine_Dei_Dati|Codice")) = 1 Then
+                    If vol > 0 Then carico = Pte * 1000 / vol
+                ElseIf vol > 0 AndAlso oreA > 0 Then
+                    carico = Qa / (oreA * vol)
+                End If
+                etaE = rendimentoEmissioneProspetto(xER, carico)
+            End If
+            Dim regCalc As Boolean = (XMLValueFromPath(xER, "Regolazione|Rendimento_Regolazione") = "CALC")
             Dim Fpe As Double = 0
             If XMLValueFromPath(xER, "Emissione|Ausiliari|Ausiliari_Presenti") <> "False" Then
                 Fpe = LoadNum(XMLValueFromPath(xER, "Emissione|Ausiliari|Fabbisogni_Elettrici"))
@@ -283,6 +316,13 @@ Partial Module mRiscaldamentoAcs
                 le = 0
                 If etaE > 0 Then le = Math.Round(Qi * (1 - etaE) / etaE, 0)
                 tRisc.Qle(m) += le
+                If regCalc Then
+                    etaRg = CalcoloRendimentoRegolazione(CSng(LoadNum(XMLValueFromPath(xER, "Altezza_Locale"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Codice"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Tipo_Pannelli|Codice"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Regolazione|Tipo_Regolazione|Codice"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Regolazione|Caratteristiche|Codice"))), tRisc.EtaGn(m), tRisc.gamma(m))
+                End If
                 If etaRg > 0 Then tRisc.QlRg(m) += Math.Round((Qi + le) * (1 - etaRg) / etaRg, 0)
                 If Fpe > 0 AndAlso oreH(m) > 0 AndAlso Qi > 0 Then
                     fc = 1
@@ -405,6 +445,157 @@ Partial Module mRiscaldamentoAcs
             Next
         End If
     End Sub
+
+    ''' <summary>
+    ''' Emission efficiency of UNI/TS 11300-2:2014 for the saved terminal code (1-based, in the list
+    ''' common.cambiaArrayTipoTerminali gives for the room height) and the mean thermal load [W/m³]:
+    ''' columns below 4, 4 to 10 and above 10. Up to 4 m prospetto 17; above, prospetto 18, read
+    ''' at 6, 10 and 14 m and interpolated on the height. Radiators on an insulated outside wall
+    ''' gain 0.01 with a reflecting wall and lose 0.04 on an uninsulated one; embedded panels are
+    ''' multiplied by their correction. An unknown code gives 0.
+    ''' </summary>
+    Private Function rendimentoEmissioneProspetto(ByVal xER As Chilkat.Xml, ByVal carico As Double) As Double
+        Dim hLoc As Single = CSng(LoadNum(XMLValueFromPath(xER, "Altezza_Locale")))
+        Dim cod As Integer = CInt(LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Codice")))
+        Dim col As Integer = If(carico < 4, 0, If(carico <= 10, 1, 2))
+        Dim eta As Double
+        Dim pannelli As Boolean
+        If hLoc <= 4 Then
+            Dim p17(,) As Single = {{0.98, 0.97, 0.95}, {0.96, 0.95, 0.92}, {0.96, 0.95, 0.94},
+                                   {0.94, 0.93, 0.92}, {0.94, 0.92, 0.9}, {0.99, 0.98, 0.97},
+                                   {0.97, 0.95, 0.93}, {0.97, 0.95, 0.93}, {0.99, 0.98, 0.97}}
+            If cod < 1 OrElse cod > 9 Then Return 0
+            eta = p17(cod - 1, col)
+            pannelli = (cod >= 6 AndAlso cod <= 8)
+        Else
+            ' per load band: 6, 10 and 14 m
+            Dim p18(,) As Single = {{0.96, 0.94, 0.92, 0.95, 0.93, 0.91, 0.93, 0.91, 0.89},
+                                   {0.94, 0.92, 0.9, 0.93, 0.91, 0.89, 0.9, 0.88, 0.86},
+                                   {0.94, 0.92, 0.9, 0.93, 0.91, 0.89, 0.92, 0.9, 0.88},
+                                   {0.97, 0.96, 0.95, 0.95, 0.94, 0.93, 0.93, 0.92, 0.91},
+                                   {0.97, 0.96, 0.95, 0.95, 0.94, 0.93, 0.93, 0.92, 0.91},
+                                   {0.96, 0.95, 0.94, 0.94, 0.93, 0.92, 0.92, 0.91, 0.9},
+                                   {0.98, 0.97, 0.96, 0.96, 0.95, 0.94, 0.94, 0.93, 0.92},
+                                   {0.99, 0.98, 0.97, 0.97, 0.97, 0.96, 0.96, 0.96, 0.95},
+                                   {0.98, 0.97, 0.96, 0.96, 0.96, 0.95, 0.95, 0.95, 0.94},
+                                   {0.98, 0.97, 0.96, 0.96, 0.96, 0.95, 0.95, 0.95, 0.95},
+                                   {0.99, 0.98, 0.97, 0.97, 0.97, 0.96, 0.96, 0.96, 0.95}}
+            If cod < 1 OrElse cod > 11 Then Return 0
+            eta = InterpLineare({6, 10, 14}, {p18(cod - 1, col * 3), p18(cod - 1, col * 3 + 1), p18(cod - 1, col * 3 + 2)}, 2, hLoc)
+            pannelli = (cod >= 10)
+        End If
+        If cod = 1 Then
+            If LoadBool(XMLValueFromPath(xER, "Emissione|Terminali|Correzioni|Per_Parete_Riflettente")) Then eta += 0.01
+            If LoadBool(XMLValueFromPath(xER, "Emissione|Terminali|Correzioni|Per_Parete_Esterna_Non_Iso")) Then eta -= 0.04
+        End If
+        Dim fPannelli As Double = LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Correzioni|Correzione_Pannelli"))
+        If pannelli AndAlso fPannelli > 0 Then eta *= fPannelli
+        Return Math.Round(eta, 4)
+    End Function
+
+    ''' <summary>
+    ''' Looks up the regulation efficiency from the zone and the regulation and characteristics
+    ''' codes, all 1-based. The zone is 1 by default. It is 2 for panel terminals when TipoPannelli
+    ''' is 1, and 3 for other panel types. Panel terminals are codes 6 to 8 below 4 m and codes 10
+    ''' to 11 otherwise. Example: zone 2, TipoRegolazione 3, Caratteristiche 2 gives 0.99. A
+    ''' Caratteristiche outside 1 to 5 matches no case and returns 0. Types 1 and 2 take the
+    ''' month's utilisation factor EtaU and gains/losses ratio Gamma (UNI/TS 11300-2, prospetto 20).
+    ''' </summary>
+    Public Function CalcoloRendimentoRegolazione(HLoc As Single, TipoTerminali As Integer, TipoPannelli As Integer, TipoRegolazione As Integer, Caratteristiche As Integer, Optional EtaU As Single = 1.0, Optional Gamma As Single = 1.0) As Single
+        Dim RendReg As Single
+        Dim Rendim As Single
+        Dim iZona As Integer
+
+        If HLoc <= 4 Then
+            Select Case TipoTerminali
+                Case 6, 7, 8
+                    iZona = IIf(TipoPannelli = 1, 2, 3)
+                Case Else
+                    iZona = 1
+            End Select
+        Else
+            Select Case TipoTerminali
+                Case 10, 11
+                    iZona = IIf(TipoPannelli = 1, 2, 3)
+                Case Else
+                    iZona = 1
+            End Select
+        End If
+        ' iZona is always set to 1, 2 or 3 above, so this block always runs. Choose then picks the
+        ' first, second or third value.
+        If iZona <> 0 Then
+            ' Example: zone 1, type 2, EtaU 1 and Gamma 0.1 give 1.0 - 0.06 = 0.94; type 1 takes
+            ' 0.05 less. The page writes "CALC" for these types; the calculation passes each month's.
+            If TipoRegolazione <= 2 Then
+                Rendim = Choose(iZona, 1.0, 0.98, 0.94)
+                If TipoRegolazione = 1 Then
+                    Rendim = Rendim - 0.05
+                End If
+                Rendim = Rendim - 0.6 * EtaU * Gamma
+            Else
+                Select Case TipoRegolazione
+                    Case 3
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.94, 0.92, 0.88)
+                            Case 2
+                                Rendim = Choose(iZona, 0.995, 0.99, 0.97)
+                            Case 3
+                                Rendim = Choose(iZona, 0.99, 0.98, 0.96)
+                            Case 4
+                                Rendim = Choose(iZona, 0.98, 0.97, 0.95)
+                            Case 5
+                                Rendim = Choose(iZona, 0.95, 0.93, 0.89)
+                        End Select
+                    Case 4
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.97, 0.95, 0.93)
+                            Case 2
+                                Rendim = Choose(iZona, 0.995, 0.99, 0.97)
+                            Case 3
+                                Rendim = Choose(iZona, 0.99, 0.98, 0.96)
+                            Case 4
+                                Rendim = Choose(iZona, 0.98, 0.97, 0.95)
+                            Case 5
+                                Rendim = Choose(iZona, 0.97, 0.96, 0.94)
+                        End Select
+                    Case 5
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.93, 0.91, 0.87)
+                            Case 2
+                                Rendim = Choose(iZona, 0.99, 0.97, 0.93)
+                            Case 3
+                                Rendim = Choose(iZona, 0.98, 0.96, 0.92)
+                            Case 4
+                                Rendim = Choose(iZona, 0.97, 0.95, 0.91)
+                            Case 5
+                                Rendim = Choose(iZona, 0.94, 0.92, 0.88)
+                        End Select
+                    Case 6
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.96, 0.94, 0.92)
+                            Case 2
+                                Rendim = Choose(iZona, 0.995, 0.98, 0.96)
+                            Case 3
+                                Rendim = Choose(iZona, 0.98, 0.97, 0.95)
+                            Case 4
+                                Rendim = Choose(iZona, 0.97, 0.96, 0.94)
+                            Case 5
+                                Rendim = Choose(iZona, 0.96, 0.95, 0.93)
+                        End Select
+                End Select
+            End If
+
+            RendReg = Rendim
+
+        End If
+
+        Return RendReg
+
+    End Function
 
 #End Region
 

@@ -121,6 +121,32 @@ Public Class RegoleTests
     End Sub
 
     <Fact>
+    Public Sub FabbisognoRiscaldamento_EmissioneDaProspettoERegolazioneCalcolataMesePerMese()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        StagioneE()
+        z.ScambiH.QIdronico(0) = 100000 : z.ScambiH.gamma(0) = 0.1 : z.ScambiH.EtaGn(0) = 1
+        z.ScambiH.QIdronico(1) = 100000 : z.ScambiH.gamma(1) = 0.5 : z.ScambiH.EtaGn(1) = 0.8
+        ' as ucRiscEmissione saves table mode: no typed ηe, radiators on an insulated outside wall
+        ' in a 2.7 m room; climatic regulation only, "CALC"
+        Dim edificio = Nodo("<Edificio><Zone><Zona guid=""z1""><Impianto><Riscaldamento>" &
+            "<Emissione_Regolazione><Sottosistema><Volume>100</Volume><Altezza_Locale>2.70</Altezza_Locale>" &
+            "<Emissione><Terminali><Codice>1</Codice></Terminali><Rendimento_Emissione>0.000</Rendimento_Emissione></Emissione>" &
+            "<Regolazione><Tipo_Regolazione><Codice>2</Codice></Tipo_Regolazione><Rendimento_Regolazione>CALC</Rendimento_Regolazione></Regolazione>" &
+            "</Sottosistema></Emissione_Regolazione></Riscaldamento></Impianto></Zona></Zone></Edificio>")
+
+        Assert.True(mRiscaldamentoAcs.mainCalcoloFabbisognoRiscaldamento(edificio, "Zona"))
+
+        ' load 200000 Wh / (season hours · 100 m³) < 4 W/m³: ηe 0.98, Ql,e = 100000·0.02/0.98 = 2041;
+        ' ηrg = 1 - 0.6·ηu·γ: January 0.94, Ql,rg = 102041·0.06/0.94 = 6513; February 0.76, 32223
+        Dim r = z.FabbRisc
+        Assert.Equal(2041, r.Qle(0))
+        Assert.Equal(6513, r.Qlrg(0))
+        Assert.Equal(32223, r.Qlrg(1))
+    End Sub
+
+    <Fact>
     Public Sub RapportoFabbisogno_QuoteRiscaldamentoEACSSecondoIlServizio()
         Dim H(11), W(11) As Double
         Dim pH(11), pW(11) As Single
