@@ -489,10 +489,12 @@ Partial Module mEnergiaPrimaria
     End Function
 
     ''' <summary>
-    ''' Volume lordo degli ambienti della zona, o di tutte le zone dell'edificio.
+    ''' Gross volume entered for the zone (Servizi_Inclusi|Riscaldamento) or the building when
+    ''' positive, otherwise the sum of the room volumes of the zone, or of all the building's zones.
     ''' </summary>
     Private Function volumeLordo(ByVal xmlIn As Chilkat.Xml) As Double
-        Dim v As Double = 0
+        Dim v As Double = LoadNum(XMLValueFromPath(xmlIn, If(xmlIn.Tag = "Zona", "Dati_Generali|Servizi_Inclusi|Riscaldamento|Volume_Lordo", "Dati_Generali|Volume_Lordo")))
+        If v > 0 Then Return v
         Dim xz As Chilkat.Xml
         If xmlIn.Tag = "Zona" Then
             xz = xmlIn

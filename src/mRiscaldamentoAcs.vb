@@ -608,8 +608,10 @@ Partial Module mRiscaldamentoAcs
             Select Case posizione
                 Case 3, 4, 6, 10
                     Ta(m) = DClimatici.Tmae(m)
-                Case 7, 8, 9
+                Case 7, 8
                     Ta(m) = Tint - btrx * (Tint - DClimatici.Tmae(m))
+                Case 9
+                    Ta(m) = CalcoloTMediaStagionaleAnnua()
                 Case Else
                     Ta(m) = Tint
             End Select

@@ -1540,7 +1540,7 @@ kSuperfici:
         End Select
 
         ' gestione elettrico di tutto impianto (avviamento e circolazione)
-        If (sTagCombPrim <> 11) Or (sTagCombPrim <> 32) Or (sTagCombPrim <> 45) AndAlso QuotaMillesimale = 0 Then
+        If (sTagCombPrim <> 11) AndAlso (sTagCombPrim <> 32) AndAlso (sTagCombPrim <> 45) AndAlso QuotaMillesimale = 0 Then
             If pEnergiaElettricaDaRete = 0 Then
                 pEnergiaTermicaUtile = 0
                 Exit Sub

@@ -23,7 +23,7 @@ Partial Public Class ucAPEConv
 
         'selezione a seconda della sezione su cui voglio estrarre i dati
         Dim xnResP As Chilkat.Xml = XMLPointerToPath(xmlResPEr, "Requisiti_Minimi")
-        Dim xnEdifZero As Chilkat.Xml = XMLPointerToPath(xmlResP, "Edificio_Zero")
+        Dim xnEdifZero As Chilkat.Xml = XMLPointerToPath(xmlResPEr, "Edificio_Zero")
         Dim xnEdifRif As Chilkat.Xml = XMLPointerToPath(xmlResP, "Edificio_Riferimento")
 
         Dim xnRisA As Chilkat.Xml
@@ -32,6 +32,7 @@ Partial Public Class ucAPEConv
         Dim xnTempAP As Chilkat.Xml
         Dim xnCom As Chilkat.Xml
         Dim xnsol As Chilkat.Xml
+        Dim xnNewCombustibileEsterno As Chilkat.Xml
         Dim intChecked As Integer
 
         xnRisA = xnRes
@@ -57,7 +58,7 @@ Partial Public Class ucAPEConv
 
                 XMLPointerToPath(xnRisA, "Energia_Elettrica|Impianto")
 
-                XMLPointerToPath(xnRisA, "Energia_Elettrica|Impianto")
+                xnNewCombustibileEsterno = XMLPointerToPath(xnRisA, "Energia_Elettrica|Impianto")
                 XMLPointerToPath(xmlProgetto, "Edifici|Edificio")
                 xnsol = XMLPointerToPath(xnRisA, "Dati_Dimensionali|Superficie_Utile|Impianto")
                 xnTempAP = XMLPointerToPath(xnEdifZero, "Edificio")
@@ -1035,6 +1036,24 @@ Partial Public Class ucAPEConv
             txtEpglren.Text = Math.Round(LoadNum(XMLValueFromPath(xnAP, "ApeConvenzionale|EPren")), 2)
             txtCO2.Text = Math.Round(LoadNum(XMLValueFromPath(xnAP, "ApeConvenzionale|CO2eq")), 2)
 
+
+            ' Extra data of Dati_Aggiuntivi, computed as ucAPE does: each service area falls back to
+            ' the heated area.
+            Dim suRisc As Double = LoadNum(lblSURisc.Content)
+            Dim suOld As Double
+            Dim xn As Chilkat.Xml = XMLPointerToPath(xnEP, "Servizi_Energetici")
+            If xn IsNot Nothing Then
+                suOld = LoadNum(XMLValueFromPath(xn, "Acqua_Calda_Sanitaria|Superficie_Utile"))
+                suACS = IIf(suOld > 0, suOld, suRisc)
+                suOld = LoadNum(XMLValueFromPath(xn, "Illuminazione|Superficie_Utile"))
+                suIlluminazione = IIf(suOld > 0, suOld, suRisc)
+                suOld = LoadNum(XMLValueFromPath(xn, "Ventilazione|Superficie_Utile"))
+                suVentilazione = IIf(suOld > 0, suOld, suRisc)
+                suOld = LoadNum(XMLValueFromPath(xn, "Trasporto|Superficie_Utile"))
+                suTrasporto = IIf(suOld > 0, suOld, suRisc)
+            End If
+            etaIlluminazione = LoadNum(XMLValueFromPath(xnEP, "Illuminazione|Etagill"))
+            ee_esportata = LoadNum(XMLSumArrayOfAttributes(XMLPointerToPath(xnNewCombustibileEsterno, "Eelpvexp")))
 
             ' Stored as the raw string, with no number conversion or rounding.
             epglnrenrifStandard = XMLValueFromPath(xnAP, "Globale|EpRif")

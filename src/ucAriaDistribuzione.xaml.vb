@@ -961,7 +961,7 @@ Public Class ucAriaDistribuzione
                     xChild = xTmp.FirstChild
                     Do While Not xChild Is Nothing
                         xChild.RemoveFromTree()
-                        xChild = xChild.NextSibling
+                        xChild = xTmp.FirstChild
                     Loop
                 End If
             End If
@@ -997,7 +997,7 @@ Public Class ucAriaDistribuzione
                     xChild = xTmp.FirstChild
                     Do While Not xChild Is Nothing
                         xChild.RemoveFromTree()
-                        xChild = xChild.NextSibling
+                        xChild = xTmp.FirstChild
                     Loop
                 End If
             End If

@@ -1221,10 +1221,11 @@ Public Class ucCapacitaTermica
             'cancella dalla la capacita termica tutti gli elementi identificati con "auto: True"
             Dim tmp As Chilkat.Xml = XMLPointerToPath(xnodezona, "Capacita_Termica|Elemento")
             Do Until tmp Is Nothing
+                Dim tmpDopo As Chilkat.Xml = tmp.NextSibling()
                 If XMLValueFromPath(tmp, "Auto") = "True" Then
                     tmp.RemoveFromTree()
                 End If
-                tmp = tmp.NextSibling()
+                tmp = tmpDopo
             Loop
             Dim xncta As Chilkat.Xml = XMLPointerToPath(xnodezona, "Capacita_Termica")
             Dim xntmp As New Chilkat.Xml

@@ -30,7 +30,7 @@ Partial Public Class ucRisultati
         rigaMesi(grd, idx, xNode, "Qh", "Fabbisogno ideale di energia termica utile", "Q<sub>h</sub>")
         rigaMesi(grd, idx, xNode, "Qh1", "Fabbisogno ideale netto per riscaldamento", "Q'<sub>h</sub>")
         rigaMesi(grd, idx, xNode, "Qgnout", "Energia termica utile richiesta al generatore", "Q<sub>gn,out</sub>")
-        caricaGeneratori(grd, xNode, "Riscaldamento", tipoRisult)
+        caricaGeneratori(grd, xNode, "Riscaldamento", tipoRisult, idx)
     End Sub
 
     ''' <summary>
@@ -53,7 +53,7 @@ Partial Public Class ucRisultati
         End If
         rigaMesi(grd, idx, xNode, "Qhw", "Fabbisogno di energia termica per la produzione di acqua calda sanitaria", "Q<sub>W</sub>")
         rigaMesi(grd, idx, xNode, "Qgnout", "Energia termica utile richiesta al generatore", "Q<sub>gn,out</sub>")
-        caricaGeneratori(grd, nodoEdificio("Fabbisogno_Termico|Acqua_Calda_Sanitaria"), "Acqua_Calda_Sanitaria", tipoRisult)
+        caricaGeneratori(grd, nodoEdificio("Fabbisogno_Termico|Acqua_Calda_Sanitaria"), "Acqua_Calda_Sanitaria", tipoRisult, idx)
     End Sub
 
     ''' <summary>
@@ -147,12 +147,12 @@ Partial Public Class ucRisultati
     End Function
 
     ''' <summary>
-    ''' One block per Sottosistema of the node's Gruppo_Termico, by Tipo|Codice. The reference
-    ''' calculation stores only the generic generator data, so its blocks are all generic.
+    ''' One block per Sottosistema of the node's Gruppo_Termico, by Tipo|Codice, numbered on from
+    ''' idx. The reference calculation stores only the generic generator data, so its blocks are
+    ''' all generic.
     ''' </summary>
-    Private Sub caricaGeneratori(ByVal grd As C1FlexGrid, ByVal xNode As Chilkat.Xml, ByVal sServizio As String, ByVal tipoRisult As Integer)
+    Private Sub caricaGeneratori(ByVal grd As C1FlexGrid, ByVal xNode As Chilkat.Xml, ByVal sServizio As String, ByVal tipoRisult As Integer, ByRef idx As Integer)
         Dim xs As Chilkat.Xml = mFunctionXml.XMLPointerToPath(xNode, "Gruppo_Termico|Sottosistema")
-        Dim idx As Integer
         Do While xs IsNot Nothing
             If xs.Tag = "Sottosistema" Then
                 Select Case If(tipoRisult = 0, CInt(LoadNum(mFunctionXml.XMLValueFromPath(xs, "Tipo|Codice"))), 0)

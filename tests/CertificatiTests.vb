@@ -157,6 +157,23 @@ Public Class CertificatiTests
     End Sub
 
     <Fact>
+    Public Sub EmiliaRomagna_CaldaiaAGas_FonteEnergeticaConIFattoriDelleTabelle()
+        Dim lookups As New Chilkat.Xml
+        Assert.True(lookups.LoadXmlFile(Path.Combine(SrcDir(), "xml", "SaCeLookups.xml")))
+        ' A gas boiler (carrier class 1) of a heating system, as saceEsportaXML passes each Sottosistema.
+        Dim caldaia = Carica("<Sottosistema><Combustibile_id192>1</Combustibile_id192>" &
+            "<Q1gnout m1=""9000"" m2=""9000"" /><Qgnin m1=""10000"" m2=""10000"" /></Sottosistema>")
+        Dim fonti As New Chilkat.Xml
+        Dim args() As Object = {"1", caldaia, 0, lookups, fonti, 0.0, 0.0, 1.0}
+        Chiama("saceAddFonteEnergeticaUtilizzata", args)
+        ' One source entry: heating gas (id 1 + 2 = 3) with its input 20000 Wh / 1000 and the factors of SaCeLookups.
+        Assert.Equal(18.0, CDbl(args(5)))
+        Assert.Equal(1, fonti.NumChildren)
+        Assert.Equal({"3", "20", "1.05", "0.2020"}, {"IDTipoFonteEnergetica", "EnergiaTermicaUtile", "FattoreConversioneEnergiaPrimariaRnen",
+            "FattoreConversioneCO2"}.Select(Function(t) fonti.FindChild("FontiEnergeticheUtilizzate|" & t).Content).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub AQE_CopiaDa_RiordinaInOrdineDiProgetto()
         ' ucAQE.CopiaDa first reorders the saved AQE_Stampa certificates: building, then its classified zones;
         ' a certificate of an element no longer in the project is dropped.

@@ -337,4 +337,43 @@ Public Class RegoleTests
 
 #End Region
 
+#Region "Issue 24: tubazioni interrate, volume lordo"
+
+    <Fact>
+    Public Sub TubazioniInterrate_AmbienteAllaTemperaturaMediaAnnuaEsterna()
+        Dim T = New Double() {2, 3, 8, 8, 16, 20, 24, 24, 19, 11, 11, 4}
+        For m = 0 To 11 : mCalcolo.DClimatici.Tmae(m) = T(m) : Next
+        Dim rete = Nodo("<Rete><Appendice_A><Posizione_Tubazioni><Codice>9</Codice></Posizione_Tubazioni>" &
+            "<Dati_Temperatura_Media><Riscaldamento><Temp_Media>50</Temp_Media></Riscaldamento></Dati_Temperatura_Media>" &
+            "<Lunghezza_Elementi>10</Lunghezza_Elementi><Trasmittanza_Tubazioni_Dati_Calcolo><Trasmittanza_Elementi>0.5" &
+            "</Trasmittanza_Elementi></Trasmittanza_Tubazioni_Dati_Calcolo></Appendice_A></Rete>")
+        Dim ore(11), carico(11) As Double
+        ore(0) = 744 : carico(0) = 1000
+        Dim args() As Object = {rete, 50.0, 20.0, 0.0, carico, ore, ore, Nothing, Nothing}
+        Privata("mRiscaldamentoAcs", "wPerditeTubazioni", args)
+        ' buried pipes (code 9): surroundings at the yearly mean outdoor temperature 150/12 = 12.5 °C,
+        ' not at the indoor 20 °C; Ql = L·U·(θm - θa)·t = 10 · 0.5 · (50 - 12.5) · 744 = 139500 Wh
+        Assert.Equal(139500.0, CType(args(7), Double())(0))
+    End Sub
+
+    <Fact>
+    Public Sub CalcoloEp_VolumeLordoInseritoERapportoSV()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        z.DDim.Sdh = 400 : mCalcolo.DatiC.IDim.Sdh = 400
+        Dim edificio = Nodo("<Edificio><Dati_Generali><Volume_Lordo>800</Volume_Lordo></Dati_Generali><Zone><Zona guid=""z1"">" &
+            "<Dati_Generali><Servizi_Inclusi><Riscaldamento><Volume_Lordo>500</Volume_Lordo></Riscaldamento></Servizi_Inclusi></Dati_Generali>" &
+            "<Ambienti><Ambiente><Dati_Generali><Volume>300</Volume></Dati_Generali></Ambiente></Ambienti></Zona></Zone></Edificio>")
+
+        Assert.True(mEnergiaPrimaria.CalcoloEp(Nothing, edificio.FindChild("Zone|Zona"), False, "Zona"))
+        Assert.True(mEnergiaPrimaria.CalcoloEp(Nothing, edificio, False, "Edificio"))
+
+        ' the gross volumes entered for the zone and the building, not the rooms' net 300 m³: S/V 400/500, 400/800
+        Dim zona = z.EPcalc.fRiscaldamento, edif = mCalcolo.DatiC.IEPcalc.fRiscaldamento
+        Assert.Equal({500.0, 0.8, 800.0, 0.5}, {zona.VolumeL, zona.SVRAtio, edif.VolumeL, edif.SVRAtio})
+    End Sub
+
+#End Region
+
 End Class
