@@ -764,10 +764,11 @@ Public Class ucAriaDistribuzione
             Dim xChild As Chilkat.Xml
             xChild = mFunctionXml.XMLPointerToPath(xTmp, "Sottosistema")
             Do While Not xChild Is Nothing
+                Dim xDopo As Chilkat.Xml = xChild.NextSibling
                 If mFunctionXml.XMLValueFromPath(xChild, "Riferimento_Guid") = guidp Then
                     xChild.RemoveFromTree()
                 End If
-                xChild = xChild.NextSibling
+                xChild = xDopo
             Loop
         End If
         xTmp = Nothing
@@ -1205,6 +1206,7 @@ Public Class ucAriaDistribuzione
         If Not xTmp Is Nothing Then
             xChild = mFunctionXml.XMLPointerToPath(xTmp, "Sottosistema")
             Do While Not xChild Is Nothing
+                Dim xDopo As Chilkat.Xml = xChild.NextSibling
                 Dim found As Boolean = False
                 ' Children are matched to their parent when Riferimento equals the parent's
                 ' description, compared case-insensitively under Option Compare Text. A child with
@@ -1273,7 +1275,7 @@ Public Class ucAriaDistribuzione
                         xChild.RemoveFromTree()
                     End If
                 End If
-                xChild = xChild.NextSibling
+                xChild = xDopo
             Loop
         End If
     End Sub

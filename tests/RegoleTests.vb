@@ -346,7 +346,7 @@ Public Class RegoleTests
 
 #End Region
 
-#Region "Issue 24: tubazioni interrate, volume lordo"
+#Region "Pipe losses and gross volume"
 
     <Fact>
     Public Sub TubazioniInterrate_AmbienteAllaTemperaturaMediaAnnuaEsterna()
