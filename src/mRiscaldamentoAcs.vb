@@ -3,64 +3,59 @@ Option Compare Text
 Imports Chilkat
 
 ''' <summary>
-''' Impianto di riscaldamento e di produzione di acqua calda sanitaria dell'edificio reale
-''' (UNI/TS 11300-2): fabbisogno di acqua calda sanitaria, perdite dei sottosistemi di erogazione,
-''' emissione, regolazione, distribuzione, accumulo e circuito primario, fabbisogno del gruppo di
-''' generazione. I risultati vanno in mCalcolo.DatiC (zone e impianto), dove li leggono i passi
-''' successivi del calcolo e mCreaXMLRes. Energie in Wh, potenze in W salvo dove indicato.
+''' Heating and domestic hot water systems of the real building (UNI/TS 11300-2): hot water
+''' need, emission, regulation, distribution, storage and primary circuit losses, generation.
+''' Results go to mCalcolo.DatiC. Energies in Wh, powers in W unless stated.
 ''' </summary>
 Partial Module mRiscaldamentoAcs
 
     ''' <summary>
-    ''' Grandezze mensili di un oggetto (zona o impianto) lungo la catena del riscaldamento.
+    ''' Monthly values of an object (zone or system) along the heating chain.
     ''' </summary>
     Public Structure tOggettoIR
-        Public Qh() As Double           'fabbisogno termico utile [Wh]
-        Public Qh1() As Double          'quota coperta da generatori ad aria [Wh]
-        Public Qhr() As Double          'fabbisogno termico lordo [Wh]
+        Public Qh() As Double           'useful heat need [Wh]
+        Public Qh1() As Double          'share covered by air generators [Wh]
+        Public Qhr() As Double          'gross heat need [Wh]
         Public gamma() As Single
         Public EtaGn() As Single
-        Public Qle() As Double          'perdite di emissione [Wh]
-        Public ne() As Double           'rendimento di emissione
-        Public QAuxE() As Double        'ausiliari elettrici di emissione [Wh]
-        Public QAuxElrh() As Double     'ausiliari di emissione recuperati [Wh]
-        Public QlRg() As Double         'perdite di regolazione [Wh]
-        Public nrg() As Double          'rendimento di regolazione
-        Public QlD() As Double          'perdite di distribuzione [Wh]
-        Public QlrhD() As Double        'perdite di distribuzione recuperate [Wh]
-        Public QAuxDlrh() As Double     'ausiliari di distribuzione recuperati [Wh]
-        Public Qls() As Double          'perdite di accumulo [Wh]
-        Public Qlrhs() As Double        'perdite di accumulo recuperate [Wh]
-        Public Qlpp() As Double         'perdite del circuito primario [Wh]
-        Public Qlrhpp() As Double       'perdite del circuito primario recuperate [Wh]
-        Public Qauxpp() As Double       'ausiliari del circuito primario [Wh]
-        Public Qauxrhpp() As Double     'ausiliari del circuito primario recuperati [Wh]
-        Public QlH() As Double          'perdite complessive dei sottosistemi [Wh]
-        Public EtaH() As Single         'rendimento complessivo dei sottosistemi
-        Public QgnOut() As Double       'richiesta al sottosistema di generazione [Wh]
-        Public CaricoTermico As Double  'potenza di progetto delle unità terminali [kW]
+        Public Qle() As Double          'emission losses [Wh]
+        Public ne() As Double           'emission efficiency
+        Public QAuxE() As Double        'emission auxiliary energy [Wh]
+        Public QAuxElrh() As Double     'recovered emission auxiliaries [Wh]
+        Public QlRg() As Double         'regulation losses [Wh]
+        Public nrg() As Double          'regulation efficiency
+        Public QlD() As Double          'distribution losses [Wh]
+        Public QlrhD() As Double        'recovered distribution losses [Wh]
+        Public QAuxDlrh() As Double     'recovered distribution auxiliaries [Wh]
+        Public Qls() As Double          'storage losses [Wh]
+        Public Qlrhs() As Double        'recovered storage losses [Wh]
+        Public Qlpp() As Double         'primary circuit losses [Wh]
+        Public Qlrhpp() As Double       'recovered primary circuit losses [Wh]
+        Public Qauxpp() As Double       'primary circuit auxiliaries [Wh]
+        Public Qauxrhpp() As Double     'recovered primary circuit auxiliaries [Wh]
+        Public QlH() As Double          'total subsystem losses [Wh]
+        Public EtaH() As Single         'total subsystem efficiency
+        Public QgnOut() As Double       'demand on the generation subsystem [Wh]
+        Public CaricoTermico As Double  'design power of the terminals [kW]
         Public PotenzaTerminali As Double
     End Structure
 
     ''' <summary>
-    ''' Fabbisogno termico lordo (utile più perdite dei sottosistemi) dell'ultimo oggetto
-    ''' calcolato dall'edificio di riferimento (mDML90) [Wh].
+    ''' Gross heat need (useful plus subsystem losses) of the last object computed by the
+    ''' reference building (mDML90) [Wh].
     ''' </summary>
     Public Qhr(11) As Double
 
     ''' <summary>
-    ''' Quota dell'energia elettrica delle pompe di circolazione ceduta al fluido termovettore e
-    ''' quindi recuperata (UNI/TS 11300-2).
+    ''' Share of the circulation pumps' electricity passed to the fluid and so recovered (UNI/TS 11300-2).
     ''' </summary>
     Private Const kRecuperoAusiliariPompe As Double = 0.85
 
 #Region "Rapporto di fabbisogno"
 
     ''' <summary>
-    ''' Carica per ogni zona il fabbisogno di energia utile per riscaldamento (Wh, sui soli giorni
-    ''' della stagione di riscaldamento) in RappFabb.Qh; da esso e dal fabbisogno di acqua calda
-    ''' sanitaria si ricavano poi le quote PH e PW. Richiede lo scambio termico e la durata della
-    ''' stagione già calcolati.
+    ''' Loads each zone's useful heating need (Wh, heating season days only) into RappFabb.Qh; with
+    ''' the hot water need it gives the PH and PW shares. Needs heat exchange and season length first.
     ''' </summary>
     Public Sub caricaRiscaldamentoxmlPhPw()
         Dim tot(11) As Double
@@ -77,10 +72,9 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Ripartisce mese per mese il carico tra riscaldamento (pH) e acqua calda sanitaria (pW)
-    ''' secondo il servizio del generatore (Utilizzo|Codice: 1 solo ACS, 2 solo riscaldamento,
-    ''' 3 e 4 entrambi): per il servizio combinato pH = QgnOutH / (QgnOutH + QgnOutW) e pW = 1 - pH.
-    ''' Un mese senza richiesta ha entrambe le quote a 0.
+    ''' Splits each month's load between heating (pH) and hot water (pW) by the generator's service
+    ''' (Utilizzo|Codice: 1 hot water, 2 heating, 3 and 4 both): combined, pH = QgnOutH / (QgnOutH +
+    ''' QgnOutW) and pW = 1 - pH. A month with no demand gets 0 for both.
     ''' </summary>
     Public Sub wRapportoFabbisogno(ByVal QgnOutH() As Double, ByVal QgnOutW() As Double, ByRef pH() As Single, ByRef pW() As Single, ByVal utilizzo As Integer)
         Dim somma As Double
@@ -103,7 +97,7 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Frazione del mese compresa nella stagione di riscaldamento.
+    ''' Share of the month inside the heating season.
     ''' </summary>
     Private Function quotaGiorniRiscaldamento(ByVal mese As Integer) As Double
         If GGMese(mese) = 0 Then Return 0
@@ -127,8 +121,8 @@ Partial Module mRiscaldamentoAcs
     End Function
 
     ''' <summary>
-    ''' Temperatura interna di riscaldamento dell'oggetto che possiede il nodo Impianto: quella della
-    ''' zona, oppure per l'edificio la media delle sue zone.
+    ''' Indoor heating temperature of the object owning the Impianto node: the zone's, or for the
+    ''' building the mean of its zones.
     ''' </summary>
     Private Function temperaturaInterna(ByVal xmlImpianto As Chilkat.Xml) As Double
         If xmlImpianto Is Nothing Then Return 0
@@ -154,14 +148,12 @@ Partial Module mRiscaldamentoAcs
 #Region "Temperature dell'acqua"
 
     ''' <summary>
-    ''' Temperature mensili di mandata e ritorno del circuito di riscaldamento servito da un
-    ''' generatore (nodo Temperature_Acqua|Riscaldamento). Origine 2: valori inseriti (12 valori
-    ''' separati da ";"). Altrimenti secondo il tipo di regolazione: 1 climatica, la temperatura
-    ''' media segue il fattore di carico FC = Qh / (Φdes × ore) con θm = θi + (θm,des - θi)·FC^(1/n)
-    ''' e salto termico (θf,des - θr,des)·FC; 2 valvole termostatiche, mandata al set-point e
-    ''' ritorno che dà la temperatura media stagionale della rete; 3 regolazione ambiente, mandata e
-    ''' ritorno di progetto. ore: ore di attivazione del mese; se nulle si usano i giorni di
-    ''' riscaldamento.
+    ''' Monthly flow and return temperatures of the heating circuit of a generator
+    ''' (Temperature_Acqua|Riscaldamento). Origin 2: entered values (12, ";"-separated). Otherwise by
+    ''' regulation type: 1 weather-compensated, with load factor FC = Qh / (Φdes × ore),
+    ''' θm = θi + (θm,des - θi)·FC^(1/n) and difference (θf,des - θr,des)·FC; 2 thermostatic valves, flow
+    ''' at set-point and return giving the network's seasonal mean; 3 room control, design flow and
+    ''' return. ore: the month's active hours; if none, the heating days.
     ''' </summary>
     Public Sub wTemperatureAcquaRiscaldamento(ByRef Tacs As mDatiCalcolo.TpTemperatureAcqua, ByVal xmlTemperature As Chilkat.Xml, ByVal QgnOutH() As Double, ByVal ore() As Double)
         Tacs.TempMandataPint = New Single(11) {}
@@ -227,9 +219,8 @@ Partial Module mRiscaldamentoAcs
 #Region "Fabbisogno di acqua calda sanitaria"
 
     ''' <summary>
-    ''' Volume giornaliero di acqua calda sanitaria [l/G] della zona o dell'edificio
-    ''' (Acqua_Calda_Sanitaria|Fabbisogno_ACS|Zona|Vw). Senza nodo il volume è 0 (con un avviso se
-    ''' il servizio è dichiarato presente); un volume negativo ferma il calcolo.
+    ''' Daily hot water volume [l/G] of the zone or building (Acqua_Calda_Sanitaria|Fabbisogno_ACS|Zona|Vw).
+    ''' No node gives 0 (warned if the service is declared); a negative volume stops the calculation.
     ''' </summary>
     Public Function wVolumeACS(ByVal xmlIn As Chilkat.Xml, ByRef zvW As Single) As Boolean
         zvW = 0
@@ -253,9 +244,9 @@ Partial Module mRiscaldamentoAcs
     End Function
 
     ''' <summary>
-    ''' Frazione del fabbisogno di acqua calda sanitaria recuperata dagli scarichi delle docce:
-    ''' efficienza dello scambiatore per la quota di erogatori (docce e vasche) che ne sono dotati.
-    ''' xmlFabbisogno è il nodo Acqua_Calda_Sanitaria|Fabbisogno_ACS|Zona; senza recupero 0.
+    ''' Share of the hot water need recovered from shower drains: exchanger efficiency times the share
+    ''' of outlets (showers and baths) fitted with it. xmlFabbisogno is Acqua_Calda_Sanitaria|Fabbisogno_ACS|Zona;
+    ''' 0 without recovery.
     ''' </summary>
     Public Function calcoloRecuperodocce(ByVal xmlFabbisogno As Chilkat.Xml) As Single
         If xmlFabbisogno Is Nothing Then Return 0
@@ -270,8 +261,8 @@ Partial Module mRiscaldamentoAcs
     End Function
 
     ''' <summary>
-    ''' Fabbisogno mensile di energia utile per acqua calda sanitaria [Wh]:
-    ''' Qh,W = ρ·c·Vw·(θer - θ0)·G, ridotto della quota recuperata dalle docce. Vw in l/G.
+    ''' Monthly useful energy for hot water [Wh]: Qh,W = ρ·c·Vw·(θer - θ0)·G, less the share recovered
+    ''' from showers. Vw in l/G.
     ''' </summary>
     Public Sub calcoloFabbisognoACS(ByVal zvW As Single, ByRef FabbTermico() As Double, ByVal recDocce As Single)
         Dim rho As Double = LoadNum(ACSMassaH2O)
@@ -288,11 +279,10 @@ Partial Module mRiscaldamentoAcs
 #Region "Impianto ACS"
 
     ''' <summary>
-    ''' Acqua calda sanitaria dell'edificio reale: fabbisogno per zona (o dell'edificio ripartito
-    ''' in parti uguali tra le zone quando Dati_Generali|Fabbisogno_ACS è "True"), quote di
-    ''' fabbisogno PH/PW, perdite di erogazione, distribuzione, accumulo e circuito primario delle
-    ''' zone e dell'impianto comune, energia richiesta alla generazione e perdite recuperate per il
-    ''' riscaldamento. False ferma il calcolo.
+    ''' Hot water of the real building: need per zone (or the building's, split evenly among the zones
+    ''' when Dati_Generali|Fabbisogno_ACS is "True"), PH/PW shares, delivery, distribution, storage and
+    ''' primary circuit losses of the zones and the common system, demand on generation and losses
+    ''' recovered for heating. False stops the calculation.
     ''' </summary>
     Public Function mainCalcoloImpiantoACS(ByRef pImpianto As Chilkat.Xml) As Boolean
         Dim iz As Chilkat.Xml
@@ -363,7 +353,7 @@ Partial Module mRiscaldamentoAcs
                 zona.FabbACS.QhW1(m) = FabbTermico(m)
                 zona.FabbACS.totQhw += FabbTermico(m)
 
-                ' quote di fabbisogno della zona
+                ' need shares of the zone
                 zona.RappFabb.Qw(m) = FabbTermico(m)
                 quoteFabbisogno(zona.RappFabb, m, zona.RappFabb.Qh(m), FabbTermico(m))
                 If Not ImpAutonomoH Then SommaPh(m) += zona.RappFabb.Qh(m)
@@ -375,7 +365,7 @@ Partial Module mRiscaldamentoAcs
             iz = iz.NextSibling
         Loop
 
-        ' quote dell'impianto comune
+        ' shares of the common system
         For m As Integer = 0 To 11
             DatiC.IRappFabb.Qh(m) = SommaPh(m)
             DatiC.IRappFabb.Qw(m) = Math.Round(SommaPw(m), 0)
@@ -398,8 +388,7 @@ Partial Module mRiscaldamentoAcs
         Dim nessuno(11) As Double
         wSottosistemiACS(XMLPointerToPath(pImpianto, "Impianto"), nessuno, False, DatiC.IACS, DatiC.IRappFabb)
 
-        ' le perdite recuperate dell'impianto comune vanno alle zone che serve, in proporzione
-        ' alla loro richiesta
+        ' the common system's recovered losses go to the zones it serves, by their demand
         Dim Qz As Double
         For Each coppia As KeyValuePair(Of String, Fzone) In DatiC.ZoneT
             If Not coppia.Value.FabbACS.Impianto_Autonomo Then
@@ -416,8 +405,8 @@ Partial Module mRiscaldamentoAcs
     End Function
 
     ''' <summary>
-    ''' Quote del mese m di riscaldamento PH = Qh / (Qh + Qw) e di acqua calda sanitaria PW = 1 - PH
-    ''' in rapp; entrambe 0 se non c'è richiesta.
+    ''' Month m shares of heating PH = Qh / (Qh + Qw) and hot water PW = 1 - PH in rapp; both 0
+    ''' with no demand.
     ''' </summary>
     Private Sub quoteFabbisogno(ByVal rapp As RapportoFabbisogno, ByVal m As Integer, ByVal Qh As Double, ByVal Qw As Double)
         Dim somma As Double = Qh + Qw
@@ -430,11 +419,10 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Sottosistemi ACS di una zona (bZona) o dell'impianto: erogazione e distribuzione
-    ''' (Impianto|Acqua_Calda_Sanitaria), accumulo e circuito primario al servizio dell'ACS
-    ''' (Impianto|Riscaldamento_ACS). Qgnout = QhW + QlWer + QlWd + QlWs + Qldpp; le perdite
-    ''' recuperabili per il riscaldamento vanno in tQwrhZ. Una zona servita dall'impianto comune
-    ''' aggiunge il proprio Qgnout a QhWImpianto.
+    ''' Hot water subsystems of a zone (bZona) or the system: delivery and distribution
+    ''' (Impianto|Acqua_Calda_Sanitaria), storage and primary circuit (Impianto|Riscaldamento_ACS).
+    ''' Qgnout = QhW + QlWer + QlWd + QlWs + Qldpp; losses recoverable for heating go to tQwrhZ. A zone
+    ''' served by the common system adds its Qgnout to QhWImpianto.
     ''' </summary>
     Private Sub wSottosistemiACS(ByVal xmlImp As Chilkat.Xml, ByRef QhWImpianto() As Double, ByVal bZona As Boolean, ByVal rAcs As FAcs, ByVal rapp As RapportoFabbisogno)
         Dim Tint As Double = temperaturaInterna(xmlImp)
@@ -451,7 +439,7 @@ Partial Module mRiscaldamentoAcs
 
         Dim xAcs As Chilkat.Xml = XMLPointerToPath(xmlImp, "Acqua_Calda_Sanitaria")
 
-        ' erogazione
+        ' delivery
         eta = LoadNum(XMLValueFromPath(xAcs, "Erogazione|Rendimento_Erogazione"))
         For m As Integer = 0 To 11
             rAcs.Etaer(m) = 1
@@ -462,7 +450,7 @@ Partial Module mRiscaldamentoAcs
             Qbase(m) = rAcs.QhW(m) + rAcs.QlWer(m)
         Next
 
-        ' distribuzione
+        ' distribution
         Dim xDist As Chilkat.Xml = XMLPointerToPath(xAcs, "Distribuzione|Zona")
         Do Until xDist Is Nothing
             Dim xRend As Chilkat.Xml = xDist.FindChild("Rendimento_Distribuzione_ACS")
@@ -504,7 +492,7 @@ Partial Module mRiscaldamentoAcs
             Qbase(m) += rAcs.QlWd(m)
         Next
 
-        ' accumulo e circuito primario al servizio dell'ACS
+        ' hot water storage and primary circuit
         Dim xRA As Chilkat.Xml = XMLPointerToPath(xmlImp, "Riscaldamento_ACS")
         wPerditeAccumulo(xRA, 1, rapp, oreW, oreH, rAcs.Qlws, rAcs.Qrhws)
         For m As Integer = 0 To 11
@@ -523,8 +511,8 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Nuovi vettori mensili (a zero) delle perdite, dei rendimenti e della richiesta alla
-    ''' generazione dei sottosistemi ACS di rAcs; li usa anche l'edificio di riferimento (mDML90).
+    ''' New zeroed monthly arrays of rAcs's hot water subsystem losses, efficiencies and generation
+    ''' demand; the reference building (mDML90) uses it too.
     ''' </summary>
     Public Sub azzeraSottosistemiACS(ByVal rAcs As FAcs)
         With rAcs
@@ -543,11 +531,10 @@ Partial Module mRiscaldamentoAcs
 #Region "Perdite dei sottosistemi (comuni a riscaldamento e ACS)"
 
     ''' <summary>
-    ''' Perdite di una rete di tubazioni secondo l'Appendice A (nodi Appendice_A e Appendice_A3 sotto
-    ''' xmlIn). Temperatura media dell'acqua: inserita (Temp_Media), oppure dai dati del circuito
-    ''' (Appendice_A3) con il fattore di carico Qcarico / (Φn × ore), altrimenti Tdefault.
-    ''' Temperatura dell'ambiente attraversato secondo la posizione delle tubazioni.
-    ''' Ql = (L + Leq)·U·(θm - θa)·ore; la percentuale di recupero vale solo nelle ore oreRec.
+    ''' Pipe network losses per Appendix A (Appendice_A and Appendice_A3 under xmlIn). Mean water
+    ''' temperature: entered (Temp_Media), else from the circuit data (Appendice_A3) with load factor
+    ''' Qcarico / (Φn × ore), else Tdefault. Surrounding temperature by pipe position.
+    ''' Ql = (L + Leq)·U·(θm - θa)·ore; the recovery percentage counts only in the oreRec hours.
     ''' </summary>
     Private Sub wPerditeTubazioni(ByVal xmlIn As Chilkat.Xml, ByVal Tdefault As Double, ByVal Tint As Double, ByVal PotenzaNominale As Double,
                                   ByVal Qcarico() As Double, ByVal ore() As Double, ByVal oreRec() As Double,
@@ -561,7 +548,7 @@ Partial Module mRiscaldamentoAcs
         Qrh = New Double(11) {}
         If xA Is Nothing Then Exit Sub
 
-        ' temperatura media dell'acqua
+        ' mean water temperature
         Dim xTM As Chilkat.Xml = xA.FindChild("Dati_Temperatura_Media|Riscaldamento")
         Dim xA3 As Chilkat.Xml = XMLPointerToPath(xmlIn, "Appendice_A3")
         If XMLValueFromPath(xTM, "Origine_Dei_Dati|Descrizione") = "Inserimento manuale" OrElse XMLPointerToPath(xTM, "Temp_Media") IsNot Nothing Then
@@ -601,7 +588,7 @@ Partial Module mRiscaldamentoAcs
             For m = 0 To 11 : Tm(m) = Tdefault : Next
         End If
 
-        ' temperatura dell'ambiente in cui corrono le tubazioni
+        ' temperature of the space the pipes run through
         Dim posizione As Integer = CInt(LoadNum(XMLValueFromPath(xA, "Posizione_Tubazioni|Codice")))
         Dim btrx As Double = LoadNum(XMLValueFromPath(xA, "Fattore_Di_Correzione_Btrx"))
         For m = 0 To 11
@@ -617,7 +604,7 @@ Partial Module mRiscaldamentoAcs
             End Select
         Next
 
-        ' trasmittanza lineica
+        ' linear transmittance
         Dim De As Double = LoadNum(XMLValueFromPath(xA, "Trasmittanza_Tubazioni_Dati_Calcolo|Diametro_Esterno_Tubi"))
         Dim Ue As Double = LoadNum(XMLValueFromPath(xA, "Trasmittanza_Tubazioni_Dati_Calcolo|Trasmittanza_Elementi"))
         Dim tipoTub As Integer = CInt(LoadNum(XMLValueFromPath(xA, "Trasmittanza_Tubazioni_Dati_Calcolo|Tipo_Tubazioni|Codice")))
@@ -653,10 +640,10 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Metodo analitico per tubazioni di distribuzione ACS senza ricircolo: l'acqua che resta nel
-    ''' tratto (volume π·d²/4·L, d in mm) si raffredda fino alla temperatura dell'ambiente
-    ''' attraversato una volta al giorno di utilizzo. Ambiente_confinante: 1 temperatura nota
-    ''' (Parametro), 2 non riscaldato con fattore btr,x (Parametro), altrimenti esterno.
+    ''' Analytic method for hot water pipes without recirculation: the water left in the run
+    ''' (volume π·d²/4·L, d in mm) cools to the surrounding temperature once per day of use.
+    ''' Ambiente_confinante: 1 known temperature (Parametro), 2 unheated with factor btr,x (Parametro),
+    ''' else outdoor.
     ''' </summary>
     Private Sub wPerditeTubazioniAnalitico(ByVal xmlIn As Chilkat.Xml, ByVal Ter As Double, ByVal Tint As Double, ByVal Qcarico() As Double,
                                            ByVal ore() As Double, ByVal oreRec() As Double, ByRef Ql() As Double, ByRef Qrh() As Double)
@@ -688,9 +675,9 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Energia elettrica di una pompa di circolazione (nodo Ad_Acqua): potenza per ore di
-    ''' attivazione; con funzionamento intermittente o a portata variabile (Tipo_Funzionamento 2)
-    ''' per il fattore di carico Qcarico / (PotenzaNominale × ore), se la potenza è nota.
+    ''' Circulation pump electricity (Ad_Acqua node): power times active hours; for intermittent or
+    ''' variable flow (Tipo_Funzionamento 2) also times the load factor Qcarico / (PotenzaNominale × ore),
+    ''' if the power is known.
     ''' </summary>
     Private Sub wAusiliariPompa(ByVal xAd As Chilkat.Xml, ByVal Qcarico() As Double, ByVal PotenzaNominale As Double, ByVal ore() As Double, ByRef Qaux() As Double)
         Qaux = New Double(11) {}
@@ -710,10 +697,10 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Perdite dei sistemi di accumulo (Riscaldamento_ACS|Accumulo|Sottosistema) per il servizio
-    ''' richiesto (1 ACS, 2 riscaldamento); un accumulo combinato (Utilizzo 3) è ripartito con le
-    ''' quote PW/PH dei mesi di riscaldamento. Perdite orarie misurate oppure KBoll·(θacc - θamb);
-    ''' recuperate nei mesi di riscaldamento se l'accumulo è in ambiente riscaldato.
+    ''' Storage losses (Riscaldamento_ACS|Accumulo|Sottosistema) for the service asked (1 hot water,
+    ''' 2 heating); a combined store (Utilizzo 3) is split by the PW/PH shares of the heating months.
+    ''' Measured hourly losses or KBoll·(θacc - θamb); recovered in heating months if the store is in a
+    ''' heated space.
     ''' </summary>
     Private Sub wPerditeAccumulo(ByVal xmlRA As Chilkat.Xml, ByVal servizio As Integer, ByVal rapp As RapportoFabbisogno,
                                  ByVal oreW() As Double, ByVal oreH() As Double, ByRef Qls() As Double, ByRef Qrhs() As Double)
@@ -743,9 +730,9 @@ Partial Module mRiscaldamentoAcs
     End Sub
 
     ''' <summary>
-    ''' Quota del mese che spetta al servizio richiesto (1 ACS, 2 riscaldamento) di un accumulo o
-    ''' circuito primario con Utilizzo uso: 1 se dedicato; se combinato (uso 3) PW o PH nei mesi di
-    ''' riscaldamento con quote definite, altrimenti tutto all'ACS.
+    ''' The month's share for the service asked (1 hot water, 2 heating) of a store or primary circuit
+    ''' with Utilizzo uso: 1 if dedicated; if combined (uso 3), PW or PH in heating months with shares
+    ''' set, otherwise all to hot water.
     ''' </summary>
     Private Function quotaServizio(ByVal uso As Integer, ByVal servizio As Integer, ByVal rapp As RapportoFabbisogno, ByVal oreH() As Double, ByVal m As Integer) As Double
         If uso = 3 AndAlso oreH(m) > 0 AndAlso rapp.Ph(m) + rapp.Pw(m) > 0 Then Return If(servizio = 1, rapp.Pw(m), rapp.Ph(m))
@@ -754,17 +741,17 @@ Partial Module mRiscaldamentoAcs
     End Function
 
     ''' <summary>
-    ''' Circuiti primari (Riscaldamento_ACS|Circuito_Primario|Sottosistema) al servizio richiesto:
-    ''' perdite delle tubazioni tra generatore e accumulo (Appendice A, se il collegamento non è
-    ''' diretto) ed energia della pompa, con la stessa ripartizione degli accumuli combinati.
+    ''' Primary circuits (Riscaldamento_ACS|Circuito_Primario|Sottosistema) for the service asked:
+    ''' pipe losses between generator and store (Appendix A, unless directly connected) and pump
+    ''' energy, split as for combined stores.
     ''' </summary>
     Private Sub wCircuitoPrimario(ByVal xmlRA As Chilkat.Xml, ByVal servizio As Integer, ByVal rapp As RapportoFabbisogno, ByVal Qcarico() As Double, ByVal Tacqua As Double, ByVal Tint As Double,
                                   ByVal oreW() As Double, ByVal oreH() As Double,
                                   ByRef Qlpp() As Double, ByRef Qrhpp() As Double, ByRef Qauxpp() As Double, ByRef Qauxrhpp() As Double)
         Dim x As Chilkat.Xml = XMLPointerToPath(xmlRA, "Circuito_Primario|Sottosistema")
         Dim Ql(11), Qrh(11), Qaux(11) As Double
-        ' la pompa di un circuito indicato come Circuito_Generazione di un generatore è già
-        ' contata negli ausiliari di quel generatore
+        ' the pump of a circuit named as a generator's Circuito_Generazione is already counted
+        ' in that generator's auxiliaries
         Dim circuitiGeneratori As New List(Of String)
         Dim xg As Chilkat.Xml = XMLPointerToPath(xmlRA, "Generazione|Sottosistema")
         Do Until xg Is Nothing
@@ -805,9 +792,8 @@ Partial Module mRiscaldamentoAcs
 #Region "Vettore energetico"
 
     ''' <summary>
-    ''' Fattori del vettore energetico di un nodo Vettore_Energetico: fattori di conversione in
-    ''' energia primaria non rinnovabile e rinnovabile, fattore di emissione di CO2, potere
-    ''' calorifico inferiore e descrizione del combustibile ("" se il vettore non è definito).
+    ''' Energy carrier factors of a Vettore_Energetico node: non-renewable and renewable primary
+    ''' energy factors, CO2 emission factor, lower heating value and fuel description ("" if undefined).
     ''' </summary>
     Public Sub wLeggiDatiVettoreEnergetico(ByVal xmlVettore As Chilkat.Xml, ByRef fpnren As Single, ByRef fpren As Single,
                                            ByRef fattoreEmissione As Single, ByRef PCI As Single, ByRef vettore As String)
@@ -820,6 +806,666 @@ Partial Module mRiscaldamentoAcs
         vettore = XMLValueFromPath(xmlVettore, "Tipo_Combustibile|Descrizione")
         If vettore Is Nothing Then vettore = ""
     End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' Heating chain values of the object being computed (zone or system).
+    ''' </summary>
+    Private tRisc As tOggettoIR
+
+#Region "Fabbisogno di energia utile"
+
+    ''' <summary>
+    ''' Useful heat of the zones (Wh). Heating: the heat exchange need over heating season days only
+    ''' (Q, Qeff with mechanical ventilation), less the hot water system's recovered losses (Q1, Q1eff);
+    ''' the mechanical ventilation part (QAeraulico) goes to the air system, the rest (QIdronico) to the
+    ''' hydronic subsystems. Cooling: the same over active days. Building totals go to
+    ''' ISTermiciH/ISTermiciC. False if the building has no zones.
+    ''' </summary>
+    Public Function cFabbisognoEnergiaUtile(ByRef pImpianto As Chilkat.Xml) As Boolean
+        Dim iz As Chilkat.Xml = XMLPointerToPath(pImpianto, "Zone|Zona")
+        If iz Is Nothing Then
+            cNuovoMessaggio(0, "Nessuna zona termica definita nell'edificio. L'elaborazione viene interrotta.")
+            Return False
+        End If
+
+        Dim totH As STermici = DatiC.ISTermiciH
+        Dim totC As STermici = DatiC.ISTermiciC
+        azzeraEnergiaUtile(totH)
+        azzeraEnergiaUtile(totC)
+
+        Do Until iz Is Nothing
+            Dim z As Fzone = DatiC.ZoneT(iz.GetAttrValue("guid"))
+            Dim quotaH() As Double = New Double(11) {}
+            Dim quotaC() As Double = New Double(11) {}
+            Dim gg() As Integer = New Integer(11) {}
+            For m As Integer = 0 To 11
+                gg(m) = fGiorniFunzionamentoMeseRiscaldamento(m)
+                If GGMese(m) > 0 Then
+                    quotaH(m) = gg(m) / GGMese(m)
+                    quotaC(m) = z.ScambiC.gg_attivazione(m) / GGMese(m)
+                End If
+            Next
+            ' recovered hot water losses reduce the heating need only
+            wEnergiaUtileServizio(z.ScambiH, quotaH, z.FabbACS.tQwrhZ, False)
+            wEnergiaUtileServizio(z.ScambiC, quotaC, Nothing, True)
+            z.ScambiH.gg_attivazione = gg
+            z.ScambiH.gg_attivazione_eff = gg
+            z.ScambiH.TotGiorni = 0
+            For m As Integer = 0 To 11
+                z.ScambiH.TotGiorni += gg(m)
+            Next
+            sommaEnergiaUtile(totH, z.ScambiH)
+            sommaEnergiaUtile(totC, z.ScambiC)
+            iz = iz.NextSibling
+        Loop
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Q, Qeff from the net need (QndWh, Qnd_effWh) for the active share of the month; heating
+    ''' (giaSuGiorni False) applies the share, the cooling need is already on active days.
+    ''' Q1 = Q - recupero; QAeraulico = mechanical ventilation losses (Qvevmc) of the period, at most
+    ''' Q1eff; QIdronico = Q1eff - QAeraulico.
+    ''' </summary>
+    Private Sub wEnergiaUtileServizio(ByVal st As STermici, ByVal quota() As Double, ByVal recupero() As Double, ByVal giaSuGiorni As Boolean)
+        st.Q = New Double(11) {} : st.Qeff = New Double(11) {}
+        st.Q1 = New Double(11) {} : st.Q1eff = New Double(11) {}
+        st.QIdronico = New Double(11) {} : st.QAeraulico = New Double(11) {}
+        st.QTot = 0 : st.QTot_eff = 0
+        If st.QndWh Is Nothing OrElse st.Qnd_effWh Is Nothing Then Exit Sub
+        Dim f, rec, aer As Double
+        For m As Integer = 0 To 11
+            f = If(giaSuGiorni, 1.0, quota(m))
+            st.Q(m) = Math.Round(st.QndWh(m) * f, 0)
+            st.Qeff(m) = Math.Round(st.Qnd_effWh(m) * f, 0)
+            rec = 0
+            If recupero IsNot Nothing Then rec = recupero(m)
+            st.Q1(m) = fMax(0, st.Q(m) - rec)
+            st.Q1eff(m) = fMax(0, st.Qeff(m) - rec)
+            aer = 0
+            If st.HveVmc > 0 AndAlso st.Qvevmc IsNot Nothing Then
+                aer = fMin(st.Q1eff(m), fMax(0, st.Qvevmc(m) / 0.0036 * quota(m)))
+            End If
+            st.QAeraulico(m) = Math.Round(aer, 0)
+            st.QIdronico(m) = st.Q1eff(m) - st.QAeraulico(m)
+            st.QTot += st.Q(m)
+            st.QTot_eff += st.Qeff(m)
+        Next
+    End Sub
+
+    Private Sub azzeraEnergiaUtile(ByVal st As STermici)
+        st.Q = New Double(11) {} : st.Qeff = New Double(11) {}
+        st.Q1 = New Double(11) {} : st.Q1eff = New Double(11) {}
+        st.QIdronico = New Double(11) {} : st.QAeraulico = New Double(11) {}
+        st.QBiomassa = New Double(11) {}
+        st.QTot = 0 : st.QTot_eff = 0
+    End Sub
+
+    Private Sub sommaEnergiaUtile(ByVal tot As STermici, ByVal st As STermici)
+        For m As Integer = 0 To 11
+            tot.Q(m) += st.Q(m)
+            tot.Qeff(m) += st.Qeff(m)
+            tot.Q1(m) += st.Q1(m)
+            tot.Q1eff(m) += st.Q1eff(m)
+            tot.QIdronico(m) += st.QIdronico(m)
+            tot.QAeraulico(m) += st.QAeraulico(m)
+        Next
+        tot.QTot += st.QTot
+        tot.QTot_eff += st.QTot_eff
+    End Sub
+
+#End Region
+
+#Region "Fabbisogno di energia termica per riscaldamento"
+
+    ''' <summary>
+    ''' Heating subsystems of the real building. "Zona" (run first): for each zone, from the hydronic
+    ''' need, its emission, regulation, distribution, storage and primary circuit losses; zones served
+    ''' by the common system add their demand to its need (IRisc.Qh). "Impianto": the same chain on
+    ''' the common system's subsystems, from IRisc.Qh.
+    ''' </summary>
+    Public Function mainCalcoloFabbisognoRiscaldamento(ByRef pImpianto As Chilkat.Xml, ByVal pOggetto As String) As Boolean
+        Static PotenzaTerminaliT As Double
+        Static QhImpianto(11) As Double
+        Dim iz As Chilkat.Xml
+        Dim guidZ As String
+        Dim autonomo As Boolean
+
+        If pImpianto Is Nothing Then
+            cNuovoMessaggio(0, "Edificio non definito: fabbisogno di energia termica per riscaldamento non calcolabile. L'elaborazione viene interrotta.")
+            Return False
+        End If
+
+        If pOggetto = "Zona" Then
+            PotenzaTerminaliT = 0
+            QhImpianto = New Double(11) {}
+            DatiC.ISTermiciH.QBiomassa = New Double(11) {}
+
+            iz = XMLPointerToPath(pImpianto, "Zone|Zona")
+            Do Until iz Is Nothing
+                guidZ = iz.GetAttrValue("guid")
+                Dim z As Fzone = DatiC.ZoneT(guidZ)
+                autonomo = (XMLValueFromPath(iz, "Dati_Generali|Servizi_Inclusi|Riscaldamento|Impianto_Autonomo") = "True")
+                With z.FabbRisc
+                    .Guid = guidZ
+                    .Id = iz.GetChildContent("Descrizione")
+                    .Impianto_Autonomo = autonomo
+                    .ApeConvenzionale = (XMLValueFromPath(iz, "Dati_Generali|ApeConvenzionale") = "True")
+                    .Qh = New Double(11) {}
+                    .Qh1 = New Double(11) {}
+                End With
+                z.ScambiH.QBiomassa = New Double(11) {}
+
+                tRisc.Qh = New Double(11) {}
+                tRisc.gamma = New Single(11) {} : tRisc.EtaGn = New Single(11) {}
+                For m As Integer = 0 To 11
+                    tRisc.Qh(m) = z.ScambiH.QIdronico(m)
+                    tRisc.gamma(m) = CSng(z.ScambiH.gamma(m)) : tRisc.EtaGn(m) = CSng(z.ScambiH.EtaGn(m))
+                    z.FabbRisc.Qh(m) = tRisc.Qh(m)
+                    z.FabbRisc.Qh1(m) = tRisc.Qh(m)
+                Next
+
+                cFabbisognoTermicoRiscaldamento(XMLPointerToPath(iz, "Impianto"), QhImpianto, True, guidZ, autonomo)
+                PotenzaTerminaliT += tRisc.PotenzaTerminali
+
+                iz = iz.NextSibling
+            Loop
+
+            With DatiC.IRisc
+                .Guid = DatiC.IDGenerali.Guid
+                .Id = DatiC.IDGenerali.Id
+                .Qh = New Double(11) {}
+                .Qh1 = New Double(11) {}
+                For m As Integer = 0 To 11
+                    .Qh(m) = Math.Round(QhImpianto(m), 0)
+                    .Qh1(m) = .Qh(m)
+                Next
+            End With
+        Else
+            tRisc.Qh = New Double(11) {}
+            For m As Integer = 0 To 11
+                tRisc.Qh(m) = fMax(0, DatiC.IRisc.Qh(m))
+            Next
+            ' gains/losses ratio and utilisation factor of the zones served, weighted on their need
+            tRisc.gamma = New Single(11) {} : tRisc.EtaGn = New Single(11) {}
+            Dim peso(11) As Double
+            For Each z As Fzone In DatiC.ZoneT.Values
+                If z.FabbRisc.Impianto_Autonomo Then Continue For
+                For m As Integer = 0 To 11
+                    peso(m) += z.FabbRisc.Qh(m)
+                    tRisc.gamma(m) += CSng(z.ScambiH.gamma(m) * z.FabbRisc.Qh(m))
+                    tRisc.EtaGn(m) += CSng(z.ScambiH.EtaGn(m) * z.FabbRisc.Qh(m))
+                Next
+            Next
+            For m As Integer = 0 To 11
+                If peso(m) > 0 Then tRisc.gamma(m) = CSng(tRisc.gamma(m) / peso(m)) : tRisc.EtaGn(m) = CSng(tRisc.EtaGn(m) / peso(m))
+            Next
+            Dim nessuno(11) As Double
+            cFabbisognoTermicoRiscaldamento(XMLPointerToPath(pImpianto, "Impianto"), nessuno, False, "", False)
+            DatiC.IRisc.PotenzaTerminali = PotenzaTerminaliT + tRisc.PotenzaTerminali
+        End If
+
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Heating chain of an object from tRisc.Qh: any share covered by an air biomass generator,
+    ''' emission and regulation (each subsystem by its share of the served volume), distribution (runs
+    ''' in series), heating storage and primary circuit. Writes the FRisc record of the zone (bZona) or
+    ''' system and adds to gtImpianto the demand of a zone served by the common system.
+    ''' </summary>
+    Private Sub cFabbisognoTermicoRiscaldamento(ByVal xImp As Chilkat.Xml, ByRef gtImpianto() As Double, ByVal bZona As Boolean, ByVal guidZ As String, ByVal autonomo As Boolean)
+        Dim fR As FRisc
+        Dim rapp As RapportoFabbisogno
+        Dim st As STermici
+        If bZona Then
+            fR = DatiC.ZoneT(guidZ).FabbRisc
+            rapp = DatiC.ZoneT(guidZ).RappFabb
+            st = DatiC.ZoneT(guidZ).ScambiH
+        Else
+            fR = DatiC.IRisc
+            rapp = DatiC.IRappFabb
+            st = DatiC.ISTermiciH
+        End If
+
+        With tRisc
+            .Qh1 = New Double(11) {} : .Qhr = New Double(11) {}
+            .Qle = New Double(11) {} : .ne = New Double(11) {}
+            .QAuxE = New Double(11) {} : .QAuxElrh = New Double(11) {}
+            .QlRg = New Double(11) {} : .nrg = New Double(11) {}
+            .QlD = New Double(11) {} : .QlrhD = New Double(11) {} : .QAuxDlrh = New Double(11) {}
+            .Qls = New Double(11) {} : .Qlrhs = New Double(11) {}
+            .Qlpp = New Double(11) {} : .Qlrhpp = New Double(11) {}
+            .Qauxpp = New Double(11) {} : .Qauxrhpp = New Double(11) {}
+            .QlH = New Double(11) {} : .QgnOut = New Double(11) {}
+            .PotenzaTerminali = 0
+        End With
+
+        Dim oreH() As Double = oreRiscaldamento()
+        Dim oreW() As Double = oreAnno()
+        Dim Tint As Double = temperaturaInterna(xImp)
+        Dim QauxD() As Double = New Double(11) {}
+        Dim Fce() As Double = New Double(11) {}
+        Dim EtaD() As Single = New Single(11) {}
+        Dim EtaS() As Single = New Single(11) {}
+        Dim Qdout() As Double = New Double(11) {}
+        Dim Qcur() As Double = New Double(11) {}
+        Dim m As Integer
+
+        ' share of the need covered by an air biomass generator (heating only)
+        Dim xGen As Chilkat.Xml = XMLPointerToPath(xImp, "Riscaldamento_ACS|Generazione|Sottosistema")
+        Do Until xGen Is Nothing
+            If LoadNum(XMLValueFromPath(xGen, "Tipo|Codice")) = 3 AndAlso LoadNum(XMLValueFromPath(xGen, "Specifica_Tecnica_Calcolo|Codice")) = 1 AndAlso
+               LoadNum(XMLValueFromPath(xGen, "Utilizzo|Codice")) = 2 AndAlso XMLValueFromPath(xGen, "Dati_Generali|Fluido_Termovettore") = "Aria" Then
+                Dim qq As Double = LoadNum(XMLValueFromPath(xGen, "Generatore|Quota_Energia_Utile"))
+                If qq = 0 Then qq = 100
+                For m = 0 To 11
+                    tRisc.Qh1(m) = Math.Round(tRisc.Qh(m) * qq / 100, 0)
+                    tRisc.Qh(m) = tRisc.Qh(m) - tRisc.Qh1(m)
+                    st.Q1(m) = tRisc.Qh(m)
+                    st.QBiomassa(m) = tRisc.Qh1(m)
+                Next
+                Exit Do
+            End If
+            xGen = xGen.NextSibling
+        Loop
+
+        Dim xRisc As Chilkat.Xml = XMLPointerToPath(xImp, "Riscaldamento")
+
+        ' emission and regulation
+        Dim volTot As Double = 0
+        Dim nSub As Integer = 0
+        Dim xER As Chilkat.Xml = XMLPointerToPath(xRisc, "Emissione_Regolazione|Sottosistema")
+        Do Until xER Is Nothing
+            volTot += LoadNum(XMLValueFromPath(xER, "Volume"))
+            nSub += 1
+            xER = xER.NextSibling
+        Loop
+        xER = XMLPointerToPath(xRisc, "Emissione_Regolazione|Sottosistema")
+        Do Until xER Is Nothing
+            Dim quota As Double = If(volTot > 0, LoadNum(XMLValueFromPath(xER, "Volume")) / volTot, 1.0 / nSub)
+            Dim etaE As Double = LoadNum(XMLValueFromPath(xER, "Emissione|Rendimento_Emissione"))
+            Dim etaRg As Double = LoadNum(XMLValueFromPath(xER, "Regolazione|Rendimento_Regolazione"))
+            Dim Pte As Double = LoadNum(XMLValueFromPath(xER, "Potenza_Totale_Terminali"))
+            ' not typed: from the table, on the mean load of the subsystem [W/m³]
+            If etaE <= 0 Then
+                Dim vol As Double = LoadNum(XMLValueFromPath(xER, "Volume"))
+                Dim Qa As Double = 0, oreA As Double = 0
+                For m = 0 To 11
+                    Qa += fMax(0, tRisc.Qh(m)) * quota
+                    oreA += oreH(m)
+                Next
+                Dim carico As Double = 0
+                If LoadNum(XMLValueFromPath(xER, "Emissione|Carico_Termico|Origine_Dei_Dati|Codice")) = 1 Then
+                    If vol > 0 Then carico = Pte * 1000 / vol
+                ElseIf vol > 0 AndAlso oreA > 0 Then
+                    carico = Qa / (oreA * vol)
+                End If
+                etaE = rendimentoEmissioneProspetto(xER, carico)
+            End If
+            Dim regCalc As Boolean = (XMLValueFromPath(xER, "Regolazione|Rendimento_Regolazione") = "CALC")
+            Dim Fpe As Double = 0
+            If XMLValueFromPath(xER, "Emissione|Ausiliari|Ausiliari_Presenti") <> "False" Then
+                Fpe = LoadNum(XMLValueFromPath(xER, "Emissione|Ausiliari|Fabbisogni_Elettrici"))
+            End If
+            Dim sempreAcceso As Boolean = (LoadNum(XMLValueFromPath(xER, "Emissione|Ausiliari|Funzionamento_Elettroventilatore|Codice")) = 1)
+            tRisc.PotenzaTerminali += Pte
+            Dim Qi, le, fc As Double
+            For m = 0 To 11
+                Qi = fMax(0, tRisc.Qh(m)) * quota
+                le = 0
+                If etaE > 0 Then le = Math.Round(Qi * (1 - etaE) / etaE, 0)
+                tRisc.Qle(m) += le
+                If regCalc Then
+                    etaRg = CalcoloRendimentoRegolazione(CSng(LoadNum(XMLValueFromPath(xER, "Altezza_Locale"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Codice"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Tipo_Pannelli|Codice"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Regolazione|Tipo_Regolazione|Codice"))),
+                        CInt(LoadNum(XMLValueFromPath(xER, "Regolazione|Caratteristiche|Codice"))), tRisc.EtaGn(m), tRisc.gamma(m))
+                End If
+                If etaRg > 0 Then tRisc.QlRg(m) += Math.Round((Qi + le) * (1 - etaRg) / etaRg, 0)
+                If Fpe > 0 AndAlso oreH(m) > 0 AndAlso Qi > 0 Then
+                    fc = 1
+                    If Not sempreAcceso AndAlso Pte > 0 Then fc = fMin(1, Qi / (Pte * 1000 * oreH(m)))
+                    tRisc.QAuxE(m) += Math.Round(Fpe * fc * oreH(m), 0)
+                End If
+            Next
+            xER = xER.NextSibling
+        Loop
+
+        For m = 0 To 11
+            Dim Qh As Double = fMax(0, tRisc.Qh(m))
+            tRisc.ne(m) = 1
+            If Qh + tRisc.Qle(m) > 0 Then tRisc.ne(m) = Math.Round(Qh / (Qh + tRisc.Qle(m)), 4)
+            tRisc.nrg(m) = 1
+            If Qh + tRisc.Qle(m) + tRisc.QlRg(m) > 0 Then tRisc.nrg(m) = Math.Round((Qh + tRisc.Qle(m)) / (Qh + tRisc.Qle(m) + tRisc.QlRg(m)), 4)
+            ' terminal fan electricity goes to the heated space
+            tRisc.QAuxElrh(m) = tRisc.QAuxE(m)
+            If tRisc.PotenzaTerminali > 0 AndAlso oreH(m) > 0 Then Fce(m) = Math.Round(Qh / (tRisc.PotenzaTerminali * 1000 * oreH(m)), 4)
+            Qdout(m) = fMax(0, Qh + tRisc.Qle(m) + tRisc.QlRg(m) - tRisc.QAuxElrh(m))
+            Qcur(m) = Qdout(m)
+        Next
+
+        ' distribution: runs in series from the terminals towards generation
+        Dim xD As Chilkat.Xml = XMLPointerToPath(xRisc, "Distribuzione|Zona")
+        Do Until xD Is Nothing
+            Dim xRend As Chilkat.Xml = xD.FindChild("Rendimento_Distribuzione")
+            Dim Ql() As Double = New Double(11) {}
+            Dim Qrh() As Double = New Double(11) {}
+            Dim Qaux() As Double = New Double(11) {}
+            Dim eta As Double = 0
+            Select Case CInt(LoadNum(XMLValueFromPath(xRend, "Metodo_Di_Calcolo|Codice")))
+                Case 1
+                    eta = LoadNum(XMLValueFromPath(xRend, "Valori_Da_Prospetti|Riscaldamento|Valore"))
+                    Dim fcorr As Double = LoadNum(XMLValueFromPath(xRend, "Valori_Da_Prospetti|Riscaldamento|Fattore_Di_Correzione"))
+                    If eta > 0 AndAlso fcorr > 0 Then eta = 1 - (1 - eta) * fcorr
+                Case 2
+                    wPerditeTubazioni(xRend, Tint, Tint, tRisc.PotenzaTerminali * 1000, Qcur, oreH, oreH, Ql, Qrh)
+                Case 3
+                    eta = LoadNum(XMLValueFromPath(xRend, "Inserimento_Manuale|Riscaldamento"))
+            End Select
+            If eta > 0 Then
+                For m = 0 To 11
+                    Ql(m) = Math.Round(Qcur(m) * (1 - eta) / eta, 0)
+                Next
+            End If
+            wAusiliariPompa(XMLPointerToPath(xD, "Ausiliari_Distribuzione|Ad_Acqua"), Qcur, tRisc.PotenzaTerminali * 1000, oreH, Qaux)
+            For m = 0 To 11
+                tRisc.QlD(m) += Ql(m)
+                tRisc.QlrhD(m) += Qrh(m)
+                QauxD(m) += Qaux(m)
+                Dim auxRec As Double = Math.Round(Qaux(m) * kRecuperoAusiliariPompe, 0)
+                tRisc.QAuxDlrh(m) += auxRec
+                Qcur(m) = fMax(0, Qcur(m) + Ql(m) - Qrh(m) - auxRec)
+            Next
+            xD = xD.NextSibling
+        Loop
+        For m = 0 To 11
+            EtaD(m) = 1
+            If Qcur(m) > 0 Then EtaD(m) = CSng(Math.Round(Qdout(m) / Qcur(m), 4))
+        Next
+
+        ' heating storage and primary circuit
+        Dim xRA As Chilkat.Xml = XMLPointerToPath(xImp, "Riscaldamento_ACS")
+        wPerditeAccumulo(xRA, 2, rapp, oreW, oreH, tRisc.Qls, tRisc.Qlrhs)
+        For m = 0 To 11
+            EtaS(m) = 1
+            Dim Qin As Double = Qcur(m) + tRisc.Qls(m) - tRisc.Qlrhs(m)
+            If Qin > 0 Then EtaS(m) = CSng(Math.Round(Qcur(m) / Qin, 4))
+            Qcur(m) = fMax(0, Qin)
+        Next
+        wCircuitoPrimario(xRA, 2, rapp, Qcur, Tint, Tint, oreW, oreH, tRisc.Qlpp, tRisc.Qlrhpp, tRisc.Qauxpp, tRisc.Qauxrhpp)
+
+        ' gross need and demand on generation
+        For m = 0 To 11
+            tRisc.QlH(m) = tRisc.Qle(m) + tRisc.QlRg(m) - tRisc.QAuxElrh(m) +
+                           tRisc.QlD(m) - tRisc.QlrhD(m) - tRisc.QAuxDlrh(m) +
+                           tRisc.Qls(m) - tRisc.Qlrhs(m) +
+                           tRisc.Qlpp(m) - tRisc.Qlrhpp(m) - tRisc.Qauxrhpp(m)
+            tRisc.Qhr(m) = fMax(0, tRisc.Qh(m)) + tRisc.QlH(m)
+            tRisc.QgnOut(m) = Math.Round(fMax(0, tRisc.Qhr(m)), 0)
+        Next
+
+        With fR
+            .CaricoTermico = tRisc.PotenzaTerminali
+            .PotenzaTerminali = tRisc.PotenzaTerminali
+            .Qle = tRisc.Qle
+            .Ne = New Single(11) {}
+            .Nrg = tRisc.nrg
+            .QauxE = tRisc.QAuxE
+            .QauxElrh = tRisc.QAuxElrh
+            .Qlrg = tRisc.QlRg
+            .Qhr = tRisc.Qhr
+            .Fce = Fce
+            .Qdout = Qdout
+            .Qld = tRisc.QlD
+            .Qrhd = tRisc.QlrhD
+            .QauxD = QauxD
+            .QauxDlrh = tRisc.QAuxDlrh
+            .Qls = tRisc.Qls
+            .Qrhs = tRisc.Qlrhs
+            .Qlcp = tRisc.Qlpp
+            .Qlrhcp = tRisc.Qlrhpp
+            .Qauxdpp = tRisc.Qauxpp
+            .Qauxdlrhpp = tRisc.Qauxrhpp
+            .EtaD = EtaD
+            .EtaS = EtaS
+            .Qgnout = tRisc.QgnOut
+            .QhauxDistrTOT = 0
+            For m = 0 To 11
+                .Ne(m) = CSng(tRisc.ne(m))
+                .QhauxDistrTOT += QauxD(m)
+            Next
+            .AuxDTot = .QhauxDistrTOT
+        End With
+
+        If bZona AndAlso Not autonomo Then
+            For m = 0 To 11
+                gtImpianto(m) += tRisc.QgnOut(m)
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Emission efficiency of UNI/TS 11300-2:2014 for the saved terminal code (1-based, in the list
+    ''' common.cambiaArrayTipoTerminali gives for the room height) and the mean thermal load [W/m³]:
+    ''' columns below 4, 4 to 10 and above 10. Up to 4 m prospetto 17; above, prospetto 18, read
+    ''' at 6, 10 and 14 m and interpolated on the height. Radiators on an insulated outside wall
+    ''' gain 0.01 with a reflecting wall and lose 0.04 on an uninsulated one; embedded panels are
+    ''' multiplied by their correction. An unknown code gives 0.
+    ''' </summary>
+    Private Function rendimentoEmissioneProspetto(ByVal xER As Chilkat.Xml, ByVal carico As Double) As Double
+        Dim hLoc As Single = CSng(LoadNum(XMLValueFromPath(xER, "Altezza_Locale")))
+        Dim cod As Integer = CInt(LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Codice")))
+        Dim col As Integer = If(carico < 4, 0, If(carico <= 10, 1, 2))
+        Dim eta As Double
+        Dim pannelli As Boolean
+        If hLoc <= 4 Then
+            Dim p17(,) As Single = {{0.98, 0.97, 0.95}, {0.96, 0.95, 0.92}, {0.96, 0.95, 0.94},
+                                   {0.94, 0.93, 0.92}, {0.94, 0.92, 0.9}, {0.99, 0.98, 0.97},
+                                   {0.97, 0.95, 0.93}, {0.97, 0.95, 0.93}, {0.99, 0.98, 0.97}}
+            If cod < 1 OrElse cod > 9 Then Return 0
+            eta = p17(cod - 1, col)
+            pannelli = (cod >= 6 AndAlso cod <= 8)
+        Else
+            ' per load band: 6, 10 and 14 m
+            Dim p18(,) As Single = {{0.96, 0.94, 0.92, 0.95, 0.93, 0.91, 0.93, 0.91, 0.89},
+                                   {0.94, 0.92, 0.9, 0.93, 0.91, 0.89, 0.9, 0.88, 0.86},
+                                   {0.94, 0.92, 0.9, 0.93, 0.91, 0.89, 0.92, 0.9, 0.88},
+                                   {0.97, 0.96, 0.95, 0.95, 0.94, 0.93, 0.93, 0.92, 0.91},
+                                   {0.97, 0.96, 0.95, 0.95, 0.94, 0.93, 0.93, 0.92, 0.91},
+                                   {0.96, 0.95, 0.94, 0.94, 0.93, 0.92, 0.92, 0.91, 0.9},
+                                   {0.98, 0.97, 0.96, 0.96, 0.95, 0.94, 0.94, 0.93, 0.92},
+                                   {0.99, 0.98, 0.97, 0.97, 0.97, 0.96, 0.96, 0.96, 0.95},
+                                   {0.98, 0.97, 0.96, 0.96, 0.96, 0.95, 0.95, 0.95, 0.94},
+                                   {0.98, 0.97, 0.96, 0.96, 0.96, 0.95, 0.95, 0.95, 0.95},
+                                   {0.99, 0.98, 0.97, 0.97, 0.97, 0.96, 0.96, 0.96, 0.95}}
+            If cod < 1 OrElse cod > 11 Then Return 0
+            eta = InterpLineare({6, 10, 14}, {p18(cod - 1, col * 3), p18(cod - 1, col * 3 + 1), p18(cod - 1, col * 3 + 2)}, 2, hLoc)
+            pannelli = (cod >= 10)
+        End If
+        If cod = 1 Then
+            If LoadBool(XMLValueFromPath(xER, "Emissione|Terminali|Correzioni|Per_Parete_Riflettente")) Then eta += 0.01
+            If LoadBool(XMLValueFromPath(xER, "Emissione|Terminali|Correzioni|Per_Parete_Esterna_Non_Iso")) Then eta -= 0.04
+        End If
+        Dim fPannelli As Double = LoadNum(XMLValueFromPath(xER, "Emissione|Terminali|Correzioni|Correzione_Pannelli"))
+        If pannelli AndAlso fPannelli > 0 Then eta *= fPannelli
+        Return Math.Round(eta, 4)
+    End Function
+
+    ''' <summary>
+    ''' Looks up the regulation efficiency from the zone and the regulation and characteristics
+    ''' codes, all 1-based. The zone is 1 by default. It is 2 for panel terminals when TipoPannelli
+    ''' is 1, and 3 for other panel types. Panel terminals are codes 6 to 8 below 4 m and codes 10
+    ''' to 11 otherwise. Example: zone 2, TipoRegolazione 3, Caratteristiche 2 gives 0.99. A
+    ''' Caratteristiche outside 1 to 5 matches no case and returns 0. Types 1 and 2 take the
+    ''' month's utilisation factor EtaU and gains/losses ratio Gamma (UNI/TS 11300-2, prospetto 20).
+    ''' </summary>
+    Public Function CalcoloRendimentoRegolazione(HLoc As Single, TipoTerminali As Integer, TipoPannelli As Integer, TipoRegolazione As Integer, Caratteristiche As Integer, Optional EtaU As Single = 1.0, Optional Gamma As Single = 1.0) As Single
+        Dim RendReg As Single
+        Dim Rendim As Single
+        Dim iZona As Integer
+
+        If HLoc <= 4 Then
+            Select Case TipoTerminali
+                Case 6, 7, 8
+                    iZona = IIf(TipoPannelli = 1, 2, 3)
+                Case Else
+                    iZona = 1
+            End Select
+        Else
+            Select Case TipoTerminali
+                Case 10, 11
+                    iZona = IIf(TipoPannelli = 1, 2, 3)
+                Case Else
+                    iZona = 1
+            End Select
+        End If
+        ' iZona is always set to 1, 2 or 3 above, so this block always runs. Choose then picks the
+        ' first, second or third value.
+        If iZona <> 0 Then
+            ' Example: zone 1, type 2, EtaU 1 and Gamma 0.1 give 1.0 - 0.06 = 0.94; type 1 takes
+            ' 0.05 less. The page writes "CALC" for these types; the calculation passes each month's.
+            If TipoRegolazione <= 2 Then
+                Rendim = Choose(iZona, 1.0, 0.98, 0.94)
+                If TipoRegolazione = 1 Then
+                    Rendim = Rendim - 0.05
+                End If
+                Rendim = Rendim - 0.6 * EtaU * Gamma
+            Else
+                Select Case TipoRegolazione
+                    Case 3
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.94, 0.92, 0.88)
+                            Case 2
+                                Rendim = Choose(iZona, 0.995, 0.99, 0.97)
+                            Case 3
+                                Rendim = Choose(iZona, 0.99, 0.98, 0.96)
+                            Case 4
+                                Rendim = Choose(iZona, 0.98, 0.97, 0.95)
+                            Case 5
+                                Rendim = Choose(iZona, 0.95, 0.93, 0.89)
+                        End Select
+                    Case 4
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.97, 0.95, 0.93)
+                            Case 2
+                                Rendim = Choose(iZona, 0.995, 0.99, 0.97)
+                            Case 3
+                                Rendim = Choose(iZona, 0.99, 0.98, 0.96)
+                            Case 4
+                                Rendim = Choose(iZona, 0.98, 0.97, 0.95)
+                            Case 5
+                                Rendim = Choose(iZona, 0.97, 0.96, 0.94)
+                        End Select
+                    Case 5
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.93, 0.91, 0.87)
+                            Case 2
+                                Rendim = Choose(iZona, 0.99, 0.97, 0.93)
+                            Case 3
+                                Rendim = Choose(iZona, 0.98, 0.96, 0.92)
+                            Case 4
+                                Rendim = Choose(iZona, 0.97, 0.95, 0.91)
+                            Case 5
+                                Rendim = Choose(iZona, 0.94, 0.92, 0.88)
+                        End Select
+                    Case 6
+                        Select Case Caratteristiche
+                            Case 1
+                                Rendim = Choose(iZona, 0.96, 0.94, 0.92)
+                            Case 2
+                                Rendim = Choose(iZona, 0.995, 0.98, 0.96)
+                            Case 3
+                                Rendim = Choose(iZona, 0.98, 0.97, 0.95)
+                            Case 4
+                                Rendim = Choose(iZona, 0.97, 0.96, 0.94)
+                            Case 5
+                                Rendim = Choose(iZona, 0.96, 0.95, 0.93)
+                        End Select
+                End Select
+            End If
+
+            RendReg = Rendim
+
+        End If
+
+        Return RendReg
+
+    End Function
+
+#End Region
+
+#Region "Generazione"
+
+    ''' <summary>
+    ''' Generation subsystem of the real building (Impianto|Riscaldamento_ACS|Generazione) of each
+    ''' zone that has one ("Zona") or of the common system ("Impianto"): the generators cover in turn
+    ''' the heating demand (Qgnout plus ventilation air treatment) and the hot water demand, with
+    ''' mGeneratori.calcoloGruppoTermico. False stops the calculation.
+    ''' </summary>
+    Public Function mainCalcoloGruppoTermico(ByRef pImpianto As Chilkat.Xml, ByVal pOggetto As String) As Boolean
+        Dim iz As Chilkat.Xml
+        Dim generazione As Chilkat.Xml
+        Dim guidZ As String
+
+        If pImpianto Is Nothing Then
+            cNuovoMessaggio(0, "Edificio non definito: sottosistema di generazione non calcolabile. L'elaborazione viene interrotta.")
+            Return False
+        End If
+        If pOggetto = "Zona" Then
+            iz = XMLPointerToPath(pImpianto, "Zone|Zona")
+        Else
+            iz = pImpianto
+        End If
+
+        Do Until iz Is Nothing
+            generazione = XMLPointerToPath(iz, "Impianto|Riscaldamento_ACS|Generazione")
+            If generazione IsNot Nothing AndAlso generazione.NumChildren > 0 Then
+                Dim fR As FRisc
+                Dim fW As FAcs
+                Dim ventilazione As Boolean
+                If pOggetto = "Zona" Then
+                    guidZ = iz.GetAttrValue("guid")
+                    fR = DatiC.ZoneT(guidZ).FabbRisc
+                    fW = DatiC.ZoneT(guidZ).FabbACS
+                    ventilazione = fR.ImpiantoAutonomoV
+                Else
+                    guidZ = ""
+                    fR = DatiC.IRisc
+                    fW = DatiC.IACS
+                    ventilazione = True
+                End If
+
+                Dim QgnoutRisc() As Double = New Double(11) {}
+                Dim QgnoutACS() As Double = New Double(11) {}
+                Dim QAuxH() As Double = New Double(11) {}
+                Dim QAuxW() As Double = New Double(11) {}
+                For m As Integer = 0 To 11
+                    QgnoutRisc(m) = fR.Qgnout(m)
+                    If ventilazione AndAlso fR.Qve_vmc IsNot Nothing Then QgnoutRisc(m) += fR.Qve_vmc(m)
+                    QgnoutACS(m) = fW.Qgnout(m)
+                Next
+
+                If Not calcoloGruppoTermico(QgnoutRisc, QgnoutACS, generazione, QAuxH, QAuxW, pOggetto, XMLPointerToPath(iz, "Impianto|Riscaldamento"), guidZ) Then
+                    Dim nome As String = iz.GetChildContent("Descrizione")
+                    If nome = "" Then nome = iz.GetAttrValue("id")
+                    cNuovoMessaggio(0, "Errore nel calcolo del sottosistema di generazione di '" & nome & "'. L'elaborazione viene interrotta.")
+                    Return False
+                End If
+                fR.gt.PotenzaNominale = fW.gt.PotenzaNominale
+            End If
+            If pOggetto <> "Zona" Then Exit Do
+            iz = iz.NextSibling
+        Loop
+
+        Return True
+    End Function
 
 #End Region
 
