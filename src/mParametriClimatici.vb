@@ -1106,6 +1106,24 @@ Module mParametriClimatici
         Dim dpr412_MeseAccenzione As String
         Dim dpr412_MeseSpegnimento As String
 
+        periodoDPR412(ZonaClimatica, dpr412_MeseAccenzione, dpr412_MeseSpegnimento)
+
+        Dim xChild As Xml
+        xChild = xmlParametriClimatici.NewChild("Durata_DPR412", "")
+        xChild.AddAttribute("accensione", dpr412_MeseAccenzione)
+        xChild.AddAttribute("spegnimento", dpr412_MeseSpegnimento)
+        DClimatici.accensione = dpr412_MeseAccenzione
+        DClimatici.spegnimento = dpr412_MeseSpegnimento
+
+        calcoloDurataRiscaldamento = True
+
+    End Function
+
+    ''' <summary>
+    ''' DPR 412/93 heating on and off dates ("dd/mm") of the climate zone; an unlisted zone leaves
+    ''' them unset.
+    ''' </summary>
+    Friend Sub periodoDPR412(ByVal ZonaClimatica As String, ByRef dpr412_MeseAccenzione As String, ByRef dpr412_MeseSpegnimento As String)
         ' Option Compare Text makes this match case-insensitive. An unlisted zone writes empty
         ' dates.
         Select Case ZonaClimatica
@@ -1128,17 +1146,7 @@ Module mParametriClimatici
                 dpr412_MeseAccenzione = "05/10"
                 dpr412_MeseSpegnimento = "22/04"
         End Select
-
-        Dim xChild As Xml
-        xChild = xmlParametriClimatici.NewChild("Durata_DPR412", "")
-        xChild.AddAttribute("accensione", dpr412_MeseAccenzione)
-        xChild.AddAttribute("spegnimento", dpr412_MeseSpegnimento)
-        DClimatici.accensione = dpr412_MeseAccenzione
-        DClimatici.spegnimento = dpr412_MeseSpegnimento
-
-        calcoloDurataRiscaldamento = True
-
-    End Function
+    End Sub
 
     Public Sub getProspettoDatiClimatici(ByRef xmlFile As Xml, ByVal nomeprospetto As String)
 
