@@ -283,20 +283,7 @@ Public Class ucGeneratoreAnalitico
             c.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
         Next
 
-        Dim txtControllo As String = Trim(txtDescrizione.Text)
-        If txtControllo = "" Then
-            ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")
-            txtDescrizione.Background = Brushes.Salmon
-            bErrori = True
-        End If
-        If oldDesc <> txtDescrizione.Text Then
-            If xml_check_descrizioneGenerazione(txtControllo, xmlGenera.GetAttrValue("guid")) = False Then
-                ucMsg.NuovoMessaggio(0, "Inserire una Descrizione univoca!")
-                txtDescrizione.Background = Brushes.Salmon
-                bErrori = True
-            End If
-        End If
-
+        If DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then bErrori = True
         If ComboVuota(cboUtilizzo, "Indicare il Servizio!") Then bErrori = True
         If ComboVuota(cboVettoreEnergetico, "Indicare il Vettore energetico!") Then bErrori = True
         If ComboVuota(cboTipoSottosistema, "Indicare il Sottosistema di generazione edificio di riferimento!") Then bErrori = True
@@ -347,14 +334,35 @@ Public Class ucGeneratoreAnalitico
     End Function
 
     ''' <summary>
-    ''' Marks an empty combo and reports it.
+    ''' Marks an empty combo and reports it; the generator editors share it.
     ''' </summary>
-    Private Function ComboVuota(cbo As ComboBox, messaggio As String) As Boolean
+    Friend Shared Function ComboVuota(cbo As ComboBox, messaggio As String) As Boolean
         If cbo.SelectedIndex > -1 Then Return False
         ucMsg.NuovoMessaggio(0, messaggio)
         cbo.BorderBrush = Brushes.Salmon
         cbo.BorderThickness = New Thickness(4)
         Return True
+    End Function
+
+    ''' <summary>
+    ''' Marks an empty description, or a changed one another generator has, and reports it.
+    ''' </summary>
+    Friend Shared Function DescrizioneNonValida(txt As TextBox, oldDesc As String, xmlGenera As Xml) As Boolean
+        Dim isError As Boolean = False
+        Dim strDescrizione As String = Trim(txt.Text)
+        If strDescrizione = "" Then
+            ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")
+            txt.Background = Brushes.Salmon
+            isError = True
+        End If
+        If oldDesc <> txt.Text Then
+            If xml_check_descrizioneGenerazione(strDescrizione, xmlGenera.GetAttrValue("guid")) = False Then
+                ucMsg.NuovoMessaggio(0, "Inserire una Descrizione univoca!")
+                txt.Background = Brushes.Salmon
+                isError = True
+            End If
+        End If
+        Return isError
     End Function
 
     Private Sub SalvaXMLAnalitico(xNodeG As Xml)

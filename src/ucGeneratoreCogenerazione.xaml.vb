@@ -124,23 +124,11 @@ Public Class ucGeneratoreCogenerazione
             c.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
         Next
 
-        Dim strDescrizione As String = Trim(txtDescrizione.Text)
-        If strDescrizione = "" Then
-            ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")
-            txtDescrizione.Background = Brushes.Salmon
-            isError = True
-        End If
-        If oldDesc <> txtDescrizione.Text Then
-            If xml_check_descrizioneGenerazione(strDescrizione, xmlGenera.GetAttrValue("guid")) = False Then
-                ucMsg.NuovoMessaggio(0, "Inserire una Descrizione univoca!")
-                txtDescrizione.Background = Brushes.Salmon
-                isError = True
-            End If
-        End If
-        If ComboVuota(cboUtilizzo, "Indicare il Servizio!") Then isError = True
-        If ComboVuota(cboVettoreEnergetico, "Indicare il Vettore energetico!") Then isError = True
-        If ComboVuota(cboMetodoCalcolo, "Indicare il Metodo di calcolo!") Then isError = True
-        If ComboVuota(cboTipologiaMotore, "Indicare la Tipologia del motore primo!") Then isError = True
+        If ucGeneratoreAnalitico.DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then isError = True
+        If ucGeneratoreAnalitico.ComboVuota(cboUtilizzo, "Indicare il Servizio!") Then isError = True
+        If ucGeneratoreAnalitico.ComboVuota(cboVettoreEnergetico, "Indicare il Vettore energetico!") Then isError = True
+        If ucGeneratoreAnalitico.ComboVuota(cboMetodoCalcolo, "Indicare il Metodo di calcolo!") Then isError = True
+        If ucGeneratoreAnalitico.ComboVuota(cboTipologiaMotore, "Indicare la Tipologia del motore primo!") Then isError = True
         If ValoreNonValido(txtPotenzaTermica, 0, 99999, "Inserire un valore valido per la Potenza termica nominale!") Then isError = True
         If ValoreNonValido(txtPotenzaElettrica, 0, 99999, "Inserire un valore valido per la Potenza elettrica nominale!") Then isError = True
         If ValoreNonValido(txtRendTermico, 0, 1, "Inserire un valore valido per il Rendimento termico nominale!") Then isError = True
@@ -154,17 +142,6 @@ Public Class ucGeneratoreCogenerazione
             If ValoreNonValido(txtVolumeAccumulo, 0, 99999, "Inserire un valore valido per il Volume dell'accumulo!") Then isError = True
         End If
         Return isError
-    End Function
-
-    ''' <summary>
-    ''' Marks an empty combo and reports it.
-    ''' </summary>
-    Private Function ComboVuota(cbo As ComboBox, messaggio As String) As Boolean
-        If cbo.SelectedIndex > -1 Then Return False
-        ucMsg.NuovoMessaggio(0, messaggio)
-        cbo.BorderBrush = Brushes.Salmon
-        cbo.BorderThickness = New Thickness(4)
-        Return True
     End Function
 
     ''' <summary>

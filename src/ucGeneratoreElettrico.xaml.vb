@@ -93,31 +93,9 @@ Public Class ucGeneratoreElettrico
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
 
-        Dim strDescrizione As String = Trim(txtDescrizione.Text)
-        If strDescrizione = "" Then
-            ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")
-            txtDescrizione.Background = Brushes.Salmon
-            isError = True
-        End If
-        If oldDesc <> txtDescrizione.Text Then
-            If xml_check_descrizioneGenerazione(strDescrizione, xmlGenera.GetAttrValue("guid")) = False Then
-                ucMsg.NuovoMessaggio(0, "Inserire una Descrizione univoca!")
-                txtDescrizione.Background = Brushes.Salmon
-                isError = True
-            End If
-        End If
-        If cboUtilizzo.SelectedIndex = -1 Then
-            ucMsg.NuovoMessaggio(0, "Indicare il Servizio!")
-            cboUtilizzo.BorderBrush = Brushes.Salmon
-            cboUtilizzo.BorderThickness = New Thickness(4)
-            isError = True
-        End If
-        If cboVettoreEnergetico.SelectedIndex = -1 Then
-            ucMsg.NuovoMessaggio(0, "Indicare il Vettore energetico!")
-            cboVettoreEnergetico.BorderBrush = Brushes.Salmon
-            cboVettoreEnergetico.BorderThickness = New Thickness(4)
-            isError = True
-        End If
+        If ucGeneratoreAnalitico.DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then isError = True
+        If ucGeneratoreAnalitico.ComboVuota(cboUtilizzo, "Indicare il Servizio!") Then isError = True
+        If ucGeneratoreAnalitico.ComboVuota(cboVettoreEnergetico, "Indicare il Vettore energetico!") Then isError = True
         If LoadNum(txtPotenzaTermicaNominale.Text) < 0 Or LoadNum(txtPotenzaTermicaNominale.Text) > 9999 Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la Potenza termica nominale (0=auto)!")
             txtPotenzaTermicaNominale.Background = Brushes.Salmon

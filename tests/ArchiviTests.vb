@@ -4,13 +4,6 @@ Imports IXDEZA
 ''' <summary>Archives, options and the licence check, through the program's own functions on data made here.</summary>
 Public Class ArchiviTests
 
-    ''' <summary>A new empty folder, ending with a separator as the program's path globals do.</summary>
-    Private Shared Function CartellaTemp() As String
-        Dim d As String = Path.Combine(Path.GetTempPath(), "ixdeza-archivi-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(d)
-        Return d & Path.DirectorySeparatorChar
-    End Function
-
     <Fact>
     Public Sub MaterialeUtenteAggiuntoSalvatoERiletto()
         ' The user archive as shipped (empty), one material added and saved compressed, as the archive

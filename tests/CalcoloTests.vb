@@ -31,12 +31,12 @@ Public Class CalcoloTests
 
         Assert.True(CBool(Privata("mDML90", "CalcoloAsol", edificio, False)))
 
-        ' opaco (UNI/TS 11300-1): Asol = α·Rse·U·A = 0.6·0.04·0.3·10 = 0.072 m²
+        ' opaque (UNI/TS 11300-1): Asol = α·Rse·U·A = 0.6·0.04·0.3·10 = 0.072 m²
         Dim opaco = edificio.FindChild("Zone|Zona|Ambienti|Ambiente|Elementi|Esterno|Elemento")
         Assert.Equal(0.072, mGlobalFunctions.LoadNum(opaco.FindChild("Invernale|Asol").Content), 5)
-        ' finestra: Asol = Fsh,gl·ggl·(1 - FF)·Aw; ggl = Fw·ggl,n (Fw vetro doppio a sud), FF = 1 - 1.6/2 = 0.2,
-        ' Fsh,gl = ((1 - fsh,with)·ggl + fsh,with·ggl+sh)/ggl con ggl+sh = 0.5·ggl: (1 - fsh,with) + 0.5·fsh,with
-        ' gennaio: Fw 0.978, fsh,with 0.81 -> 0.595·0.65526·0.8·2 = 0.62381; luglio: Fw 0.766, fsh,with 0.62 -> 0.69·0.51322·1.6 = 0.56659
+        ' window: Asol = Fsh,gl·ggl·(1 - FF)·Aw; ggl = Fw·ggl,n (Fw of double glazing facing south), FF = 1 - 1.6/2 = 0.2,
+        ' Fsh,gl = ((1 - fsh,with)·ggl + fsh,with·ggl+sh)/ggl with ggl+sh = 0.5·ggl: (1 - fsh,with) + 0.5·fsh,with
+        ' January: Fw 0.978, fsh,with 0.81 -> 0.595·0.65526·0.8·2 = 0.62381; July: Fw 0.766, fsh,with 0.62 -> 0.69·0.51322·1.6 = 0.56659
         Dim vetro = opaco.NextSibling
         Assert.Equal(0.2, mGlobalFunctions.LoadNum(vetro.FindChild("Ff").Content), 6)
         Assert.Equal(0.62381, mGlobalFunctions.LoadNum(vetro.FindChild("Invernale|Asol").GetAttrValue("gen")), 5)
@@ -46,7 +46,7 @@ Public Class CalcoloTests
     <Fact>
     Public Sub FattoreUtilizzazioneApporti_PerRapportoApportiDispersioni()
         Dim z As New mDatiCalcolo
-        ' gennaio γ = Qgn/Qht = 500/1000 con τ = 30 h; febbraio γ = 1; marzo apporti negativi (γ = -0.5)
+        ' January γ = Qgn/Qht = 500/1000 with τ = 30 h; February γ = 1; March negative gains (γ = -0.5)
         z.Qd(0) = 800 : z.Qve(0) = 200 : z.Qint(0) = 300 : z.QsolTR(0) = 200 : z.Tau(0) = 30
         z.Qd(1) = 1000 : z.Qint(1) = 1000 : z.Tau(1) = 30
         z.Qd(2) = 1000 : z.Qint(2) = -500 : z.Tau(2) = 30
@@ -67,17 +67,17 @@ Public Class CalcoloTests
             mCalcolo.DClimaticiH.Tmae(m) = Te(m)
             Dim Ht = 100 * 0.0864 * mFunctionCalc1.GGMese(m)   ' H·t [MJ/K]
             z.Htradj(m) = 100
-            z.Qd(m) = Ht * (20 - Te(m))   ' dispersioni con θi = 20 °C
-            z.Qint(m) = Ht * 2            ' apporti interni pari a 2 K di salto
+            z.Qd(m) = Ht * (20 - Te(m))   ' losses at θi = 20 °C
+            z.Qint(m) = Ht * 2            ' internal gains worth 2 K
             z.EtaGn(m) = 1
         Next
         mCalcolo.cLimitiFunzionamentoZona(z)
-        ' UNI/TS 11300-1 10.1: θlim = θi - ηgn·Qgn/(H·t) = 20 - 2 = 18 °C; riscaldamento nei giorni con θe < θlim,
-        ' θe giornaliera interpolata linearmente tra i valori del 15 di ogni mese.
-        ' primavera, 15/4 (14) -> 15/5 (22), 30 giorni: 14 + 8·k/30 < 18 per k <= 14 -> ultimo giorno il 29/4
-        ' autunno, 15/9 (22) -> 15/10 (14), 30 giorni: 22 - 8·k/30 < 18 per k >= 16 -> primo giorno l'1/10
+        ' UNI/TS 11300-1 10.1: θlim = θi - ηgn·Qgn/(H·t) = 20 - 2 = 18 °C; heating on the days with θe < θlim,
+        ' daily θe interpolated linearly between the values of the 15th of each month.
+        ' spring, 15/4 (14) -> 15/5 (22), 30 days: 14 + 8·k/30 < 18 for k <= 14 -> last day 29/4
+        ' autumn, 15/9 (22) -> 15/10 (14), 30 days: 22 - 8·k/30 < 18 for k >= 16 -> first day 1/10
         Assert.Equal({29, 4, 1, 10}, {z.ds.gOff, z.ds.mOff, z.ds.gOn, z.ds.mOn})
-        ' 1/1 - 29/4: 119 giorni; 1/10 - 31/12: 92 giorni
+        ' 1/1 - 29/4: 119 days; 1/10 - 31/12: 92 days
         Assert.Equal(211, z.ds.ng)
     End Sub
 
@@ -99,12 +99,12 @@ Public Class CalcoloTests
         Dim g = mCalcolo.DatiC.IRisc.gt.Gen("g1")
         ' UNI/TS 11300-2: Qgn,l = Qgn,out·(1 - ηgn)/ηgn = 900000·0.1/0.9 = 100000 Wh; Qgn,in = 1000000 Wh
         Assert.Equal({100000.0, 1000000.0}, {g.GenGen.Qgnlt(0), g.Qgnin(0)})
-        ' DM 26/06/2015: QP,nren = Qdel·fP,nren (gas naturale 1.05) = 1050000 Wh, QP,ren = 0;
-        ' CO2 = 0.1969 kg/kWh·1000 kWh = 196.9 kg; consumo 1000000/9450 Wh/Sm³ = 105.820 Sm³
+        ' DM 26/06/2015: QP,nren = Qdel·fP,nren (natural gas 1.05) = 1050000 Wh, QP,ren = 0;
+        ' CO2 = 0.1969 kg/kWh·1000 kWh = 196.9 kg; use 1000000/9450 Wh/Sm³ = 105.820 Sm³
         Assert.Equal({1050000.0, 0.0, 1050000.0}, {g.QPdel(0), g.QPren(0), g.QPtot(0)})
         Assert.Equal(196.9, g.CO2emdel(0), 5)
         Assert.Equal(105.82, g.Combustibile_Consumo(0), 3)
-        ' la richiesta coperta viene tolta a quella lasciata ai generatori successivi
+        ' the covered demand is taken off what is left to the next generators
         Assert.Equal(0.0, QH(0))
     End Sub
 
@@ -113,13 +113,13 @@ Public Class CalcoloTests
         mFunctionXml.xmlTabelle_DM_RequisitiMinimi.LoadXmlFile(TabelleDir() & "DM_Requisiti_minimi.xml")
         Dim progetto = mFunctionXml.xmlProgetto
         Try
-            ' nuova costruzione, residenziale, S/V 0.8, zona E: H'T = 180/400 = 0.45 < 0.50;
-            ' Asol,est/Asup,utile = (7 + 5)/400 = 0.030 <= 0.030 (DM 26/06/2015 App. A tab. 10 e 11)
+            ' new building, residential, S/V 0.8, zone E: H'T = 180/400 = 0.45 < 0.50;
+            ' Asol,est/Asup,utile = (7 + 5)/400 = 0.030 <= 0.030 (DM 26/06/2015 App. A tab. 10 and 11)
             Dim v = Verifiche(1, 0.8, 180, 0)
             Assert.Equal({"0.45", "0.5", "Positiva"}, Esito(v, "VerificaH1T"))
             Assert.Equal({"0.03", "0.03", "Positiva"}, Esito(v, "Verifica_ASolEst"))
-            ' riqualificazione (codice 2): limite per sola zona climatica 0.65; H'T = 280/400 = 0.70 non è inferiore;
-            ' terziario (destinazione 3): limite 0.040
+            ' renovation (code 2): limit by climate zone only 0.65; H'T = 280/400 = 0.70 is not below;
+            ' tertiary (use 3): limit 0.040
             v = Verifiche(2, 0.8, 280, 3)
             Assert.Equal({"0.7", "0.65", "Negativa"}, Esito(v, "VerificaH1T"))
             Assert.Equal({"0.03", "0.04", "Positiva"}, Esito(v, "Verifica_ASolEst"))

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports System.Xml
 
 ''' <summary>
@@ -61,41 +60,29 @@ Public Class CertificatiTests
 <codiceEdificioScolastico /><tipologiaEdilizia>2</tipologiaEdilizia><tipologiaCostruttiva>3</tipologiaCostruttiva></datiExtra>
 </ape2015><Dati_Aggiuntivi><Destinazione_Uso>E.1 (1) - abitazioni</Destinazione_Uso><Combinato>False</Combinato></Dati_Aggiuntivi></APE_Stampa>"
 
-    Private ReadOnly tmp As String = Path.Combine(Path.GetTempPath(), "certificati-test") & Path.DirectorySeparatorChar
+    Private ReadOnly tmp As String = CartellaTemp()
 
     Public Sub New()
         common.separatoreDecimale = "."
         common.separatoreMigliaia = ","
-        Directory.CreateDirectory(tmp)
         ' get_zipped_xsl reads tablesPath & "xmlestesoV12_00\main.xsl": on Linux that is one file name.
         File.Copy(Path.Combine(TabelleDir(), "xmlestesoV12_00", "main.xsl"), tmp & "xmlestesoV12_00\main.xsl", True)
         common.tablesPath = tmp
-        mFunctionXml.xmlPrj = Carica("<MasterClima><Progetto><Dati_Generali><Tipologia_Edilizia>2</Tipologia_Edilizia>" &
+        mFunctionXml.xmlPrj = Nodo("<MasterClima><Progetto><Dati_Generali><Tipologia_Edilizia>2</Tipologia_Edilizia>" &
             "<Tipologia_Costruttiva>3</Tipologia_Costruttiva></Dati_Generali></Progetto></MasterClima>")
         ' Building results as CreaXmlEP writes them (EP|Edificio, one service per element).
-        mFunctionXml.xmlResP = Carica("<Output><Calcolo_11300><Edifici><Edificio><EP><Edificio guid=""ed-1"" id="""">" &
+        mFunctionXml.xmlResP = Nodo("<Output><Calcolo_11300><Edifici><Edificio><EP><Edificio guid=""ed-1"" id="""">" &
             "<Volume_Lordo>350</Volume_Lordo><Destinazione_Uso><Codice>1</Codice></Destinazione_Uso>" &
             "<Riscaldamento><Incluso>True</Incluso><EP>80.5</EP><EPren>3</EPren><EPtot>83.5</EPtot></Riscaldamento>" &
             "<Acqua_Calda_Sanitaria><Incluso>True</Incluso><EP>20.25</EP><EPren>2</EPren><EPtot>22.25</EPtot></Acqua_Calda_Sanitaria>" &
             "</Edificio></EP></Edificio></Edifici></Calcolo_11300></Output>")
-        mFunctionXml.xmlResPEr = Carica("<Output />")
+        mFunctionXml.xmlResPEr = Nodo("<Output />")
     End Sub
-
-    Private Shared Function Carica(testo As String) As Chilkat.Xml
-        Dim x As New Chilkat.Xml
-        Assert.True(x.LoadXml(testo))
-        Return x
-    End Function
 
     ''' <summary>The ape2015 copy salvaXMLRegionale starts from.</summary>
     Private Shared Function Certificato() As Chilkat.Xml
-        Return Carica(Carica(APE).FindChild("ape2015").GetXml())
+        Return Nodo(Nodo(APE).FindChild("ape2015").GetXml())
     End Function
-
-    Private Shared Sub Chiama(nome As String, ParamArray args() As Object)
-        Dim m = GetType(common).Assembly.GetType("IXDEZA.mXMLRegionale").GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Static)
-        m.Invoke(Nothing, args)
-    End Sub
 
     ''' <summary>validateFull's check: the tree saved, loaded without resolver, validated against xml\nome_schema by
     ''' the program's XmlValidationErrorBuilder; Nothing means valid.</summary>
@@ -112,7 +99,7 @@ Public Class CertificatiTests
     <Fact>
     Public Sub Sicilia_DocumentoEstesoValidoSchemaCompleto()
         Dim x = Certificato()
-        Chiama("applicaFiltroRegionale", x, 19, 0)
+        Privata("mXMLRegionale", "applicaFiltroRegionale", x, 19, 0)
         Assert.Equal("codiceISTATRegione", x.FindChild("datiAttestato").FirstChild().Tag)
         Assert.Equal("19", x.FindChild("datiAttestato|codiceISTATRegione").Content)
         Assert.Equal("0", x.FindChild("datiAttestato|codiceIdentificativo").Content)
@@ -121,14 +108,14 @@ Public Class CertificatiTests
         Dim doc As New Chilkat.Xml
         doc.Tag = "documento"
         doc.InsertChildTreeAfter(0, x)
-        Chiama("appendDatiCalcoloV12", doc, "")
+        Privata("mXMLRegionale", "appendDatiCalcoloV12", doc, "")
         Assert.Null(Errori("APEx2015_[completo]_(v5).xml", doc))
     End Sub
 
     <Fact>
     Public Sub Piemonte_DocumentoConDatiCalcoloValidoSchemaSipee()
         Dim x = Certificato()
-        Chiama("applicaFiltroRegionale", x, 1, 0)
+        Privata("mXMLRegionale", "applicaFiltroRegionale", x, 1, 0)
         ' Piemonte's totals are the sums over the services of datiImpianti: epnren 80.5 + 20.25, epren 3 + 2.
         Assert.Equal("100.75", x.FindChild("prestazioneImpianti|epglnren").Content)
         Assert.Equal("5", x.FindChild("prestazioneImpianti|epglren").Content)
@@ -138,7 +125,7 @@ Public Class CertificatiTests
         doc.Encoding = "UTF-8"
         doc.AddAttribute("xmlns", "http://www.csi.it/sicee/siceeweb/xml/xmlapecompleto2015/data")
         doc.InsertChildTreeAfter(0, x)
-        Chiama("appendDatiCalcoloV12", doc, "")
+        Privata("mXMLRegionale", "appendDatiCalcoloV12", doc, "")
         Assert.Equal("45.07", doc.FindChild("datiCalcolo|datiGenerali|latitudineGIS").Content)
         Assert.Equal("80.5", doc.FindChild("datiCalcolo|servizi|servizio|epnren").Content)
         Assert.Null(Errori("APE2015completo-schema-v5.0.0.xsd", doc))
@@ -147,7 +134,7 @@ Public Class CertificatiTests
     <Fact>
     Public Sub Marche_CertificatoSenzaElementoObbligatorio_Respinto()
         Dim x = Certificato()
-        Chiama("applicaFiltroRegionale", x, 11, 0)
+        Privata("mXMLRegionale", "applicaFiltroRegionale", x, 11, 0)
         Assert.NotNull(x.FindChild("prestazioneImpianti|gasolio"))
         Assert.Null(Errori("APEx2015_v12.xsd", x))
         x.FindChild("datiFabbricato|rapportoSV").RemoveFromTree()
@@ -161,11 +148,11 @@ Public Class CertificatiTests
         Dim lookups As New Chilkat.Xml
         Assert.True(lookups.LoadXmlFile(Path.Combine(SrcDir(), "xml", "SaCeLookups.xml")))
         ' A gas boiler (carrier class 1) of a heating system, as saceEsportaXML passes each Sottosistema.
-        Dim caldaia = Carica("<Sottosistema><Combustibile_id192>1</Combustibile_id192>" &
+        Dim caldaia = Nodo("<Sottosistema><Combustibile_id192>1</Combustibile_id192>" &
             "<Q1gnout m1=""9000"" m2=""9000"" /><Qgnin m1=""10000"" m2=""10000"" /></Sottosistema>")
         Dim fonti As New Chilkat.Xml
         Dim args() As Object = {"1", caldaia, 0, lookups, fonti, 0.0, 0.0, 1.0}
-        Chiama("saceAddFonteEnergeticaUtilizzata", args)
+        Privata("mXMLRegionale", "saceAddFonteEnergeticaUtilizzata", args)
         ' One source entry: heating gas (id 1 + 2 = 3) with its input 20000 Wh / 1000 and the factors of SaCeLookups.
         Assert.Equal(18.0, CDbl(args(5)))
         Assert.Equal(1, fonti.NumChildren)
@@ -179,9 +166,9 @@ Public Class CertificatiTests
         ' a certificate of an element no longer in the project is dropped.
         Dim pro = common.regularPROVersion
         common.regularPROVersion = True
-        mFunctionXml.xmlProgetto = Carica("<Progetto><Edifici><Edificio guid=""e1""><Zone><Zona guid=""z1""><Dati_Generali>" &
+        mFunctionXml.xmlProgetto = Nodo("<Progetto><Edifici><Edificio guid=""e1""><Zone><Zona guid=""z1""><Dati_Generali>" &
             "<Classificazione>True</Classificazione></Dati_Generali></Zona></Zone></Edificio></Edifici></Progetto>")
-        mFunctionXml.xmlAQEStampa = Carica("<Elaborati><AQE_Stampa guid=""z1""><aqe2015 /></AQE_Stampa>" &
+        mFunctionXml.xmlAQEStampa = Nodo("<Elaborati><AQE_Stampa guid=""z1""><aqe2015 /></AQE_Stampa>" &
             "<AQE_Stampa guid=""vecchio""><aqe2015 /></AQE_Stampa><AQE_Stampa guid=""e1""><aqe2015 /></AQE_Stampa></Elaborati>")
         mFunctionXml.RiordinaXmlAQE()
         common.regularPROVersion = pro

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 Imports IXDEZA
 
 ''' <summary>
@@ -8,17 +7,6 @@ Imports IXDEZA
 ''' Save and Open that don't: scriviFile's archive and the conversion of older projects.
 ''' </summary>
 Public Class ProgettoTests
-
-    ''' <summary>Calls a Private Sub/Function of one of the program's modules.</summary>
-    Private Shared Function Privato(modulo As Type, nome As String, ParamArray args() As Object) As Object
-        Return modulo.GetMethod(nome, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
-    End Function
-
-    Private Shared Function Cartella() As String
-        Dim d = Path.Combine(Path.GetTempPath(), "ixdeza-prj-" & Guid.NewGuid().ToString("N")) & "/"
-        Directory.CreateDirectory(d)
-        Return d
-    End Function
 
     Private Shared Function Doc(tag As String, figlio As String, testo As String) As Chilkat.Xml
         Dim x As New Chilkat.Xml
@@ -30,7 +18,7 @@ Public Class ProgettoTests
     ''' <summary>Save writes the eight entries Open extracts, each holding the document it came from.</summary>
     <Fact>
     Public Sub Salva_ScriveLeVociCheApriRilegge()
-        Dim d = Cartella()
+        Dim d = CartellaTemp()
         common.version = "3.4.0.10"
         Dim prj = Doc("MasterClima", "Progetto", "")
         prj.FindChild("Progetto").NewChild("Dati_Generali", "").NewChild("Nome", "Villetta però")
@@ -43,7 +31,7 @@ Public Class ProgettoTests
         mFunctionXml.xmlAPEStampa = Doc("Elaborati", "APE", "A4")
         mFunctionXml.xmlAQEStampa = Doc("Elaborati", "AQE", "B")
         mFunctionXml.xmlAPEConvStampa = Doc("Elaborati", "APE", "conv")
-        Privato(GetType(common), "scriviFile", d & "casa.mcfx")
+        Privata("common", "scriviFile", d & "casa.mcfx")
 
         ' Read back as LoadDocument does: the archive opened with its password, all entries extracted.
         Using z As New Ionic.Zip.ZipFile(d & "casa.mcfx")
@@ -67,9 +55,9 @@ Public Class ProgettoTests
     ''' <summary>A project saved with the .xml extension is the plain project XML.</summary>
     <Fact>
     Public Sub Salva_InXml_ScriveIlProgettoInChiaro()
-        Dim d = Cartella()
+        Dim d = CartellaTemp()
         mFunctionXml.xmlPrj = Doc("MasterClima", "Progetto", "")
-        Privato(GetType(common), "scriviFile", d & "casa.xml")
+        Privata("common", "scriviFile", d & "casa.xml")
         Dim letto As New Chilkat.Xml
         Assert.True(letto.LoadXmlFile(d & "casa.xml"))
         Assert.Equal(mFunctionXml.xmlPrj.GetXml(), letto.GetXml())
@@ -93,7 +81,7 @@ Public Class ProgettoTests
             x.NewChild("Dati_Componente", "").NewChild("Trasmittanza_Termica", "").NewChild("Valore", "2")
         Next
         Try
-            Assert.True(CBool(Privato(GetType(mVersioni), "TrasformaXML", s)))
+            Assert.True(CBool(Privata("mVersioni", "TrasformaXML", s)))
         Finally
             common.separatoreDecimale = separatori.Item1 : common.separatoreMigliaia = separatori.Item2
         End Try
@@ -127,7 +115,7 @@ Public Class ProgettoTests
                 el.NewChild("Elemento", "").NewChild("Ambiente_confinante", "").NewChild("Descrizione", c)
             Next
         Next
-        Privato(GetType(mVersioni), "TrasformaXMLElementi", p)
+        Privata("mVersioni", "TrasformaXMLElementi", p)
 
         Dim conta = Function(amb As Integer) {"Esterno", "Non_Climatizzato", "Climatizzato", "Terreno", "Serra_Solare"}.
             Select(Function(g) ambienti.GetChild(amb).FindChild("Elementi|" & g).NumChildren).ToArray()

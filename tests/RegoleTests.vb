@@ -14,8 +14,7 @@ Public Class RegoleTests
 
     ''' <summary>The program's table load (common.initXMLTabelle) on the shipped files.</summary>
     Private Shared Sub CaricaTabelle()
-        Dim utente = Path.Combine(Path.GetTempPath(), "regole-utente-" & Guid.NewGuid().ToString("N")) & "/"
-        Directory.CreateDirectory(utente)
+        Dim utente = CartellaTemp()
         For Each f In Directory.GetFiles(Path.Combine(SrcDir(), "DatiUtente"))
             File.Copy(f, utente & Path.GetFileName(f))
         Next
@@ -39,15 +38,15 @@ Public Class RegoleTests
         Assert.True(mRiscaldamentoAcs.mainCalcoloImpiantoACS(edificio))
 
         ' UNI/TS 11300-2: QW = ρ·c·Vw·(θer - θ0)·G = 1000 kg/m³ · 1.162 Wh/(kg K) · 0.2 m³ · (40 - 15) K · 31 d
-        '   = 180110 Wh (febbraio, 28 d: 162680); perdite di erogazione QW·(1 - η)/η con η 0.95 = 9479
+        '   = 180110 Wh (February, 28 d: 162680); delivery losses QW·(1 - η)/η with η 0.95 = 9479
         Dim acs = mCalcolo.DatiC.ZoneT("z1").FabbACS
         Assert.Equal(180110, acs.QhW(0))
         Assert.Equal(162680, acs.QhW(1))
         Assert.Equal(9479, acs.QlWer(0))
         Assert.Equal(189589, acs.Qgnout(0))
-        ' nessun fabbisogno di riscaldamento: la quota della zona è tutta ACS
+        ' no heating need: the zone's share is all hot water
         Assert.Equal(1, mCalcolo.DatiC.ZoneT("z1").RappFabb.Pw(0))
-        ' la zona non è autonoma: la sua richiesta diventa il fabbisogno dell'impianto comune
+        ' the zone is not autonomous: its demand becomes the shared system's need
         Assert.Equal(189589, mCalcolo.DatiC.IACS.QhW(0))
         Assert.Equal(189589, mCalcolo.DatiC.IACS.Qgnout(0))
     End Sub
@@ -57,12 +56,12 @@ Public Class RegoleTests
         Dim fabb = Nodo("<Zona><Vw>100</Vw><Recupero_Da_Docce><Presente>True</Presente><Efficienza>0.4</Efficienza>" &
             "<Numero_Docce_ConRecupero>2</Numero_Docce_ConRecupero><Numero_Docce_Totali>3</Numero_Docce_Totali>" &
             "<Numero_Vasche>1</Numero_Vasche></Recupero_Da_Docce></Zona>")
-        ' 0.4 di efficienza su 2 erogatori dei 4 (3 docce + 1 vasca): 0.4 · 2/4 = 0.2
+        ' efficiency 0.4 on 2 of the 4 outlets (3 showers + 1 bath): 0.4 · 2/4 = 0.2
         Dim rec = mRiscaldamentoAcs.calcoloRecuperodocce(fabb)
         Assert.Equal(0.2F, rec)
         Dim Q() As Double = Nothing
         mRiscaldamentoAcs.calcoloFabbisognoACS(100, Q, rec)
-        ' 1000 · 1.162 · 0.1 · 25 · 31 = 90055 Wh, meno il 20 % recuperato = 72044
+        ' 1000 · 1.162 · 0.1 · 25 · 31 = 90055 Wh, less the 20 % recovered = 72044
         Assert.Equal(72044, Q(0))
 
         fabb.FindChild("Recupero_Da_Docce|Presente").Content = "False"
@@ -83,11 +82,11 @@ Public Class RegoleTests
 
         Assert.True(mRiscaldamentoAcs.cFabbisognoEnergiaUtile(edificio))
 
-        ' gennaio tutto in stagione; aprile 15 giorni su 30: 300000 · 15/30 = 150000; luglio fuori stagione
+        ' January all in season; April 15 days of 30: 300000 · 15/30 = 150000; July out of season
         Assert.Equal(300000, z.ScambiH.Q(0))
         Assert.Equal(150000, z.ScambiH.Q(3))
         Assert.Equal(0, z.ScambiH.Q(6))
-        ' le perdite ACS recuperate riducono il fabbisogno di riscaldamento: 150000 - 10000
+        ' recovered hot-water losses lower the heating need: 150000 - 10000
         Assert.Equal(140000, z.ScambiH.Q1(3))
         Assert.Equal(140000, z.ScambiH.QIdronico(3))
     End Sub
@@ -109,14 +108,14 @@ Public Class RegoleTests
 
         Assert.True(mRiscaldamentoAcs.mainCalcoloFabbisognoRiscaldamento(edificio, "Zona"))
 
-        ' UNI/TS 11300-2, sottosistemi in serie: Ql,e = Qh(1-ηe)/ηe = 11111; Ql,rg = (Qh+Ql,e)(1-ηrg)/ηrg = 5848;
+        ' UNI/TS 11300-2, subsystems in series: Ql,e = Qh(1-ηe)/ηe = 11111; Ql,rg = (Qh+Ql,e)(1-ηrg)/ηrg = 5848;
         ' Ql,d = 116959·(1-ηd)/ηd = 6156; Qgn,out = 123115 ≈ Qh/(ηe·ηrg·ηd) = 100000/0.81225
         Dim r = z.FabbRisc
         Assert.Equal(11111, r.Qle(0))
         Assert.Equal(5848, r.Qlrg(0))
         Assert.Equal(6156, r.Qld(0))
         Assert.Equal(123115, r.Qgnout(0))
-        ' zona servita dall'impianto comune
+        ' zone served by the shared system
         Assert.Equal(123115, mCalcolo.DatiC.IRisc.Qh(0))
     End Sub
 
@@ -151,10 +150,10 @@ Public Class RegoleTests
         Dim H(11), W(11) As Double
         Dim pH(11), pW(11) As Single
         H(0) = 300 : W(0) = 100 : W(1) = 50
-        ' servizio combinato: pH = QH/(QH+QW) = 300/400, pW = 1 - pH; mese senza richiesta 0/0
+        ' combined service: pH = QH/(QH+QW) = 300/400, pW = 1 - pH; month without demand 0/0
         mRiscaldamentoAcs.wRapportoFabbisogno(H, W, pH, pW, 3)
         Assert.Equal({0.75F, 0.25F, 0.0F, 1.0F, 0.0F, 0.0F}, {pH(0), pW(0), pH(1), pW(1), pH(2), pW(2)})
-        ' solo ACS (1) e solo riscaldamento (2)
+        ' hot water only (1) and heating only (2)
         mRiscaldamentoAcs.wRapportoFabbisogno(H, W, pH, pW, 1)
         Assert.Equal({0.0F, 1.0F}, {pH(0), pW(0)})
         mRiscaldamentoAcs.wRapportoFabbisogno(H, W, pH, pW, 2)
@@ -177,13 +176,13 @@ Public Class RegoleTests
 
         ' θm = θi + (θm,des - θi)·FC^(1/n) = 20 + 40·0.5^(1/1.3) = 43.4697; Δθ = 20·FC: 48.47 / 38.47
         Assert.Equal({48.47F, 38.47F}, {t.TempMandataPint(0), t.TempRitornoPint(0)})
-        ' pieno carico: valori di progetto; carico nullo: temperatura ambiente
+        ' full load: design values; no load: room temperature
         Assert.Equal({70.0F, 50.0F, 20.0F, 20.0F}, {t.TempMandataPint(1), t.TempRitornoPint(1), t.TempMandataPint(2), t.TempRitornoPint(2)})
     End Sub
 
     <Fact>
     Public Sub LimitiDPR412_PeriodoDiAccensioneDellaZonaClimatica()
-        ' DPR 412/93 art. 9, zona E: dal 15 ottobre al 15 aprile, 17+30+31+31+28+31+15 = 183 giorni
+        ' DPR 412/93 art. 9, zone E: 15 October to 15 April, 17+30+31+31+28+31+15 = 183 days
         Assert.True(mEnergiaPrimaria.cLimitiFunzionamentoDPR412(Nothing, "E"))
         Dim ds = mCalcolo.mHeatingP412.ds
         Assert.Equal({15, 10, 15, 4, 183}, {ds.gOn, ds.mOn, ds.gOff, ds.mOff, ds.ng})
@@ -195,13 +194,13 @@ Public Class RegoleTests
         Dim pn(11), pmin(11), pint(11) As Double
         Dim ritorno(11) As Double
         ritorno(0) = 30
-        ' generatore monostadio (tipo 0), fumi a 30 + 10 = 40 °C saturi, O2 3 %, aria comburente secca;
-        ' metano: 8.52 Nm³ di fumi secchi e 9.52 di aria stechiometrici, 1.6 kg d'acqua, Hi 9.45 kWh per Nm³
+        ' single-stage generator (type 0), saturated flue gas at 30 + 10 = 40 °C, O2 3 %, dry combustion air;
+        ' methane: stoichiometric 8.52 Nm³ dry flue gas and 9.52 air, 1.6 kg water, Hi 9.45 kWh per Nm³
         Privata("mProceduraAnalitica", "calcolaFattoreRecupero", 0, 24.0, 8.0, 0, ritorno, ritorno, ritorno,
                 10.0, 3.0, 10.0, 3.0, 8.52, 1.6, 9.52, Nothing, 0.0, 100.0, 9.45, pn, pmin, pint)
         ' Vfl = 8.52·20.94/(20.94-3) = 9.9447; x(40 °C sat.) = pv/(p-pv)·18.015/22.414 = 0.06309 kg/Nm³
-        ' condensa 1.6 - 9.9447·0.06309 = 0.97258 kg; r = (2501 - 2.361·40)/3600 = 0.66849 kWh/kg
-        ' recupero = 0.97258·0.66849/9.45 = 6.88 % di Hi; monostadio: stesso valore a Pmin e Pint
+        ' condensate 1.6 - 9.9447·0.06309 = 0.97258 kg; r = (2501 - 2.361·40)/3600 = 0.66849 kWh/kg
+        ' recovery = 0.97258·0.66849/9.45 = 6.88 % of Hi; single-stage: same value at Pmin and Pint
         Assert.Equal(6.88, pn(0), 2)
         Assert.Equal(pn(0), pmin(0))
         Assert.Equal(pn(0), pint(0))
@@ -216,9 +215,9 @@ Public Class RegoleTests
         StagioneE()
         Dim gg(11) As Double
         For m = 0 To 11 : gg(m) = mCalcolo.fGiorniFunzionamentoMeseRiscaldamento(m) : Next
-        ' mesi pieni con i giorni del calendario (febbraio 28), ottobre dal 15 (17 giorni), aprile fino al 15
+        ' full months with their calendar days (February 28), October from the 15th (17 days), April up to the 15th
         Assert.Equal(New Double() {31, 28, 31, 15, 0, 0, 0, 0, 0, 17, 30, 31}, gg)
-        ' somma sull'intervallo 0..11: i 183 giorni del DPR 412 per la zona E
+        ' sum over 0..11: the 183 days of DPR 412 for zone E
         Assert.Equal(183, mFunctionCalc1.SumRange(gg, 0, 12))
         Assert.Equal(31, mFunctionCalc1.SumRange(gg, 11, 1))
     End Sub
@@ -226,8 +225,8 @@ Public Class RegoleTests
     <Fact>
     Public Sub MesiParziali_ValoreMedioSoloSuiGiorniInStagione()
         StagioneE()
-        ' valori a metà mese; marzo = aprile e ottobre = novembre: i giorni in stagione di aprile (1-15) e di
-        ' ottobre (15-31) stanno tra due valori uguali, quelli fuori stagione salgono verso maggio / scendono da settembre
+        ' mid-month values; March = April and October = November: the in-season days of April (1-15) and of
+        ' October (15-31) lie between two equal values, those out of season rise towards May / fall from September
         Dim T = New Double() {2, 3, 8, 8, 16, 20, 24, 24, 19, 11, 11, 4}
         For m = 0 To 11 : mCalcolo.DClimatici.Tmae(m) = T(m) : Next
 
@@ -235,7 +234,7 @@ Public Class RegoleTests
 
         Assert.Equal(8, mCalcolo.DClimaticiH.Tmae(3), 6)
         Assert.Equal(11, mCalcolo.DClimaticiH.Tmae(9), 6)
-        ' mesi interi copiati
+        ' whole months copied
         Assert.Equal(2, mCalcolo.DClimaticiH.Tmae(0))
         Assert.Equal(16, mCalcolo.DClimaticiH.Tmae(4))
     End Sub
@@ -244,9 +243,9 @@ Public Class RegoleTests
     Public Sub InterpolazioneTabellare_FattoreLuceDiurnaPerLatitudineEMese()
         mCalcolo.DClimatici.platitudine = 42
         Dim fd(11) As Double
-        ' penetrazione luce diurna 1, controllo di presenza (Fm 0.2), illuminamento 1: niu = 1.2425 - 0.0117·42 = 0.7511
+        ' daylight penetration 1, presence control (Fm 0.2), illuminance 1: niu = 1.2425 - 0.0117·42 = 0.7511
         Privata("mIlluminazione", "CalcoloFDMEse", 1, 1, 1, fd)
-        ' tabella tra le righe 38° e 46°: gennaio (0.65 + 0.49)/2 = 0.57, giugno (1.17 + 1.41)/2 = 1.29
+        ' table between rows 38° and 46°: January (0.65 + 0.49)/2 = 0.57, June (1.17 + 1.41)/2 = 1.29
         ' FD = 1 - niu·Fm·f: 1 - 0.7511·0.2·0.57 = 0.9143746; 1 - 0.7511·0.2·1.29 = 0.8062162
         Assert.Equal(0.9143746, fd(0), 5)
         Assert.Equal(0.8062162, fd(5), 5)
@@ -262,7 +261,7 @@ Public Class RegoleTests
         Privata("mTrasmissione", "extraFlussoRadiazioneVoltaCelesteElemento", el, libero, New Double(11) {})
         el.FindChild("Ostruzioni|Distanza").Content = "1.7320508"
         Privata("mTrasmissione", "extraFlussoRadiazioneVoltaCelesteElemento", el, ostruito, New Double(11) {})
-        ' atan(1/√3) = 30°: il fattore di ostruzione della riga 30° è 0.52
+        ' atan(1/√3) = 30°: the obstruction factor of row 30° is 0.52
         Assert.Equal(0.52, ostruito(0) / libero(0), 4)
     End Sub
 
@@ -274,13 +273,13 @@ Public Class RegoleTests
     Public Sub FattoriOmbreggiatura_PerMeseAngoloEsposizioneInterpolatiSullaLatitudine()
         CaricaTabelle()
         Assert.True(mDatiClimatici.SetUpFattoriOmbreggiatura(41))
-        ' fhor di ottobre (UNI/TS 11300-1 prospetto D.10), ostruzione 40°: S 0.35 a 40° N e 0.22 a 42° N -> 0.285;
-        ' E/O 0.33 e 0.34 -> 0.335; SE/SO = media di S ed E/O = 0.31
+        ' October fhor (UNI/TS 11300-1 prospetto D.10), obstruction 40°: S 0.35 at 40° N and 0.22 at 42° N -> 0.285;
+        ' E/W 0.33 and 0.34 -> 0.335; SE/SW = mean of S and E/W = 0.31
         Dim f = mCalcolo.DClimatici.mFhor
         Assert.Equal(0.285F, f(9, 4, 0))
         Assert.Equal(0.335F, f(9, 4, 1))
         Assert.Equal(0.31F, f(9, 4, 4))
-        ' riga 0°: nessuna ostruzione
+        ' row 0°: no obstruction
         Assert.Equal(1.0F, f(9, 0, 0))
     End Sub
 
@@ -297,7 +296,7 @@ Public Class RegoleTests
         Finally
             mFunctionXml.xmlProgetto = progetto
         End Try
-        ' DM 26/06/2015, App. A tab. 1-4 (edificio di riferimento), zona E: 2015 / 2019-2021
+        ' DM 26/06/2015, App. A tab. 1-4 (reference building), zone E: 2015 / 2019-2021
         Assert.Equal({0.3, 0.25, 0.3, 1.8}, {mDML90.TLimite2015.T_VE, mDML90.TLimite2015.T_SE, mDML90.TLimite2015.T_PAV, mDML90.TLimite2015.T_FIN})
         Assert.Equal({0.26, 0.22, 0.26, 1.4}, {mDML90.TLimite2019.T_VE, mDML90.TLimite2019.T_SE, mDML90.TLimite2019.T_PAV, mDML90.TLimite2019.T_FIN})
     End Sub
@@ -306,11 +305,11 @@ Public Class RegoleTests
     Public Sub ConduttivitaVetro_SoloMaterialiDellaCategoriaVetri()
         CaricaTabelle()
         Dim c As Single
-        ' vetro sodo-calcico, UNI EN ISO 10456: λ = 1.00 W/(m K)
+        ' soda-lime glass, UNI EN ISO 10456: λ = 1.00 W/(m K)
         Assert.True(mControllo.ConduttivitaDaCodiceVetro("VET001", c))
         Assert.Equal(1.0F, c)
         Assert.Equal("Vetri", mFunctionXml.recuperaCategoriaMat("VET"))
-        ' un materiale di altra categoria non dà conduttività
+        ' a material of another category gives no conductivity
         Assert.False(mControllo.ConduttivitaDaCodiceVetro("ARI001", c))
     End Sub
 
@@ -328,7 +327,7 @@ Public Class RegoleTests
         Dim fpnren, fpren, co2, pci As Single
         Dim descr As String = Nothing
         mRiscaldamentoAcs.wLeggiDatiVettoreEnergetico(dest.FindChild("Vettore_Energetico"), fpnren, fpren, co2, pci, descr)
-        ' DM 26/06/2015 All. 1 tab. 1: energia elettrica da rete fP,nren 1.95, fP,ren 0.47
+        ' DM 26/06/2015 All. 1 tab. 1: grid electricity fP,nren 1.95, fP,ren 0.47
         Assert.Equal({1.95F, 0.47F, 0.4332F}, {fpnren, fpren, co2})
         Assert.Equal("Energia elettrica da rete", descr)
     End Sub
@@ -339,7 +338,7 @@ Public Class RegoleTests
 
     <Fact>
     Public Sub PressioneDiSaturazione_SuAcquaESuGhiaccio()
-        ' 610.5·e^(17.269·20/(237.3+20)) = 2337 Pa; sotto 0 °C su ghiaccio: 610.5·e^(21.875·(-5)/(265.5-5)) = 401.2 Pa
+        ' 610.5·e^(17.269·20/(237.3+20)) = 2337 Pa; below 0 °C over ice: 610.5·e^(21.875·(-5)/(265.5-5)) = 401.2 Pa
         Assert.Equal(2337, mParametriClimatici.Psat(20), 0)
         Assert.Equal(401.2, mParametriClimatici.Psat(-5), 1)
     End Sub

@@ -10,20 +10,13 @@ Imports System.Xml.Linq
 ''' </summary>
 Public Class StampeTests
 
-    ''' <summary>A fresh folder; the program joins "\Progetto1.xml" to it, so it is given ending in "/".</summary>
-    Private Shared Function Cartella() As String
-        Dim d = Path.Combine(Path.GetTempPath(), "stampe-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(d)
-        Return d
-    End Function
-
     ' Project report (backstage butPrint, print type 0): Progetto1.xml is a copy of the project with the
     ' structures laid flat in the order Opachi, Trasparenti, Ponti_Termici, Pavimenti, each room's
     ' elements flat in the order Esterno, Non climatizzato, Climatizzato, Terreno, Serra_Solare, and the
     ' results (with the reference building) under Output; the live project is left as it was.
     <Fact>
     Public Sub ProgettoDellaStampaCalcolo_InPianoConRisultati()
-        Dim d = Cartella()
+        Dim d = CartellaTemp()
         Dim prj As New Chilkat.Xml
         prj.LoadXml("<Masterclima><Progetto><Strutture>" &
             "<Pavimenti><Struttura n=""pav""/></Pavimenti><Trasparenti><Struttura n=""fin""/></Trasparenti>" &
@@ -39,14 +32,14 @@ Public Class StampeTests
         IXDEZA.mFunctionXml.xmlResPEr = New Chilkat.Xml
         IXDEZA.mFunctionXml.xmlResPEr.LoadXml("<Output><Edificio_Riferimento_Standard/><Edificio_Riferimento/><Requisiti_Minimi/></Output>")
         IXDEZA.common.NProcessoStampe = 1
-        IXDEZA.mIPC.percorsoProcesso = d & "/"
+        IXDEZA.mIPC.percorsoProcesso = d
         Try
             IXDEZA.mIPC.aggiornaProgettoStampeDaCalcolo()
         Finally
             IXDEZA.common.NProcessoStampe = 0
         End Try
 
-        Dim x = XDocument.Load(d & "/\Progetto1.xml").Root
+        Dim x = XDocument.Load(d & "\Progetto1.xml").Root
         Dim nomi = Function(e As XElement) String.Join(",", e.Elements().Select(Function(c) c.Attribute("n").Value))
         Assert.Equal("mur1,mur2,fin,pt,pav", nomi(x.Element("Progetto").Element("Strutture")))
         Assert.Equal("est1,est2,cli,ter", nomi(x.Descendants("Ambiente").Single().Element("Elementi")))
@@ -60,13 +53,13 @@ Public Class StampeTests
     ' leaving one Stampe_Personalizzate, and xmlStampePersonalizzate points at the new one.
     <Fact>
     Public Sub SalvataggioStampe_SostituisceLeStampePersonalizzate()
-        Dim d = Cartella()
-        File.WriteAllText(d & "/\Stampe.xml",
+        Dim d = CartellaTemp()
+        File.WriteAllText(d & "\Stampe.xml",
             "<?xml version=""1.0"" encoding=""utf-8""?><Stampe><Stampe_Personalizzate><Layout n=""nuovo""/></Stampe_Personalizzate></Stampe>")
         Dim prj As New Chilkat.Xml
         prj.LoadXml("<Masterclima><Progetto/><Stampe_Personalizzate><Layout n=""vecchio""/></Stampe_Personalizzate></Masterclima>")
         IXDEZA.mFunctionXml.xmlPrj = prj
-        IXDEZA.mIPC.percorsoProcesso = d & "/"
+        IXDEZA.mIPC.percorsoProcesso = d
 
         IXDEZA.mIPC.salvataggioStampe()
 

@@ -21,6 +21,13 @@ Friend Module TestSupport
         Return Path.Combine(SrcDir(), "Dati", "Tabelle") & Path.DirectorySeparatorChar
     End Function
 
+    ''' <summary>A new empty folder, ending with a separator as the program's path globals do.</summary>
+    Friend Function CartellaTemp() As String
+        Dim d As String = Path.Combine(Path.GetTempPath(), "ixdeza-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(d)
+        Return d & Path.DirectorySeparatorChar
+    End Function
+
     ''' <summary>A Chilkat.Xml node read from the given text.</summary>
     Friend Function Nodo(testo As String) As Chilkat.Xml
         Dim x As New Chilkat.Xml
