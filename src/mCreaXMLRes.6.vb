@@ -285,4 +285,38 @@ Partial Module mCreaXMLRes
         xn4.NewChild("CO2eq_T", ReplaceComma(CStr(item.CO2eqT)))
     End Sub
 
+    ''' <summary>
+    ''' Puts under Fabbisogno_Termico (xnP) a copy of the Acqua_Calda_Sanitaria section that
+    ''' ScriviAcquaCaldaSaniataria already wrote beside it (same parent): its Zona nodes, with each
+    ''' zone's hot-water needs and losses, and Impianto, to which the thermal group is added later.
+    ''' Without that section only the Zona and Impianto nodes are made, with their attributes.
+    ''' </summary>
+    Private Sub copiaACSinFabbisognoTermico(ByVal xnP As Chilkat.Xml)
+        Dim xnAcs As Chilkat.Xml = Nothing
+        Dim xnE As Chilkat.Xml = xnP.GetParent()
+        If xnE IsNot Nothing Then
+            Dim xn As Chilkat.Xml = xnE.FirstChild()
+            Do Until xn Is Nothing
+                If xn.Tag = "Acqua_Calda_Sanitaria" AndAlso xn.FindChild("Impianto") IsNot Nothing Then xnAcs = xn
+                xn = xn.NextSibling()
+            Loop
+        End If
+
+        If xnAcs IsNot Nothing Then
+            XMLCopyTree(xnAcs, xnP)
+            Exit Sub
+        End If
+
+        Dim xnNuovo As Chilkat.Xml = xnP.NewChild("Acqua_Calda_Sanitaria", "")
+        For Each zona As KeyValuePair(Of String, Fzone) In DatiC.ZoneT
+            Dim xnZ As Chilkat.Xml = xnNuovo.NewChild("Zona", Nothing)
+            xnZ.AddAttribute("guid", zona.Value.Guid)
+            xnZ.AddAttribute("id", zona.Value.Id)
+            xnZ.AddAttribute("Impianto_Autonomo", CStr(zona.Value.FabbACS.Impianto_Autonomo))
+        Next
+        Dim xnI As Chilkat.Xml = xnNuovo.NewChild("Impianto", Nothing)
+        xnI.AddAttribute("guid", DatiC.IDGenerali.Guid)
+        xnI.AddAttribute("id", DatiC.IDGenerali.Id)
+    End Sub
+
 End Module

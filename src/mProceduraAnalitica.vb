@@ -1909,4 +1909,66 @@ exitProcedure:
     End Function
 
 
+    ''' <summary>
+    ''' Condensing recovery of condensing generators (analytical method) for the month, in percentage
+    ''' points of the burner power taken off the flue losses, at nominal, minimum and intermediate
+    ''' power. The intermediate point uses return TempRitornoAcquaPint, with ΔT and O2 interpolated at
+    ''' the mean power between fiCnMin and FiCn. Hi is in kWh per fuel unit, as the stoichiometric
+    ''' volumes.
+    ''' </summary>
+    Private Sub calcolaFattoreRecupero(ByVal mese As Integer, ByVal FiCn As Double, ByVal fiCnMin As Double, ByVal tipoGeneratore As Integer,
+                                       ByVal TempRitornoAcquaPmin() As Double, ByVal TempRitornoAcquaPn() As Double, ByVal TempRitornoAcquaPint() As Double,
+                                       ByVal DtWfl As Double, ByVal O2flDry As Double, ByVal DtWflMin As Double, ByVal O2flDryMin As Double,
+                                       ByVal VflStDry As Double, ByVal MH2OSt As Double, ByVal VairStDry As Double, ByVal TaGn() As Double,
+                                       ByVal Humair As Double, ByVal Humfl As Double, ByVal Hi As Double,
+                                       ByVal recuperoPn() As Double, ByVal recuperoPmin() As Double, ByVal recuperoPint() As Double)
+        Dim Ta As Double = 0
+        If TaGn IsNot Nothing Then Ta = TaGn(mese)
+
+        recuperoPn(mese) = recuperoCondensazione(TempRitornoAcquaPn(mese) + DtWfl, O2flDry, VflStDry, MH2OSt, VairStDry, Ta, Humair, Humfl, Hi)
+
+        If tipoGeneratore = 0 Then
+            ' Single-stage generator: one operating point.
+            recuperoPmin(mese) = recuperoPn(mese)
+            recuperoPint(mese) = recuperoPn(mese)
+        Else
+            recuperoPmin(mese) = recuperoCondensazione(TempRitornoAcquaPmin(mese) + DtWflMin, O2flDryMin, VflStDry, MH2OSt, VairStDry, Ta, Humair, Humfl, Hi)
+            Dim frazione As Double = 1
+            If FiCn > fiCnMin Then frazione = ((FiCn + fiCnMin) / 2 - fiCnMin) / (FiCn - fiCnMin)
+            Dim DtInt As Double = DtWflMin + (DtWfl - DtWflMin) * frazione
+            Dim O2Int As Double = O2flDryMin + (O2flDry - O2flDryMin) * frazione
+            recuperoPint(mese) = recuperoCondensazione(TempRitornoAcquaPint(mese) + DtInt, O2Int, VflStDry, MH2OSt, VairStDry, Ta, Humair, Humfl, Hi)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Latent heat recovered [% of Hi] with flue gas at Tfl and O2 on dry flue gas, combustion air at
+    ''' Ta with relative humidity Humair and flue gas leaving at Humfl (% or fraction). Condensate =
+    ''' combustion vapour + air moisture - vapour left in the flue gas.
+    ''' </summary>
+    Private Function recuperoCondensazione(ByVal Tfl As Double, ByVal O2 As Double, ByVal VflStDry As Double, ByVal MH2OSt As Double,
+                                           ByVal VairStDry As Double, ByVal Ta As Double, ByVal Humair As Double, ByVal Humfl As Double, ByVal Hi As Double) As Double
+        Const O2Aria As Double = 20.94
+        If Hi <= 0 OrElse VflStDry <= 0 OrElse O2 < 0 OrElse O2 >= O2Aria Then Return 0
+        Dim Vfl As Double = VflStDry * O2Aria / (O2Aria - O2)
+        Dim Vair As Double = VairStDry + (Vfl - VflStDry)
+        Dim mCondensa As Double = MH2OSt + Vair * umiditaAssoluta(Ta, Humair) - Vfl * umiditaAssoluta(Tfl, Humfl)
+        If mCondensa <= 0 Then Return 0
+        ' Condensation heat at flue gas temperature [kWh/kg].
+        Dim r As Double = (2501 - 2.361 * Tfl) / 3600
+        Return Math.Round(mCondensa * r / Hi * 100, 4)
+    End Function
+
+    ''' <summary>
+    ''' Water vapour per normal m³ of dry gas [kg/m³] at T [°C] and relative humidity UR, with the
+    ''' Magnus saturation pressure at atmospheric pressure.
+    ''' </summary>
+    Private Function umiditaAssoluta(ByVal T As Double, ByVal UR As Double) As Double
+        Const pAtm As Double = 101325
+        Dim phi As Double = If(UR > 1, UR / 100, UR)
+        Dim pv As Double = phi * 610.94 * Math.Exp(17.625 * T / (T + 243.04))
+        If pv >= pAtm Then pv = pAtm * 0.999
+        Return pv / (pAtm - pv) * 18.015 / 22.414
+    End Function
+
 End Module
