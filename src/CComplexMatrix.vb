@@ -5,6 +5,10 @@ Public Class CComplexMatrix
     Public z21 As CComplexNumber
     Public z22 As CComplexNumber
 
+    Public Sub New()
+        Class_Initialize()
+    End Sub
+
     Private Sub Class_Initialize()
         z11 = New CComplexNumber
         z12 = New CComplexNumber
