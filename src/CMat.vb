@@ -253,6 +253,12 @@ Public Class CMat
             Me.PermeabilitaVapore = backupCopy.PermeabilitaVapore
             Me.ResistenzaVapore = backupCopy.ResistenzaVapore
             Me.Retino = backupCopy.Retino
+            Me.Isolante = backupCopy.Isolante
+            Me.NNodi = backupCopy.NNodi
+            Me.NFourier = backupCopy.NFourier
+            Me.Dx = backupCopy.Dx
+            Me.CapacitaSpecifica = backupCopy.CapacitaSpecifica
+            Me.Enabled = backupCopy.Enabled
         End If
     End Sub
     ''' <summary>
