@@ -157,7 +157,15 @@ Public Class cResLocale
         If Not inEdit Then Return
 
         inEdit = False
-
+        m_guid = backupCopy.m_guid
+        m_edificio = backupCopy.m_edificio
+        m_zona = backupCopy.m_zona
+        m_locale = backupCopy.m_locale
+        m_valT = backupCopy.m_valT
+        m_valH = backupCopy.m_valH
+        m_valRH = backupCopy.m_valRH
+        m_valHL = backupCopy.m_valHL
+        backupCopy = Nothing
     End Sub
     Public Sub EndEdit() Implements IEditableObject.EndEdit
         If Not inEdit Then
@@ -400,7 +408,22 @@ Public Class cResComp
         If Not inEdit Then Return
 
         inEdit = False
-
+        m_tipo = backupCopy.m_tipo
+        m_codice = backupCopy.m_codice
+        m_conf = backupCopy.m_conf
+        m_esp = backupCopy.m_esp
+        m_descr = backupCopy.m_descr
+        m_trasmTer = backupCopy.m_trasmTer
+        m_gradi = backupCopy.m_gradi
+        m_fg1 = backupCopy.m_fg1
+        m_fg2 = backupCopy.m_fg2
+        m_gw = backupCopy.m_gw
+        m_ek = backupCopy.m_ek
+        m_bu = backupCopy.m_bu
+        m_areaLung = backupCopy.m_areaLung
+        m_dispTerm = backupCopy.m_dispTerm
+        m_perc = backupCopy.m_perc
+        backupCopy = Nothing
     End Sub
     Public Sub EndEdit() Implements IEditableObject.EndEdit
         If Not inEdit Then
@@ -561,7 +584,16 @@ Public Class cResEspos
         If Not inEdit Then Return
 
         inEdit = False
-
+        m_esposizione = backupCopy.m_esposizione
+        m_codice = backupCopy.m_codice
+        m_conf = backupCopy.m_conf
+        m_tipo = backupCopy.m_tipo
+        m_descr = backupCopy.m_descr
+        m_trasmTer = backupCopy.m_trasmTer
+        m_areaLung = backupCopy.m_areaLung
+        m_dispTerm = backupCopy.m_dispTerm
+        m_perc = backupCopy.m_perc
+        backupCopy = Nothing
     End Sub
     Public Sub EndEdit() Implements IEditableObject.EndEdit
         If Not inEdit Then

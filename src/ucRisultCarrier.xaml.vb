@@ -554,6 +554,19 @@ Public Class cResCarrier
     Public Sub CancelEdit() Implements IEditableObject.CancelEdit
         If inEdit Then
             inEdit = False
+            m_guid = backupCopy.m_guid
+            m_ora = backupCopy.m_ora
+            m_trasm = backupCopy.m_trasm
+            m_irraggia = backupCopy.m_irraggia
+            m_carSens = backupCopy.m_carSens
+            m_carLate = backupCopy.m_carLate
+            m_infSens = backupCopy.m_infSens
+            m_infLate = backupCopy.m_infLate
+            m_qs = backupCopy.m_qs
+            m_ql = backupCopy.m_ql
+            m_qtot = backupCopy.m_qtot
+            m_r = backupCopy.m_r
+            backupCopy = Nothing
         End If
     End Sub
     ''' <summary>
