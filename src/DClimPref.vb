@@ -94,6 +94,7 @@ Public Class DClimPref
         If inEdit Then
             ' Clearing the flag before restoring is harmless because the setters never read it.
             inEdit = False
+            Me.GUID = backupCopy.GUID
             Me.Regione = backupCopy.Regione
             Me.Provincia = backupCopy.Provincia
             Me.SiglaProv = backupCopy.SiglaProv

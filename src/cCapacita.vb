@@ -135,6 +135,7 @@ Public Class cCapacita
             ' does nothing. Each restored value goes through its setter and notifies bound
             ' screens.
             inEdit = False
+            Guid = backupCopy.Guid
             Origine = backupCopy.Origine
             Codice = backupCopy.Codice
             Descrizione = backupCopy.Descrizione
