@@ -24,9 +24,7 @@ Public NotInheritable Class GridExport
 
     Public Shared Sub SavePdf(ByVal flex As C1FlexGrid, ByVal s As System.IO.Stream, ByVal options As PdfExportOptions)
         Dim pdf = New C1PdfDocument()
-        ' The footer always shows "Page n" without a total here, and the caller's options object
-        ' is changed.
-        options.KnownPageCount = False
+        ' The footer shows a total only when the caller's options ask for one.
         RenderGrid(pdf, flex, options)
         pdf.Save(s)
         ' The stream is closed after saving, so the caller cannot write to it further.
@@ -66,6 +64,7 @@ Public NotInheritable Class GridExport
         ' With a 96 margin and an 816-wide page, the usable width is 816 - 192 = 624.
         Dim size = New Size(rc.Width - margin.Left - margin.Right, rc.Height - margin.Top - margin.Bottom)
 
+        Dim frozenColumns = flex.FrozenColumns
         flex.FrozenColumns = 0
         ' This shrinks the font when there are more than five columns. For 10 columns: 624 / 10 /
         ' 8 = 7.8.
@@ -74,8 +73,8 @@ Public NotInheritable Class GridExport
         Dim images = flex.GetPageImages(options.ScaleMode, size, 100)
         flex.FontSize = fontSize
 
-        ' The grid is left with one frozen column afterwards.
-        flex.FrozenColumns = 1
+        ' The grid gets its original frozen column count back afterwards.
+        flex.FrozenColumns = frozenColumns
 
         For x As Integer = 0 To images.Count - 1
             ' The document already has its first page.
