@@ -53,7 +53,7 @@ Public Class IPC
                 Me.listenning = True
             End If
 
-            startListen = (hSlot <> 0)
+            startListen = (hSlot <> -1)
             hMyMailslot = hSlot
         Else
             startListen = (CInt(hMyMailslot) <> 0)
