@@ -628,21 +628,21 @@ Partial Public Class MainWindow
         intestazioneIPC = cIPC.getData
 
         If intestazioneIPC <> "" Then
-            If intestazioneIPC.Substring(0, 5) = "ready" Then
+            If Microsoft.VisualBasic.Left(intestazioneIPC, 5) = "ready" Then
                 stampePronte = True
                 ' On "ready" the flag stampePronte is set and "K" is sent back through
                 ' mailSlotFileNameSendTo to process NProcessoStampe.
                 sIPC.sendData("K", NProcessoStampe, mailSlotFileNameSendTo)
             End If
 
-            If intestazioneIPC.Substring(0, 4) = "save" Then
+            If Microsoft.VisualBasic.Left(intestazioneIPC, 4) = "save" Then
                 ' stampaChanged is set before saving, so that a later close with a pending command
                 ' still asks the user about saving.
                 stampaChanged = True
                 salvataggioStampe()
             End If
 
-            If intestazioneIPC.Substring(0, 5) = "close" Then
+            If Microsoft.VisualBasic.Left(intestazioneIPC, 5) = "close" Then
                 ' Only in the non-PRO version, the first line of percorso.txt is started as a
                 ' process. It is read with the system ANSI code page (Encoding.Default). A missing
                 ' file or an empty first line starts nothing.
@@ -650,7 +650,9 @@ Partial Public Class MainWindow
                     ' gestione del percorso del processo di stampa
                     Dim rigaDaLeggere As String = Nothing
                     If IO.File.Exists(percorsoProcesso + "\percorso.txt") Then
-                        rigaDaLeggere = New IO.StreamReader(percorsoProcesso + "\percorso.txt", System.Text.Encoding.Default).ReadLine
+                        Using lettore As New IO.StreamReader(percorsoProcesso + "\percorso.txt", System.Text.Encoding.Default)
+                            rigaDaLeggere = lettore.ReadLine
+                        End Using
                         If Len(rigaDaLeggere) > 0 Then
                             Process.Start(rigaDaLeggere)
                         End If
@@ -689,7 +691,7 @@ Partial Public Class MainWindow
                 propostaChiusura = False
             End If
 
-            If intestazioneIPC.Substring(0, 9) = "non_posso" Then
+            If Microsoft.VisualBasic.Left(intestazioneIPC, 9) = "non_posso" Then
                 ' era stata richiesta la chiusura del processo di stampa ma non ha ancora finito di elaborare e vuole eseguire
                 ' una azione conflittuale con la chiusura (apri o nuovo documento)
                 stampaChanged = True
