@@ -13,7 +13,7 @@ Module Mollier
     Dim bt As common.AriaUmida
 
 
-    Function ConvPressioneAltezza(ByRef Pressure As Single, ByVal Altitude As Single, ByVal flag As Integer) As Boolean
+    Function ConvPressioneAltezza(ByRef Pressure As Single, ByRef Altitude As Single, ByVal flag As Integer) As Boolean
         Dim j As Integer
         Dim k As Integer
         Dim DX As Single
@@ -57,7 +57,7 @@ Module Mollier
             Exit Function
         End If
 
-        If (Not (flag)) Then
+        If (flag = 0) Then
             Xin = Altitude
         Else
             Xin = Pressure
@@ -72,7 +72,7 @@ Module Mollier
 
             For j = 0 To 12
                 If (j <> k) Then
-                    If (Not (flag)) Then
+                    If (flag = 0) Then
                         DX = DX * (Xin - APchart(j)) / (APchart(k) - APchart(j))
                     Else
                         DX = DX * (Xin - AHchart(j)) / (AHchart(k) - AHchart(j))
@@ -80,14 +80,14 @@ Module Mollier
                 End If
             Next j
 
-            If (Not (flag)) Then
+            If (flag = 0) Then
                 ris = ris + DX * AHchart(k)
             Else
                 ris = ris + DX * APchart(k)
             End If
         Next k
 
-        If (Not (flag)) Then
+        If (flag = 0) Then
             Pressure = ris
         Else
             Altitude = ris
@@ -209,7 +209,7 @@ Module Mollier
     ' Inizializza le proprieta' dell'aria umida da Pressione (pb), Temperatura a
     ' bulbo secco (db),Temperatura di rugiada (dp).
     '--------------------------------------------------------------------------------
-    Function Psdbdp(ByVal pb As Double, ByVal db As Double, ByVal dp As Double, ByVal p As common.AriaUmida) As Integer
+    Function Psdbdp(ByVal pb As Double, ByVal db As Double, ByVal dp As Double, ByRef p As common.AriaUmida) As Integer
         Dim Pvs As Double
         If (dp > db) Then
             ResetAriaUmida(p)
@@ -266,7 +266,7 @@ Module Mollier
     'Inizializza le proprieta' dell'aria umida da:
     'Pressione (pb), Temperatura a bulbo secco (db),Umidita' assoluta (w).
     '--------------------------------------------------------------------------------
-    Function Psdbw(ByVal pb As Double, ByVal db As Double, ByVal w As Double, ByVal p As common.AriaUmida) As Integer
+    Function Psdbw(ByVal pb As Double, ByVal db As Double, ByVal w As Double, ByRef p As common.AriaUmida) As Integer
 
         Dim Pvs As Double
         Dim w1 As Double
@@ -428,7 +428,7 @@ Module Mollier
         p.er = 0
         Return p.er
     End Function
-    Function Psdph(ByVal pb As Double, ByVal dp As Double, ByVal H As Double, ByVal p As common.AriaUmida) As Integer
+    Function Psdph(ByVal pb As Double, ByVal dp As Double, ByVal H As Double, ByRef p As common.AriaUmida) As Integer
         Dim Hs As Double
         p.pv = Pvsf(pb, dp)
         If (pb - p.pv = 0) Then
@@ -522,7 +522,7 @@ Module Mollier
 
         Else ' Temperatura < 0
             Alf1 = 9.096936 * Halacqua
-            Alf2 = -3.36654 * System.Math.Log10(Gacqua)
+            Alf2 = -3.56654 * System.Math.Log10(Gacqua)
             Alf3 = 0.876817 * Hlacqua
             Alf4 = -2.2195983
         End If
@@ -534,7 +534,7 @@ Module Mollier
     '--------------------------------------------------------------------------------
     'Reset delle proprieta' dell'aria umida
     '--------------------------------------------------------------------------------
-    Public Sub ResetAriaUmida(ByVal p As common.AriaUmida)
+    Public Sub ResetAriaUmida(ByRef p As common.AriaUmida)
         ' er is left alone; every caller sets it right after the reset.
         p.db = 0
         p.wb = 0

@@ -318,7 +318,7 @@ Module mFunction
             f = 0.00042873 * (10 ^ (4.76955 * a) - 1)
         Else
             c = 9.096936 * a
-            d = -3.36654 * m_UNI13788.Log10(theta)
+            d = -3.56654 * m_UNI13788.Log10(theta)
             e = 0.876817 * (b)
             f = -2.2195983
         End If
