@@ -89,7 +89,11 @@ Namespace My
                     ' The type is registered before New T so that a reentrant access during
                     ' construction hits the check above.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
