@@ -68,11 +68,10 @@ Public Class RisVerificheCellFactory
                 ' "U<sub>w</sub>", the text becomes "Uw" and start is 1.
                 tb.Text = tb.Text.Replace(match.Value, match.Groups(1).Value)
 
-                ' Offsets are shifted by one to pass the Run's opening boundary. Start+1 to
-                ' start+2 covers just the character at index start, so only the first character of
-                ' the subscript text is lowered.
+                ' Offsets are shifted by one to pass the Run's opening boundary. The range covers
+                ' the whole subscript text starting at index start, so all of it is lowered.
                 Dim startSelection As TextPointer = tb.ContentStart.GetPositionAtOffset(start + 1)
-                Dim endSelection As TextPointer = tb.ContentStart.GetPositionAtOffset(start + 2)
+                Dim endSelection As TextPointer = tb.ContentStart.GetPositionAtOffset(start + 1 + match.Groups(1).Length)
 
                 Dim selection As TextRange = New TextRange(startSelection, endSelection)
 
@@ -188,6 +187,7 @@ Public Class RisVerificheCellFactory
 
         For index As Integer = row.Index + 1 To row.Grid.Rows.Count - 1
             Dim gr As GroupRow = TryCast(rows(index), GroupRow)
+            If gr Is Nothing Then Continue For
 
             If gr.Level < level Then
                 Return False
