@@ -252,7 +252,7 @@ Public Class UNI13788
         Dim pAepi As Single, pAepiNumeratore As Single
         Dim Ma() As Double
         Dim b As Integer, sdc As Single
-        Dim sTeorica As Single
+        Dim sTeorica As Single, sdeEst As Double, sdeInt As Double
 
         Dim DeltaPortataTot As Double, sumDeltaP As Single
         Dim DeltapAE As Single
@@ -475,6 +475,7 @@ Public Class UNI13788
                     '------------------------------------------------------------------
                     'assegnazione psI
                     ste = iVTI.pe(mc1 - 1)
+                    sdeEst = si(0).sde
                     ' Outer pressure bound is the nearest condensing plane on the outside of mc,
                     ' or the outdoor pressure if there is none.
                     For idx5 = mc - 1 To 1 Step -1
@@ -482,6 +483,7 @@ Public Class UNI13788
                         If si(idx5).bCondensazione(mc1 - 1) Then
 
                             ste = si(idx5).Psat(mc1 - 1)
+                            sdeEst = si(idx5).sde
                             Exit For
                         End If
                     Next
@@ -489,6 +491,7 @@ Public Class UNI13788
                     '------------------------------------------------------------------
                     'assegnazione psVapore
                     pAepi = iVTI.pi(mc1 - 1)
+                    sdeInt = DeltaPortataTot
 
                     ' Inner pressure bound is the nearest condensing plane toward the inside,
                     ' searched only up to b-2, or the indoor pressure.
@@ -496,6 +499,7 @@ Public Class UNI13788
 
                         If si(idx5).bCondensazione(mc1 - 1) Then
                             pAepi = si(idx5).Psat(mc1 - 1)
+                            sdeInt = si(idx5).sde
                             Exit For
                         End If
 
@@ -509,7 +513,7 @@ Public Class UNI13788
                             ' Vapour flow arriving from the inside minus flow leaving to the
                             ' outside. A positive result adds condensate; a negative one removes
                             ' it.
-                            sTeorica = (pAepi - pAepiNumeratore) / (DeltaPortataTot - si(mc).sde) - (pAepiNumeratore - ste) / si(mc).sde
+                            sTeorica = (pAepi - pAepiNumeratore) / (sdeInt - si(mc).sde) - (pAepiNumeratore - ste) / (si(mc).sde - sdeEst)
                         End If
 
                         si(mc).GC(mc1 - 1) = m_UNI13788.calcolaD0(mc1) * sTeorica
@@ -526,7 +530,7 @@ Public Class UNI13788
                             si(mc).pv(mc1 - 1) = si(mc).Psat(mc1 - 1)
                             pAepiNumeratore = si(mc).Psat(mc1 - 1)
 
-                            sTeorica = (pAepi - pAepiNumeratore) / (DeltaPortataTot - si(mc).sde) - (pAepiNumeratore - ste) / si(mc).sde
+                            sTeorica = (pAepi - pAepiNumeratore) / (sdeInt - si(mc).sde) - (pAepiNumeratore - ste) / (si(mc).sde - sdeEst)
 
                             si(mc).GC(mc1 - 1) = m_UNI13788.calcolaD0(mc1) * sTeorica
 
