@@ -198,8 +198,11 @@ Public Class ucTraspAscensore
                 'Use the culture-specific separator
                 Dim myText As System.Windows.Controls.TextBox = CType(sender, System.Windows.Controls.TextBox)
                 ' Existing occurrences of the typed separator are rewritten to separatoreDecimale.
-                ' The keystroke itself is not cancelled, so the typed character is still inserted.
-                myText.Text = Replace(myText.Text, e.Text, separatoreDecimale)
+                ' The keystroke is handled here: the separator is placed at the caret and the caret follows it.
+                Dim pos As Integer = myText.SelectionStart
+                myText.Text = Replace(myText.Text.Remove(pos, myText.SelectionLength).Insert(pos, e.Text), e.Text, separatoreDecimale)
+                myText.SelectionStart = pos + 1
+                e.Handled = True
             Else
                 e.Handled = True
             End If
@@ -398,11 +401,10 @@ Public Class ucTraspAscensore
 
         txtNumAscensori.Text = LoadNum(XMLValueFromPath(xmlElem, "Numero_Ascensori"))
         chkCollegati.IsChecked = LoadBool(XMLValueFromPath(xmlElem, "Collegati"))
-        ' N02 also inserts group separators, so 1234.5 shows as "1.234,50" under Italian culture.
-        txtP.Text = LoadNum(XMLValueFromPath(xmlElem, "Portata")).ToString("N02")
-        ' N00 rounds away the decimals that SalvaXMLAscensore writes with N02. With the .NET
-        ' Framework rounding, 12.5 shows as 13 and the next save stores 13.
-        txtCorsa.Text = LoadNum(XMLValueFromPath(xmlElem, "Corsa")).ToString("N00")
+        ' F2 shows two decimals without group separators, so 1234.5 shows as "1234,50" under Italian culture.
+        txtP.Text = LoadNum(XMLValueFromPath(xmlElem, "Portata")).ToString("F2")
+        ' N02 keeps the two decimals that SalvaXMLAscensore writes with N02.
+        txtCorsa.Text = LoadNum(XMLValueFromPath(xmlElem, "Corsa")).ToString("N02")
         txtCorsaMedia.Text = LoadNum(XMLValueFromPath(xmlElem, "Corsa_Media")).ToString("N00")
 
         '//////////////////////////////////////
@@ -448,7 +450,7 @@ Public Class ucTraspAscensore
         '//////////////////////////////////////
         '          Eventuali Altri Sistemi
         '//////////////////////////////////////
-        txtEAltri.Text = LoadNum(XMLValueFromPath(xmlElem, "Altri_Sistemi")).ToString("N02")
+        txtEAltri.Text = LoadNum(XMLValueFromPath(xmlElem, "Altri_Sistemi")).ToString("F2")
         ' FC is stored as a fraction and shown in thousandths: 0.25 is shown as 250.
         txtFc.Text = (LoadNum(XMLValueFromPath(xmlElem, "FC")) * 1000).ToString
 
@@ -486,18 +488,25 @@ Public Class ucTraspAscensore
         txtGiorniDic.Background = Brushes.White
 
         cboTipoImpianto.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoImpianto.ClearValue(Control.BorderThicknessProperty)
 
         cboCategoria.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboCategoria.ClearValue(Control.BorderThicknessProperty)
 
         cboZPerCento.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboZPerCento.ClearValue(Control.BorderThicknessProperty)
 
         cboCHI.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboCHI.ClearValue(Control.BorderThicknessProperty)
 
         cboQuadroComando.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboQuadroComando.ClearValue(Control.BorderThicknessProperty)
 
         cboVelocita.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVelocita.ClearValue(Control.BorderThicknessProperty)
 
         cboTipoIlluminazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoIlluminazione.ClearValue(Control.BorderThicknessProperty)
 
         If Trim(txtDescrizione.Text) = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")

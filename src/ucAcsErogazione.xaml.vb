@@ -183,6 +183,7 @@ Public Class ucAcsErogazione
         ucMsg.CancellaMessaggi()
         Me.txtErogazione.Background = Brushes.White
         Me.cboOrigineDati.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        Me.cboOrigineDati.ClearValue(Control.BorderThicknessProperty)
 
         'ORIGINE DEI DATI'
         If cboOrigineDati.SelectedIndex = -1 Then

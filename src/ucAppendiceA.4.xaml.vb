@@ -47,11 +47,17 @@ Partial Public Class ucAppendiceA
         ' The grey 172,172,172 border is the neutral look that invalid combos are switched away
         ' from.
         cboOrigineDatiTrasmittanza.BorderBrush = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(172, 172, 172))
+        cboOrigineDatiTrasmittanza.ClearValue(Control.BorderThicknessProperty)
         cboTipoTubazioni.BorderBrush = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(172, 172, 172))
+        cboTipoTubazioni.ClearValue(Control.BorderThicknessProperty)
         cboOrigineDatiLambdaG.BorderBrush = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(172, 172, 172))
+        cboOrigineDatiLambdaG.ClearValue(Control.BorderThicknessProperty)
         cboOrigineDatiZ.BorderBrush = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(172, 172, 172))
+        cboOrigineDatiZ.ClearValue(Control.BorderThicknessProperty)
         cboPosTubazioni.BorderBrush = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(172, 172, 172))
+        cboPosTubazioni.ClearValue(Control.BorderThicknessProperty)
         cboTipoCalcolo.BorderBrush = New Windows.Media.SolidColorBrush(Windows.Media.Color.FromRgb(172, 172, 172))
+        cboTipoCalcolo.ClearValue(Control.BorderThicknessProperty)
 
 
         If cboOrigineDatiTrasmittanza.SelectedIndex = -1 Then

@@ -29,6 +29,7 @@ Partial Public Class ucAppendiceA
                 ' The combo border goes back to grey (172, 172, 172), the colour used here for a
                 ' valid selection.
                 cboOrigineStrato1.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+                cboOrigineStrato1.ClearValue(Control.BorderThicknessProperty)
                 Dim value As Single = LoadNum(txtSpesStrato1.Text)
                 ' Zero is tested first so that an empty or zero thickness gets the "insert"
                 ' message. Negative values and values between 0 and 1 fall to the next branch. The
@@ -71,6 +72,7 @@ Partial Public Class ucAppendiceA
                 txtSpesStrato2.Background = Brushes.White
                 txtCondutStrato2.Background = Brushes.White
                 cboOrigineStrato2.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+                cboOrigineStrato2.ClearValue(Control.BorderThicknessProperty)
                 Dim value As Single = LoadNum(txtSpesStrato2.Text)
                 If value = 0 Then
                     ucMsg.NuovoMessaggio(0, "Inserire lo Spessore strato 2!")
@@ -106,6 +108,7 @@ Partial Public Class ucAppendiceA
                 txtSpesStrato3.Background = Brushes.White
                 txtCondutStrato3.Background = Brushes.White
                 cboOrigineStrato3.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+                cboOrigineStrato3.ClearValue(Control.BorderThicknessProperty)
                 Dim value As Single = LoadNum(txtSpesStrato3.Text)
                 If value = 0 Then
                     ucMsg.NuovoMessaggio(0, "Inserire lo Spessore strato 3!")
@@ -141,6 +144,7 @@ Partial Public Class ucAppendiceA
                 txtSpesStrato4.Background = Brushes.White
                 txtCondutStrato4.Background = Brushes.White
                 cboOrigineStrato4.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+                cboOrigineStrato4.ClearValue(Control.BorderThicknessProperty)
                 Dim value As Single = LoadNum(txtSpesStrato4.Text)
                 If value = 0 Then
                     ucMsg.NuovoMessaggio(0, "Inserire lo Spessore strato 4!")
@@ -176,6 +180,7 @@ Partial Public Class ucAppendiceA
                 txtSpesStrato5.Background = Brushes.White
                 txtCondutStrato5.Background = Brushes.White
                 cboOrigineStrato5.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+                cboOrigineStrato5.ClearValue(Control.BorderThicknessProperty)
                 Dim value As Single = LoadNum(txtSpesStrato5.Text)
                 If value = 0 Then
                     ucMsg.NuovoMessaggio(0, "Inserire lo Spessore strato 5!")

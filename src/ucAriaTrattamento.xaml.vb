@@ -316,8 +316,11 @@ Public Class ucAriaTrattamento
         txtEfficienza.Background = Brushes.White
 
         cboTipoImpianto.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoImpianto.ClearValue(Control.BorderThicknessProperty)
         cboTipoFunzionamento.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoFunzionamento.ClearValue(Control.BorderThicknessProperty)
         cboSpecifiche.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboSpecifiche.ClearValue(Control.BorderThicknessProperty)
 
         With mVariabili.ucMsg
             If cboTipoImpianto.SelectedIndex = -1 Then

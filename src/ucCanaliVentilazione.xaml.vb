@@ -352,8 +352,11 @@ Public Class ucCanaliVentilazione
         txtDint.Background = Brushes.White
         txtConduttivita.Background = Brushes.White
         cboAmbiente.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAmbiente.ClearValue(Control.BorderThicknessProperty)
         cboTipoCondotta.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoCondotta.ClearValue(Control.BorderThicknessProperty)
         cboClasse.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboClasse.ClearValue(Control.BorderThicknessProperty)
 
         ' Uniqueness is checked only when the description differs from the one loaded or last
         ' saved, so re-saving a section under its own name does not clash with itself. A clash

@@ -913,17 +913,26 @@ Public Class ucGeneratoreBiomassa
 
         '---- Azzera colore del bordo delle ComboBox segnalati come incorrette
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
 
         cboAccumulo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAccumulo.ClearValue(Control.BorderThicknessProperty)
         cboOrigineDatiAccumulo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboOrigineDatiAccumulo.ClearValue(Control.BorderThicknessProperty)
 
         cboValoreDiBase.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboValoreDiBase.ClearValue(Control.BorderThicknessProperty)
         cboRapportoPotenze.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboRapportoPotenze.ClearValue(Control.BorderThicknessProperty)
         cboTemperaturaRitorno.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTemperaturaRitorno.ClearValue(Control.BorderThicknessProperty)
 
         cboTipoGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoGeneratore.ClearValue(Control.BorderThicknessProperty)
 
 
         ' Se la descrizione è vuota / corretto il colore dello sfondo

@@ -281,6 +281,7 @@ Public Class ucGeneratoreAnalitico
         Next
         For Each c As ComboBox In {cboUtilizzo, cboVettoreEnergetico, cboTipoSottosistema, cboTipologia, cboUbicazione, cboCircolazione, cboTipoFunzionamento}
             c.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+            c.ClearValue(Control.BorderThicknessProperty)
         Next
 
         If DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then bErrori = True

@@ -122,6 +122,7 @@ Public Class ucGeneratoreCogenerazione
         Next
         For Each c As ComboBox In {cboUtilizzo, cboVettoreEnergetico, cboMetodoCalcolo, cboTipologiaMotore}
             c.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+            c.ClearValue(Control.BorderThicknessProperty)
         Next
 
         If ucGeneratoreAnalitico.DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then isError = True

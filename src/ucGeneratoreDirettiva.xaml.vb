@@ -547,11 +547,17 @@ Public Class ucGeneratoreDirettiva
         txtFrazionePerditeCaricoNullo.Background = Brushes.White
 
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
         cboTipoGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoGeneratore.ClearValue(Control.BorderThicknessProperty)
         cboTipoBruciatore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoBruciatore.ClearValue(Control.BorderThicknessProperty)
         cboUbicazioneGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUbicazioneGeneratore.ClearValue(Control.BorderThicknessProperty)
 
 
         'Controllo del campo Descrizione

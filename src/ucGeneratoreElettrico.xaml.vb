@@ -91,7 +91,9 @@ Public Class ucGeneratoreElettrico
         txtFattorePerdita.Background = Brushes.White
         txtDeltaT.Background = Brushes.White
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
 
         If ucGeneratoreAnalitico.DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then isError = True
         If ucGeneratoreAnalitico.ComboVuota(cboUtilizzo, "Indicare il Servizio!") Then isError = True

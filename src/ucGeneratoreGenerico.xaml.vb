@@ -146,8 +146,11 @@ Public Class ucGeneratoreGenerico
         ' Borders go back to grey before the checks, so fields corrected since the last run stop
         ' showing red.
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
 
         ' Descrizione
         Dim strDescrizione As String = Trim(txtDescrizione.Text)

@@ -1474,12 +1474,19 @@ Partial Public Class ucGeneratorePDC
         txtTemperaturaCostanteTuttiMesi.Background = Brushes.White
 
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboSorgenteFredda.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboSorgenteFredda.ClearValue(Control.BorderThicknessProperty)
         cboPozzoCaldoRiscaldamento.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboPozzoCaldoRiscaldamento.ClearValue(Control.BorderThicknessProperty)
         cboAccumuloRiscaldamento.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAccumuloRiscaldamento.ClearValue(Control.BorderThicknessProperty)
         cboTipoCircuito.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoCircuito.ClearValue(Control.BorderThicknessProperty)
         cboModalitaFunzionamento.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboModalitaFunzionamento.ClearValue(Control.BorderThicknessProperty)
 
 
         tmp = Trim(txtDescrizione.Text)

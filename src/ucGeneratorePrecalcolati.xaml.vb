@@ -564,12 +564,19 @@ Public Class ucGeneratorePrecalcolati
         txtRendimentoCombustioneGeneratore.Background = Brushes.White
         txtPotAuxPn.Background = Brushes.White
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoGeneratore.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
         cboRapportoPotenze.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboRapportoPotenze.ClearValue(Control.BorderThicknessProperty)
         cboDT.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboDT.ClearValue(Control.BorderThicknessProperty)
         cboTemperaturaRitorno.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTemperaturaRitorno.ClearValue(Control.BorderThicknessProperty)
         Dim descr As String
         descr = Trim(txtDescrizione.Text)
         If descr = "" Then

@@ -93,7 +93,9 @@ Public Class ucGeneratoreRecuperoPDC
 
         txtDescrizione.Background = Brushes.White
         cboUtilizzo.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboRecuperoPdC.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboRecuperoPdC.ClearValue(Control.BorderThicknessProperty)
 
         Dim descrizione As String = Trim(txtdescrizione.Text)
         If descrizione = "" Then

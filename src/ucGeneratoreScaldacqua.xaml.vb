@@ -245,10 +245,15 @@ Public Class ucGeneratoreScaldacqua
         mVariabili.ucMsg.CancellaMessaggi()
         txtDescrizione.Background = Brushes.White
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
         cboTipoApparecchio.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoApparecchio.ClearValue(Control.BorderThicknessProperty)
         cboVersione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVersione.ClearValue(Control.BorderThicknessProperty)
 
         Dim descrizione As String = Trim(txtDescrizione.Text)                                   '--Descrizione
         If descrizione = "" Then

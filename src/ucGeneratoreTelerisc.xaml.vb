@@ -242,9 +242,13 @@ Public Class ucGeneratoreTelerisc
         txtPotenzaNominale.Background = Brushes.White
 
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboOrigineDati.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboOrigineDati.ClearValue(Control.BorderThicknessProperty)
         cboUbicazioneSottostazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUbicazioneSottostazione.ClearValue(Control.BorderThicknessProperty)
 
         ' -------------------------------
         '   controllo descrizione

@@ -185,9 +185,13 @@ Partial Public Class ucRaffDistribuzione
         txtRendimentoDistribuzione.Background = Brushes.White
         ' This restores the grey border that the combo boxes carry before being highlighted.
         cboAmbiente.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAmbiente.ClearValue(Control.BorderThicknessProperty)
         cboFunzionamentoVent.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboFunzionamentoVent.ClearValue(Control.BorderThicknessProperty)
         cboAltezza.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAltezza.ClearValue(Control.BorderThicknessProperty)
         cboVelocitaPompa.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVelocitaPompa.ClearValue(Control.BorderThicknessProperty)
         ' Trim makes a description made only of spaces count as empty.
         If Trim(txtDescrizione.Text) = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")

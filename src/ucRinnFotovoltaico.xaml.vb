@@ -683,9 +683,13 @@ Public Class ucRinnFotovoltaico
 
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
         cboOrigineDati.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboOrigineDati.ClearValue(Control.BorderThicknessProperty)
         cboPotenzaPicco.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboPotenzaPicco.ClearValue(Control.BorderThicknessProperty)
         cboTipologiaCollettore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipologiaCollettore.ClearValue(Control.BorderThicknessProperty)
         cboGradoVentilazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboGradoVentilazione.ClearValue(Control.BorderThicknessProperty)
 
         If txtDescrizione.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")

@@ -1197,15 +1197,25 @@ Public Class ucRinnTermico
         txtPotenzaNominaleAusiliariValore.Background = Brushes.White
 
         cboUtilizzo.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboOrigineDati.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboOrigineDati.ClearValue(Control.BorderThicknessProperty)
         cboTipologiaCollettore.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboTipologiaCollettore.ClearValue(Control.BorderThicknessProperty)
         cboNloop.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboNloop.ClearValue(Control.BorderThicknessProperty)
         cboUloop.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboUloop.ClearValue(Control.BorderThicknessProperty)
         cboIAM.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboIAM.ClearValue(Control.BorderThicknessProperty)
         cboAccumulo.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboAccumulo.ClearValue(Control.BorderThicknessProperty)
         cboIntegrazione.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboIntegrazione.ClearValue(Control.BorderThicknessProperty)
         cboPerditeDistribuzione.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboPerditeDistribuzione.ClearValue(Control.BorderThicknessProperty)
         cboPotenzaNominaleAusiliari.BorderBrush = New SolidColorBrush(System.Windows.Media.Color.FromRgb(172, 172, 172))
+        cboPotenzaNominaleAusiliari.ClearValue(Control.BorderThicknessProperty)
 
 
         '##Check di validitàcampi anagrafici

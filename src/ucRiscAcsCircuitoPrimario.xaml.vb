@@ -521,7 +521,9 @@ Public Class ucRiscAcsCircuitoPrimario
         txtDescrizione.Background = Brushes.White
         txtPotenzaScambiatore.Background = Brushes.White
         cboDistanzaSerbGenCP.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboDistanzaSerbGenCP.ClearValue(Control.BorderThicknessProperty)
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
 
         If Trim(txtDescrizione.Text) = "" Then
             ucMsg.NuovoMessaggio(enMsgColor.rosso, "Inserire la Descrizione!")

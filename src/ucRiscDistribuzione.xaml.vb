@@ -563,7 +563,9 @@ Public Class ucRiscDistribuzione
         TxtEtaD.Background = Brushes.White
 
         cboMetodoCalcolo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboMetodoCalcolo.ClearValue(Control.BorderThicknessProperty)
         cboTipoImp.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoImp.ClearValue(Control.BorderThicknessProperty)
 
         If Trim(txtDescrizioneZonaDist.Text) = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")

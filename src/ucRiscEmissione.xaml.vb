@@ -807,11 +807,17 @@ Public Class ucRiscEmissione
         txtWvnE.Background = Brushes.White
         txtWvnE.Background = Brushes.White
         cboOrigineDatiCaricoTermico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboOrigineDatiCaricoTermico.ClearValue(Control.BorderThicknessProperty)
         cboTipoTerminali.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoTerminali.ClearValue(Control.BorderThicknessProperty)
         cboTipoPannelli.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoPannelli.ClearValue(Control.BorderThicknessProperty)
         cboFunzVentilatore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboFunzVentilatore.ClearValue(Control.BorderThicknessProperty)
         cboTipoRegolazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoRegolazione.ClearValue(Control.BorderThicknessProperty)
         cboCaratteristicheReg.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboCaratteristicheReg.ClearValue(Control.BorderThicknessProperty)
 
         Dim ApStringa As String = Trim(txtDescrizioneZ.Text)
         If ApStringa = "" Then

@@ -337,7 +337,7 @@ Public Class ucTraspMontacarichi
 
             txtNumAscensori.Text = LoadNum(XMLValueFromPath(xmlElem, "Numero_Ascensori")).ToString
             chkCollegati.IsChecked = LoadBool(XMLValueFromPath(xmlElem, "Collegati"))
-            txtP.Text = LoadNum(XMLValueFromPath(xmlElem, "Portata")).ToString("N02")
+            txtP.Text = LoadNum(XMLValueFromPath(xmlElem, "Portata")).ToString("F2")
 
             txtNumCorse.Text = LoadNum(XMLValueFromPath(xmlElem, "Numero_Corse")).ToString
             txtCorsa.Text = LoadNum(XMLValueFromPath(xmlElem, "Corsa")).ToString
@@ -400,12 +400,19 @@ Public Class ucTraspMontacarichi
         txtGiorniDic.Background = Brushes.White
 
         cboTipoImpianto.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoImpianto.ClearValue(Control.BorderThicknessProperty)
         cboCategoria.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboCategoria.ClearValue(Control.BorderThicknessProperty)
         cboZPerCento.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboZPerCento.ClearValue(Control.BorderThicknessProperty)
         cboCHI.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboCHI.ClearValue(Control.BorderThicknessProperty)
         cboQuadroComando.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboQuadroComando.ClearValue(Control.BorderThicknessProperty)
         cboVelocita.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVelocita.ClearValue(Control.BorderThicknessProperty)
         cboTipoIlluminazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoIlluminazione.ClearValue(Control.BorderThicknessProperty)
 
         If Trim(txtDescrizione.Text) = "" Then
             mVariabili.ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")

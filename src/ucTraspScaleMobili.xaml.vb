@@ -346,7 +346,9 @@ Public Class ucTraspScaleMobili
         txtGiorniDic.Background = Brushes.White
 
         cboTipoImpianto.BorderBrush = New SolidColorBrush(Color.FromArgb(255, 172, 172, 172))
+        cboTipoImpianto.ClearValue(Control.BorderThicknessProperty)
         cboCategoria.BorderBrush = New SolidColorBrush(Color.FromArgb(255, 172, 172, 172))
+        cboCategoria.ClearValue(Control.BorderThicknessProperty)
 
         If Trim(txtDescrizione.Text) = "" Then
             mVariabili.ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")

@@ -234,7 +234,7 @@ Public Class ucTraspMontascale
                 cboTipoIlluminazione.SelectedIndex = LoadNum(XMLValueFromPath(xmlElem, "Illuminazione|Codice")) - 1
                 chkSpegnimento.IsChecked = LoadBool(XMLValueFromPath(xmlElem, "spegnimento"))
 
-                txtEAltri.Text = LoadNum(XMLValueFromPath(xmlElem, "Altri_Sistemi")).ToString("N02")
+                txtEAltri.Text = LoadNum(XMLValueFromPath(xmlElem, "Altri_Sistemi")).ToString("F2")
 
                 ' FC is stored as a fraction and shown in thousandths, for example 0.25 becomes
                 ' 250. SalvaXMLMontascale divides by 1000 again.
@@ -278,10 +278,14 @@ Public Class ucTraspMontascale
 
 
         cboTipoImpianto.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoImpianto.ClearValue(Control.BorderThicknessProperty)
         cboCategoria.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboCategoria.ClearValue(Control.BorderThicknessProperty)
 
         cboQuadroComando.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboQuadroComando.ClearValue(Control.BorderThicknessProperty)
         cboTipoIlluminazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoIlluminazione.ClearValue(Control.BorderThicknessProperty)
 
         ' All checks run and set the flag rather than returning early, so every faulty field is
         ' marked in one pass.
