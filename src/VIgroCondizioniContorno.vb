@@ -200,6 +200,11 @@ Public Class VIgroCondizioniContorno
             Pe = temp_Task.Pe
             Pi = temp_Task.Pi
             EnabledEst = temp_Task.EnabledEst
+            ColorTempInt = temp_Task.ColorTempInt
+            ColorPressInt = temp_Task.ColorPressInt
+            ColorEst = temp_Task.ColorEst
+            EnabledTempInt = temp_Task.EnabledTempInt
+            EnabledPresInt = temp_Task.EnabledPresInt
             m_Editing = False
         End If
     End Sub
