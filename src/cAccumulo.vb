@@ -24,7 +24,7 @@ Public Class cAccumulo
             ' so either kind of change is neither stored nor reported.
             If m_Guid <> value Then
                 m_Guid = value
-                OnPropertyChanged("guid")
+                OnPropertyChanged("Guid")
             End If
         End Set
     End Property
@@ -34,7 +34,7 @@ Public Class cAccumulo
             Return m_descrizione
         End Get
         Set(ByVal value As String)
-            If m_descrizione <> value Then
+            If StrComp(m_descrizione, value, CompareMethod.Binary) <> 0 Then
                 m_descrizione = value
                 OnPropertyChanged("Descrizione")
             End If
