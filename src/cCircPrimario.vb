@@ -21,7 +21,7 @@ Public Class cCircPrimario
             ' setting "" over Nothing raises nothing.
             If m_Guid <> value Then
                 m_Guid = value
-                OnPropertyChanged("guid")
+                OnPropertyChanged("Guid")
             End If
         End Set
     End Property
