@@ -27,7 +27,7 @@ Public Class cDistribuzioneHW : Implements IEditableObject, INotifyPropertyChang
             ' is neither stored nor reported. VB also treats Nothing and "" as equal here.
             If Not (m_Guid = value) Then
                 m_Guid = value
-                OnPropertyChanged("guid")
+                OnPropertyChanged("Guid")
             End If
         End Set
     End Property
