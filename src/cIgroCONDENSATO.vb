@@ -282,6 +282,7 @@ Public Class VIgroCondensaInterstiz
         End Get
         Set(ByVal value As ObservableCollection(Of Interfaccia))
             m_Interfacce = value
+            NotifyPropertyChanged("Interfacce")
         End Set
     End Property
     ' OBBLIGATI PER VIEW MODEL
