@@ -58,7 +58,7 @@ Public Class cTmedia
             ' event on every set.
             If m_umedia <> value Then
                 m_umedia = value
-                OnPropertyChanged("Trasmittanza media")
+                OnPropertyChanged("UMedia")
             End If
         End Set
     End Property
