@@ -43,10 +43,10 @@ Public Class cTrasporto
             Return Me.m_descrizione
         End Get
         Set(ByVal value As String)
-            ' Option Compare Text makes this <> ignore case, so changing only the casing is
-            ' neither stored nor notified. VB also treats Nothing and "" as equal, so switching
+            ' StrComp with CompareMethod.Binary is case-sensitive, so a change of casing is
+            ' stored and notified. It still treats Nothing and "" as equal, so switching
             ' between them silently keeps the old value. The same holds for every setter below.
-            If value <> Me.m_descrizione Then
+            If StrComp(value, Me.m_descrizione, CompareMethod.Binary) <> 0 Then
                 Me.m_descrizione = value
                 NotifyPropertyChanged("Descrizione")
             End If
@@ -58,7 +58,7 @@ Public Class cTrasporto
             Return m_categoria
         End Get
         Set(ByVal value As String)
-            If Me.m_categoria <> value Then
+            If StrComp(Me.m_categoria, value, CompareMethod.Binary) <> 0 Then
                 Me.m_categoria = value
                 NotifyPropertyChanged("Categoria")
             End If
@@ -72,7 +72,7 @@ Public Class cTrasporto
             Return m_portata
         End Get
         Set(ByVal value As String)
-            If Me.m_portata <> value Then
+            If StrComp(Me.m_portata, value, CompareMethod.Binary) <> 0 Then
                 Me.m_portata = value
                 NotifyPropertyChanged("Portata")
             End If
@@ -85,7 +85,7 @@ Public Class cTrasporto
             Return m_passeggeri
         End Get
         Set(ByVal value As String)
-            If Me.m_passeggeri <> value Then
+            If StrComp(Me.m_passeggeri, value, CompareMethod.Binary) <> 0 Then
                 Me.m_passeggeri = value
                 NotifyPropertyChanged("Passeggeri")
             End If
@@ -98,7 +98,7 @@ Public Class cTrasporto
             Return m_impianto
         End Get
         Set(ByVal value As String)
-            If Me.m_impianto <> value Then
+            If StrComp(Me.m_impianto, value, CompareMethod.Binary) <> 0 Then
                 Me.m_impianto = value
                 NotifyPropertyChanged("Impianto")
             End If
