@@ -36,8 +36,8 @@ Module CalcRs
         If numIntercapedini > 0 Then
             ReDim ArrRsIntercapedine(numIntercapedini)
             ReDim ArrDtIntercapedine(numIntercapedini)
-            For i = 1 To numIntercapedini
-                ArrDtIntercapedine(i) = 15 / numIntercapedini
+            For i = 0 To numIntercapedini
+                ArrDtIntercapedine(i) = 15 / (numIntercapedini + 1)
             Next
             sommatoria_Rsi = 0
             ' DT = 1 against a sum of 0 makes the convergence test true on the first pass.
