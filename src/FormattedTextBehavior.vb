@@ -41,8 +41,8 @@ Public Class FormattedTextBehavior
             subScriptString = rawString.Substring(startIndex, rawString.IndexOf(endTag) - startIndex)
         End If
 
-        ' Only text before the first <sub> is kept. For "U<sub>w</sub> x" this shows "U" plus a
-        ' subscript "w", and " x" is not shown.
+        ' The text before the first <sub>, the subscript and the text after the first </sub> are
+        ' shown: "U<sub>w</sub> x" shows "U", a subscript "w" and " x".
         Dim formattedParts As String() = rawString.Split(New String() {startTag}, StringSplitOptions.None)
 
         textBlock.Inlines.Add(formattedParts(0))
@@ -54,5 +54,8 @@ Public Class FormattedTextBehavior
         }
 
         textBlock.Inlines.Add(subScriptRun)
+        If rawString.Contains(startTag) AndAlso rawString.Contains(endTag) Then
+            textBlock.Inlines.Add(rawString.Substring(rawString.IndexOf(endTag) + endTag.Length))
+        End If
     End Sub
 End Class

@@ -403,9 +403,10 @@ Module common
                 Dim xml As New Chilkat.Xml
                 xml.LoadXmlFile(fileName)
                 If Not xml Is Nothing Then
-                    Dim nuovaVersione As Single = LoadNum(xml.GetChildContent("version"))
+                    Dim nuovaVersione As System.Version = Nothing
+                    System.Version.TryParse(xml.GetChildContent("version"), nuovaVersione)
                     Dim sPath As String = xml.FindChild("path").Content
-                    If nuovaVersione > CDbl("3.4.0.10") Then
+                    If nuovaVersione IsNot Nothing AndAlso nuovaVersione > New System.Version("3.4.0.10") Then
                         r = 1
                     End If
                 End If
@@ -651,6 +652,9 @@ Module common
             subscriptRun.BaselineAlignment = BaselineAlignment.Subscript
             subscriptRun.FontSize = 9
             txtBlock.Inlines.Add(subscriptRun)
+            If strSymbolText.Contains(strStartSub) AndAlso strSymbolText.Contains(strEndSub) Then
+                txtBlock.Inlines.Add(strSymbolText.Substring(strSymbolText.IndexOf(strEndSub) + strEndSub.Length))
+            End If
         End If
     End Sub
 
