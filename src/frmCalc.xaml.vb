@@ -59,7 +59,9 @@ Public Class frmCalc
                 ' Fine stays disabled while the background run is going. mostraErrori re-enables
                 ' it, so the window cannot be closed partway through the chain.
                 btnFine.IsEnabled = False
+                Mouse.OverrideCursor = Nothing
                 worker.RunWorkerAsync()
+                Exit Sub
             End If
         Else
             lblErrore.Visibility = Windows.Visibility.Visible
@@ -210,6 +212,8 @@ Public Class frmCalc
         If DClimatici.pmmOn > 0 And DClimatici.pmmOff > 0 Then
             If Not CaricaDatiClimatici(xmlDC, DClimatici.pmmOff, DClimatici.pmmOn, DClimatici.pddOff, DClimatici.pddOn, 0, 0, 0, 0) Then
                 CalcoloFinito = False
+                lblErrore.Visibility = Windows.Visibility.Visible
+                Mouse.OverrideCursor = Nothing
                 Exit Sub
             End If
         End If
