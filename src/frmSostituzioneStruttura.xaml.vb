@@ -178,6 +178,7 @@ Public Class frmSostituzioneStruttura
     End Sub
 
     Private Sub lstComponentiNew_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles lstComponentiNew.SelectionChanged
+        If Me.lstComponentiNew.SelectedValue Is Nothing Then Exit Sub
         Dim xmlTmp As Chilkat.Xml = XMLPointerToPath(xmlStrutturePRJ, "Opachi")
         Dim xmlG As Chilkat.Xml = xmlTmp.SearchForAttribute(xmlTmp, "Struttura", "id", Me.lstComponentiNew.SelectedValue)
         'Descrizione componente destinazione
