@@ -96,6 +96,7 @@ Module mAllineamentoStrutture
         For i = 0 To Stru.spess.GetUpperBound(0)
             ' The library file is searched before the user file, so the library entry wins for a
             ' repeated id.
+            tmpB = False
             xmlNode = xmlMateriali.SearchForAttribute(xmlMateriali, "Materiali", "id", Stru.codice(i))
             If Not xmlNode Is Nothing Then
                 'materiale di LIBRERIA
@@ -205,6 +206,7 @@ Module mAllineamentoStrutture
 
         End If
 
+        Return True
     End Function
 
     ''' <summary>
