@@ -269,8 +269,7 @@ Partial Module mCalcolo
                                                             End If
                                                         End If
                                                     End If
-                                                End If
-                                                If XMLValueFromPath(xmlElementoSub, "Esposizione|Acronimo") = "OR(C)" Then
+                                                ElseIf XMLValueFromPath(xmlElementoSub, "Esposizione|Acronimo") = "OR(C)" Then
                                                     ' Tabella2 rows need Origine_Dei_Dati code "2" and
                                                     ' do not test Livello.
                                                     If XMLValueFromPath(xmlElementoSub, "Origine_Dei_Dati|Codice") = "2" Then
@@ -368,6 +367,7 @@ Partial Module mCalcolo
                                 dHt = 0
                                 dComp = 0
                                 Btrx = 0
+                                newVal = 0
                                 ' Only elements bordering a "U" space are handled here. Technical
                                 ' closures go to Tabella4. Opaque Livello "0" elements with
                                 ' Origine_Dei_Dati code "1" open a TabellaNC row.
@@ -403,6 +403,7 @@ Partial Module mCalcolo
                                                 ' sGiacitura starts as "Opaco" for every group; only
                                                 ' a qualifying TR child changes it.
                                                 Dim sGiacitura As String = "Opaco"
+                                                Dim sCodiceGruppo As String = sCodice
                                                 xmlElementoSub2 = xmlTabella0.NewChild("OP", Nothing)
 
                                                 xmlElementoSub2.NewChild("Codice", sCodice)
@@ -472,7 +473,7 @@ Partial Module mCalcolo
                                                 If Btrx = 0 Then
                                                     xmlElementoSub2.NewChild("Verifica", "True")
                                                 Else
-                                                    Select Case getCodiceGiacitura(sCodice, sGiacitura)
+                                                    Select Case getCodiceGiacitura(sCodiceGruppo, sGiacitura)
                                                         Case 4
                                                             ' The TabellaNC limit is the limit of the matching
                                                             ' table divided by btrx. Codes 4, 5 and 6 use
