@@ -405,6 +405,10 @@ Partial Module mCalcolo
                     combustibileid = (mGlobalFunctions.LoadNum(XMLValueFromPath(xGen, "Vettore_Energetico|Tipo_Combustibile|Codice")))
                     combustibile = XMLValueFromPath(xGen, "Vettore_Energetico|Tipo_Combustibile|Descrizione")
                     Pci = (mGlobalFunctions.LoadNum(XMLValueFromPath(xGen, "Vettore_Energetico|Potere_Calorifico_Inferiore")))
+                Else
+                    combustibileid = 0
+                    combustibile = ""
+                    Pci = 0
                 End If
 
                 ' An electric system writes no carrier block, because clearing the name fails the
@@ -458,6 +462,7 @@ Partial Module mCalcolo
                     ' This chain is not null-checked.
                     combustibileid = LoadNum(PsistTMP.FindChild("id192").Content)
                     combustibile = XMLValueFromPath(PsistTMP, "Descrizione")
+                    Pci = (mGlobalFunctions.LoadNum(XMLValueFromPath(xGen, "Vettore_Energetico|Potere_Calorifico_Inferiore")))
                     ' Pci is forced to 1 only for carrier id 0.
                     If combustibileid = 0 Then Pci = 1
 
