@@ -110,13 +110,13 @@ Partial Module mCalcolo
                     XMLCopyChildTree(xmlAmbienteIU, xmlZna)
                 Else
 
-                    Hiu_Riscaldamento = LoadNum(xmlZna.GetChildContent("Riscaldamento"))
-                    Hiu_Riscaldamento = Hiu_Riscaldamento + LoadNum(xmlAmbienteIU.GetChildContent("Riscaldamento"))
-                    xmlZna.FindChild("Riscaldamento").Content = ReplaceComma(Hiu_Riscaldamento)
+                    Hiu_Riscaldamento = LoadNum(XMLValueFromPath(xmlZna, "Riscaldamento|Hiu"))
+                    Hiu_Riscaldamento = Hiu_Riscaldamento + LoadNum(XMLValueFromPath(xmlAmbienteIU, "Riscaldamento|Hiu"))
+                    xmlZna.FindChild("Riscaldamento").UpdateChildContent("Hiu", ReplaceComma(Hiu_Riscaldamento))
 
-                    Hiu_Raffrescamento = LoadNum(xmlZna.GetChildContent("Raffrescamento"))
-                    Hiu_Raffrescamento = Hiu_Raffrescamento + LoadNum(xmlAmbienteIU.GetChildContent("Raffrescamento"))
-                    xmlZna.FindChild("Raffrescamento").Content = ReplaceComma(Hiu_Raffrescamento)
+                    Hiu_Raffrescamento = LoadNum(XMLValueFromPath(xmlZna, "Raffrescamento|Hiu"))
+                    Hiu_Raffrescamento = Hiu_Raffrescamento + LoadNum(XMLValueFromPath(xmlAmbienteIU, "Raffrescamento|Hiu"))
+                    xmlZna.FindChild("Raffrescamento").UpdateChildContent("Hiu", ReplaceComma(Hiu_Raffrescamento))
 
                 End If
 
@@ -211,6 +211,9 @@ Partial Module mCalcolo
 
                     ApportoSolare_SE_IU_OP_H = New Double(11) {}
                     ApportoSolare_SE_IU_OP_C = New Double(11) {}
+
+                    wQsol_OPServraH = New Double(11) {}
+                    wQsol_OPServraC = New Double(11) {}
 
                     xmlAmbiente = xmlZona.FindChild("Ambienti|Ambiente")
                     While Not xmlAmbiente Is Nothing
@@ -378,6 +381,7 @@ Partial Module mCalcolo
 
                         ' Hiu here accumulates the Hue child of each Ambiente for the current
                         ' season. It is then written out as this zone's season Hue.
+                        wStringa = IIf(ontz = 1, "Riscaldamento", "Raffrescamento")
                         xmlAmbienteZnz = xmlVettore.FindChild("Ambiente")
                         While Not xmlAmbienteZnz Is Nothing
                             ' This check is needed on the second pass: the season node appended to
@@ -434,7 +438,7 @@ Partial Module mCalcolo
                             End If
                         Next
 
-                        ' The season name comes from the wStringa set inside the loop above.
+                        ' The season name comes from the wStringa set at the start of this pass.
                         xmlAmbienteSera = xmlVettore.NewChild(wStringa, Nothing)
 
                         xmlAmbienteSera.NewChild("Hue", ReplaceComma(Hiu))
