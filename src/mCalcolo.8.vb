@@ -94,8 +94,8 @@ Partial Module mCalcolo
                 dsinv.gOn = mHeatingP.ds.gOn
             End If
         ElseIf mHeatingP.ds.mOn > mHeatingP412.ds.mOn Then
-            dsinv.mOn = mHeatingP412.ds.mOn
-            dsinv.gOn = mHeatingP412.ds.gOn
+            dsinv.mOn = mHeatingP.ds.mOn
+            dsinv.gOn = mHeatingP.ds.gOn
         End If
 
         DatiC.IStagione.dsH = mHeatingP.ds

@@ -1357,8 +1357,8 @@ Partial Module mTrasmissione
                 End If
             Else
                 If mCalcolo.mHeatingP.ds.mOn > mCalcolo.mHeatingP412.ds.mOn Then
-                    mCalcolo.dsinv.mOn = mCalcolo.mHeatingP412.ds.mOn
-                    mCalcolo.dsinv.gOn = mCalcolo.mHeatingP412.ds.gOn
+                    mCalcolo.dsinv.mOn = mCalcolo.mHeatingP.ds.mOn
+                    mCalcolo.dsinv.gOn = mCalcolo.mHeatingP.ds.gOn
                 End If
             End If
         End If
