@@ -92,7 +92,7 @@ Partial Module mCalcolo
         ' building's results.
         DatiC = Nothing
         DatiC = New cDatiCalc
-        If Not mDML90.DML90STep(pXmlProgetto, xmlzero) Then CDML90 = False
+        If Not mDML90.DML90STep(pXmlProgetto, xmlzero) Then CDML90 = False Else CDML90 = True
 Fine:
 
     End Function
@@ -205,7 +205,7 @@ Fine:
         End If
 
         '***********************************************
-        CalcoloAStep = True
+        If CalcoloAStep Is Nothing Then CalcoloAStep = True
 Fine:
 
     End Function
@@ -243,7 +243,7 @@ Fine:
             End If
             DatiC = Nothing
             DatiC = New cDatiCalc
-            If Not mDML90.DML90vecchio(pXmlProgetto, xmlEdificioRiferimento, xmlzero) Then Calcolovecchio = False
+            Dim esitoRiferimento As Boolean = mDML90.DML90vecchio(pXmlProgetto, xmlEdificioRiferimento, xmlzero)
             If regularPROVersion Then
                 XmlT = XMLPointerToPath(xmlProgetto, "Dati_Generali|Moduli_Attivi")
                 If Not (XmlT Is Nothing) Then
@@ -267,7 +267,7 @@ Fine:
                 xmlCarrierPrj.Clear()
             End If
 
-            Calcolovecchio = True
+            Calcolovecchio = esitoRiferimento
         End If
 
     End Function
