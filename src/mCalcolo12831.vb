@@ -288,14 +288,10 @@ Module mCalcolo12831
                                         Case "U", "SS"
                                             ' U and SS elements are included only at level 0.
                                             ' Otherwise the second Select sets ok to False.
-                                            If XMLValueFromPath(ptrElemento, "Livello") = "0" Then
-                                                bAmbEsterno = True
-                                            End If
+                                            bAmbEsterno = (XMLValueFromPath(ptrElemento, "Livello") = "0")
                                             bAmbInterrato = False
                                         Case "N"
-                                            If XMLValueFromPath(ptrElemento, "Livello") = "0" Then
-                                                bAmbInterrato = True
-                                            End If
+                                            bAmbInterrato = (XMLValueFromPath(ptrElemento, "Livello") = "0")
                                             bAmbEsterno = False
                                         Case Else
                                             bAmbEsterno = False
@@ -322,7 +318,7 @@ Module mCalcolo12831
                                             g_Btr = 1.0
                                             g_bDouble = 1.0
                                             ' recupera il valore di bdouble, se possibile...
-                                            If LoadNum(XMLValueFromPath(ptrElemento, "Esposizione|Codice")) <> 0 Then
+                                            If LoadNum(XMLValueFromPath(ptrElemento, "Esposizione|Codice")) <> 0 AndAlso ptrEdificioOpzioni IsNot Nothing Then
                                                 Dim i As Integer = 0
                                                 sRif = XMLValueFromPath(ptrElemento, "Esposizione|Acronimo")
                                                 '
@@ -409,6 +405,7 @@ Module mCalcolo12831
                                                     Dim temp_hu As Double
 
                                                     g_Btr = 1.0
+                                                    teoConfine = calcoloTemperaturaAmbienteAdiacente(ti, g_Btr, m_Te)
                                                     If XMLPointerToPath(ptrElemento, "Fattore_Di_Correzione_Btrx|Origine_Dei_Dati") IsNot Nothing Then
                                                         ' Codes 1 to 4 select how Btr is obtained. Any other
                                                         ' code gives Btr = 0 and a boundary temperature
