@@ -1289,24 +1289,30 @@ fineCalcolo:
         Next
 
         np = XMLPointerToPath(xmlCarrierPrj, "Dati_Climatici|BS")
-        For k = 0 To 23
-            TEstBs(k) = LoadNum(np.GetAttrValue(CStr(k + 1)))
-        Next
+        If Not np Is Nothing Then
+            For k = 0 To 23
+                TEstBs(k) = LoadNum(np.GetAttrValue(CStr(k + 1)))
+            Next
+        End If
 
         np = XMLPointerToPath(xmlCarrierPrj, "Dati_Climatici|BU")
-        For k = 0 To 23
-            TEstBu(k) = LoadNum(np.GetAttrValue(CStr(k + 1)))
-        Next
+        If Not np Is Nothing Then
+            For k = 0 To 23
+                TEstBu(k) = LoadNum(np.GetAttrValue(CStr(k + 1)))
+            Next
+        End If
 
         np = XMLPointerToPath(xmlCarrierPrj, "Dati_Climatici|RSM")
 
         Dim TxtOr(8) As String
 
         ' RIrrMax follows the wOrientamenti order, indices 0..8.
-        For k = 0 To 8
-            TxtOr(k) = wOrientamenti(k)
-            RIrrMax(k) = LoadNum(np.GetAttrValue((TxtOr(k))))
-        Next
+        If Not np Is Nothing Then
+            For k = 0 To 8
+                TxtOr(k) = wOrientamenti(k)
+                RIrrMax(k) = LoadNum(np.GetAttrValue((TxtOr(k))))
+            Next
+        End If
 
         CaricaArrayOstruzioni()
         '****************************************************************************
@@ -1868,9 +1874,11 @@ fineCalcolo:
         Ta = "RS" & z
 
         xn1 = XMLPointerToPath(xmlCarrierPrj, "Dati_Climatici|RS|" & z)
-        For i = 0 To 23
-            tbsT(i) = LoadNum(xn1.GetAttrValue("A" & i + 1))
-        Next
+        If Not xn1 Is Nothing Then
+            For i = 0 To 23
+                tbsT(i) = LoadNum(xn1.GetAttrValue("A" & i + 1))
+            Next
+        End If
 
         Ass = LoadNum(XMLValueFromPath(xnE, "Fattore_assorbimento_solare"))
 
@@ -1911,6 +1919,7 @@ fineCalcolo:
         Next
 
         Dim j, h As Integer
+        j = 1
         ' 12 hours covers hours 6..17, 16 hours covers hours 6..21, and 24 hours covers every
         ' hour.
         Select Case orefun
@@ -2234,7 +2243,7 @@ fineElementi:
         orientamento = espo
         ' OR(C) reads the OR attribute of RSM. Every other acronym is used as given.
         If espo = "OR(C)" Then orientamento = "OR"
-        R1dir = LoadNum(np.GetAttrValue(orientamento))
+        If Not np Is Nothing Then R1dir = LoadNum(np.GetAttrValue(orientamento))
 
         If cFattAcc(espo, flagSchermo, pesopav, orefun, d) Then
 
@@ -2372,6 +2381,7 @@ continueElem:
         Dim xn1, xn2, npp As Chilkat.Xml
 
         xn1 = xmlCarrierPrj.SearchForAttribute(Nothing, "RSV", "Con_Schermo", sch)
+        If xn1 Is Nothing Then Exit Sub
 
         'case relativo all'orientamento orizzontale: cambia il tipo di componente da considerare...
         'Inserito percorso per orizzontale Nord
