@@ -106,6 +106,7 @@ Partial Module mControllo
                 valC = 0
 
                 xval = xm1.FindChild("Valore")
+                Dim xnext As Xml = xm1.NextSibling()
                 ' An element counts when its guid matches or, failing that, its Codice_Struttura
                 ' does. ElseIf keeps an element that matches both from being counted twice.
                 If xm1.GetAttrValue("guid") = guidcorrente Then
@@ -124,7 +125,7 @@ Partial Module mControllo
                 suH += val
                 suC += valC
 
-                xm1 = xm1.NextSibling()
+                xm1 = xnext
             Loop
 
             ' For external elements, those listed under Serra_Solare of the same room go into the
@@ -136,6 +137,7 @@ Partial Module mControllo
                     valC = 0
 
                     xval = xm1.FindChild("Valore")
+                    Dim xnext As Xml = xm1.NextSibling()
 
                     If xm1.GetAttrValue("guid") = guidcorrente Then
                         val = LoadNum(xval.FindChild("Riscaldamento").Content)
@@ -150,7 +152,7 @@ Partial Module mControllo
                     suH += val
                     suC += valC
 
-                    xm1 = xm1.NextSibling()
+                    xm1 = xnext
                 Loop
             End If
             ' For the unconditioned type, elements listed under Climatizzato are added as well,
@@ -162,6 +164,7 @@ Partial Module mControllo
                     valC = 0
 
                     xval = xm1.FindChild("Valore")
+                    Dim xnext As Xml = xm1.NextSibling()
 
                     If xm1.GetAttrValue("guid") = guidcorrente Then
                         val = LoadNum(xval.FindChild("Riscaldamento").Content)
@@ -176,7 +179,7 @@ Partial Module mControllo
                     suH += val
                     suC += valC
 
-                    xm1 = xm1.NextSibling()
+                    xm1 = xnext
                 Loop
             End If
 
@@ -626,7 +629,7 @@ Partial Module mControllo
     ''' <summary>
     ''' True for opaque components with type code 1, or for any id found in Pavimenti.
     ''' </summary>
-    Public Function CaricaDatiStrutturaCT(idStruttura As String, ByRef xNodeStruttura As Xml, Descrizione As String, ByVal tipo As String) As Boolean
+    Public Function CaricaDatiStrutturaCT(idStruttura As String, ByRef xNodeStruttura As Xml, ByRef Descrizione As String, ByVal tipo As String) As Boolean
         Dim tipoC As Integer
 
         If VerificaCodiceEsistente(UCase(idStruttura), xNodeStruttura, tipo) = True Then

@@ -1082,6 +1082,7 @@ Public Class ucCapacitaTermica
             Do Until xnp Is Nothing
                 ' Both values are cleared for each element, so a non-matching element adds 0.
                 svalueH = 0 : svalueC = 0
+                Dim xnpDopo As Chilkat.Xml = xnp.NextSibling
                 If xnp.GetAttrValue("guid") = guidcorrente Then
                     svalueH = LoadNum(XMLValueFromPath(xnp, "Valore|Riscaldamento"))
                     svalueC = LoadNum(XMLValueFromPath(xnp, "Valore|Raffrescamento"))
@@ -1093,12 +1094,13 @@ Public Class ucCapacitaTermica
                 End If
                 suH += svalueH
                 suC += svalueC
-                xnp = xnp.NextSibling
+                xnp = xnpDopo
             Loop
             If tipo = "Esterno" Then
                 xns = XMLPointerToPath(xna, "Elementi|Serra_Solare|Elemento")
                 Do Until xns Is Nothing
                     svalueH = 0 : svalueC = 0
+                    Dim xnsDopo As Chilkat.Xml = xns.NextSibling
                     If xns.GetAttrValue("guid") = guidcorrente Then
                         svalueH = LoadNum(XMLValueFromPath(xns, "Valore|Riscaldamento"))
                         svalueC = LoadNum(XMLValueFromPath(xns, "Valore|Raffrescamento"))
@@ -1110,13 +1112,14 @@ Public Class ucCapacitaTermica
                     End If
                     suH += svalueH
                     suC += svalueC
-                    xns = xns.NextSibling
+                    xns = xnsDopo
                 Loop
             End If
             If tipo = "Non_Climatizzato" Then
                 xns = XMLPointerToPath(xna, "Elementi|Climatizzato|Elemento")
                 Do Until xns Is Nothing
                     svalueH = 0 : svalueC = 0
+                    Dim xnsDopo As Chilkat.Xml = xns.NextSibling
                     If xns.GetAttrValue("guid") = guidcorrente Then
                         svalueH = LoadNum(XMLValueFromPath(xns, "Valore|Riscaldamento"))
                         svalueC = LoadNum(XMLValueFromPath(xns, "Valore|Raffrescamento"))
@@ -1128,7 +1131,7 @@ Public Class ucCapacitaTermica
                     End If
                     suH += svalueH
                     suC += svalueC
-                    xns = xns.NextSibling
+                    xns = xnsDopo
                 Loop
             End If
             xna = xna.NextSibling
