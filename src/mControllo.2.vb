@@ -467,6 +467,18 @@ Partial Module mControllo
                 '-------------
                 If iChild1.FindChild("Verifiche|Sfasamento").Content = "True" Then
 
+                    sZona = DClimatici.pZonaClimatica
+
+                    If sZona = "" Then
+                        cNuovoMessaggio(0, "Attenzione! Mancano i dati climatici!")
+                        bEsito = False
+                        Return bEsito
+                    End If
+
+                    If iTipoDati = 2 Then
+                        uRisStrutturaOp.Y12Value = LoadNum(iChild1.FindChild("Output|Periodic_Thermal_Transmittance|Value").Content)
+                    End If
+
                     If VerificaSfasamento(dMinIrradianza, sVerificaIrraMChieste, sGiacitura, dMinMassaF, uRisStrutturaOp.Y12Value, sVerificaLimMassaF, sZona) = True Then
 
                         ' This check and the mass check both write Verifica_Irradianza. When both
@@ -748,6 +760,7 @@ Partial Module mControllo
                         ''fine serramento interno
 
                         'Serramento ESTERNO
+                        dSpessI = 0
                         uStrutturaIN.numlastre = LoadNum(XMLValueFromPath(iChild1, "Serramento_Esterno|Numero_Lastre")) - 1
                         ' Type 3 skips this step, and the node is null-checked because it may be
                         ' absent.
@@ -912,6 +925,11 @@ Partial Module mControllo
                             If dSpessI = 0 Then 'Serramento DA AGGIUNGERE esternamente
                                 dSpessI = uStrutturaIN.arrEmiss(uStrutturaIN.numlastre)
                             End If
+
+                            ' Kg keeps the inner glass Ug, as the screen stores it; the glass
+                            ' limit check below reads it.
+                            iChild2 = iChild1.FindChild("Output|Serramento_Interno")
+                            iChild2.UpdateChildContent("Kg", ReplaceComma(Round(fVetri.KVetro1, 3)))
 
                             'Trasm. del vetro DOPPIA FINESTRA
                             fVetri.KVetro1 = CalcoloVetroAccoppiata(fVetri.KVetro1, fVetri.KVetro2, fRsi, fRse, dDistanza, dSpessI)
