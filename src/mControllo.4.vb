@@ -140,8 +140,8 @@ Partial Module mControllo
             Call CalcoloPInt(VTI)
         End If
 
-        VTI.MeseAccensione = CInt(Mid$(mCalcolo.DClimatici.accensione, InStr(1, sMese, "/") + 1, 2))
-        VTI.MeseSpegnimento = CInt(Mid$(mCalcolo.DClimatici.spegnimento, InStr(1, sMese, "/") + 1, 2))
+        VTI.MeseAccensione = CInt(Mid$(mCalcolo.DClimatici.accensione, InStr(1, mCalcolo.DClimatici.accensione, "/") + 1, 2))
+        VTI.MeseSpegnimento = CInt(Mid$(mCalcolo.DClimatici.spegnimento, InStr(1, mCalcolo.DClimatici.spegnimento, "/") + 1, 2))
         ' Example: 2.34567 is rounded to 2.346 before the check.
         resistenza = Math.Round(resistenza, 3)
         Call CalcolaVerificaTermoigrometrica(resistenza, VTI, i0, sVerifica, VTIOutSup, fRsi)
