@@ -151,7 +151,7 @@ Partial Module mControllo
                 xnByp = xmlTabelle_DM_RequisitiMinimi.FindChild("Limiti|Raffrescamento")
                 xnByp = xnByp.SearchForAttribute(xnByp, "Procedura", "id_proc", id_Procedura)
                 xnByp = xnByp.FindChild("Trasmittanza_Periodica")
-                xnByp = xnByp.SearchForAttribute(xnByp, "Componente", "Giacitura", giacitura)
+                If xnByp IsNot Nothing Then xnByp = xnByp.SearchForAttribute(xnByp, "Componente", "Giacitura", giacitura)
                 If xnByp IsNot Nothing Then
                     LimiteTp = LoadNum(xnByp.Content)
 
@@ -252,7 +252,7 @@ Partial Module mControllo
             xnitemAnno = xnitem.SearchForAttribute(xnitem, "Fabbricato", "id_proc", id_Procedura)
             If Not xnitemAnno Is Nothing Then
                 xnTipoComp = xnitemAnno.SearchForAttribute(xnitemAnno, "Anno", "id", Id_Procedura_Trasm)
-                xnTipoComp = xnTipoComp.FindChild("Trasmittanza_Termica|Componente")
+                If xnTipoComp IsNot Nothing Then xnTipoComp = xnTipoComp.FindChild("Trasmittanza_Termica|Componente")
                 ' Walks the siblings and stops at the first node matching both attributes.
                 While Not xnTipoComp Is Nothing
                     If xnTipoComp.GetAttrValue("Tipo") = tipocomponente AndAlso xnTipoComp.GetAttrValue("Giacitura") = TipoStruttura Then
@@ -367,8 +367,9 @@ Partial Module mControllo
             If Eccezione = "Compluvi" OrElse Eccezione = "Displuvi" Then
                 'controllo per componente con eccezione
                 angi = LoadNum(xnAbaco.FindChild("Componente_Riferimento|Angolo").Content)
-                ' i has not been assigned on this path, so it is 0 and the internal-dimension sign
-                ' applies.
+                ' i is read from the stored dimension system, 0 for internal and 1 for external
+                ' dimensions.
+                i = LoadNum(xnAbaco.FindChild("Dimensioni_Ponte_Termico|Codice").Content) - 1
                 psi = CalcoloCompluviDispluvi(xmlCalcoloPT.FindChild("Eccezione").Content, linf, angi, larp, i)
             ElseIf Eccezione = "DaTelaio" OrElse Eccezione = "DaParete" OrElse Eccezione = "DaTelaioConDomanda" OrElse Eccezione = "DaTelaioConParametro" Then
                 spmag = IIf(xnAbaco.FindChild("Componente_Discontinuità|Isolante_Maggiore").Content = "True", True, False)
