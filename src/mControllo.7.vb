@@ -198,7 +198,7 @@ Partial Module mControllo
 
                 ' When no thermal bridge is present, strpv.PsiPt is not set here and is passed on
                 ' with the value it had on entry.
-                If xnP.FindChild("Ponte_Termico|Ponte_Termico_Presente").Content = "True" Then
+                If XMLValueFromPath(xnP, "Ponte_Termico|Ponte_Termico_Presente") = "True" Then
                     strpv.PsiPt = CSng(LoadNum(xnP.FindChild("Ponte_Termico|Trasmittanza_Termica").Content))
                 End If
                 CalcoloPavimentiSuTerreno(lambda, strpv, rispv)
@@ -226,7 +226,7 @@ Partial Module mControllo
                 strpv.ResPTerr = CSng(LoadNum(xnP.FindChild("Struttura_Terr|Resistenza").Content))
                 strpv.zAer = CSng(LoadNum(xnP.FindChild("Struttura_Terr|Profondita").Content))
 
-                If xnP.FindChild("Ponte_Termico|Ponte_Termico_Presente").Content = "True" Then
+                If XMLValueFromPath(xnP, "Ponte_Termico|Ponte_Termico_Presente") = "True" Then
                     strpv.PsiPt = CSng(LoadNum(xnP.FindChild("Ponte_Termico|Trasmittanza_Termica").Content))
                 End If
                 CalcoloPavimentiAerati(lambda, vv, strpv, rispv)
@@ -243,7 +243,7 @@ Partial Module mControllo
                 strpv.rseVE = CSng(LoadNum(xnP.FindChild("Struttura_VE|Rse").Content))
                 strpv.z = CSng(LoadNum(xnP.FindChild("Struttura_VE|Profondita").Content))
                 strpv.perimetroVE = CSng(LoadNum(xnP.FindChild("Struttura_VE|Perimetro_VE").Content))
-                If xnP.FindChild("Ponte_Termico|Ponte_Termico_Presente").Content = "True" Then
+                If XMLValueFromPath(xnP, "Ponte_Termico|Ponte_Termico_Presente") = "True" Then
                     strpv.PsiPt = CSng(LoadNum(xnP.FindChild("Ponte_Termico|Trasmittanza_Termica").Content))
                 End If
                 strpv.ctOr = CSng(LoadNum(xnP.FindChild("Struttura_OR|Capacita_Termica").Content))
@@ -265,7 +265,7 @@ Partial Module mControllo
                 strpv.rseVE = CSng(LoadNum(xnP.FindChild("Struttura_VE|Rse").Content))
                 strpv.z = CSng(LoadNum(xnP.FindChild("Struttura_VE|Profondita").Content))
                 strpv.perimetroVE = CSng(LoadNum(xnP.FindChild("Struttura_VE|Perimetro_VE").Content))
-                If xnP.FindChild("Ponte_Termico|Ponte_Termico_Presente").Content = "True" Then
+                If XMLValueFromPath(xnP, "Ponte_Termico|Ponte_Termico_Presente") = "True" Then
                     strpv.PsiPt = CSng(LoadNum(xnP.FindChild("Ponte_Termico|Trasmittanza_Termica").Content))
                 End If
                 strpv.ctOr = CSng(LoadNum(xnP.FindChild("Struttura_OR|Capacita_Termica").Content))
