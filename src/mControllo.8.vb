@@ -104,7 +104,7 @@ Partial Module mControllo
         rispv.U = psi + 2 * rispv.DeltaPSI / rispv.B1
         ' Only the Hg total uses U rounded to 3 decimals; rispv.U itself keeps the unrounded
         ' value.
-        rispv.Hg = strpv.Area * Math.Round(rispv.U, 3) + strpv.perimetro * (strpv.PsiPt + rispv.DeltaPSI)
+        rispv.Hg = strpv.Area * Math.Round(rispv.U, 3) + strpv.perimetro * strpv.PsiPt
 
         Return rispv.Hg
 
@@ -133,7 +133,7 @@ Partial Module mControllo
         'Trasmittanza del pavimento interrato con parete riscaldata a monte
         rispv.Uf = CalcoloUbF(rispv.DT, strpv.z, rispv.B1, lambda)
 
-        If (strpv.Area + strpv.z * strpv.perimetro) <> 0 Then
+        If (strpv.Area + strpv.z * strpv.perimetroVE) <> 0 Then
             rispv.U = ((strpv.Area * rispv.Uf) + (strpv.z * strpv.perimetroVE * rispv.Ubw)) / (strpv.Area + (strpv.z * strpv.perimetroVE))
         End If
 

@@ -182,7 +182,7 @@ Module mfunctionCalc
             rispv.dW = lambda * (.rsiVE + .ResW + .rseVE)
             rispv.Ubw = CalcoloUbW(lambda, .Z, rispv.DT, rispv.dW)
             rispv.Ubf = CalcoloUbF(rispv.DT, .Z, rispv.B1, lambda)
-            If (.Area + .Z * .perimetro) <> 0 Then
+            If (.Area + .Z * .perimetroVE) <> 0 Then
                 rispv.U = (.Area * rispv.Ubf + .Z * .perimetroVE * rispv.Ubw) / (.Area + .Z * .perimetroVE)
             End If
             ' Hg uses Ubf and Ubw rounded to three decimals, while U above uses the unrounded
