@@ -313,9 +313,8 @@ Partial Module mControllo
                                                         XmlCategoria.NewChild("Descrizione", XmlOrigine.FindChild("Permeabilita_Chiusura|Descrizione").Content)
                                                     End If
                                                     XmlChiusureOsc.NewChild("Resistenza_Termica_Addizionale", ReplaceComma(LoadNum(XmlOrigine.FindChild("Resistenza_Termica_Addizionale").Content)))
-
-                                                    XmlChiusureOsc.Tag = "Chiusure_Oscuranti"
                                                 End If
+                                                XmlChiusureOsc.Tag = "Chiusure_Oscuranti"
                                                 ' The new block goes right after
                                                 ' Emissivita_Superficie_Esterna.
                                                 ' Trasmittanza_Energia_Solare is then placed after
@@ -395,12 +394,11 @@ Partial Module mControllo
                                                         XmlOrigine.UpdateChildContent("Codice", PonteTermico.origineDati + 1)
                                                         XmlOrigine.UpdateChildContent("Descrizione", gArrayOrigineDatiPT(PonteTermico.origineDati))
                                                     End If
+                                                    ' A category of -1 is stored as 8, "Altro", with
+                                                    ' Codice 9.
+                                                    If PonteTermico.Categoria = -1 Then PonteTermico.Categoria = 8
                                                     XmlOrigine = xmlStruttura.FindChild("Categoria")
                                                     If XmlOrigine Is Nothing Then
-                                                        ' A category of -1 is stored as 8, "Altro", with
-                                                        ' Codice 9, but only when the Categoria node is
-                                                        ' created here.
-                                                        If PonteTermico.Categoria = -1 Then PonteTermico.Categoria = 8
                                                         XmlOrigine = xmlStruttura.NewChild("Categoria", "")
                                                         XmlOrigine.NewChild("Codice", PonteTermico.Categoria + 1)
                                                         XmlOrigine.NewChild("Descrizione", garrayCategoriaPT(PonteTermico.Categoria))
@@ -722,26 +720,25 @@ Partial Module mControllo
                                                 End If
                                         End Select
                                 End Select
-                            Next
 
-                            ' This runs once, after the loop, so only the node xmlStruttura last
-                            ' pointed to is checked. It applies to a Livello 0 row whose
-                            ' neighbouring space is "Serra solare". A True result from
-                            ' CercaSerreSolari rejects the row, and the message says the named
-                            ' zone does not exist or is not a sunspace.
-                            If xmlStruttura IsNot Nothing AndAlso LoadNum(xmlStruttura.FindChild("Livello").Content) = 0 AndAlso XMLValueFromPath(xmlStruttura, "Ambiente_confinante|Descrizione") = "Serra solare" Then
-                                If CercaSerreSolari(xmlStruttura.FindChild("Serra_Solare|Descrizione").Content) = True Then
-                                    cNuovoMessaggio(0, "La zona '" & xmlStruttura.FindChild("Serra_Solare|Descrizione").Content & "' indicata come serra solare nella riga " & contatoreRiga + 1 & " della scheda Trasmissione, nell'ambiente " & strAmbiente & " della zona " & strNomeZona & " non esiste o non è una serra solare! Verificare i dati.")
-                                    Return False
+                                ' This runs for every row. It applies to a Livello 0 row whose
+                                ' neighbouring space is "Serra solare". A True result from
+                                ' CercaSerreSolari rejects the row, and the message says the named
+                                ' zone does not exist or is not a sunspace.
+                                If xmlStruttura IsNot Nothing AndAlso LoadNum(xmlStruttura.FindChild("Livello").Content) = 0 AndAlso XMLValueFromPath(xmlStruttura, "Ambiente_confinante|Descrizione") = "Serra solare" Then
+                                    If CercaSerreSolari(xmlStruttura.FindChild("Serra_Solare|Descrizione").Content) = True Then
+                                        cNuovoMessaggio(0, "La zona '" & xmlStruttura.FindChild("Serra_Solare|Descrizione").Content & "' indicata come serra solare nella riga " & contatoreRiga + 1 & " della scheda Trasmissione, nell'ambiente " & strAmbiente & " della zona " & strNomeZona & " non esiste o non è una serra solare! Verificare i dati.")
+                                        Return False
+                                    End If
+                                    ' The stored guid is replaced whenever it differs from the one
+                                    ' GuidDaSerraSolare returns for the named sunspace. This keeps the
+                                    ' link valid after the sunspace is renamed or recreated.
+                                    strGuidSerra = GuidDaSerraSolare(xmlStruttura.FindChild("Serra_Solare|Descrizione").Content)
+                                    If xmlStruttura.FindChild("Serra_Solare|guid").Content <> strGuidSerra Then
+                                        xmlStruttura.FindChild("Serra_Solare").UpdateChildContent("guid", strGuidSerra)
+                                    End If
                                 End If
-                                ' The stored guid is replaced whenever it differs from the one
-                                ' GuidDaSerraSolare returns for the named sunspace. This keeps the
-                                ' link valid after the sunspace is renamed or recreated.
-                                strGuidSerra = GuidDaSerraSolare(xmlStruttura.FindChild("Serra_Solare|Descrizione").Content)
-                                If xmlStruttura.FindChild("Serra_Solare|guid").Content <> strGuidSerra Then
-                                    xmlStruttura.FindChild("Serra_Solare").UpdateChildContent("guid", strGuidSerra)
-                                End If
-                            End If
+                            Next
                         End If
 
                         ' Verifico componenti pavimento verso terra
@@ -998,7 +995,7 @@ Partial Module mControllo
                                                     End If
                                                 Else
                                                     intCodiceGiacitura = CInt(LoadNum(XMLValueFromPath(xmlStruttura, "Giacitura|Codice")))
-                                                    strGiacitura = XMLValueFromPath(XmlAbaco, "Giacitura|Descrizione")
+                                                    strGiacitura = XMLValueFromPath(xmlStruttura, "Giacitura|Descrizione")
                                                 End If
                                         End Select
                                 End Select
@@ -1247,7 +1244,10 @@ Partial Module mControllo
                         ' "Da progetto".
                         If XMLValueFromPath(xmlStruttura, "Auto") = "True" Then
                             ' Rimuovo solo gli elementi automatici
+                            XmlOrigine = xmlStruttura.NextSibling()
                             xmlStruttura.RemoveFromTree()
+                            xmlStruttura = XmlOrigine
+                            Continue Do
                         Else
                             If xmlStruttura.NumChildren = 0 Then
                                 Exit Do
