@@ -164,8 +164,8 @@ Partial Module mCreaXMLRes
         xnFer.NewChild("QpHtot", ReplaceComma(Fer.Qphtot))
         xnFer.NewChild("QpWren", ReplaceComma(Fer.Qpwren))
         xnFer.NewChild("QpWtot", ReplaceComma(Fer.Qpwtot))
-        xnFer.NewChild("QpCren", Fer.Qpcren)
-        xnFer.NewChild("QpCtot", Fer.Qpctot)
+        xnFer.NewChild("QpCren", ReplaceComma(Fer.Qpcren))
+        xnFer.NewChild("QpCtot", ReplaceComma(Fer.Qpctot))
 
         xnfercop = xnFer.NewChild("Copertura_ACS", Nothing)
         xnfercop.NewChild("QR", ReplaceComma(Fer.QRW))
