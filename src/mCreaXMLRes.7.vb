@@ -96,8 +96,6 @@ Partial Module mCreaXMLRes
             xn4.NewChild("QPnren", ReplaceComma(item.fRaffrescamento.Qpnren))
             xn4.NewChild("EP", ReplaceComma(item.fRaffrescamento.Epnren))
             xn4.NewChild("Etagms", ReplaceComma(item.fRaffrescamento.Etagms))
-            xn4.NewChild("QCren", ReplaceComma(item.fRaffrescamento.Qren))
-            xn4.NewChild("QCelren", ReplaceComma(item.fRaffrescamento.Qelren))
             xn4.NewChild("QPren", ReplaceComma(item.fRaffrescamento.QPren))
             xn4.NewChild("EPren", ReplaceComma(item.fRaffrescamento.Epren))
             xn4.NewChild("QPtot", ReplaceComma(item.fRaffrescamento.QPtot))
