@@ -111,7 +111,8 @@ Partial Module mDML90
                             Tipo = xnel.FindChild("Tipo_Di_Componente|Descrizione").Content
                             ' Only level-0 elements read btrx. Every limit below is divided by it:
                             ' T_VE 0.26 with btrx 0.8 gives 0.325. While DaC is 0 the division is
-                            ' skipped and the transmittance stays 0.
+                            ' skipped and the transmittance stays 0. DaC is not reset, so the
+                            ' level-1 elements that follow keep their level-0 parent's btrx.
                             Dim DatoLivello As Integer = CInt(LoadNum(xnel.FindChild("Livello").Content))
                             Dim DaC As Single
                             trasmittanza = 0
@@ -568,6 +569,7 @@ Partial Module mDML90
                         Codice = CInt(LoadNum(XMLValueFromPath(xn, "Utilizzo|Codice")))
                         ' The reference-subsystem code selects the variant for boilers, district
                         ' heating and types 8 to 10.
+                        iTipoCombustibileGen = 0
                         If Not (xn.FindChild("Sottosistema_Generazione_Riferimento") Is Nothing) Then
                             iTipoCombustibileGen = CInt(LoadNum(xn.FindChild("Sottosistema_Generazione_Riferimento|Codice").Content))
                         End If
