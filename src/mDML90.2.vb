@@ -71,7 +71,7 @@ Partial Module mDML90
 
         End Select
 
-        xmlSez.NewChild("Incluso", "True")
+        If xmlLim.FindChild("Riscaldamento|Incluso").Content = "True" Then xmlSez.NewChild("Incluso", "True")
         xmlSez.NewChild("Superficie_Utile", ReplaceComma(CStr(SuU1)))
         xmlEle = xmlSez.NewChild("Ep_invol", "")
         xmlEle.NewChild("Valore", ReplaceComma(CStr(Epi)))
