@@ -76,7 +76,7 @@ Partial Module mDML90
                 Hz = Hz + Sh1
                 If cliccato = True Then
                     AsoleSum = AsoleSum + Asi
-                    AsoleSumDef = AsoleSumDef + Hz
+                    AsoleSumDef = AsoleSumDef + Sh1
                 End If
                 xmlZ = xmlZ.NextSibling
             End While
@@ -235,6 +235,7 @@ Partial Module mDML90
                                             trasmittanza_periodica = LoadNum(xmlE.FindChild("Valore|Raffrescamento").Content)
                                             cstruttura = xmlE.FindChild("Codice_Struttura").Content
                                             xmlAS = mFunctionXml.xmlStrutturePRJ.SearchForAttribute(mFunctionXml.xmlStrutturePRJ, "Struttura", "id", cstruttura)
+                                            trasmittanza_termica_periodica = 0
                                             If XMLPointerToPath(xmlAS, "Dati_Componente|Output|Periodic_Thermal_Transmittance|Value") Is Nothing = False Then
                                                 trasmittanza_termica_periodica = LoadNum(xmlAS.FindChild("Dati_Componente|Output|Periodic_Thermal_Transmittance|Value").Content)
                                             End If
@@ -289,6 +290,7 @@ Partial Module mDML90
                                                 ' searches the whole structures document.
                                                 Dim xmls As Chilkat.Xml = XMLPointerToPath(mFunctionXml.xmlStrutturePRJ, "Opachi")
                                                 xmlAS = xmls.SearchForAttribute(xmls, "Struttura", "id", cstruttura)
+                                                trasmittanza_termica_periodica = 0
                                                 If XMLPointerToPath(xmlAS, "Dati_Componente|Output|Periodic_Thermal_Transmittance|Value") Is Nothing = False Then
                                                     trasmittanza_termica_periodica = LoadNum(xmlAS.FindChild("Dati_Componente|Output|Periodic_Thermal_Transmittance|Value").Content)
                                                 End If
@@ -423,9 +425,8 @@ Partial Module mDML90
         ' MsgBox shows only OK, and its result converts to True, so each message just pauses
         ' before the step runs.
         If MsgBox("Creo xml input eriferimento") Then ErifStep1()
-        ' Both statements belong to the single-line If, and ErifStep3 runs whatever ErifStep2
-        ' returns.
-        If MsgBox("calcolo eriferimento") Then ErifStep2() : ErifStep3()
+        ' ErifStep3 runs only when ErifStep2 returns True.
+        If MsgBox("calcolo eriferimento") Then If ErifStep2() Then ErifStep3()
     End Sub
 
     Public Sub CaricaTrasmittanze(ByVal anno As String)
