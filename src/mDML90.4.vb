@@ -91,6 +91,13 @@ Partial Module mDML90
                     Rd = New Double(11) {}
                     Ng = New Double(11) {}
 
+                    Dim zNodo As Chilkat.Xml = pImpianto.FindChild("Zone|Zona")
+                    Do Until zNodo Is Nothing OrElse zNodo.GetAttrValue("guid") = zona.Key
+                        zNodo = zNodo.NextSibling()
+                    Loop
+                    Dim acsAutonomoZ As Boolean = False
+                    If Not zNodo Is Nothing Then acsAutonomoZ = (XMLValueFromPath(zNodo, "Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo") = "True")
+
                     'memorizzo i consumi assegnati alla zona considerata
                     For m = 0 To 11
                         'carico termico per il calcolo della percentuale 
@@ -98,9 +105,9 @@ Partial Module mDML90
                         QhW1Z(m) = FabbTermico(m) / totTV
                         Qhza(m) = zona.Value.RappFabb.Qh(m)
 
-                        ' This reads the flag as stored before this call. The XML zone loop below
-                        ' rewrites FabbACS.Impianto_Autonomo afterwards.
-                        If zona.Value.FabbACS.Impianto_Autonomo = True Then SommaPh(m) = SommaPh(m) + Qhza(m)
+                        ' This reads the flag from the zone's XML node. The XML zone loop below
+                        ' stores it in FabbACS.Impianto_Autonomo afterwards.
+                        If acsAutonomoZ = True Then SommaPh(m) = SommaPh(m) + Qhza(m)
                         SmmaPw(m) = SmmaPw(m) + QhW1Z(m)
 
                         Dim SommaQh As Double
@@ -133,8 +140,8 @@ Partial Module mDML90
 
                 guidZ = iiz.GetAttrValue("guid")
                 ' The two reads of the same flags below give the values actually stored. This read
-                ' uses .Content directly and needs the node to exist.
-                ImpAutonomoV = IIf(iiz.FindChild("Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo").Content = "True", True, False)
+                ' also goes through XMLValueFromPath.
+                ImpAutonomoV = IIf(XMLValueFromPath(iiz, "Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo") = "True", True, False)
                 'aperturaestiva
                 SWContinua = IIf(XMLValueFromPath(iiz, "Dati_Generali|ApeConvenzionale") = "True", True, False)
                 perditaModuloThS = LoadNum(XMLValueFromPath(iiz, "Dati_Generali|QM_XEl"))
@@ -154,7 +161,9 @@ Partial Module mDML90
                 'cerco il terminale acs
                 iz = iiz.FindChild("Acqua_Calda_Sanitaria|Fabbisogno_ACS|Zona")
 
+                Ng = New Double(11) {}
                 For idx = 0 To 11
+                    Ng(idx) = DatiC.ZoneT(guidZ).RappFabb.Pw(idx)
                     DatiC.ZoneT(guidZ).FabbACS.QhW(idx) = QhW1Z(idx)
                     DatiC.ZoneT(guidZ).FabbACS.QhW1(idx) = QhW1Z(idx)
                 Next
@@ -195,8 +204,9 @@ Partial Module mDML90
 
                 'TENGO CONTO DEI RECUPERI DI CALORE DELLE ACQUE DI SCARICO
                 iz = Nothing
+                recDocce = 0
                 ' The recovery is recalculated only when the zone has a hot-water need node.
-                ' Otherwise recDocce keeps its current value.
+                ' Otherwise no recovery is applied.
                 If Not iiz.FindChild("Acqua_Calda_Sanitaria|Fabbisogno_ACS") Is Nothing Then
                     iz = iiz.FindChild("Acqua_Calda_Sanitaria|Fabbisogno_ACS|Zona")
                 End If
@@ -331,6 +341,11 @@ fineCalcolocarichiTermiciACSdm90:
             QhImpianto = New Double(11) {}
             PotenzaTerminaliT = 0
 
+            For i = 0 To 11
+                Medie(i).cGamma = New clsMedia()
+                Medie(i).cEtaGn = New clsMedia()
+            Next
+
             iz = pImpianto.FindChild("Zone|Zona")
             Do Until iz Is Nothing
                 guidZ = iz.GetAttrValue("guid")
@@ -341,7 +356,7 @@ fineCalcolocarichiTermiciACSdm90:
                 End If
 
                 DatiC.ZoneT(guidZ).FabbRisc.Guid = iz.GetAttrValue("guid")
-                DatiC.ZoneT(guidZ).FabbRisc.Id = iz.GetAttrValue("Descrizione")
+                DatiC.ZoneT(guidZ).FabbRisc.Id = iz.GetChildContent("Descrizione")
                 DatiC.ZoneT(guidZ).FabbRisc.Impianto_Autonomo = ImpAutonomoV
                 DatiC.ZoneT(guidZ).FabbRisc.ApeConvenzionale = ApeConvenzionaleV
 
@@ -362,8 +377,6 @@ fineCalcolocarichiTermiciACSdm90:
 
                 'medie pesate sul fabbisogno
                 For i = 0 To 11
-                    Medie(i).cGamma = New clsMedia()
-                    Medie(i).cEtaGn = New clsMedia()
                     Medie(i).cGamma.addWeighted(tRiscER.gamma(i), tRiscER.Qh(i))
                     Medie(i).cEtaGn.addWeighted(tRiscER.EtaGn(i), tRiscER.Qh(i))
                 Next

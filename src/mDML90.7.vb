@@ -220,7 +220,7 @@ Partial Module mDML90
 
         If presente Then
             'Determinazione della presenza d'impianto autonomo ACS
-            impianto_autonomo = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo").Content = "True", True, False)
+            impianto_autonomo = IIf(XMLValueFromPath(xmlIn, "Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo") = "True", True, False)
 
             'CALCOLO DEL FABBISOGNO MENSILE
 
