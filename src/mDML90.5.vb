@@ -344,7 +344,7 @@ Partial Module mDML90
             Qabbinc = LoadNum(CanaleCollettori.FindChild("Inclinazione").Content)
             AzimutRadX = LoadNum(CanaleCollettori.FindChild("Azimut").Content)    '(pag 158 def.az.radx-senso antiorario)
         Else
-            cNuovoMessaggio(0, "Generatore solare termico: " & xmlG.FindChild("Descrizione").Content & " non correttamente definito!")
+            cNuovoMessaggio(0, "Generatore solare termico: " & Descrizione & " non correttamente definito!")
         End If
         ' Reflectance stays 0 unless Y|Riflettanza|Valore exists; its monthly values are read from
         ' attributes named by gMonthDesc.
