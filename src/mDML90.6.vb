@@ -237,7 +237,7 @@ Partial Module mDML90
                     Qc_tot(im) = Qc_idr_tot(im) + Qcl_m(im)
                     ' Example: 1000 demand + 250 losses + 200 ventilation = 1450 generator output.
                     Qgn_out_estivo(im) = Qc_tot(im) + Qvmc_tot(im)
-                    EtaG_Estivo(im) = LoadNum(obj.FindChild("Generazione|Rendimento|Valore").Content)
+                    EtaG_Estivo(im) = LoadNum(XMLValueFromPath(obj, "Generazione|Rendimento|Valore"))
                 Next
 
                 '    output Qgn_in_estivo
