@@ -283,7 +283,7 @@ Partial Module mDML90
                 EpctotRT_APE += EpctotN
             End If
 
-            DatiC.ZoneT(id_zona).EPcalc.fRaffrescamento.EtaG = (EtaG)
+            DatiC.ZoneT(id_zona).EPcalc.fACS.EtaG = (EtaG)
             DatiC.ZoneT(id_zona).EPcalc.fACS.SUEp = (SuW)
 
             For i = 0 To 11
@@ -324,8 +324,7 @@ Partial Module mDML90
 
         presente = IIf(XMLValueFromPath(xmlIn, "Dati_Generali|Servizi_Inclusi|Raffrescamento|Presente") = "True", True, False)
         DatiC.ZoneT(id_zona).EPcalc.fRaffrescamento.presente = (presente)
-        ' This flag is also what the ventilation block reads, since ventilation reads no flag
-        ' of its own.
+        ' Only cooling reads this flag; ventilation uses the zone's FabbVent.ImpiantoAutonomo.
         impianto_autonomo = IIf(XMLValueFromPath(xmlIn, "Dati_Generali|Servizi_Inclusi|Raffrescamento|Impianto_Autonomo") = "True", True, False)
 
         ' Unlike heating, the cooling total includes negative months.
@@ -367,7 +366,7 @@ Partial Module mDML90
 
             EtaE = EtaDRaff
             DatiC.ZoneT(id_zona).EPcalc.fRaffrescamento.EtaE = EtaE
-            If EtaE > 0 Then rapporto_energie = (1 - EtaE) / EtaE
+            If EtaE > 0 Then rapporto_energie = (1 - EtaE) / EtaE Else rapporto_energie = 0
 
             For i = 0 To 11
                 ' Negative months are clipped before losses are added, and the total is
@@ -459,10 +458,9 @@ Partial Module mDML90
         DatiC.ZoneT(id_zona).EPcalc.fVentilazione.presente = (presente)
 
         If presente Then
-            ' impianto_autonomo here holds the cooling flag. When it is False and the zone's
-            ' own FabbVent.ImpiantoAutonomo is True, no energy is added and the indices stay
-            ' 0.
-            If impianto_autonomo Then
+            ' An autonomous zone takes its own EV; otherwise the building-level energy is
+            ' shared by the zone's m3V.
+            If DatiC.ZoneT(id_zona).FabbVent.ImpiantoAutonomo Then
                 For i = 0 To 11
                     ' The same EV is added to each of the twelve months.
                     Q(i) += DatiC.ZoneT(id_zona).FabbVent.EV
@@ -520,7 +518,7 @@ Partial Module mDML90
             DatiC.ZoneT(id_zona).EPcalc.fVentilazione.SUEp = (SuV)
             DatiC.ZoneT(id_zona).EPcalc.fVentilazione.Epnren = (Epnren_n)
 
-            If SuV > 0 Then QHR_rin_n = Round(EpctotN * rid_perdite / SuV, 4)
+            If SuV > 0 Then QHR_rin_n = Round(EpctotN * rid_perdite / SuV, 4) Else QHR_rin_n = 0
             DatiC.ZoneT(id_zona).EPcalc.fVentilazione.Epren = (QHR_rin_n)
             EPH_n = Epnren_n + QHR_rin_n
             Qh_n += QHR_rin_n
