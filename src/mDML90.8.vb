@@ -142,7 +142,8 @@ Partial Module mDML90
 
                                 Xml = xmlProprieta.FindChild("Invernale|Asol")
                                 If Xml Is Nothing Then
-                                    Dim Xpar As Xml = xmlProprieta.NewChild("Invernale", Nothing)
+                                    Dim Xpar As Xml = xmlProprieta.FindChild("Invernale")
+                                    If Xpar Is Nothing Then Xpar = xmlProprieta.NewChild("Invernale", Nothing)
                                     Xml = Xpar.NewChild("Asol", Nothing)
                                 Else
                                     Xml.RemoveAllAttributes()
@@ -166,7 +167,8 @@ Partial Module mDML90
 
                                 Xml = xmlProprieta.FindChild("Estivo|Asol")
                                 If Xml Is Nothing Then
-                                    Dim Xpar As Xml = xmlProprieta.NewChild("Estivo", Nothing)
+                                    Dim Xpar As Xml = xmlProprieta.FindChild("Estivo")
+                                    If Xpar Is Nothing Then Xpar = xmlProprieta.NewChild("Estivo", Nothing)
                                     Xml = Xpar.NewChild("Asol", Nothing)
                                 Else
                                     Xml.RemoveAllAttributes()
