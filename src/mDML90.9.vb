@@ -85,21 +85,19 @@ Partial Module mDML90
 
                                 Dim HT As Single
 
-                                If Not XmlE1 Is Nothing Then
+                                HT = 0
+                                If Not XmlE1 Is Nothing AndAlso XmlE1.NumChildren > 0 Then
+                                    ' The arrays are sized to the divider count and hold only
+                                    ' divider data. With no divider node, HT stays 0.
+                                    ReDim Btr(XmlE1.NumChildren - 1), Tband(XmlE1.NumChildren - 1), Chi(XmlE1.NumChildren - 1)
                                     For k = 0 To XmlE1.NumChildren - 1
                                         XmlDiv = XmlE1.GetChild(k)
-                                        ' The arrays are resized to the divider count plus one.
-                                        ' Slot 0 keeps the level-0 heating value, slots from 1 on
-                                        ' are overwritten with divider data, and extra earlier
-                                        ' entries are dropped. With no divider node, HT is
-                                        ' computed from the arrays exactly as left above.
-                                        ReDim Preserve Btr(k + 1), Tband(k + 1), Chi(k + 1)
-                                        Btr(k + 1) = LoadNum(XmlDiv.FindChild("Superficie").Content)
-                                        Tband(k + 1) = LoadNum(XmlDiv.FindChild("Trasmittanza_Termica").Content)
-                                        Chi(k + 1) = 0.0!
+                                        Btr(k) = LoadNum(XmlDiv.FindChild("Superficie").Content)
+                                        Tband(k) = LoadNum(XmlDiv.FindChild("Trasmittanza_Termica").Content)
+                                        Chi(k) = 0.0!
                                     Next
+                                    HT = calcola_Hiu_Ht(Btr, Tband, Chi)
                                 End If
-                                HT = calcola_Hiu_Ht(Btr, Tband, Chi)
                                 ' volume di Ambiente non climatizzato calcolo RI  
                                 RI = LoadNum(XmlE.FindChild("Fattore_Di_Correzione_Btrx|Tasso_Ricambio_Aria").Content)
                                 Vol = LoadNum(XmlE.FindChild("Fattore_Di_Correzione_Btrx|Volume").Content)
@@ -250,6 +248,7 @@ Partial Module mDML90
         Dim strAbb As String = "Esterno|Terreno|Non_Climatizzato|Climatizzato|Serra_Solare"
         Dim str() As String = strAbb.Split("|")
         Dim XmlER As Chilkat.Xml, Liv As Integer, k As Integer
+        Dim Incongruente As Boolean = False
         For IndZ = 0 To XmlZ.NumChildren - 1
             XmlA = XmlZ.GetChild(IndZ).FindChild("Ambienti")
             If XmlA Is Nothing Then Continue For
@@ -277,9 +276,9 @@ Partial Module mDML90
                         ElseIf Liv = 1 Then
                             If CInt(XmlER.FindChild("Ambiente_confinante|Codice").Content) <> AmbConf Then
                                 cNuovoMessaggio(0, "Attenzione ci sono  delle pareti che presentano delle incongruenze! Contattare l'assistenza!")
-                                ' Only a message is raised. The walk continues, and the result is
-                                ' set to True at the end.
-                                ControlloCongruenza = False
+                                ' A message is raised. The walk continues, and the result is
+                                ' False at the end.
+                                Incongruente = True
                             End If
                             If AmbConf = 1 Or AmbConf = 4 Then
                                 If XMLValueFromPath(XmlER, "Tipo_Di_Componente|Acronimo") <> "PT" Then
@@ -304,7 +303,7 @@ Partial Module mDML90
                 Next
             Next
         Next
-        ControlloCongruenza = True
+        ControlloCongruenza = Not Incongruente
     End Function
     ''' <summary>
     ''' Codes 1 and 5 map exposure 1 to 10 to orientations; for example, 6 gives "SE" and "Sud/Est".
