@@ -513,7 +513,7 @@ Partial Module mDML90
                 DatiC.ZoneT(id_zona).EPcalc.fVentilazione.Qtot(i) = (Qlimite(i))
                 DatiC.ZoneT(id_zona).EPcalc.fVentilazione.Qtotren(i) = (Qnondisperdibile(i))
             Next
-            DatiC.ZoneT(id_zona).EPcalc.fVentilazione.Qpnren = (EpctotN)
+            DatiC.ZoneT(id_zona).EPcalc.fVentilazione.Qpnren = Round(EpctotN * rid_rend, 0)
             DatiC.ZoneT(id_zona).EPcalc.fVentilazione.EtaG = 0.25
             DatiC.ZoneT(id_zona).EPcalc.fVentilazione.SUEp = (SuV)
             DatiC.ZoneT(id_zona).EPcalc.fVentilazione.Epnren = (Epnren_n)

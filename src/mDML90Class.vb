@@ -185,10 +185,12 @@ Partial Module mDML90
             DatiC.IEPcalc.fRiscaldamento.Eptot = EpApi
         End If
 
-        ' QIdeale_tot, QtotrenDRaff_tot and IEQtotren_mese are not cleared between heating and hot
-        ' water, so the hot-water sums build on the heating ones.
+        ' QIdeale_tot is not cleared between heating and hot water, so its hot-water sum builds on
+        ' the heating one.
         IEPnren_mese = Nothing
         QTotIdealRaff_tot = 0
+        QtotrenDRaff_tot = 0
+        ReDim IEQtotren_mese(11)
         IEQlu_mese = Nothing
         IEQtot_mese = Nothing
         IEQgnIn_mese = Nothing
@@ -329,8 +331,8 @@ Partial Module mDML90
                 IEQgnOut_mese(i) += IEQvmc_mese(i)
             Next
             For i = 0 To 11
-                ' Qh1 for cooling is taken from the Qmese sums, not from IEQh1_mese.
-                DatiC.IEPcalc.fRaffrescamento.Qh1(i) = IEPnren_mese(i)
+                ' Qh1 for cooling is taken from the zone Qh1 sums.
+                DatiC.IEPcalc.fRaffrescamento.Qh1(i) = IEQh1_mese(i)
                 'zona
                 DatiC.IEPcalc.fRaffrescamento.Qlu(i) = IEQlu_mese(i)
                 DatiC.IEPcalc.fRaffrescamento.Qve_vmc(i) = IEQvmc_mese(i)
@@ -351,6 +353,7 @@ Partial Module mDML90
                 IEQgnIn_mese(i) = IEQgnOut_mese(i) + IEQlu_mese(i)
             Next
             QTotIdealRaff_tot = 0
+            QtotrenDRaff_tot = 0
             ' For example, Qgnin 400 gives Qtot 780 and Qtotren 188.
             Wfix = 1.95
             Wvar = 0.47
@@ -433,9 +436,9 @@ Partial Module mDML90
             EpApi = EpglRen2 + EpglNren
             ApglRen2 += EpglRen2
             DatiC.IEPcalc.fVentilazione.SUEp = AL1
-            ' For ventilation, Qpnren stores the divided sum without Wfix, unlike lighting and
+            ' For ventilation, Qpnren stores the divided sum with Wfix, like lighting and
             ' transport.
-            DatiC.IEPcalc.fVentilazione.Qpnren = QVentTot
+            DatiC.IEPcalc.fVentilazione.Qpnren = Math.Round(QVentTot * Wfix, 0)
             DatiC.IEPcalc.fVentilazione.Epnren = EpglNren
             'anno 2013
             DatiC.IEPcalc.fVentilazione.EtaG = 0.25
