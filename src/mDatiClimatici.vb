@@ -66,7 +66,7 @@ Module mDatiClimatici
                         Dim TAB As Single = Math.Abs(DateDiff("d", DateSerial(anno1, mmSuc, 15), DateSerial(2010, i, 15)))
                         ' DateSerial carries a day number past the month's end into the following
                         ' month.
-                        Dim TAC As Single = Math.Abs(DateDiff("d", DateSerial(anno1, mmSuc, 15), DateSerial(anno1, i, GGMese(mmSuc - 1) + 1)))
+                        Dim TAC As Single = Math.Abs(DateDiff("d", DateSerial(anno1, mmSuc, 15), DateSerial(2010, i, GGMese(i - 1) + 1)))
                         Dim TAD As Single = Math.Abs(DateDiff("d", DateSerial(anno1, mmSuc, 15), DateSerial(2010, i, ddOn)))
 
                         DClimaticiH.Tmae(i - 1) = cDatiClimaticiInvernaleInterp(DClimatici.Tmae, TAB, TAC, TAD, mmSuc - 1, i - 1)
