@@ -434,7 +434,7 @@ Module mDinamico
                         nodi.Add(_nodi)
 
                         _nodi = New CNodiLayer
-                        _nodi.NNodo = k + 1
+                        _nodi.NNodo = nodi(nodi.Count - 1).NNodo + 1
                         _nodi.NNodolayer = nnodolayer + 1
                         _nodi.CapacitaSpec = 0.0
                         ' The inner surface node has no capacity and nothing beyond it, so both
