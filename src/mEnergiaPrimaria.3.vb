@@ -682,6 +682,7 @@ Partial Module mEnergiaPrimaria
                             QcAuxRete(Mese) = Math.Round(QcAuxZ(Mese) - ElarB * (QcAuxZ(Mese) / Ctot), 0)
                             QlAuxRete(Mese) = Math.Round(QlAuxZ(Mese) - ElarB * (QlAuxZ(Mese) / Ctot), 0)
                             QvAuxRete(Mese) = Math.Round(QvAuxZ(Mese) - ElarB * (QvAuxZ(Mese) / Ctot), 0)
+                            QtAuxRete(Mese) = Math.Round(QtAuxZ(Mese) - ElarB * (QtAuxZ(Mese) / Ctot), 0)
                             QhAuxGenRete(Mese) = Math.Round(QhAuxGenZ(Mese) - ElarB * (QhAuxGenZ(Mese) / Ctot), 0)
                             QwAuxGenRete(Mese) = Math.Round(QwAuxGenZ(Mese) - ElarB * (QwAuxGenZ(Mese) / Ctot), 0)
                             QcAuxGenRete(Mese) = Math.Round(QcAuxGenZ(Mese) - ElarB * (QcAuxGenZ(Mese) / Ctot), 0)
@@ -1300,7 +1301,7 @@ Partial Module mEnergiaPrimaria
                             QhPtot(Mese) = QhPtot(Mese) + gen.Value.QPren(Mese)
                         End If
                         If fpren > 0 Then
-                            QhRen(Mese) = gen.Value.QPren(Mese)
+                            QhRen(Mese) = QhRen(Mese) + gen.Value.QPren(Mese)
                         End If
                         QhEres(Mese) = QhEres(Mese) + gen.Value.GenPdc.QpEres(Mese)
                     Next
@@ -1352,7 +1353,7 @@ Partial Module mEnergiaPrimaria
                             QwPtot(Mese) = QwPtot(Mese) + gen.Value.QPren(Mese)
                         End If
                         If fpren > 0 Then
-                            QwRen(Mese) = gen.Value.QPren(Mese)
+                            QwRen(Mese) = QwRen(Mese) + gen.Value.QPren(Mese)
                         End If
                         QwEres(Mese) = QwEres(Mese) + gen.Value.GenPdc.QpEres(Mese)
                     Next
@@ -1406,7 +1407,7 @@ Partial Module mEnergiaPrimaria
                     QhPtot(Mese) = QhPtot(Mese) + gen.Value.QPren(Mese)
                 End If
                 If fpren > 0 Then
-                    QhRen(Mese) = gen.Value.QPren(Mese)
+                    QhRen(Mese) = QhRen(Mese) + gen.Value.QPren(Mese)
                 End If
                 QhEres(Mese) = QhEres(Mese) + gen.Value.GenPdc.QpEres(Mese)
             Next
@@ -1456,7 +1457,7 @@ Partial Module mEnergiaPrimaria
                     QwPtot(Mese) = QwPtot(Mese) + gen.Value.QPren(Mese)
                 End If
                 If fpren > 0 Then
-                    QwRen(Mese) = gen.Value.QPren(Mese)
+                    QwRen(Mese) = QwRen(Mese) + gen.Value.QPren(Mese)
                 End If
                 QwEres(Mese) = QwEres(Mese) + gen.Value.GenPdc.QpEres(Mese)
             Next
@@ -1538,6 +1539,7 @@ Partial Module mEnergiaPrimaria
             consElZ.ApeConvenzionale = ConsumoEl
             DatiC.IEp.ConsumoC.Add(common.getGUID(), consElZ)
             consElZ = Nothing
+            ConsumoEl = 0
         End If
         ' The building's own cooling system, with the same rules as zone cooling.
         If Not DatiC.IRaff.Impianto_Autonomo Then
