@@ -79,7 +79,11 @@ Partial Module mEnergiaPrimaria
         Next
         For Each AppoDict In ep.ConsumoC
             dlbAPEc = AppoDict.Value.ApeConvenzionale
-            intId = AppoDict.Value.combustibileId192
+            If AppoDict.Value.combustibileId192 = "*99*" Then
+                intId = 13
+            Else
+                intId = AppoDict.Value.combustibileId192
+            End If
             If intId <> 13 Then
                 vstrCombustibili(intId) = AppoDict.Value.combustibileId192
                 vdlbCmb_Consumo(intId) = vdlbCmb_Consumo(intId) + AppoDict.Value.CombustibileConsumo
@@ -255,7 +259,11 @@ Partial Module mEnergiaPrimaria
         Dim AppoConsumo As Consumo
 
         For Each AppoDict In eph.Consumo
-            intId = AppoDict.Value.combustibileId192
+            If AppoDict.Value.combustibileId192 = "*99*" Then
+                intId = 13
+            Else
+                intId = AppoDict.Value.combustibileId192
+            End If
             dlbAPEc = AppoDict.Value.ApeConvenzionale
 
             ' An id outside 0 to 13 fails on the array index. Id 13 entries are copied one by one
@@ -279,7 +287,11 @@ Partial Module mEnergiaPrimaria
         Next
         For Each AppoDict In epw.Consumo
             dlbAPEc = AppoDict.Value.ApeConvenzionale
-            intId = AppoDict.Value.combustibileId192
+            If AppoDict.Value.combustibileId192 = "*99*" Then
+                intId = 13
+            Else
+                intId = AppoDict.Value.combustibileId192
+            End If
             If intId <> 13 Then
                 vstrCombustibili(intId) = intId
                 vdlbCmb_Consumo(intId) = vdlbCmb_Consumo(intId) + AppoDict.Value.CombustibileConsumo
@@ -299,7 +311,11 @@ Partial Module mEnergiaPrimaria
         Next
         For Each AppoDict In epc.Consumo
             dlbAPEc = AppoDict.Value.ApeConvenzionale
-            intId = AppoDict.Value.combustibileId192
+            If AppoDict.Value.combustibileId192 = "*99*" Then
+                intId = 13
+            Else
+                intId = AppoDict.Value.combustibileId192
+            End If
             If intId <> 13 Then
                 vstrCombustibili(intId) = intId
                 vdlbCmb_Consumo(intId) = vdlbCmb_Consumo(intId) + AppoDict.Value.CombustibileConsumo
