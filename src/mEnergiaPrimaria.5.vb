@@ -268,9 +268,9 @@ Partial Module mEnergiaPrimaria
         End If
         mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.ImpiantoAutonomo = ImpiantoAutonomo
         mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Q = CPH
-        mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Q_eff = QHpren_eff
+        mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Q_eff = CPH
         mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Qt = QaprenTotEf
-        mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Qteff = QaprenhTot_eff
+        mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Qteff = QaprenTotEf
         mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Qc = QAPren
         mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Qren = QaprenTot
         mCalcolo.DatiC.ZoneT.Item(codiceGuid).EPW.Qelren = QpenElRaCa
