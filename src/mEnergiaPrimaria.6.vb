@@ -103,8 +103,10 @@ Partial Module mEnergiaPrimaria
 
             If SUDev > 0 Then
                 ' This overwrites EpgInv with renewable energy per area. When the area is zero,
-                ' the earlier total remains in EpgInv.
+                ' EpgInv is set to 0.
                 EpgInv = Math.Round(Qren / SUDev, 4)
+            Else
+                EpgInv = 0
             End If
 
             If sezione = "Zona" Then
