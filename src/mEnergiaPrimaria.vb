@@ -420,7 +420,7 @@ Partial Module mEnergiaPrimaria
                 ReDim sommaA(11)
                 For cIstz = 0 To 11
                     sommaA(cIstz) = Qelcgren(cIstz) + Qelcg(cIstz)
-                    If sumArray(sommaA) = 0 Then
+                    If cIstz = 11 AndAlso sumArray(sommaA) = 0 Then
                         fEnergiaElettricaOnSite = False
                         Exit For
                     End If
@@ -954,7 +954,7 @@ Partial Module mEnergiaPrimaria
             ' sommaA is rebuilt as the building's monthly cogeneration output, renewable plus
             ' non-renewable.
             sommaA(cIstz) = Qelcgren(cIstz) + Qelcg(cIstz)
-            If sumArray(sommaA) = 0 Then
+            If cIstz = 11 AndAlso sumArray(sommaA) = 0 Then
                 fEnergiaElettricaOnSite = False
             End If
         Next
@@ -1066,6 +1066,8 @@ Partial Module mEnergiaPrimaria
             nZone = DatiC.ZoneT.Count
             For Each zona As KeyValuePair(Of String, Fzone) In DatiC.ZoneT
                 sguidZ = zona.Value.Guid
+                ReDim QHElAuxCGZ(11), QWElAuxCGZ(11), QCElAuxCGZ(11), QVElAuxCGZ(11), QLElAuxCGZ(11), QTElAuxCGZ(11), QHElGenCGZ(11), QCElGenCGZ(11), QWElGenCGZ(11)
+                ReDim QHElAuxFVZ(11), QWElAuxFVZ(11), QCElAuxFVZ(11), QVElAuxFVZ(11), QLElAuxFVZ(11), QTElAuxFVZ(11), QHElGenFVZ(11), QCElGenFVZ(11), QWElGenFVZ(11)
                 For cIstz = 0 To 11
                     QCElGenZ(cIstz) = zona.Value.Enel.QCElGen(cIstz)
                     QWElGenZ(cIstz) = zona.Value.Enel.QWElGen(cIstz)
