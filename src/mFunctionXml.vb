@@ -1090,7 +1090,7 @@ Module mFunctionXml
                 Do While Not xmlTmp Is Nothing
                     If Not xmlTmp.FindChild("id").Content = "*99*" Then
                         cbo.Items.Add(xmlTmp.FindChild("Descrizione").Content)
-                        If xmlTmp.FindChild("id").Content = selVal Then
+                        If xmlTmp.FindChild("Descrizione").Content = selVal Then
                             cbo.SelectedIndex = cbo.Items.Count - 1
                         End If
                     End If
