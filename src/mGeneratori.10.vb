@@ -610,6 +610,7 @@ Partial Module mGeneratori
             DatiCGW.Combustibile_id192 = id192
             DatiCGW.Combustibile_Descrizione = DatiCGW.Vett.TipoCombDescr
             DatiCGW.Combustibile_Unita_Misura = DatiCGW.Vett.Umisura
+            DatiCGW.Combustibile_Consumo = Combustibile_ConsumoW
             DatiCGW.Energia_da_rete = QgnAuxW
         End If
 
