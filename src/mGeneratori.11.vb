@@ -146,7 +146,7 @@ Partial Module mGeneratori
                                 wMinAltAux = wMax - -wn + (wn - wMin)
                                 kp = Math.Sin(wMax) - Math.Sin(-wn) + (Math.Sin(wn) - Math.Sin(wMin))
                                 Lp = Math.Cos(wMax) - Math.Cos(-wn) + (Math.Cos(wn) - Math.Cos(wMin))
-                                Mp = (A * wMinAltAux + B * kp - C * Lp) / (D * wn + E * Math.Sin(wn)) / 2
+                                Mp = A * wMinAltAux + B * kp - C * Lp
                             Else
                                 wMinAux = wMin
                                 wMaxAux = wn
@@ -247,6 +247,9 @@ Partial Module mGeneratori
                                     If Not (appoOstrMin(i, 1) >= -wn) Then
                                         wMinAux = appoOstrMin(i, 0)
                                         wMaxAux = wn
+                                    Else
+                                        wMinAux = 0
+                                        wMaxAux = 0
                                     End If
                                 Else
                                     If appoOstrMin(i, 1) > -wn Then
@@ -282,10 +285,10 @@ Partial Module mGeneratori
                         If wMaxAux > wMaxAlt AndAlso wMinAux < wMaxAlt Then wMaxAux = wMaxAlt
                         If wMinAux < wMinAlt AndAlso wMaxAux > wMinAlt Then wMinAux = wMinAlt
                         If wMaxAux <= wMaxAlt And wMinAux >= wMinAlt Then
-                            k = k + 1
                             appoOstrMin(k, 0) = wMinAux
                             appoOstrMin(k, 1) = wMaxAux
                             appoOstrMin(k, 2) = 1
+                            k = k + 1
                         End If
                     End If
                 Next
@@ -311,7 +314,7 @@ Partial Module mGeneratori
                     ' Overlapping shaded intervals are merged, and the list shrinks by one for
                     ' each merge.
                     i = 1
-                    While i <= Numo
+                    While i < Numo
                         If appoOstrMin(i, 0) <= appoOstrMin(i - 1, 1) Then
                             If appoOstrMin(i, 1) <= appoOstrMin(i - 1, 1) Then
                                 appoOstrMin(i, 2) = 0
@@ -319,7 +322,7 @@ Partial Module mGeneratori
                                 appoOstrMin(i - 1, 1) = appoOstrMin(i, 1)
                                 appoOstrMin(i, 2) = 0
                             End If
-                            For j = i To Numo - 1
+                            For j = i To Numo - 2
                                 appoOstrMin(j, 0) = appoOstrMin(j + 1, 0)
                                 appoOstrMin(j, 1) = appoOstrMin(j + 1, 1)
                                 appoOstrMin(j, 2) = appoOstrMin(j + 1, 2)
@@ -331,10 +334,10 @@ Partial Module mGeneratori
                     End While
                     For i = 0 To Numo - 1
                         If i = 0 Then wMinMax(0, 0) = wMinAlt Else wMinMax(i, 0) = appoOstrMin(i - 1, 1)
-                        wMinMax(i, 0) = appoOstrMin(i, 0)
+                        wMinMax(i, 1) = appoOstrMin(i, 0)
                     Next
                     If i > 0 Then
-                        wMinMax(i, 0) = appoOstrMin(i - 1, 0)
+                        wMinMax(i, 0) = appoOstrMin(i - 1, 1)
                         wMinMax(i, 1) = wMaxAlt
                     End If
                     For i = 0 To Numo
@@ -408,7 +411,8 @@ uscita:
         Genaux_ACS.UtilizzoDesc = XMLValueFromPath(xmlG, "Utilizzo|Descrizione")
         Genaux_ACS.SpecificaTecnica = XMLValueFromPath(xmlG, "Specifica_Tecnica_Calcolo|Codice")
 
-        fcG = xmlVettoriEnergeticiArchivio.SearchForContent(xmlVettoriEnergeticiArchivio, "id192", "9").GetParent()
+        fcG = xmlVettoriEnergeticiArchivio.SearchForContent(xmlVettoriEnergeticiArchivio, "id192", "9")
+        If fcG IsNot Nothing Then fcG = fcG.GetParent()
         If fcG IsNot Nothing Then
             Genaux_Unit.Vett.TipoCombCod = "-1"
             Genaux_Unit.Vett.TipoCombDescr = "Solare termico"
