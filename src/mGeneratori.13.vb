@@ -649,7 +649,7 @@ Partial Module mGeneratori
                     ' Heating may use only the capacity left after the DHW output, capped at
                     ' QgnOutH. If that value is not positive, or GGMese is zero, the month stays
                     ' at the zero from the ReDim above.
-                    QgnOut = d0.FignPn * d0.Tgn(JM) * 24 - RW.Q1gnOut(JM)
+                    QgnOut = d0.FignPn * d0.Tgn(JM) - RW.Q1gnOut(JM)
                     If QgnOut > 0 And GGMese(JM) > 0 Then
                         If QgnOut < QgnOutH(JM) Then
                             d0.Qgnout(JM) = QgnOut
@@ -842,9 +842,9 @@ Partial Module mGeneratori
             RW.Qpdel(ggm) = Math.Round(QgnInJ1(ggm) * fattorePEN, 0)
             '----correzione dovuta a inserimento pompa di calore/elettrica
             If TipoCombustibileId192 = "0" Then
-                RW.QEl(ggm) = RW.Qgnin(ggm)
-                RH.QEl(ggm) = RH.Qgnin(ggm)
-                RH.QpdelEl(ggm) = Math.Round(RH.Qgnin(ggm) * fattorePEN, 0)
+                RW.QEl(ggm) = QgnInJ1(ggm)
+                RH.QEl(ggm) = QgnInJ(ggm)
+                RH.QpdelEl(ggm) = Math.Round(QgnInJ(ggm) * fattorePEN, 0)
                 RH.QprenEL(ggm) = Math.Round(QgnInJ(ggm) * fattorePREN, 0)
                 RW.QpdelEl(ggm) = Math.Round(QgnInJ1(ggm) * fattorePEN, 0)
                 RW.QprenEL(ggm) = Math.Round(QgnInJ1(ggm) * fattorePREN, 0)
@@ -943,7 +943,7 @@ Partial Module mGeneratori
             Sottosistemah.CO2emdel = RH.CO2Del
             Sottosistemah.kemdel = fattoreCO2
             Sottosistemah.Qaux = QgnAuxJ
-            Sottosistemah.QgnAuxEl = RH.QgnAuxEl
+            Sottosistemah.QgnAuxEl = AuxElH
             For JM As Integer = 0 To 11
                 ' This adds to QAUxH instead of assigning, so the caller must zero it before the
                 ' first call. Each call adds this generator's own auxiliary energy and its circuit
