@@ -149,10 +149,10 @@ Partial Module mGeneratori
             If (Ut And 1) > 0 Then '''''''''ACS
 
                 For m As Integer = 0 To 11
-                    ' This assigns the whole QgnOutW array, not month by month. QgnOutW is reduced
+                    ' This copies QgnOutW month by month. QgnOutW is reduced
                     ' in place further down.
-                    gt2.Qgnout = QgnOutW
-                    gt2.Q1gnout = QgnOutW
+                    gt2.Qgnout(m) = QgnOutW(m)
+                    gt2.Q1gnout(m) = Qgnout2(m)
                     gt2.Qgnin(m) = 0
                     gt2.Qdel(m) = 0
                     gt2.QPdel(m) = 0
@@ -598,7 +598,7 @@ Partial Module mGeneratori
 
                 End If
                 gt2.Qgnout(m) = QgnOutW(m)
-                gt2.Q1gnout(m) = QgnOutW(m)
+                gt2.Q1gnout(m) = Qgnltw(m)
                 gt2.Ton(m) = RatingW(m)
                 gt2.GenGen.Etagn(m) = Etagn(m)
                 gt2.GenGen.Qgnlt(m) = Qlttw(m)

@@ -667,7 +667,7 @@ exit_:
             For i As Integer = 0 To 11
 
                 sottoeInv.Qgnout(i) = QgnOutW(i)
-                sottoeInv.Q1gnout(i) = QgnOutW(i)
+                sottoeInv.Q1gnout(i) = Qgnw(i)
             Next
             sottoeInv.Ton = tonfabbW
 
