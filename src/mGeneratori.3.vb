@@ -257,7 +257,7 @@ Partial Module mGeneratori
                     datiCog.QCGelout(indh) = Math.Round(datiCog.QCGelout(indh), 0)
                 Next
             End If
-            wAuxElCircuitoGeneratore(xmlG, TconsFonte, TconsFonteAux_El, xmlG.FindChild("Circuito_Generazione").Content, 1)
+            wAuxElCircuitoGeneratore(xmlG, TconsFonte, TconsFonteAux_El, XMLValueFromPath(xmlG, "Circuito_Generazione"), 1)
         Else
 
             pt_interplin.Clear()
