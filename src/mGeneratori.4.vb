@@ -8,7 +8,7 @@ Partial Module mGeneratori
                                                             ByVal PelCGout As Double(,), _
                                                             ByVal PterCGout As Double(,), _
                                                             ByVal PpCGin As Double(,), _
-                                                            ByVal numeroelementi As Integer)
+                                                            ByRef numeroelementi As Integer)
         Dim i As Integer
         Dim x As Double
         Dim yTemp As Double
@@ -298,14 +298,14 @@ Partial Module mGeneratori
                 For i = 0 To 23
                     ' Hourly weight is the degree-hours below 17, with none when it is warmer. For
                     ' example 7 °C outdoors gives 10. If no hour is below 17, x is zero and every
-                    ' share becomes NaN.
+                    ' share stays zero.
                     aProfiloH(i) = 17 - Val(z(i))
                     If aProfiloH(i) < 0 Then aProfiloH(i) = 0
                     x = x + aProfiloH(i)
                 Next
                 For i = 0 To 23
                     ' Shares are percentages of the day and sum to 100.
-                    aProfiloH(i) = 100 * aProfiloH(i) / x                      'Valori %
+                    If x > 0 Then aProfiloH(i) = 100 * aProfiloH(i) / x        'Valori %
                 Next
             End If
         End If
@@ -424,8 +424,8 @@ Partial Module mGeneratori
                 j = 3
                 y2 = mxBetaHW(j)
                 ' With pAlfa between 0 and 1 the result combines the module entry y1 and entry 3
-                ' (y2), each weighted by pAlfa.
-                pXCG(i) = 1.0 - pAlfa(i) * y1 + pAlfa(i) * y2
+                ' (y2), weighted by 1 - pAlfa and pAlfa.
+                pXCG(i) = (1.0 - pAlfa(i)) * y1 + pAlfa(i) * y2
             End If
         Next
     End Sub
@@ -446,7 +446,7 @@ Partial Module mGeneratori
                                                      ByVal PelCGout As Double(,), _
                                                      ByVal PterCGout As Double(,), _
                                                      ByVal PpCGin As Double(,), _
-                                                     ByVal numeroelementi As Integer)
+                                                     ByRef numeroelementi As Integer)
         Dim i As Integer
         Dim v As Double
         Dim alfa As Double = 1.0
