@@ -129,7 +129,7 @@ Partial Module mGeneratori
             SottoSys.Vett.fpnren = LoadNum(mFunctionXml.XMLValueFromPath(tmpXML, "Fattore_Conversione_Energia_Primaria"))
             SottoSys.Vett.fpren = LoadNum(mFunctionXml.XMLValueFromPath(tmpXML, "Fattore_Conversione_Energia_Primaria_Rinnovabile"))
             SottoSys.Vett.fCo2 = LoadNum(mFunctionXml.XMLValueFromPath(tmpXML, "Fattore_Emissione_CO2_Eq"))
-            SottoSys.Vett.Umisura = LoadNum(mFunctionXml.XMLValueFromPath(tmpXML, "Unita_Misura"))
+            SottoSys.Vett.Umisura = mFunctionXml.XMLValueFromPath(tmpXML, "Unita_Misura")
             ' Scaled by 1000 so that the Qgnin / Pci division below gives fuel quantity.
             SottoSys.Vett.PCI = LoadNum(mFunctionXml.XMLValueFromPath(tmpXML, "Potere_Calorifico_Inferiore")) * 1000
 
@@ -512,7 +512,7 @@ Partial Module mGeneratori
 
                 SottoSys2.CO2emdel = RisW.CO2Del
 
-                SottoSys2.Qaux(sc) = 0
+                SottoSys2.Qaux(sc) = RisW.QgnAux(sc)
 
                 SottoSys2.QgnAuxEl = RisW.QgnAuxEl
 
