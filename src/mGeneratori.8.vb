@@ -69,6 +69,7 @@ Partial Module mGeneratori
             For ICH = 0 To 11
                 ' One bin per month, its hours being operating days times 24, e.g. 30 days gives
                 ' 720 h.
+                GENH1.BinPdc(ICH) = New mBIN
                 mese = fGiorniFunzionamentoMeseRiscaldamento(ICH)
 
                 If mese > 0 Then
@@ -108,7 +109,7 @@ LINIZIOH:
         ReDim Qgn_Auh(11)
 
         For iMese = 0 To 11
-            If GENH1.BinPdc(iMese).tmin + GENH1.BinPdc(iMese).tmax > 0 Then
+            If GENH1.BinPdc(iMese).tmin <> 0 Or GENH1.BinPdc(iMese).tmax <> 0 Then
                 mese = GENH1.BinPdc(iMese).mese
                 If mese > 0 Then
                     ' t and H hold one value per bin separated by ";", entry 0 belonging to tmin.
@@ -412,6 +413,7 @@ LINIZIOH:
         If iSorgenteFredda > 2 Then
             For ICH = 0 To 11
                 ' One bin per month, with hours equal to GGMese times 24.
+                GENW1.BinPdc(ICH) = New mBIN
                 mese = GGMese(ICH)
                 If mese > 0 Then
                     GENW1.BinPdc(ICH).mese = ICH + 1
@@ -499,11 +501,13 @@ LINIZIOACS:
                         End If
                     Next
                 Else
-                    QrichBin.Add(j, 0)
+                    For j = TminBin To TmaxBin
+                        QrichBin.Add(j, 0)
+                    Next
                 End If
 
-                ' Nothing is computed or written for a month with no eligible bin. Its totals stay
-                ' zero.
+                ' Nothing is computed for a month with no eligible bin. Its totals stay zero and
+                ' its H is set to zero running hours.
                 If lowerTemp > -999 And higherTemp < 999 Then
                     If Not lowerTemp = -999 And Not higherTemp = 999 Then
                         bandCop = wCOPeffettivoACS(RecordTemperature.TempMandataPint(iMese), lowerTemp, higherTemp, xmlG, PotBin, QrhBin, QauxBin, COPBin)
@@ -514,7 +518,7 @@ LINIZIOACS:
                         If j >= lowerTemp And j <= higherTemp Then
                             ' Hours needed at the bin power, e.g. 600 / 4 = 150. A bin with only
                             ' 120 h is capped at 120, giving 480 instead of 600.
-                            If PotBin(j) <> 0 Then lapse = QrichBin(j) / PotBin(j)
+                            If PotBin(j) <> 0 Then lapse = QrichBin(j) / PotBin(j) Else lapse = 0
                             idx = TmaxBin - TminBin - (TmaxBin - j)
                             If lapse > QpWch(idx) Then lapse = QpWch(idx)
                             Tempo(iMese) = Tempo(iMese) + lapse
@@ -588,6 +592,13 @@ LINIZIOACS:
                     If Math.Abs(Qrichm2(iMese) - dcoph(iMese)) <= 10 Then
                         dcoph(iMese) = Qrichm2(iMese)
                     End If
+                Else
+                    binString = Nothing
+                    For j = TminBin To TmaxBin
+                        binString &= "0"
+                        If j <> TmaxBin Then binString &= ";"
+                    Next
+                    GENW1.BinPdc(iMese).H = binString
                 End If
             End If
         Next iMese
@@ -611,6 +622,8 @@ LINIZIOACS:
                 GENW.QprenEL(ICH) = GENW.Qpren(ICH)
             End If
             GENW.CO2Del(ICH) = Math.Round(GENW.kemdel * (GENW.Qdel(ICH) / 1000), 5)
+
+            GENW.QgnAux(ICH) = Qgn_Auh(ICH)
         Next ICH
 
         Dim sumQW As Double = 0
