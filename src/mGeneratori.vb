@@ -606,6 +606,7 @@ exit_:
             QPelW = New Double(11) {}
             QPrenW = New Double(11) {}
             QPtotW = New Double(11) {}
+            etagn = New Single(11) {}
 
             For mese = 0 To 11
                 If pest > 0 Then
