@@ -39,6 +39,8 @@ Module mGlobalFunctions
                 Msg = Replace(Msg, "%2", Args(1))
             Case MSG_TXT.MSG_UBOUND_GRIGLIE
                 Msg = "E' stato superato il numero di righe massimo previsto (100)."
+            Case MSG_TXT.MSG_INVALID_OP_ROW
+                Msg = "Operazione non valida per la riga selezionata."
             Case MSG_TXT.MSG_IMPOSSIBILE_SALVARE_CODICE_DUPLICATO
                 Msg = "Impossibile salvare. Il codice è duplicato! Modificare i dati e procedere al salvataggio."
             Case MSG_TXT.MSG_DATO_PROSPETTO_MANCANTE
