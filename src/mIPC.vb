@@ -107,9 +107,8 @@ Module mIPC
             Status = ReadFile(hMyMailslot, MyBuffer, MyBuffer.Length, BytesRead, Nothing)
 
             If BytesRead Then
-                ' The whole buffer is decoded, not just BytesRead, so a shorter reply leaves
-                ' trailing NUL characters in the string.
-                MailMessage = System.Text.Encoding.Unicode.GetString(MyBuffer)
+                ' Only the BytesRead bytes actually received are decoded.
+                MailMessage = System.Text.Encoding.Unicode.GetString(MyBuffer, 0, BytesRead)
                 IPCReadMessage = True
                 GetMailslotInfo(hMyMailslot, 0&, NextMessageInQueue, MessagesLeft, 0&)
             End If
@@ -213,7 +212,7 @@ Module mIPC
     Public Sub salvataggioStampe()
 
         Dim xml As New Chilkat.Xml
-        xml.LoadXmlFile(percorsoProcesso & "\Stampe.xml")
+        If Not xml.LoadXmlFile(percorsoProcesso & "\Stampe.xml") OrElse xml.NumChildren = 0 Then Exit Sub
         Dim daCanc As Chilkat.Xml = xmlPrj.GetChildWithTag("Stampe_Personalizzate")
         If Not daCanc Is Nothing Then
             daCanc.RemoveFromTree()
@@ -267,6 +266,7 @@ Module mIPC
         xmlStrutturaSrc = XMLPointerToPath(xmlStruttureSrc, "Opachi|Struttura")
 
         Do Until xmlStrutturaSrc Is Nothing
+            xmlTemp2 = New Chilkat.Xml
             xmlTemp2.LoadXml(xmlStrutturaSrc.GetXml)
             xmlStruttureDst.AddChildTree(xmlTemp2)
             xmlStrutturaSrc = xmlStrutturaSrc.NextSibling
@@ -274,6 +274,7 @@ Module mIPC
         xmlStrutturaSrc = XMLPointerToPath(xmlStruttureSrc, "Trasparenti|Struttura")
 
         Do Until xmlStrutturaSrc Is Nothing
+            xmlTemp2 = New Chilkat.Xml
             xmlTemp2.LoadXml(xmlStrutturaSrc.GetXml)
             xmlStruttureDst.AddChildTree(xmlTemp2)
             xmlStrutturaSrc = xmlStrutturaSrc.NextSibling
@@ -281,6 +282,7 @@ Module mIPC
         xmlStrutturaSrc = XMLPointerToPath(xmlStruttureSrc, "Ponti_Termici|Struttura")
 
         Do Until xmlStrutturaSrc Is Nothing
+            xmlTemp2 = New Chilkat.Xml
             xmlTemp2.LoadXml(xmlStrutturaSrc.GetXml)
             xmlStruttureDst.AddChildTree(xmlTemp2)
             xmlStrutturaSrc = xmlStrutturaSrc.NextSibling
@@ -288,6 +290,7 @@ Module mIPC
         xmlStrutturaSrc = XMLPointerToPath(xmlStruttureSrc, "Pavimenti|Struttura")
 
         Do Until xmlStrutturaSrc Is Nothing
+            xmlTemp2 = New Chilkat.Xml
             xmlTemp2.LoadXml(xmlStrutturaSrc.GetXml)
             xmlStruttureDst.AddChildTree(xmlTemp2)
             xmlStrutturaSrc = xmlStrutturaSrc.NextSibling
