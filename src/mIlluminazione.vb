@@ -50,13 +50,17 @@ Module mIlluminazione
                     Foz = LoadNum(xillum.FindChild("Fattore_Dipendenza_Occupazione_FO|FO").Content)
 
                     ' Code 1 builds monthly factors from tables and code 2 uses one user value.
-                    ' Any other code leaves Fd as the previous room set it, since Fd is shared.
+                    ' Any other code sets Fd to 1, as unmatched codes do in CalcoloFDMEse.
                     If LoadNum(xillum.FindChild("Fattore_Utilizzo_FD|Origine_Dei_Dati|Codice").Content) = 1 Then
                         CalcoloFDMEse(LoadNum(xillum.FindChild("Fattore_Utilizzo_FD|Penetrazione_Luce_Diurna|Codice").Content), LoadNum(xillum.FindChild("Fattore_Utilizzo_FD|Controllo_Illuminazione_Artificiale|Codice").Content), LoadNum(xillum.FindChild("Fattore_Utilizzo_FD|Illuminamento_Mantenuto|Codice").Content), Fd)
                     ElseIf LoadNum(xillum.FindChild("Fattore_Utilizzo_FD|Origine_Dei_Dati|Codice").Content) = 2 Then
                         Fdu = LoadNum(xillum.FindChild("Fattore_Utilizzo_FD|FD").Content)
                         For pt = 0 To 11
                             Fd(pt) = Fdu
+                        Next pt
+                    Else
+                        For pt = 0 To 11
+                            Fd(pt) = 1
                         Next pt
                     End If
                     Tnotturnoz = LoadNum(xillum.FindChild("Tempi_Operativita|Tempi_Operativita_Notturna").Content)
@@ -142,8 +146,8 @@ Module mIlluminazione
                 While Not xAmbiente Is Nothing
                     xillum = xAmbiente.FindChild("Illuminazione")
 
-                    ' Unlike the zone loop, an empty Illuminazione node is still processed here.
-                    If Not xillum Is Nothing Then
+                    ' As in the zone loop, an empty Illuminazione node is skipped here.
+                    If Not xillum Is Nothing AndAlso xillum.NumChildren > 0 Then
                         Pin = LoadNum(xillum.FindChild("Potenza_Installata").Content)
                         FCn = LoadNum(xillum.FindChild("Fattore_Illuminamento_Costante_FC|FC").Content)
                         Tgiornalieroz = LoadNum(xillum.FindChild("Tempi_Operativita|Tempi_Operativita_Diurna").Content)
@@ -156,6 +160,10 @@ Module mIlluminazione
                             Fdu = LoadNum(xillum.FindChild("Fattore_Utilizzo_FD|FD").Content)
                             For pt = 0 To 11
                                 Fd(pt) = Fdu
+                            Next pt
+                        Else
+                            For pt = 0 To 11
+                                Fd(pt) = 1
                             Next pt
                         End If
                         Tnotturnoz = LoadNum(xillum.FindChild("Tempi_Operativita|Tempi_Operativita_Notturna").Content)
