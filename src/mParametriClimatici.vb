@@ -339,73 +339,83 @@ Module mParametriClimatici
         Erase Hnone
         Erase Hn
 
+        ReDim HdH(11)
+        ReDim Hbh(11)
+        ReDim Hor(11)
+        ReDim Hs(11)
+        ReDim Hsose(11)
+        ReDim Heo(11)
+        ReDim Hnone(11)
+        ReDim Hn(11)
+
         If lRif1 = lRif2 Then
             'Esiste il singolo riferimento
-            LetturaDatiLRif(lRif1, strHbh(iMese), strHbh(iMese), latitudine)
+            LetturaDatiLRif(lRif1, strHdH, strHbh, latitudine)
 
             pArray = Split(strHdH, ",")
             ' Anything but exactly 12 values returns False before anything is written.
             If UBound(pArray) <> 11 Then Return pRet
 
-            For iMese = 1 To 12
-                HdH(iMese) = Val(pArray(iMese - 1))
+            For iMese = 0 To 11
+                HdH(iMese) = Val(pArray(iMese))
             Next
 
             pArray = Split(strHbh, ",")
             If UBound(pArray) <> 11 Then Return pRet
-            For iMese = 1 To 12
-                Hbh(iMese) = Val(pArray(iMese - 1))
+            For iMese = 0 To 11
+                Hbh(iMese) = Val(pArray(iMese))
             Next
 
         Else
             'Interpolazione lineare (eventuale)
             'prima LOC
-            LetturaDatiLRif(lRif1, strHbh(iMese), strHbh(iMese), latitudine)
+            LetturaDatiLRif(lRif1, strHdH, strHbh, latitudine)
             latitudine_lRif1 = latitudine
             pArray = Split(strHdH, ",")
             If UBound(pArray) <> 11 Then Return pRet
-            For iMese = 1 To 12
-                HdH_lRif1(iMese) = Val(pArray(iMese - 1))
+            For iMese = 0 To 11
+                HdH_lRif1(iMese) = Val(pArray(iMese))
             Next
 
             pArray = Split(strHbh, ",")
             If UBound(pArray) <> 11 Then Return pRet
-            For iMese = 1 To 12
-                Hbh_lRif1(iMese) = Val(pArray(iMese - 1))
+            For iMese = 0 To 11
+                Hbh_lRif1(iMese) = Val(pArray(iMese))
             Next
 
             'seconda LOC
-            LetturaDatiLRif(lRif2, strHbh(iMese), strHbh(iMese), latitudine)
+            LetturaDatiLRif(lRif2, strHdH, strHbh, latitudine)
             latitudine_lRif2 = latitudine
             pArray = Split(strHdH, ",")
             If UBound(pArray) <> 11 Then Return pRet
-            For iMese = 1 To 12
-                HdH_lRif2(iMese) = Val(pArray(iMese - 1))
+            For iMese = 0 To 11
+                HdH_lRif2(iMese) = Val(pArray(iMese))
             Next
 
             pArray = Split(strHbh, ",")
             If UBound(pArray) <> 11 Then Return pRet
-            For iMese = 1 To 12
-                Hbh_lRif2(iMese) = Val(pArray(iMese - 1))
+            For iMese = 0 To 11
+                Hbh_lRif2(iMese) = Val(pArray(iMese))
             Next
 
             ' Equal reference latitudes would divide by zero, so the first location is used.
             If latitudine_lRif2 - latitudine_lRif1 = 0 Then
 
-                For iMese = 1 To 12
+                For iMese = 0 To 11
                     HdH(iMese) = HdH_lRif1(iMese)
                     Hbh(iMese) = Hbh_lRif1(iMese)
                 Next
 
             ElseIf latitudine_lRif1 = latitudineEffettiva Then
 
-                For iMese = 1 To 12
+                latitudine = latitudineEffettiva
+                For iMese = 0 To 11
                     HdH(iMese) = HdH_lRif1(iMese)
                     Hbh(iMese) = Hbh_lRif1(iMese)
                 Next
             ElseIf latitudine_lRif2 = latitudineEffettiva Then
 
-                For iMese = 1 To 12
+                For iMese = 0 To 11
                     HdH(iMese) = HdH_lRif2(iMese)
                     Hbh(iMese) = Hbh_lRif2(iMese)
                 Next
@@ -413,7 +423,8 @@ Module mParametriClimatici
 
                 ' Linear weight by latitude. Example: references at 44 and 46 with 45 gives 0.5.
                 JolleyTrapezio = (latitudineEffettiva - latitudine_lRif1) / (latitudine_lRif2 - latitudine_lRif1)
-                For iMese = 1 To 12
+                latitudine = latitudineEffettiva
+                For iMese = 0 To 11
                     HdH(iMese) = Math.Round(HdH_lRif1(iMese) + (HdH_lRif2(iMese) - HdH_lRif1(iMese)) * JolleyTrapezio, 3)
                     Hbh(iMese) = Math.Round(Hbh_lRif1(iMese) + (Hbh_lRif2(iMese) - Hbh_lRif1(iMese)) * JolleyTrapezio, 3)
                 Next
@@ -430,13 +441,13 @@ Module mParametriClimatici
 
         ' Each reference location is turned into five vertical orientations at tilt 90° with
         ' ALBEDO.
-        For iMese = 1 To 12
+        For iMese = 0 To 11
             Hor(iMese) = HdH(iMese) + Hbh(iMese)
-            Hs(iMese) = Math.Round((HVEsp(iMese, HdH(iMese), Hbh(iMese), "S", latitudine, ALBEDO, 90)), 3)
-            Hsose(iMese) = Math.Round((HVEsp(iMese, HdH(iMese), Hbh(iMese), "SO", latitudine, ALBEDO, 90)), 3)
-            Heo(iMese) = Math.Round((HVEsp(iMese, HdH(iMese), Hbh(iMese), "E", latitudine, ALBEDO, 90)), 3)
-            Hnone(iMese) = Math.Round((HVEsp(iMese, HdH(iMese), Hbh(iMese), "NO", latitudine, ALBEDO, 90)), 3)
-            Hn(iMese) = Math.Round((HVEsp(iMese, HdH(iMese), Hbh(iMese), "N", latitudine, ALBEDO, 90)), 3)
+            Hs(iMese) = Math.Round((HVEsp(iMese + 1, HdH(iMese), Hbh(iMese), "S", latitudine, ALBEDO, 90)), 3)
+            Hsose(iMese) = Math.Round((HVEsp(iMese + 1, HdH(iMese), Hbh(iMese), "SO", latitudine, ALBEDO, 90)), 3)
+            Heo(iMese) = Math.Round((HVEsp(iMese + 1, HdH(iMese), Hbh(iMese), "E", latitudine, ALBEDO, 90)), 3)
+            Hnone(iMese) = Math.Round((HVEsp(iMese + 1, HdH(iMese), Hbh(iMese), "NO", latitudine, ALBEDO, 90)), 3)
+            Hn(iMese) = Math.Round((HVEsp(iMese + 1, HdH(iMese), Hbh(iMese), "N", latitudine, ALBEDO, 90)), 3)
         Next
 
         xChild = xmlOut.NewChild("Hdh", "")
