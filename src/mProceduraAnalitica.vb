@@ -289,8 +289,9 @@ Module mProceduraAnalitica
                     xmlTmp = .SearchForTag(Nothing, "Fattore_Carico_Impostato")
                     ' The twelve monthly load factors are the attributes of this tag, read in
                     ' position order.
+                    datiAna.ArrayFattoreCaricoManuale = New Double(11) {}
                     For i = 0 To 11
-                        datiAna.ArrayFattoreCaricoManuale(i + 1) = LoadNum(xmlTmp.GetAttributeValue(i))
+                        datiAna.ArrayFattoreCaricoManuale(i) = LoadNum(xmlTmp.GetAttributeValue(i))
                     Next
                 End If
 
@@ -1072,7 +1073,7 @@ Module mProceduraAnalitica
                 Else
                     DatiC.IRisc.gt.Gen.Add(Qg, generatore_modulare_H)
                 End If
-            Case 3
+            Case 3, 4
                 If poggetto = "Zona" Then
                     DatiC.ZoneT.Item(sguid).FabbRisc.gt.Gen.Add(Qg, generatore_modulare_H)
                     DatiC.ZoneT.Item(sguid).FabbACS.gt.Gen.Add(Qg, generatore_modulare_W)
@@ -1227,9 +1228,9 @@ Module mProceduraAnalitica
                                      0)
             Case 2 'Modulare
                 ProceduraModulari(datigen.Wbr, _
-                                  datigen.FiCn, _
+                                  (datigen.FiCn), _
                                   datigen.P1chOn, _
-                                  datigen.fiCnMin, _
+                                  (datigen.fiCnMin), _
                                   datigen.P1chOnMin, _
                                   datigen.WbrMin, _
                                   Qgnout, _
@@ -1250,7 +1251,7 @@ Module mProceduraAnalitica
                                   datigen.TGn, _
                                   datigen.waf, _
                                   0.8, _
-                                  datigen.FiRef, _
+                                  (datigen.FiRef), _
                                   resG.TgnwPmin, _
                                   ErroreGeneratore, _
                                   datigen.NumModuli, _
@@ -1320,7 +1321,7 @@ Module mProceduraAnalitica
                               ByVal Qgnlt() As Double, _
                               ByVal QgnAux() As Double, _
                               ByVal QgnAuxRl() As Double, _
-                              ByVal ErroreGeneratore As Boolean, _
+                              ByRef ErroreGeneratore As Boolean, _
                               ByVal Qbr() As Double, _
                               ByVal Qaf() As Double, _
                               ByVal ArrayFattoreCarico() As Double, _
@@ -1439,7 +1440,7 @@ exitProcedure:
                                       ByVal QgnLt() As Double, _
                                       ByVal QgnAux() As Double, _
                                       ByVal QgnAuxRl() As Double, _
-                                      ByVal ErroreGeneratore As Boolean)
+                                      ByRef ErroreGeneratore As Boolean)
         Dim PchOnMin As Double
         Dim PchOnMax As Double
         Dim PgnEnv As Double
@@ -1796,7 +1797,7 @@ exitProcedure:
                 ' powers.
                 FiCnMax = FiCnMax * Nt
                 fiCnMin = fiCnMin * Nt
-                ProceduraMultistadio(WbrMax, FiCnMax, PchOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, QgnIn, Qgnlt, QgnAux, QgnAuxRl, ErroreGeneratore, Qbr, Qaf, ArrayFattoreCaricoManuale, FattoreCaricoManuale, 0)
+                ProceduraMultistadio(WbrMax, FiCnMax, P1chOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, QgnIn, Qgnlt, QgnAux, QgnAuxRl, ErroreGeneratore, Qbr, Qaf, ArrayFattoreCaricoManuale, FattoreCaricoManuale, 0)
 
             Case 1 ' parallelo
                 ' First works out the group load factor at full group power, then how many modules
@@ -1862,7 +1863,7 @@ exitProcedure:
                             FiCnMaxKirth(mese) = Nt
                         End If
                         FiCnMax = FiCnMaxKWSavedforCycle * FiCnMaxKirth(mese)
-                        ProceduraMultistadio(WbrMax, FiCnMax, PchOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, _
+                        ProceduraMultistadio(WbrMax, FiCnMax, P1chOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, _
                                     QgnIn, _
                                     Qgnlt, QgnAux, QgnAuxRl, ErroreGeneratore, _
                                     Qbr, Qaf, _
@@ -1891,7 +1892,7 @@ exitProcedure:
                                       ByVal PchOnAvg As Double, _
                                       ByVal fiCnAvg() As Double, _
                                       ByVal FiCnMax As Double, _
-                                      ByVal ErroreGeneratore As Boolean)
+                                      ByRef ErroreGeneratore As Boolean)
         ' 11300-2 6.4.3 Figura 2
         ' Passo 7 per ogni mese
         If (QgnOut(mese) - Qaf(mese)) < 0 Then
