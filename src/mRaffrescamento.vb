@@ -740,7 +740,7 @@ Module mRaffrescamento
          End If
          ' coeffemissone stays zero when there is no generator data, and so does this emission.
          CO2emdel(i) = System.Math.Round(coeffemissone * (Qdel(i) / 1000), 5)
-         CO2emaux(i) = System.Math.Round(kemaux * ((Qauxe(i) + QauxDvn(i) + QauxDpo(i) + Qauxd(i) + QauxCp(i) + Qauxgn(i)) / 1000), 5)
+         CO2emaux(i) = System.Math.Round(kemaux * ((Qauxe(i) + Qauxd(i) + QauxCp(i) + Qauxgn(i)) / 1000), 5)
 
       Next i
       If bZona Then
@@ -1088,6 +1088,10 @@ Module mRaffrescamento
                Select Case iAmbiente
                   Case 1, 2
                      recTmp = XMLPointerToPath(pRecordSottosistema, "Calcolo_Semplificato|Ubicazione|Temp_Ambiente")
+
+                     If iAmbiente = 2 Then
+                        btrx = LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Ubicazione|btrx"))
+                     End If
 
                      If Not recTmp Is Nothing Then
                         For i = 0 To 11
@@ -1810,7 +1814,7 @@ Module mRaffrescamento
                   Exit For
                ElseIf ValoreRif < valore_Y Then
                   valoreVarSup = i
-                  valoreVarInf = i - 1
+                  valoreVarInf = i + 1
                   If Not valoreVarInf < 1 Then
                      Exit For
                   Else
@@ -1955,8 +1959,8 @@ Module mRaffrescamento
 
                If recTmp1.FindChild("Valvola_Pressostatica").GetAttributeValue(0) <> "True" Then
                   eta5 = wCoefficiente_D19(LoadNum(recTmp1.FindChild("D_19").GetAttributeValue(0)))
-                  eta6 = wCoefficiente_D9_D20(LoadNum(recTmp1.FindChild("D_9").GetAttributeValue(0)))
-                  eta7 = wCoefficiente_D10_D21(LoadNum(recTmp1.FindChild("D_10").GetAttributeValue(0)))
+                  eta6 = wCoefficiente_D9_D20(LoadNum(recTmp1.FindChild("D_20").GetAttributeValue(0)))
+                  eta7 = wCoefficiente_D10_D21(LoadNum(recTmp1.FindChild("D_21").GetAttributeValue(0)))
                End If
          End Select
       End If
