@@ -115,6 +115,7 @@ Partial Module mTrasmissione
             .Qh = New Double(11) {}
             .Q1h = New Double(11) {}
             .Qhr = New Double(11) {}
+            .Qnd_eff = New Double(11) {}
             .ds.gOff = 0
             .ds.gOn = 0
             .ds.mOff = 0
@@ -174,6 +175,7 @@ Partial Module mTrasmissione
             .EtaGn = New Single(11) {}
             .Qnd = New Double(11) {}
             .Qh = New Double(11) {}
+            .Qnd_eff = New Double(11) {}
             .Af = 0
             .Aw = 0
             .ds.gOff = 0
@@ -656,6 +658,15 @@ Partial Module mTrasmissione
             QxsOP = New Double(11) {} : QxsOP_v = New Double(11) {} : QxsTR = New Double(11) {} : QxsTR_v = New Double(11) {}
 
             udtParziale = udtTotale
+
+            With udtParziale
+                .Heating.Phi_sd_op = New Double(11) {}
+                .Cooling.Phi_sd_op = New Double(11) {}
+                .Heating.Phi_sd_w = New Double(11) {}
+                .Cooling.Phi_sd_w = New Double(11) {}
+                .Heating.Phi_si_part = New Double(11) {}
+                .Cooling.Phi_si_part = New Double(11) {}
+            End With
 
             Ht_v = 0.0 : Su_v = 0.0
 
@@ -1160,7 +1171,7 @@ Partial Module mTrasmissione
                 ' clamped to 0.
                 somqnd = mCalcolo.mCooling.Qgn(i) - mCalcolo.mCooling.EtaGn(i) * mCalcolo.mCooling.qht(i)
                 mCalcolo.mCooling.Qnd(i) = fMax(0, Math.Round(somqnd, 3))
-                somqnd = mCalcolo.mCooling.Qgn(i) - mCalcolo.mCooling.EtaGn(i) * mCalcolo.mCooling.Qht_eff(i)
+                somqnd = mCalcolo.mCooling.Qgn(i) - mCalcolo.mCooling.EtaGn_Eff(i) * mCalcolo.mCooling.Qht_eff(i)
                 mCalcolo.mCooling.Qnd_eff(i) = fMax(0, Math.Round(somqnd, 3))
 
                 ' sommatoria dei contributi della zona
@@ -1189,11 +1200,9 @@ Partial Module mTrasmissione
                     .ds.gOn = mCalcolo.mCooling.ds.gOn : .ds.mOn = mCalcolo.mCooling.ds.mOn
                 Else
 
-                    ' A zone with no start date (month and day both 0) is handled before New Date
-                    ' is called. New Date throws on a month or day of 0.
-                    If mCalcolo.mCooling.ds.mOn = 0 And mCalcolo.mCooling.ds.gOn = 0 Then
-                        .ds.gOn = mCalcolo.mCooling.ds.gOn : .ds.mOn = mCalcolo.mCooling.ds.mOn
-                    Else
+                    ' A zone with no start date (month and day both 0) leaves the building start as
+                    ' it is and never reaches New Date, which throws on a month or day of 0.
+                    If mCalcolo.mCooling.ds.mOn <> 0 Or mCalcolo.mCooling.ds.gOn <> 0 Then
                         ' The fixed year 2010 is not a leap year, so a stored 29 February would
                         ' throw here.
                         Dim oDataFine As Date = New Date(2010, mCalcolo.mCooling.ds.mOn, mCalcolo.mCooling.ds.gOn)
@@ -1210,9 +1219,8 @@ Partial Module mTrasmissione
                     .ds.gOff = mCalcolo.mCooling.ds.gOff : .ds.mOff = mCalcolo.mCooling.ds.mOff
                 Else
 
-                    If mCalcolo.mCooling.ds.mOn = 0 And mCalcolo.mCooling.ds.gOn = 0 Then
-                        .ds.gOn = mCalcolo.mCooling.ds.gOn : .ds.mOn = mCalcolo.mCooling.ds.mOn
-                    Else
+                    ' Likewise a zone with no end date leaves the building end as it is.
+                    If mCalcolo.mCooling.ds.mOff <> 0 Or mCalcolo.mCooling.ds.gOff <> 0 Then
                         Dim oDataFine As Date = New Date(2010, mCalcolo.mCooling.ds.mOff, mCalcolo.mCooling.ds.gOff)
                         Dim oDATAINIZIO As Date = New Date(2010, .ds.mOff, .ds.gOff)
                         Dim result As TimeSpan = oDataFine.Subtract(oDATAINIZIO)
@@ -1225,16 +1233,16 @@ Partial Module mTrasmissione
 
             With oServizi.Raffrescamento
 
-                .Hd = Htr
-                .Hg = Hg
-                .Hu = Hu
-                .Hve = Hve
-                .HveVmc = Hve_vmc
-                .HveNat = Hve_nat
+                .Hd = Htr_v
+                .Hg = Hg_v
+                .Hu = Hu_v
+                .Hve = Hve_v
+                .HveVmc = Hve_vmc_v
+                .HveNat = Hve_nat_v
                 .Ht = Ht_v
                 .Su = Su_v
 
-                .QveSup = udtParziale.Heating.qvesup
+                .QveSup = udtParziale.Cooling.qvesup
 
                 .Ha = New Double(11) {}
                 .Htradj = New Double(11) {}
