@@ -216,6 +216,10 @@ Partial Module mTrasmissione
                         End If
                     Case "SS"
                         'trasferimento
+                        Riscaldamento = xmlElementi.GetChildContent("Riscaldamento")
+                        Raffrescamento = xmlElementi.GetChildContent("Raffrescamento")
+                        tipo_acr = mFunctionXml.XMLValueFromPath(xmlElementi, "Tipo_Di_Componente|Acronimo")
+                        Livello = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElementi, "Livello"))
                         If Livello = "0" Then
                             ' The Serra_Solare|Descrizione value is used as the id of the zone to
                             ' look up.
@@ -680,7 +684,7 @@ Partial Module mTrasmissione
                         'qsol_es
                         xmlRiscaldamentoSerra = mFunctionXml.XMLPointerToPath(xmlSerra, "Riscaldamento")
                         xmlFsh = mFunctionXml.XMLPointerToPath(xmlRiscaldamentoSerra, "Fsh")
-                        hiu_u = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlRiscaldamentoSerra, "Hiu"))
+                        hiu_u = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlUtilizzo, "Riscaldamento|Hiu"))
                         hiu_ue = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlRiscaldamentoSerra, "Hiu"))
                         'fu = Hiu / somma dei Hiu
                         btrx = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlRiscaldamentoSerra, "btrx"))
@@ -719,7 +723,7 @@ Partial Module mTrasmissione
                         'idem per il raffrescamento
                         xmlRiscaldamentoSerra = mFunctionXml.XMLPointerToPath(xmlSerra, "Raffrescamento")
                         xmlFsh = xmlRiscaldamentoSerra.FindChild("Fsh")
-                        hiu_u = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlRiscaldamentoSerra, "Hiu"))
+                        hiu_u = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlUtilizzo, "Raffrescamento|Hiu"))
                         hiu_ue = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlRiscaldamentoSerra, "Hiu"))
                         'fu = Hiu / somma dei Hiu
                         btrx = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlRiscaldamentoSerra, "btrx"))
