@@ -63,6 +63,8 @@ Partial Module mTrasmissione
                         If Wk_xml_2 IsNot Nothing Then
                             Bebind_Exposed = LoadNum(Wk_xml_2.GetChildContent("Codice")) <> 0
                         End If
+                        Valore = 0
+                        Area = 0
                         If InR = True Then
                             Area = LoadNum(XMLValueFromPath(wkXml1, "Valore|Riscaldamento"))
                             Valore = TrasmittanzaTermica * Area
@@ -112,6 +114,8 @@ Partial Module mTrasmissione
                             TrasmittanzaTermica_Nuova = TrasmittanzaTermica
                         End If
 
+                        Valore = 0
+                        Area = 0
                         If InR = True Then
                             Area = LoadNum(XMLValueFromPath(wkXml1, "Valore|Riscaldamento"))
                             SuperficieVetroTotale = LoadNum(XMLValueFromPath(wkXml1, "Superficie_Vetro_Totale|Riscaldamento"))
@@ -225,6 +229,8 @@ Partial Module mTrasmissione
                         ' A Btrg of zero is taken as 1, so Hg then counts in full.
                         If Btrg = 0 Then Btrg = 1
 
+                        Valore = 0
+                        Area = 0
                         If InR = True Then
                             Area = LoadNum(XMLValueFromPath(wkXml1, "Valore|Riscaldamento"))
                             ' Ground elements with a crawl space use the coefficient Hg directly,
