@@ -304,7 +304,7 @@ Module mTrasporto
                 vWinterp(0) = 3.3
                 vWinterp(1) = 4.4
                 vWinterp(2) = 5.4
-                wp = InterpLineare(vH3, vWinterp, 3, H)
+                wp = InterpLineare(vH3, vWinterp, 2, H)
         End Select
         CalcoloWcsc = wp
     End Function
