@@ -162,7 +162,7 @@ Module mVentilazione
 
                         If XMLValueFromPath(ventMeccanica, "Ventilazione_Notturna|Stato") = "True" Then
                             Dim Qven As Double
-                            Qven = LoadNum(XMLValueFromPath(ventMeccanica, "Ventilazione_Notturna|Tasso_Ricambio_Aria")) * volumePar / 3600
+                            Qven = LoadNum(XMLValueFromPath(ventMeccanica, "Ventilazione_Notturna|Tasso_Ricambio_Aria")) * volumePar
                             QveC = 1200 * coeffH * Qvne * 0.67 / 3600 ' 2/3 di ore notturne
                             QveC = QveC + 1200 * coeffH * 1.5 * Qven * 0.33 / 3600
 
@@ -708,11 +708,13 @@ Module mVentilazione
 
         If xmlDest.NumChildren > 0 Then
 
-            ' Each pass hangs the segments that reference the current parent under the Node with
-            ' that id. It then drops placed segments and orphans, and ends only when the working
-            ' copy has no children.
+            ' Each pass hangs the segments that reference an already placed Node under the Node
+            ' with that id. It then drops placed segments and orphans, and ends when the working
+            ' copy has no children or when a pass neither places nor drops a segment (segments
+            ' that reference each other in a loop).
             Do
 
+                Dim nSegmenti As Integer = xmlSrcBK.NumChildren
                 xn = xmlSrcBK.GetSelf()
 
                 bFound = xn.LastChild2
@@ -720,11 +722,11 @@ Module mVentilazione
 
                     If Not xn.HasAttribute("id") Then
 
-                        If xn.FindChild("Riferimento").Content = Riferimento Then
+                        If xmlDest.SearchForAttribute(xmlDest.GetSelf(), "Node", "id", xn.FindChild("Riferimento").Content) IsNot Nothing Then
 
                             Dim nodo As Chilkat.Xml
 
-                            nodo = xmlDest.SearchForAttribute(xmlDest.GetSelf(), "Node", "id", Riferimento).NewChild("Node", Nothing)
+                            nodo = xmlDest.SearchForAttribute(xmlDest.GetSelf(), "Node", "id", xn.FindChild("Riferimento").Content).NewChild("Node", Nothing)
                             guidLocale = xn.FindChild("Descrizione").Content
                             nodo.AddAttribute("id", guidLocale)
                             xn.AddAttribute("id", Nothing)
@@ -755,14 +757,14 @@ Module mVentilazione
                         xn.RemoveFromTree()
                     End If
 
-                    If xmlSrcBK.SearchForAttribute(xmlSrcBK.GetSelf, "Node", "id", xn.FindChild("Riferimento").Content) Is Nothing Then
+                    If xmlDest.SearchForAttribute(xmlDest.GetSelf(), "Node", "id", xn.FindChild("Riferimento").Content) Is Nothing AndAlso xmlSrcBK.SearchForContent(xmlSrcBK.GetSelf, "Descrizione", xn.FindChild("Riferimento").Content) Is Nothing Then
                         xn.RemoveFromTree()
                     End If
 
                     bFound = xn.PreviousSibling2
                 Loop
 
-                If xmlSrcBK.NumChildren = 0 Then Exit Do
+                If xmlSrcBK.NumChildren = 0 Or xmlSrcBK.NumChildren = nSegmenti Then Exit Do
 
                 Riferimento = guidLocale
 
