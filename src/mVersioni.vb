@@ -20,8 +20,9 @@ Module mVersioni
         If (System.IO.Directory.Exists(vPath)) Then
             System.IO.Directory.Delete(vPath, True)
         End If
+        Dim z As Ionic.Zip.ZipFile = Nothing
         Try
-            Dim z As New Ionic.Zip.ZipFile(fnam1)
+            z = New Ionic.Zip.ZipFile(fnam1)
             z.Password = "CHILKAT_KEY_ZIP"
             Dim vBase As String = System.IO.Path.GetFullPath(vPath)
             For Each zEntry As Ionic.Zip.ZipEntry In z
@@ -56,7 +57,7 @@ Module mVersioni
                 TrasformaXML(xmlx)
 
                 xmlStrutturePRJ = XMLPointerToPath(xmlProgetto, "Strutture")
-                xmlx.Clear()
+                xmlx = Nothing
 
                 xmlx = TrasformaXMLElementi(xmlProgetto)
             Else
@@ -123,7 +124,7 @@ Module mVersioni
                 Return False
             End If
 
-            If Mid(appv1, Len("IXDEZA") + 2, 4) > Left(Versione_Soft_IXDEZA, 4) Then
+            If ConfrontaVersione(Mid(appv1, Len("IXDEZA") + 2), Versione_Soft_IXDEZA) > 0 Then
                 If MsgBox("Si sta cercando di aprire un archivio creato con una versione successiva di IXDEZA." &
                           vbCrLf &
                           "Per evitare perdite di dati e/o errori bloccanti, viene impedito l'accesso al file." & vbCrLf &
@@ -144,12 +145,24 @@ Module mVersioni
             appo = True
 
         Catch ex As Exception
+            If z IsNot Nothing Then z.Dispose()
             MsgBox("File non valido!", vbCritical)
             appo = False
         End Try
         Return appo
 
 
+    End Function
+
+    Private Function ConfrontaVersione(ByVal v1 As String, ByVal v2 As String) As Integer
+        Dim p1() As String = Split(v1 & ".", ".")
+        Dim p2() As String = Split(v2 & ".", ".")
+        For i As Integer = 0 To 1
+            Dim n1 As Double = Val(p1(i))
+            Dim n2 As Double = Val(p2(i))
+            If n1 <> n2 Then Return n1.CompareTo(n2)
+        Next
+        Return 0
     End Function
 
     ''' <summary>
@@ -348,7 +361,7 @@ Module mVersioni
         End If
 
         ' Falls back to the project's Valori when the results copy exists but is empty.
-        If xmlpv.NumChildren = 0 Then
+        If xmlpv Is Nothing OrElse xmlpv.NumChildren = 0 Then
             xmlpv = XMLPointerToPath(xmlPrj, "Progetto|Dati_Climatici|Valori")
         End If
 
