@@ -275,7 +275,7 @@ Partial Public Class MainWindow
         tipoOption = 1
 
         timerStampe = New DispatcherTimer
-        timerStampe.Interval = New TimeSpan(2000)
+        timerStampe.Interval = TimeSpan.FromMilliseconds(2000)
         AddHandler timerStampe.Tick, AddressOf timerStampe_Tick
 
         ' The project panel always starts on the general view, and any previous professional data
