@@ -390,7 +390,7 @@ Module mfunctionCalc
             rispv.sd = .Area
             rispv.U = r1 + 2 * rispv.DeltaPSI / rispv.B1
 
-            rispv.Hg = .Area * Math.Round(rispv.U, 3) + .perimetro * (.PsiPt + rispv.DeltaPSI)
+            rispv.Hg = .Area * Math.Round(rispv.U, 3) + .perimetro * .PsiPt
 
 
         End With
