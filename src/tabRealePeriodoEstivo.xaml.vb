@@ -68,12 +68,12 @@ Partial Public Class ucRisultati
                                 nRiga = 1
 
                                 ' When umSel is 1, every row that shows stUM is divided by 3.6 and
-                                ' labelled [Wh]. Any other value keeps the factor at 1 and the
+                                ' labelled [kWh]. Any other value keeps the factor at 1 and the
                                 ' label at [MJ]. For example, a stored 36 shows as 10.00 under
-                                ' [Wh] and as 36.00 under [MJ].
+                                ' [kWh] and as 36.00 under [MJ].
                                 If umSel = 1 Then
                                     cFattore = 3.6
-                                    stUM = "[Wh]"
+                                    stUM = "[kWh]"
                                 End If
 
                                 ' Each row is added to its grid before its cells are filled. The
@@ -405,7 +405,7 @@ Partial Public Class ucRisultati
                                 row.Background = Brushes.White
                                 row(0) = nRiga.ToString
                                 row(1) = "Extra flusso termico per radiazione infrarossa verso la volta celeste (opachi)"
-                                row(2) = "Q<sub>ve,vmc</sub>"
+                                row(2) = ""
                                 row(3) = stUM
                                 row(4) = ""
                                 lstStringhe = New List(Of String)({"", "", "", "", "", "", "", "", "", "", "", "", ""})

@@ -79,7 +79,7 @@ Partial Public Class ucRisultati
                             Dim xmlDati As New Chilkat.Xml
                             ' Energy rows labelled with um are divided by valUm. With umSel other
                             ' than 1, the stored value is shown as is under [MJ]. With umSel = 1
-                            ' it is divided by 3.6 under [Wh], so a stored 36 shows as 36.00 or as
+                            ' it is divided by 3.6 under [kWh], so a stored 36 shows as 36.00 or as
                             ' 10.00.
                             Dim um As String = "[MJ]"
                             Dim valUm As Single = 1
@@ -90,7 +90,7 @@ Partial Public Class ucRisultati
                             ' divisor of 1.
                             If umSel = 1 Then
                                 valUm = 3.6
-                                um = "[Wh]"
+                                um = "[kWh]"
                             End If
 
                             ' Every row below follows the same pattern: create it, append it to
