@@ -471,12 +471,13 @@ Public Class uc12831Fabbricato
                         End If
                     End If
                 End If
+                r = Not pers
             End If
 
-            r = False
-            ' The room loop runs whether or not the zone itself was updated. Rooms that are not
-            ' personalized therefore take the building values even inside a personalized zone.
+            ' The room loop is skipped inside a personalized zone, whose rooms that are not
+            ' personalized keep the zone values.
             N1 = XMLPointerToPath(zne, "Ambienti|Ambiente")
+            If r Then N1 = Nothing
             Do Until N1 Is Nothing
                 N2 = XMLPointerToPath(N1, "Dati_Generali")
                 If N2.NumChildren > 0 Then

@@ -389,10 +389,12 @@ Partial Public Class ucEdificioGenerale
 
                 End If
             End If
-            ' Rooms are visited for every zone, even one whose Dati_Generali is empty. A room's
+            ' Rooms are visited for every zone that is not personalized, even one whose
+            ' Dati_Generali is empty; rooms of a personalized zone keep the zone's values. A room's
             ' Destinazione_Uso is updated only if it already exists and is never created here.
             ' Room temperatures are not touched.
             xmlApp = XMLPointerToPath(xmlEdif, "Ambienti|Ambiente")
+            If XMLValueFromPath(xmlAmb, "Dati_Personalizzati") = "True" Then xmlApp = Nothing
             While xmlApp IsNot Nothing
                 xmlAmb = XMLPointerToPath(xmlApp, "Dati_Generali")
                 If xmlAmb.NumChildren > 0 Then
