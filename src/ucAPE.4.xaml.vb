@@ -73,21 +73,23 @@ Partial Public Class ucAPE
         xmlOut1 = XMLPointerToPath(xmlAPE, "datiGenerali|datiIdentificativi|fotoEdificio")
         If xmlOut1 IsNot Nothing Then
             xmlOut2 = XMLPointerToPath(xmlOut1, "immagine")
-            ' GetTempFileName creates an empty .tmp file. Only the name with the .jpg extension is
-            ' written below, so the image is saved to a path beside that file.
+            ' GetTempFileName creates an empty .tmp file, which is removed at once. Only the name
+            ' with the .jpg extension is written below, and that file is removed after loading.
             pathfile = System.IO.Path.GetTempFileName()
+            System.IO.File.Delete(pathfile)
             pathfile = pathfile.Replace(".tmp", ".jpg")
             ' An empty immagine element writes no file, and the photo stays blank.
-            If Not xmlOut2.Content = "" Then
+            If xmlOut2 IsNot Nothing AndAlso Not xmlOut2.Content = "" Then
                 ' Chilkat decodes the element's Base64 content and writes the bytes to the file,
                 ' with no unzip and no decryption. The image is only loaded when the write reports
                 ' success.
                 If (xmlOut2.SaveBinaryContent(pathfile, False, False, "") = True) Then
                     Dim imageSrouceConverter = New ImageSourceConverter()
                     imgFoto.Source = Nothing
-                    imgFoto.Source = imageSrouceConverter.ConvertFromString(pathfile)
+                    imgFoto.Source = imageSrouceConverter.ConvertFrom(System.IO.File.ReadAllBytes(pathfile))
                 End If
             End If
+            System.IO.File.Delete(pathfile)
         End If
 
         lblRegione.Content = XMLValueFromPath(xmlAPE, "datiExtra|regione")
@@ -117,6 +119,7 @@ Partial Public Class ucAPE
         ' extra ones. With no children the loop body never runs.
         xmlOut = XMLPointerToPath(xmlAPE, "datiGenerali|datiIdentificativi|catasto")
 
+        If xmlOut IsNot Nothing Then
         For i = 0 To xmlOut.NumChildren - 1
 
             xmlOut1 = xmlOut.GetChild(i)
@@ -405,6 +408,7 @@ Partial Public Class ucAPE
 
             End Select
         Next
+        End If
 
         chk1Risc.IsChecked = LoadBool(XMLValueFromPath(xmlAPE, "datiGenerali|serviziEnergeticiPresenti|climatizzazioneInvernale"))
         chk2Raff.IsChecked = LoadBool(XMLValueFromPath(xmlAPE, "datiGenerali|serviziEnergeticiPresenti|climatizzazioneEstiva"))
@@ -442,10 +446,11 @@ Partial Public Class ucAPE
         End Select
 
         intval = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneGlobale|prestazioneEnergeticaGlobale|edificioEnergiaQuasiZero"))
-        ' The mark is only ever set here. Any value other than 1 leaves whatever txtZero already
-        ' held.
+        ' The mark is only ever set here. Any value other than 1 clears it.
         If intval = 1 Then
             txtZero.Text = "X"
+        Else
+            txtZero.Text = ""
         End If
         txtClasse.Text = XMLValueFromPath(xmlAPE, "prestazioneGlobale|prestazioneEnergeticaGlobale|classificazione|classeEnergetica")
         txtEpgl.Text = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneGlobale|prestazioneEnergeticaGlobale|classificazione|epglnren"))
@@ -464,9 +469,8 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0)) IsNot Nothing Then
             chkFonti1.IsChecked = True
             lblFonti1.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0) & "|consumoAnnuo"))
-            ' Unlike consumoAnnuo, the unit is not passed through LoadNum. The raw string is
-            ' converted straight into the index.
-            cmbFontiUm1.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0) & "|consumoAnnuoUM")
+            ' Like consumoAnnuo, the unit is passed through LoadNum before becoming the index.
+            cmbFontiUm1.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0) & "|consumoAnnuoUM"))
         Else
             chkFonti1.IsChecked = False
             lblFonti1.Content = ""
@@ -476,7 +480,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1)) IsNot Nothing Then
             chkFonti2.IsChecked = True
             lblFonti2.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1) & "|consumoAnnuo"))
-            cmbFontiUm2.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1) & "|consumoAnnuoUM")
+            cmbFontiUm2.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1) & "|consumoAnnuoUM"))
         Else
             chkFonti2.IsChecked = False
             lblFonti2.Content = ""
@@ -486,7 +490,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2)) IsNot Nothing Then
             chkFonti3.IsChecked = True
             lblFonti3.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2) & "|consumoAnnuo"))
-            cmbFontiUm3.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2) & "|consumoAnnuoUM")
+            cmbFontiUm3.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2) & "|consumoAnnuoUM"))
         Else
             chkFonti3.IsChecked = False
             lblFonti3.Content = ""
@@ -496,7 +500,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3)) IsNot Nothing Then
             chkFonti4.IsChecked = True
             lblFonti4.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3) & "|consumoAnnuo"))
-            cmbFontiUm4.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3) & "|consumoAnnuoUM")
+            cmbFontiUm4.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3) & "|consumoAnnuoUM"))
         Else
             chkFonti4.IsChecked = False
             lblFonti4.Content = ""
@@ -506,7 +510,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4)) IsNot Nothing Then
             chkFonti5.IsChecked = True
             lblFonti5.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4) & "|consumoAnnuo"))
-            cmbFontiUm5.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4) & "|consumoAnnuoUM")
+            cmbFontiUm5.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4) & "|consumoAnnuoUM"))
         Else
             chkFonti5.IsChecked = False
             lblFonti5.Content = ""
@@ -516,7 +520,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5)) IsNot Nothing Then
             chkFonti6.IsChecked = True
             lblFonti6.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5) & "|consumoAnnuo"))
-            cmbFontiUm6.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5) & "|consumoAnnuoUM")
+            cmbFontiUm6.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5) & "|consumoAnnuoUM"))
         Else
             chkFonti6.IsChecked = False
             lblFonti6.Content = ""
@@ -526,7 +530,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6)) IsNot Nothing Then
             chkFonti7.IsChecked = True
             lblFonti7.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6) & "|consumoAnnuo"))
-            cmbFontiUm7.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6) & "|consumoAnnuoUM")
+            cmbFontiUm7.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6) & "|consumoAnnuoUM"))
         Else
             chkFonti7.IsChecked = False
             lblFonti7.Content = ""
@@ -536,7 +540,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7)) IsNot Nothing Then
             chkFonti8.IsChecked = True
             lblFonti8.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7) & "|consumoAnnuo"))
-            cmbFontiUm8.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7) & "|consumoAnnuoUM")
+            cmbFontiUm8.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7) & "|consumoAnnuoUM"))
         Else
             chkFonti8.IsChecked = False
             lblFonti8.Content = ""
@@ -546,7 +550,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8)) IsNot Nothing Then
             chkFonti9.IsChecked = True
             lblFonti9.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8) & "|consumoAnnuo"))
-            cmbFontiUm9.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8) & "|consumoAnnuoUM")
+            cmbFontiUm9.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8) & "|consumoAnnuoUM"))
         Else
             chkFonti9.IsChecked = False
             lblFonti9.Content = ""
@@ -556,7 +560,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9)) IsNot Nothing Then
             chkFonti10.IsChecked = True
             lblFonti10.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9) & "|consumoAnnuo"))
-            cmbFontiUm10.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9) & "|consumoAnnuoUM")
+            cmbFontiUm10.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9) & "|consumoAnnuoUM"))
         Else
             chkFonti10.IsChecked = False
             lblFonti10.Content = ""
@@ -566,7 +570,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10)) IsNot Nothing Then
             chkFonti11.IsChecked = True
             lblFonti11.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10) & "|consumoAnnuo"))
-            cmbFontiUm11.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10) & "|consumoAnnuoUM")
+            cmbFontiUm11.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10) & "|consumoAnnuoUM"))
         Else
             chkFonti11.IsChecked = False
             lblFonti11.Content = ""
@@ -576,7 +580,7 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11)) IsNot Nothing Then
             chkFonti12.IsChecked = True
             lblFonti12.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11) & "|consumoAnnuo"))
-            cmbFontiUm12.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11) & "|consumoAnnuoUM")
+            cmbFontiUm12.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11) & "|consumoAnnuoUM"))
         Else
             chkFonti12.IsChecked = False
             lblFonti12.Content = ""
@@ -586,18 +590,25 @@ Partial Public Class ucAPE
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12)) IsNot Nothing Then
             chkFonti13.IsChecked = True
             lblFonti13.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12) & "|consumoAnnuo"))
-            cmbFontiUm13.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12) & "|consumoAnnuoUM")
+            cmbFontiUm13.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12) & "|consumoAnnuoUM"))
         Else
             chkFonti13.IsChecked = False
             lblFonti13.Content = ""
             cmbFontiUm13.SelectedIndex = -1
         End If
 
-        ' The fourteenth fuel is the free-text "other" source. It goes into three lists, and
-        ' Items.Add appends one entry per load. Only the Else branch clears the lists and disables
-        ' them.
+        ' The fourteenth fuel is the free-text "other" source. It goes into three lists. Both
+        ' branches clear the lists first. The If branch enables them and adds one entry each, and
+        ' the Else branch disables them.
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13)) IsNot Nothing Then
             chkFonti14.IsChecked = True
+            cmbFontiAltro.Items.Clear()
+            cmbFontiVal.Items.Clear()
+            cmbFontiUmAltro.Items.Clear()
+
+            cmbFontiAltro.IsEnabled = True
+            cmbFontiVal.IsEnabled = True
+            cmbFontiUmAltro.IsEnabled = True
             cmbFontiAltro.Items.Add(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|descrizioneFonteEnergetica"))
             cmbFontiVal.Items.Add(LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|consumoAnnuo")))
             cmbFontiUmAltro.Items.Add(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|consumoAnnuoUM"))

@@ -74,9 +74,10 @@ Partial Public Class ucAPEConv
         xmlTmp = XMLPointerToPath(xmlAPE, "datiGenerali|datiIdentificativi|fotoEdificio")
         If xmlTmp IsNot Nothing Then
             xmlImm = XMLPointerToPath(xmlTmp, "immagine")
-            ' GetTempFileName creates an empty .tmp file. The image is written to the same name
-            ' ending in .jpg instead, which is a separate file.
+            ' GetTempFileName creates an empty .tmp file, which is removed at once. The image is
+            ' written to the same name ending in .jpg, and that file is removed after loading.
             xAttributi = Path.GetTempFileName
+            IO.File.Delete(xAttributi)
             xAttributi = xAttributi.Replace(".tmp", ".jpg")
             ' The Content test skips an empty immagine element. SaveBinaryContent writes the
             ' element's encoded content out as binary, with no unzip and no decryption. When it
@@ -85,8 +86,9 @@ Partial Public Class ucAPEConv
                 Dim converter As New ImageSourceConverter
                 Dim Path As String = xAttributi
                 imgFoto.Source = Nothing
-                imgFoto.Source = converter.ConvertFromString(Path)
+                imgFoto.Source = converter.ConvertFrom(IO.File.ReadAllBytes(Path))
             End If
+            IO.File.Delete(xAttributi)
         End If
 
         lblRegione.Content = XMLValueFromPath(xmlAPE, "datiExtra|regione")
@@ -416,10 +418,11 @@ Partial Public Class ucAPEConv
                 imgBlknEst3.Visibility = Windows.Visibility.Hidden
         End Select
         dUso = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneGlobale|prestazioneEnergeticaGlobale|edificioEnergiaQuasiZero"))
-        ' txtZero is written only when the flag is 1. Any other value leaves its current text in
-        ' place.
+        ' txtZero is marked only when the flag is 1. Any other value clears it.
         If dUso = 1 Then
             txtZero.Text = "X"
+        Else
+            txtZero.Text = ""
         End If
         txtClasse.Text = XMLValueFromPath(xmlAPE, "prestazioneGlobale|prestazioneEnergeticaGlobale|classificazione|classeEnergetica")
         txtEpgl.Text = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneGlobale|prestazioneEnergeticaGlobale|classificazione|epglnren"))
@@ -431,9 +434,8 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0)) Is Nothing Then
             chkFonti1.IsChecked = True
             lblFonti1.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0) & "|consumoAnnuo"))
-            ' consumoAnnuoUM goes into SelectedIndex through implicit string-to-integer
-            ' conversion. It must be integer text whenever the source element exists.
-            cmbFontiUm1.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0) & "|consumoAnnuoUM")
+            ' Like consumoAnnuo, consumoAnnuoUM is passed through LoadNum before becoming the index.
+            cmbFontiUm1.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(0) & "|consumoAnnuoUM"))
         Else
             chkFonti1.IsChecked = False
             lblFonti1.Content = ""
@@ -442,7 +444,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1)) Is Nothing Then
             chkFonti2.IsChecked = True
             lblFonti2.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1) & "|consumoAnnuo"))
-            cmbFontiUm2.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1) & "|consumoAnnuoUM")
+            cmbFontiUm2.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(1) & "|consumoAnnuoUM"))
         Else
             chkFonti2.IsChecked = False
             lblFonti2.Content = ""
@@ -451,7 +453,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2)) Is Nothing Then
             chkFonti3.IsChecked = True
             lblFonti3.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2) & "|consumoAnnuo"))
-            cmbFontiUm3.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2) & "|consumoAnnuoUM")
+            cmbFontiUm3.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(2) & "|consumoAnnuoUM"))
         Else
             chkFonti3.IsChecked = False
             lblFonti3.Content = ""
@@ -460,7 +462,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3)) Is Nothing Then
             chkFonti4.IsChecked = True
             lblFonti4.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3) & "|consumoAnnuo"))
-            cmbFontiUm4.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3) & "|consumoAnnuoUM")
+            cmbFontiUm4.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(3) & "|consumoAnnuoUM"))
         Else
             chkFonti4.IsChecked = False
             lblFonti4.Content = ""
@@ -469,7 +471,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4)) Is Nothing Then
             chkFonti5.IsChecked = True
             lblFonti5.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4) & "|consumoAnnuo"))
-            cmbFontiUm5.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4) & "|consumoAnnuoUM")
+            cmbFontiUm5.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(4) & "|consumoAnnuoUM"))
         Else
             chkFonti5.IsChecked = False
             lblFonti5.Content = ""
@@ -478,7 +480,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5)) Is Nothing Then
             chkFonti6.IsChecked = True
             lblFonti6.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5) & "|consumoAnnuo"))
-            cmbFontiUm6.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5) & "|consumoAnnuoUM")
+            cmbFontiUm6.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(5) & "|consumoAnnuoUM"))
         Else
             chkFonti6.IsChecked = False
             lblFonti6.Content = ""
@@ -487,7 +489,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6)) Is Nothing Then
             chkFonti7.IsChecked = True
             lblFonti7.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6) & "|consumoAnnuo"))
-            cmbFontiUm7.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6) & "|consumoAnnuoUM")
+            cmbFontiUm7.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(6) & "|consumoAnnuoUM"))
         Else
             chkFonti7.IsChecked = False
             lblFonti7.Content = ""
@@ -496,7 +498,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7)) Is Nothing Then
             chkFonti8.IsChecked = True
             lblFonti8.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7) & "|consumoAnnuo"))
-            cmbFontiUm8.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7) & "|consumoAnnuoUM")
+            cmbFontiUm8.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(7) & "|consumoAnnuoUM"))
         Else
             chkFonti8.IsChecked = False
             lblFonti8.Content = ""
@@ -505,7 +507,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8)) Is Nothing Then
             chkFonti9.IsChecked = True
             lblFonti9.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8) & "|consumoAnnuo"))
-            cmbFontiUm9.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8) & "|consumoAnnuoUM")
+            cmbFontiUm9.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(8) & "|consumoAnnuoUM"))
         Else
             chkFonti9.IsChecked = False
             lblFonti9.Content = ""
@@ -514,7 +516,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9)) Is Nothing Then
             chkFonti10.IsChecked = True
             lblFonti10.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9) & "|consumoAnnuo"))
-            cmbFontiUm10.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9) & "|consumoAnnuoUM")
+            cmbFontiUm10.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(9) & "|consumoAnnuoUM"))
         Else
             chkFonti10.IsChecked = False
             lblFonti10.Content = ""
@@ -523,7 +525,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10)) Is Nothing Then
             chkFonti11.IsChecked = True
             lblFonti11.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10) & "|consumoAnnuo"))
-            cmbFontiUm11.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10) & "|consumoAnnuoUM")
+            cmbFontiUm11.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(10) & "|consumoAnnuoUM"))
         Else
             chkFonti11.IsChecked = False
             lblFonti11.Content = ""
@@ -532,7 +534,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11)) Is Nothing Then
             chkFonti12.IsChecked = True
             lblFonti12.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11) & "|consumoAnnuo"))
-            cmbFontiUm12.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11) & "|consumoAnnuoUM")
+            cmbFontiUm12.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(11) & "|consumoAnnuoUM"))
         Else
             chkFonti12.IsChecked = False
             lblFonti12.Content = ""
@@ -541,7 +543,7 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12)) Is Nothing Then
             chkFonti13.IsChecked = True
             lblFonti13.Content = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12) & "|consumoAnnuo"))
-            cmbFontiUm13.SelectedIndex = XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12) & "|consumoAnnuoUM")
+            cmbFontiUm13.SelectedIndex = LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(12) & "|consumoAnnuoUM"))
         Else
             chkFonti13.IsChecked = False
             lblFonti13.Content = ""
