@@ -771,8 +771,9 @@ Partial Public Class ucAPE
         xNode = xmlApe.NewChild("soggettoCertificatore", "")
 
         ' The later checks override earlier ones, so with several boxes ticked the last one wins:
-        ' company over technician over body. With none ticked, ind keeps whatever value it last
-        ' held.
+        ' company over technician over body. With none ticked, 0 is written, the same as the first
+        ' option.
+        ind = 0
         If chkEnte.IsChecked Then
             ind = 0
         End If
