@@ -96,7 +96,9 @@ Partial Public Class ucAPE
                 xnSuh = xnSuh.SearchForAttribute(xnSuh, "Zona", "guid", SguidZ)
                 xnTemp = XMLPointerToPath(xmlProgetto, "Edifici|Edificio")
                 xnEpGen = xnTemp.SearchForAttribute(xnTemp, "Zona", "guid", SguidZ)
-                xnZeroEnergy = xnTemp.SearchForAttribute(xnZeroEnergy, "Zona", "guid", SguidZ)
+                ' Zone entries are children of Edificio_Zero|Edificio, as read for the building.
+                xnZeroEnergy = XMLPointerToPath(xnZeroEnergy, "Edificio")
+                If xnZeroEnergy IsNot Nothing Then xnZeroEnergy = xnZeroEnergy.SearchForAttribute(xnZeroEnergy, "Zona", "guid", SguidZ)
             End If
 
             ' Veneto gets its own uppercase list of system types for all twelve combos, and every
@@ -988,6 +990,7 @@ Partial Public Class ucAPE
                 ' GetTempFileName creates a unique empty .tmp file. Replacing the extension gives
                 ' a .jpg path beside it, and the image is written there.
                 strData = System.IO.Path.GetTempFileName
+                Dim strTmp As String = strData
                 strData = strData.Replace(".tmp", ".jpg")
                 ' SaveBinaryContent decodes the node content into the file with no unzip and no
                 ' decryption. When it returns False the image stays empty.
@@ -995,8 +998,10 @@ Partial Public Class ucAPE
                     Dim cvt1 As New System.Windows.Media.ImageSourceConverter
                     Dim s10 As String = strData
                     imgFoto.Source = Nothing
-                    imgFoto.Source = cvt1.ConvertFromString(s10)
+                    imgFoto.Source = cvt1.ConvertFrom(System.IO.File.ReadAllBytes(s10))
                 End If
+                System.IO.File.Delete(strData)
+                System.IO.File.Delete(strTmp)
             End If
 
             lblRegione.Content = XMLValueFromPath(xmlProgetto, "Dati_Climatici|Regione")
@@ -1133,6 +1138,7 @@ Partial Public Class ucAPE
             lblFonti13.Content = ""
             chkFonti13.IsChecked = False
             cmbFontiUm13.SelectedIndex = -1
+            chkFonti14.IsChecked = False
 
             ' Starts at the first Vettore_Energetico and walks all following siblings until
             ' NextSibling returns Nothing. Siblings with another tag are visited too. When the

@@ -194,14 +194,16 @@ Public Class ucMainElaborati
                     immagine = XMLPointerToPath(xmlImmagineEdificio, "immagine")
                     If immagine IsNot Nothing Then
                         ' The temporary name is given a .jpg ending so that the extension check in
-                        ' caricaFotoEdificioDaFile accepts it.
+                        ' caricaFotoEdificioDaFile accepts it. Both temporary files are removed.
                         Dim f As String = IO.Path.GetTempFileName()
+                        IO.File.Delete(f)
                         f = f.Replace(".tmp", ".jpg")
                         If immagine.SaveBinaryContent(f, False, False, "") Then
                             ' The stored original path is passed for the label, so the user sees
                             ' the original name and not the temporary file.
                             caricaFotoEdificioDaFile(f, True, XMLValueFromPath(xmlImmagineEdificio, "file"))
                         End If
+                        IO.File.Delete(f)
                     Else
                         xmlImmagineEdificio = Nothing
                         caricaNoFoto()
@@ -241,7 +243,8 @@ Public Class ucMainElaborati
             Exit Sub
         End If
 
-        Dim bitmapImg = New System.Windows.Media.Imaging.BitmapImage(New System.Uri(sFileName))
+        ' Read from the bytes, so the file is not held open and a temporary copy can be deleted.
+        Dim bitmapImg = System.Windows.Media.Imaging.BitmapFrame.Create(New IO.MemoryStream(IO.File.ReadAllBytes(sFileName)), System.Windows.Media.Imaging.BitmapCreateOptions.None, System.Windows.Media.Imaging.BitmapCacheOption.OnLoad)
         ' The limit is inclusive: 512 x 512 is accepted, 513 x 100 is rejected.
         If bitmapImg.PixelWidth > 512 Or bitmapImg.PixelHeight > 512 Then
             ucMsg.NuovoMessaggio(0, "Immagine non valida. La dimensione massima prevista é di 512 x 512 pixels!")
@@ -257,7 +260,7 @@ Public Class ucMainElaborati
         labFile.ToolTip = sFileNameForXML
 
         imgEdificio.Source = Nothing
-        imgEdificio.Source = imageConverter.ConvertFromString(File)
+        imgEdificio.Source = imageConverter.ConvertFrom(IO.File.ReadAllBytes(File))
 
         ' Both callers pass True, so reloading the stored photo also rewrites the node from the
         ' temporary copy.
