@@ -332,7 +332,13 @@ Partial Public Class ucAPE
             e.Handled = False
         ElseIf (e.Text = ".") Or (e.Text = ",") Then
             Dim box As TextBox = sender
+            Dim pos As Integer = box.SelectionStart
+            Dim lung As Integer = box.SelectionLength
             box.Text = Replace(box.Text, e.Text, separatoreDecimale)
+            box.Select(pos, lung)
+            box.SelectedText = CStr(separatoreDecimale)
+            box.Select(pos + CStr(separatoreDecimale).Length, 0)
+            e.Handled = True
         Else
             e.Handled = True
         End If
