@@ -127,7 +127,7 @@ Partial Public Class ucAPEConv
             ' Writing stops at the first empty box, so boxes after a gap are never written. The
             ' list must be filled from txtAltriSub1 onward without holes. The same rule holds for
             ' the Cat1 and Cat2 lists.
-            For i = 0 To 19
+            For i = 0 To 0
                 If txtAltriSub1.Text = "" Then Exit For
                 datiCata.NewChild("altriSubalterni", txtAltriSub1.Text)
                 If txtAltriSub2.Text = "" Then Exit For
@@ -198,7 +198,7 @@ Partial Public Class ucAPEConv
                     subaXml.NewChild("subDA", txtda7Cat1.Text)
                     subaXml.NewChild("subA", txtda8Cat1.Text)
                 End If
-                For i = 0 To 19
+                For i = 0 To 0
                     If txtAltriSub1Cat1.Text = "" Then Exit For
                     datiCata.NewChild("altriSubalterni", txtAltriSub1Cat1.Text)
                     If txtAltriSub2Cat1.Text = "" Then Exit For
@@ -267,7 +267,7 @@ Partial Public Class ucAPEConv
                     subaXml.NewChild("subDA", txtda7Cat2.Text)
                     subaXml.NewChild("subA", txtda8Cat2.Text)
                 End If
-                For i = 0 To 19
+                For i = 0 To 0
                     If txtAltriSub1Cat2.Text = "" Then Exit For
                     datiCata.NewChild("altriSubalterni", txtAltriSub1Cat2.Text)
                     If txtAltriSub2Cat2.Text = "" Then Exit For
@@ -693,6 +693,7 @@ Partial Public Class ucAPEConv
 
             ' The checks run in sequence, so when several boxes are ticked the last one wins:
             ' società over tecnico over ente.
+            i = 0
             If chkEnte.IsChecked Then
                 i = 0
             End If
