@@ -345,13 +345,15 @@ Partial Public Class ucAPEConv
             Dim xnFoto As Chilkat.Xml = XMLPointerToPath(xmlImmagineEdificio, "immagine")
             If xnFoto IsNot Nothing Then
                 Dim FTmp As String = IO.Path.GetTempFileName()
+                IO.File.Delete(FTmp)
                 FTmp = FTmp.Replace(".tmp", ".jpg")
                 ' The node content is saved with no decompression and no decryption. Only a
                 ' successful save loads the file into the control.
                 If xnFoto.SaveBinaryContent(FTmp, False, False, "") Then
                     Dim imgsc As ImageSourceConverter = New ImageSourceConverter()
-                    imgFoto.Source = Nothing : imgFoto.Source = imgsc.ConvertFromString(FTmp)
+                    imgFoto.Source = Nothing : imgFoto.Source = imgsc.ConvertFrom(IO.File.ReadAllBytes(FTmp))
                 End If
+                IO.File.Delete(FTmp)
             End If
 
             ' Climate data come from the project, not from xnRes, so they are filled for every
@@ -565,6 +567,8 @@ Partial Public Class ucAPEConv
             lblFonti13.Content = ""
             chkFonti13.IsChecked = False
             cmbFontiUm13.SelectedIndex = -1
+
+            chkFonti14.IsChecked = False
 
             xnCom = XMLPointerToPath(xnEP, "Globale|Consumo_Combustibile_Totale|Vettore_Energetico")
 
