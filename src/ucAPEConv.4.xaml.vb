@@ -82,7 +82,7 @@ Partial Public Class ucAPEConv
             ' The Content test skips an empty immagine element. SaveBinaryContent writes the
             ' element's encoded content out as binary, with no unzip and no decryption. When it
             ' returns False the photo stays empty.
-            If xmlImm.Content <> "" AndAlso xmlImm.SaveBinaryContent(xAttributi, False, False, "") Then
+            If xmlImm IsNot Nothing AndAlso xmlImm.Content <> "" AndAlso xmlImm.SaveBinaryContent(xAttributi, False, False, "") Then
                 Dim converter As New ImageSourceConverter
                 Dim Path As String = xAttributi
                 imgFoto.Source = Nothing
@@ -116,7 +116,7 @@ Partial Public Class ucAPEConv
         ' Parcels are taken by position: the first child fills the main fields, the second the
         ' Cat1 set and the third the Cat2 set. A fourth or later parcel is not shown. Only the
         ' second and third read comuneCatastale.
-        For i1 = 0 To xmlTmp.NumChildren - 1
+        For i1 = 0 To If(xmlTmp Is Nothing, 0, xmlTmp.NumChildren) - 1
             xmlImm = xmlTmp.GetChild(i1)
             Select Case i1
                 Case 0
@@ -552,8 +552,14 @@ Partial Public Class ucAPEConv
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13)) Is Nothing Then
             chkFonti14.IsChecked = True
             ' The free-text source goes into the item lists of three combos rather than a
-            ' selection. Here items are only added; the lists are cleared and disabled in the Else
-            ' branch.
+            ' selection. Here the lists are cleared and enabled before the items are added; in the
+            ' Else branch they are cleared and disabled.
+            cmbFontiAltro.Items.Clear()
+            cmbFontiVal.Items.Clear()
+            cmbFontiUmAltro.Items.Clear()
+            cmbFontiAltro.IsEnabled = True
+            cmbFontiVal.IsEnabled = True
+            cmbFontiUmAltro.IsEnabled = True
             cmbFontiAltro.Items.Add(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|descrizioneFonteEnergetica"))
             cmbFontiVal.Items.Add(LoadNum(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|consumoAnnuo")))
             cmbFontiUmAltro.Items.Add(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|consumoAnnuoUM"))
