@@ -326,11 +326,11 @@ Partial Public Class ucAPEConv
         xDest = XMLPointerToPath(xn, "EP|Edificio")
         If Not xDest Is Nothing Then
             stringa = XMLValueFromPath(xDest, "Destinazione_Uso|Descrizione")
-            ' The code is the text before the first "-", so the description must contain one. Left
-            ' gets posvirgola - 1, which is -1 when no "-" is found. For example, "E.1 (1) - text"
-            ' gives "E.1 (1) ", with a trailing space, which is why the comparisons trim.
+            ' The code is the text before the first "-"; without one, the whole description is
+            ' taken. For example, "E.1 (1) - text" gives "E.1 (1) ", with a trailing space, which
+            ' is why the comparisons trim.
             posvirgola = InStr(1, stringa, "-", vbTextCompare)
-            Destinazione = Left(stringa, posvirgola - 1)
+            Destinazione = Left(stringa, If(posvirgola > 0, posvirgola - 1, Len(stringa)))
             ' Option Compare Text makes these comparisons ignore case.
             If Trim(Destinazione) <> Trim("E.1 (1)") And Trim(Destinazione) <> Trim("E.1 (2)") Then optNonResidenziale.IsChecked = True
         End If
@@ -341,12 +341,12 @@ Partial Public Class ucAPEConv
             If xDest.GetAttrValue("ApeConvenzionale") = "True" Then
                 stringa = XMLValueFromPath(xDest, "Destinazione_Uso|Descrizione")
                 posvirgola = InStr(1, stringa, "-", vbTextCompare)
-                Dim stringDest As String = Left(stringa, posvirgola - 1)
+                Dim stringDest As String = Left(stringa, If(posvirgola > 0, posvirgola - 1, Len(stringa)))
                 ' A code is skipped when it already occurs anywhere in the joined text, so
                 ' duplicates are added once. For example, building "E.1 (1) - x" plus zones "E.2 -
                 ' y" and "E.1 (1) - z" gives "E.1 (1)  - E.2 ".
                 If InStr(1, Destinazione, stringDest, vbTextCompare) = 0 Then
-                    Destinazione = Destinazione & " - " & stringDest
+                    Destinazione = If(Destinazione = "", stringDest, Destinazione & " - " & stringDest)
                     If Trim(stringDest) <> Trim("E.1 (1)") And Trim(stringDest) <> Trim("E.1 (2)") Then optNonResidenziale.IsChecked = True
                 End If
             End If
