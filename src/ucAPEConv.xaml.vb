@@ -159,8 +159,8 @@ Partial Public Class ucAPEConv
     ''' <summary>
     ''' Digits are let through. Char.IsNumber also accepts other Unicode numeric characters, not
     ''' only 0-9. For a dot or comma, existing occurrences of that same character in the text are
-    ''' swapped for common.separatoreDecimale, and the keystroke itself is not blocked. Every other
-    ''' character is rejected.
+    ''' swapped for common.separatoreDecimale, and the separator is inserted at the caret in place of
+    ''' the keystroke. Every other character is rejected.
     ''' </summary>
     Private Sub NumericText_Validate(ByVal sender As Object, ByVal e As TextCompositionEventArgs)
 
@@ -170,8 +170,14 @@ Partial Public Class ucAPEConv
 
         ElseIf (e.Text = ".") Or (e.Text = ",") Then
             Dim t As TextBox = DirectCast(sender, TextBox)
+            Dim pos As Integer = t.SelectionStart
+            Dim selLen As Integer = t.SelectionLength
             ' Start 1 and count -1 replace all occurrences.
             t.Text = Replace(t.Text, e.Text, common.separatoreDecimale, 1, -1, CompareMethod.Text)
+            t.Select(pos, selLen)
+            t.SelectedText = common.separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -231,8 +237,8 @@ Partial Public Class ucAPEConv
             If TypeOf (e.Editor) Is Border Then
                 txt = TryCast(TryCast(e.Editor, Border).Child, TextBox)
                 ' If focus left the editor first, the text saved at that moment replaces the
-                ' editor's text. The flag is cleared only here, so a flag raised but not consumed
-                ' carries over to the next power edit in any of the three grids.
+                ' editor's text. The flag is cleared here and when a power cell is prepared for
+                ' edit, so a flag left from an earlier edit does not carry over.
                 If focusChanged Then
                     ' Every dot becomes a comma, e.g. "12.5" gives "12,5" and "1.200.5" gives
                     ' "1,200,5".
@@ -245,6 +251,8 @@ Partial Public Class ucAPEConv
         End If
     End Sub
     Private Sub grdRiscaldamento_PrepareCellForEdit(ByVal sender As Object, ByVal e As CellEditEventArgs) Handles grdRiscaldamento.PrepareCellForEdit
+        ' A power edit starts without a flag left from an earlier one.
+        If e.Column = 5 Then focusChanged = False
 
 
         ' Columns 0, 1 and 4 edit through a C1FlexComboBox. Turning off virtualization creates
@@ -374,6 +382,7 @@ Partial Public Class ucAPEConv
         End If
     End Sub
     Private Sub grdRaffrescamento_PrepareCellForEdit(ByVal sender As Object, ByVal e As CellEditEventArgs) Handles grdRaffrescamento.PrepareCellForEdit
+        If e.Column = 5 Then focusChanged = False
 
 
         If e.Column = 0 Or e.Column = 1 Or e.Column = 4 Then
@@ -488,6 +497,7 @@ Partial Public Class ucAPEConv
         End If
     End Sub
     Private Sub grdAcs_PrepareCellForEdit(ByVal sender As Object, ByVal e As CellEditEventArgs) Handles grdAcs.PrepareCellForEdit
+        If e.Column = 5 Then focusChanged = False
 
 
         If e.Column = 0 Or e.Column = 1 Or e.Column = 4 Then
