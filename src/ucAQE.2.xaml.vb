@@ -307,10 +307,15 @@ Partial Public Class ucAQE
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim c As TextBox = CType(sender, TextBox)
+            Dim pos As Integer = c.SelectionStart, lun As Integer = c.SelectionLength
             ' Every existing occurrence of the typed separator in the text is replaced with
             ' separatoreDecimale. For example, with "." as separatoreDecimale, typing "," into
             ' "3,5" turns it into "3.5".
             c.Text = Replace(c.Text, e.Text, separatoreDecimale)
+            c.Select(pos, lun)
+            c.SelectedText = separatoreDecimale
+            c.CaretIndex = pos + separatoreDecimale.Length
+            e.Handled = True
         Else
             e.Handled = True
         End If
