@@ -961,8 +961,9 @@ Partial Public Class ucAQE
             Dim spath As String
             ' GetTempFileName creates an empty .tmp file, and swapping the extension gives a
             ' second path that SaveBinaryContent writes. Replace acts on every ".tmp" in the full
-            ' path, not only the extension. Neither file is deleted here.
+            ' path, not only the extension. Both files are deleted once the image is loaded.
             spath = System.IO.Path.GetTempFileName
+            Dim sTmpPath As String = spath
             spath = spath.Replace(".tmp", ".jpg")
             ' Chilkat decodes the node's binary content into the file and returns False on
             ' failure. It is called with no unzip, no decryption and no password.
@@ -970,9 +971,11 @@ Partial Public Class ucAQE
                 Dim converterD As System.Windows.Media.ImageSourceConverter
                 converterD = New System.Windows.Media.ImageSourceConverter()
                 imgFoto.Source = Nothing
-                ' The converter loads the image from the file path just written.
-                imgFoto.Source = converterD.ConvertFromString(spath)
+                ' The converter loads the image from the bytes of the file just written.
+                imgFoto.Source = converterD.ConvertFrom(System.IO.File.ReadAllBytes(spath))
             End If
+            System.IO.File.Delete(sTmpPath)
+            System.IO.File.Delete(spath)
         End If
         lblRegione.Content = XMLValueFromPath(mFunctionXml.xmlProgetto, "Dati_Climatici|Regione")
         lblComune.Content = XMLValueFromPath(mFunctionXml.xmlProgetto, "Dati_Climatici|Comune")
@@ -981,27 +984,26 @@ Partial Public Class ucAQE
         txtLatGis.Text = Math.Round(LoadNum(XMLValueFromPath(mFunctionXml.xmlProgetto, "Dati_Climatici|Latitudine")), 6)
         txtLongGIS.Text = Math.Round(LoadNum(XMLValueFromPath(mFunctionXml.xmlProgetto, "Dati_Climatici|Longitudine_Progetto")), 6)
         lblZona.Content = XMLValueFromPath(mFunctionXml.xmlProgetto, "Dati_Climatici|Zona_Climatica")
-        ' The heating area is written only while the label reads zero. A value from an earlier
-        ' call therefore stays when another zone or the whole building is shown, and the label
-        ' stays zero when heating is absent.
-        If LoadNum(lblSURisc.Content) = 0 Then
-            ' Option Compare Text makes this also match "true" or "TRUE".
-            If XMLValueFromPath(xnGP, "Servizi_Energetici|Riscaldamento|Presente") = "True" Then
-                If LoadNum(XMLValueFromPath(xnGP, "Servizi_Energetici|Riscaldamento|Superficie_Utile")) > 0 Then
-                    ' Two formats reach the same label. N02 adds group separators, so 1234.5
-                    ' becomes "1,234.50" in an English culture, while the fallback below gives
-                    ' 1234.5. Anything reading the label back must accept both.
-                    lblSURisc.Content = LoadNum(XMLValueFromPath(xnGP, "Servizi_Energetici|Riscaldamento|Superficie_Utile")).ToString("N02")
-                Else
-                    ' With no stored heating area, the value falls back to Suh from the
-                    ' useful-area plant node of the section.
-                    lblSURisc.Content = Math.Round(LoadNum(XMLValueFromPath(xnImp, "Suh")), 2)
-                End If
+        ' The heating area label is reset to zero on every call and then written, so each zone
+        ' or the whole building shows its own value, and the label stays zero when heating is
+        ' absent.
+        lblSURisc.Content = 0
+        ' Option Compare Text makes this also match "true" or "TRUE".
+        If XMLValueFromPath(xnGP, "Servizi_Energetici|Riscaldamento|Presente") = "True" Then
+            If LoadNum(XMLValueFromPath(xnGP, "Servizi_Energetici|Riscaldamento|Superficie_Utile")) > 0 Then
+                ' Two formats reach the same label. N02 adds group separators, so 1234.5
+                ' becomes "1,234.50" in an English culture, while the fallback below gives
+                ' 1234.5. Anything reading the label back must accept both.
+                lblSURisc.Content = LoadNum(XMLValueFromPath(xnGP, "Servizi_Energetici|Riscaldamento|Superficie_Utile")).ToString("N02")
+            Else
+                ' With no stored heating area, the value falls back to Suh from the
+                ' useful-area plant node of the section.
+                lblSURisc.Content = Math.Round(LoadNum(XMLValueFromPath(xnImp, "Suh")), 2)
             End If
         End If
 
 
-        ' Unlike the heating area, the volume is overwritten on every call.
+        ' Like the heating area, the volume is overwritten on every call.
         lblVRisc.Content = Math.Round(LoadNum(XMLValueFromPath(xnGP, "Volume_Lordo")), 2)
         ' Cooling area and volume are only defaulted when empty or zero, so edits in these boxes
         ' survive refreshes. The area copies the heating label, so it must be set after that
