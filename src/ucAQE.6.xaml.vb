@@ -78,16 +78,18 @@ Partial Class ucAQE
             ' GetTempFileName creates an empty .tmp file. The image itself is written to the same
             ' name with a .jpg extension.
             s = IO.Path.GetTempFileName
+            IO.File.Delete(s)
             s = s.Replace(".tmp", ".jpg")
             ' An empty image element is never written to disk. The two False flags tell Chilkat to
             ' save the content with no decompression and no decryption.
-            If pXmlC.Content <> "" AndAlso pXmlC.SaveBinaryContent(s, False, False, "") Then
-                ' The converter loads the picture from the file path just written.
+            If pXmlC IsNot Nothing AndAlso pXmlC.Content <> "" AndAlso pXmlC.SaveBinaryContent(s, False, False, "") Then
+                ' The converter decodes the picture from the bytes of the file just written.
                 Dim ic = New ImageSourceConverter()
                 Dim stmp As String = s
                 imgFoto.Source = Nothing
-                imgFoto.Source = ic.ConvertFromString(stmp)
+                imgFoto.Source = ic.ConvertFrom(IO.File.ReadAllBytes(stmp))
             End If
+            IO.File.Delete(s)
         End If
 
         lblRegione.Content = XMLValueFromPath(xmlAQE, "datiGenerali|datiIdentificativi|regione")
