@@ -143,9 +143,9 @@ Partial Public Class ucAcsDistribuzione
     Private Sub btnAzzera_Click(sender As Object, e As RoutedEventArgs) Handles btnAzzera.Click
         Dim resp As MessageBoxResult = MessageBox.Show("Sei sicuro di voler eliminare tutti gli Elementi?", "IXDEZA", MessageBoxButton.YesNo, MessageBoxImage.Information)
         If resp = MessageBoxResult.Yes Then
-            ' Assumes xmlElemento is the Acqua_Calda_Sanitaria node and already has a
-            ' Distribuzione child. Every Zona is removed, including any added by other means.
-            xmlElemento.FindChild("Distribuzione").RemoveAllChildren()
+            ' Assumes xmlElemento is the Acqua_Calda_Sanitaria node. When it has a
+            ' Distribuzione child, every Zona is removed, including any added by other means.
+            If xmlElemento.FindChild("Distribuzione") IsNot Nothing Then xmlElemento.FindChild("Distribuzione").RemoveAllChildren()
             xmlDistribuz = xmlElemento.FindChild("Distribuzione")
             selectedGuid = ""
 
@@ -174,7 +174,7 @@ Partial Public Class ucAcsDistribuzione
 
                 ' selectedGuid was set by lstElementi_SelectionChanged for the same selected item,
                 ' so the XML node removed matches the list entry.
-                Dim objzona As Chilkat.Xml = xmlDistribuz.GetChildWithAttr("Zona", "guid", selectedGuid)
+                Dim objzona As Chilkat.Xml = getElementoSelezionato(selectedGuid)
                 If objzona IsNot Nothing Then
                     objzona.RemoveFromTree()
                     objzona = Nothing
@@ -425,8 +425,8 @@ Partial Public Class ucAcsDistribuzione
                 objSistema.Guid = xn0.GetAttrValue("guid")
             End If
 
-            objSistema.Descrizione = xn0.GetChildContent("Descrizione")
-            Dim xCalcolo As Chilkat.Xml = xn0.GetChildWithTag("Rendimento_Distribuzione")
+            objSistema.Descrizione = xn0.GetChildContent("Descrizione_Zona")
+            Dim xCalcolo As Chilkat.Xml = xn0.GetChildWithTag("Rendimento_Distribuzione_ACS")
 
             If xCalcolo IsNot Nothing Then
                 Dim xCalcoloTipo As Chilkat.Xml = xCalcolo.GetChildWithTag("Metodo_Di_Calcolo")
@@ -435,25 +435,29 @@ Partial Public Class ucAcsDistribuzione
                     objSistema.Metodo = xCalcoloTipo.GetChildContent("Descrizione")
                     objSistema.Image = impostaImmagineMetodo(CInt(LoadNum(xCalcoloTipo.GetChildContent("Codice")) - 1))
 
+                    ' Same summary columns as leggiCircuiti.
                     Select Case LoadNum(xCalcoloTipo.GetChildContent("Codice")) - 1
-                        Case 0
+                        Case 1
                             objSistema.Trasmittanza = "--"
                             objSistema.Lunghezza = "--"
                             objSistema.PosTubi = "--"
-                        Case 1
-                            objSistema.Trasmittanza = "0"
+                            objSistema.tMedia = "--"
+                            objSistema.Wpo = "--"
+                        Case 0
+                            objSistema.Trasmittanza = LoadNum(XMLValueFromPath(xCalcolo, "Appendice_A|Trasmittanza_Tubazioni_Dati_Calcolo|Trasmittanza_Elementi")).ToString("N03")
                             objSistema.Lunghezza = LoadNum(XMLValueFromPath(xCalcolo, "Appendice_A|Lunghezza_Elementi")).ToString("N02")
                             objSistema.PosTubi = gArrayPosTubazioni(CInt(LoadNum(XMLValueFromPath(xCalcolo, "Appendice_A|Posizione_Tubazioni|Codice")) - 1))
+                            objSistema.tMedia = LoadNum(XMLValueFromPath(xCalcolo, "Appendice_A|Dati_Temperatura_Media|Riscaldamento|Temp_Media")).ToString("N02")
+                            objSistema.Wpo = CStr(LoadNum(XMLValueFromPath(xn0, "Ausiliari_Dist_ACS|Ad_Acqua|Potenza_Elettrica_Pompa")))
                         Case 2
-                            objSistema.Trasmittanza = "--"
-                            objSistema.Lunghezza = "--"
-                            objSistema.PosTubi = "--"
+                            objSistema.Trasmittanza = "CALC"
+                            objSistema.Lunghezza = LoadNum(XMLValueFromPath(xCalcolo, "Metodo_Analitico|Lunghezza")).ToString("N02")
+                            objSistema.PosTubi = XMLValueFromPath(xCalcolo, "Metodo_Analitico|Ambiente_confinante|Descrizione")
+                            objSistema.tMedia = CStr(IIf(LoadNum(XMLValueFromPath(xCalcolo, "Metodo_Analitico|Ambiente_confinante|Parametro")) = 0, "CALC", LoadNum(XMLValueFromPath(xCalcolo, "Metodo_Analitico|Ambiente_confinante|Parametro")).ToString("N02")))
+                            objSistema.Wpo = "--"
                         Case Else
 
                     End Select
-                    '****WPO ACS Richiesta il 06/07/2023 e implementata il 10/07/2023
-
-                    objSistema.Wpo = CStr(LoadNum(XMLValueFromPath(xn0, "Ausiliari_Distribuzione|Ad_Acqua|Potenza_Elettrica_Pompa")))
 
                 End If
             End If
@@ -717,7 +721,7 @@ Partial Public Class ucAcsDistribuzione
             If bErrore = False Then
                 bErrore = ucWpo.ValidateForm()
                 If Me.tabAppA.Visibility = Windows.Visibility.Visible Then
-                    bErrore = ucAppA.ValidateForm()
+                    bErrore = ucAppA.ValidateForm() Or bErrore
                 End If
             End If
 

@@ -178,7 +178,7 @@ Public Class ucRaffCircuitoPrimario
             'Validate WPO
             bHasErrors = ucWpo.ValidateForm()
             'Validate Appendice A
-            If cboDistanzaSerbGenCP.SelectedIndex > 0 And tabAppA.Visibility = Visibility.Visible Then bHasErrors = ucAppA.ValidateForm()
+            If cboDistanzaSerbGenCP.SelectedIndex > 0 And tabAppA.Visibility = Visibility.Visible Then bHasErrors = ucAppA.ValidateForm() Or bHasErrors
         End If
 
         Return bHasErrors

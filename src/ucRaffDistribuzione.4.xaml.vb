@@ -358,7 +358,7 @@ Partial Public Class ucRaffDistribuzione
             ' while its tab is visible.
             If cboMetodo.SelectedIndex = 0 Then 'dettagliato
                 If tabAppA.Visibility = Visibility.Visible Then
-                    mErrore = ucAppA.ValidateForm()
+                    mErrore = ucAppA.ValidateForm() Or mErrore
                 End If
             ElseIf cboMetodo.SelectedIndex = 1 Then 'semplificato
                 'Validazione Metodo Semplificato

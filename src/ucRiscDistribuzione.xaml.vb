@@ -626,7 +626,7 @@ Public Class ucRiscDistribuzione
         If Not ValidateForm Then
             ValidateForm = ucWpo.ValidateForm()
             If tabAppA.Visibility = Windows.Visibility.Visible Then
-                ValidateForm = ucAppA.ValidateForm()
+                ValidateForm = ucAppA.ValidateForm() Or ValidateForm
             End If
 
         End If
