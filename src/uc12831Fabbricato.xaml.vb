@@ -165,20 +165,19 @@ Public Class uc12831Fabbricato
 
     ''' <summary>
     ''' Digits pass. Char.IsNumber also accepts other Unicode numeric characters, and minus is
-    ''' rejected, so negatives cannot be typed. For '.' or ',' that character in the existing text
-    ''' is replaced by separatoreDecimale. Handled stays False, so the typed character is also
-    ''' inserted.
+    ''' rejected, so negatives cannot be typed. A typed '.' or ',' is entered as separatoreDecimale
+    ''' at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(ByVal sender As Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtBox As TextBox
-            Dim value As String
 
             txtBox = CType(sender, TextBox)
-            value = txtBox.Text
-            txtBox.Text = Replace(value, e.Text, separatoreDecimale)
+            txtBox.SelectedText = separatoreDecimale
+            txtBox.CaretIndex = txtBox.SelectionStart + txtBox.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

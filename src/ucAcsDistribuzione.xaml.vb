@@ -35,7 +35,7 @@ Partial Public Class ucAcsDistribuzione
                         xmlDistribuz = xmlElemento.NewChild("Distribuzione", "")
                     End If
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Acqua_Calda_Sanitaria" Then
                 ' In this branch xmlDistribuz stays Nothing. The Distribuzione node is created by
                 ' SalvaXMLDistribuzioneACS on the first save.
                 xmlElemento = xmlElemento.NewChild("Acqua_Calda_Sanitaria", "")
@@ -310,16 +310,17 @@ Partial Public Class ucAcsDistribuzione
     End Sub
 
     ''' <summary>
-    ''' Char.IsNumber also accepts non-ASCII digits. For "." or ",", existing occurrences in the box
-    ''' are rewritten to common.separatoreDecimale. Handled stays False, so the typed character
-    ''' itself is still inserted.
+    ''' Char.IsNumber also accepts non-ASCII digits. A typed "." or "," is entered as
+    ''' common.separatoreDecimale at the caret.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         If System.Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtBox As TextBox = CType(sender, TextBox)
-            txtBox.Text = Replace(txtBox.Text, e.Text, common.separatoreDecimale)
+            txtBox.SelectedText = common.separatoreDecimale
+            txtBox.CaretIndex = txtBox.SelectionStart + txtBox.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -24,7 +24,7 @@ Public Class ucAcsErogazione
                     xmlErogazione = xmlElemento.GetChildWithTag("Erogazione")
                 End If
 
-            Else
+            ElseIf xmlElemento.Tag <> "Acqua_Calda_Sanitaria" Then
                 xmlElemento = xmlElemento.NewChild("Acqua_Calda_Sanitaria", "")
             End If
         End If
@@ -60,8 +60,10 @@ Public Class ucAcsErogazione
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             With CType(sender, TextBox)
-                .Text = Replace(.Text, e.Text, common.separatoreDecimale)
+                .SelectedText = common.separatoreDecimale
+                .CaretIndex = .SelectionStart + .SelectionLength
             End With
+            e.Handled = True
         Else
             e.Handled = True
         End If

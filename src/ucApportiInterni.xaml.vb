@@ -61,7 +61,9 @@ Public Class ucApportiInterni
             e.Handled = False
         ElseIf (e.Text = "." Or e.Text = ",") Then
             Dim txt As TextBox = DirectCast(sender, TextBox)
-            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale, 1, -1, CompareMethod.Text)
+            txt.SelectedText = separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

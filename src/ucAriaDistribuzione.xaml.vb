@@ -74,7 +74,7 @@ Public Class ucAriaDistribuzione
                         mFunctionXml.xmlCanaliVentilazione = xmlElemento.NewChild("Distribuzione_Aria", "")
                     End If
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Ventilazione" Then
                 xmlElemento = xmlElemento.NewChild("Ventilazione", "")
                 mFunctionXml.xmlCanaliVentilazione = xmlElemento.NewChild("Distribuzione_Aria", "")
             End If

@@ -33,7 +33,7 @@ Public Class ucAriaTrattamento
                 If xmlElemento Is Nothing = False Then
                     xmlTrattamento = xmlElemento.GetChildWithTag("Trattamento_Aria")
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Ventilazione" Then
                 xmlElemento = xmlElemento.NewChild("Ventilazione", "")
             End If
         End If

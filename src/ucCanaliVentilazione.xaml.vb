@@ -132,15 +132,18 @@ Public Class ucCanaliVentilazione
     End Sub
 
     ''' <summary>
-    ''' Digits pass. A typed '.' or ',' first replaces every existing occurrence of that same
-    ''' character with separatoreDecimale, and is then inserted itself because Handled stays False.
-    ''' Any other character is blocked.
+    ''' Digits pass. A typed '.' or ',' is entered as separatoreDecimale at the caret. Any other
+    ''' character is blocked.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
-            CType(sender, TextBox).Text = Replace(CType(sender, TextBox).Text, e.Text, separatoreDecimale)
+            With CType(sender, TextBox)
+                .SelectedText = separatoreDecimale
+                .CaretIndex = .SelectionStart + .SelectionLength
+            End With
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -339,15 +339,16 @@ Public Class ucCapacitaTermica
 
     ''' <summary>
     ''' Char.IsNumber accepts any Unicode numeric character, not just 0-9, while minus signs and
-    ''' letters are blocked. On "." or ",", existing characters of the typed kind are rewritten to
-    ''' common.separatoreDecimale. The typed character is still inserted, since Handled stays False.
+    ''' letters are blocked. A typed "." or "," is entered as common.separatoreDecimale at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = sender
-            t.Text = Replace(t.Text, e.Text, common.separatoreDecimale)
+            t.SelectedText = common.separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

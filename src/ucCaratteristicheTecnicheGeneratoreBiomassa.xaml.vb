@@ -318,9 +318,8 @@ Public Class ucGeneratoreBiomassa
 
     ''' <summary>
     ''' Digits pass; Char.IsNumber also accepts other Unicode numeric characters. A typed "." or ","
-    ''' first turns every existing occurrence of that character into separatoreDecimale, and the
-    ''' typed character itself is not blocked. Everything else, including "-", is rejected. Pasted
-    ''' text does not raise PreviewTextInput, so ValidateForm still range-checks every value.
+    ''' is entered as separatoreDecimale at the caret. Everything else, including "-", is rejected.
+    ''' Pasted text does not raise PreviewTextInput, so ValidateForm still range-checks every value.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
         'NumericText_Validate
@@ -329,7 +328,9 @@ Public Class ucGeneratoreBiomassa
         ElseIf e.Text = "." Or e.Text = "," Then
             'correzione
             With CType(sender, TextBox)
-                .Text = Replace(.Text, e.Text, separatoreDecimale)
+                .SelectedText = separatoreDecimale
+                .CaretIndex = .SelectionStart + .SelectionLength
+                e.Handled = True
             End With
         Else
             e.Handled = True

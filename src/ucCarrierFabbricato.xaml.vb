@@ -93,7 +93,9 @@ Public Class ucCarrierFabbricato
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txt As TextBox = DirectCast(sender, TextBox)
-            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
+            txt.SelectedText = separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+            e.Handled = True
             Return
         Else
             e.Handled = True

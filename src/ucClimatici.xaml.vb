@@ -333,10 +333,11 @@ Public Class ucClimatici
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtS As TextBox = CType(sender, TextBox)
-            ' A typed "." or "," is still inserted, because Handled stays False. Copies of that
-            ' character already in the box are rewritten to separatoreDecimale. Any other
+            ' A typed "." or "," is entered as separatoreDecimale at the caret. Any other
             ' non-digit, the minus sign included, is rejected.
-            txtS.Text = Replace(txtS.Text, e.Text, separatoreDecimale, , , CompareMethod.Text)
+            txtS.SelectedText = separatoreDecimale
+            txtS.CaretIndex = txtS.SelectionStart + txtS.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
 

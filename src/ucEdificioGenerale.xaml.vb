@@ -87,15 +87,17 @@ Partial Public Class ucEdificioGenerale
     End Sub
     ''' <summary>
     ''' Only the first character of the composed text is checked. Digits pass, and other characters
-    ''' except point and comma are blocked. For a point or comma, the same character already in the
-    ''' box is replaced by separatoreDecimale, and the typed one is still inserted.
+    ''' except point and comma are blocked. A point or comma is entered as separatoreDecimale at the
+    ''' caret.
     ''' </summary>
     Public Sub NumericText_Validate(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             With CType(sender, TextBox)
-                .Text = Replace(.Text, e.Text, separatoreDecimale)
+                .SelectedText = separatoreDecimale
+                .CaretIndex = .SelectionStart + .SelectionLength
+                e.Handled = True
             End With
         Else
             e.Handled = True

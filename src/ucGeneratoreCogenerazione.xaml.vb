@@ -35,7 +35,9 @@ Public Class ucGeneratoreCogenerazione
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtInput As TextBox = sender
-            txtInput.Text = Replace(txtInput.Text, e.Text, separatoreDecimale)
+            txtInput.SelectedText = separatoreDecimale
+            txtInput.CaretIndex = txtInput.SelectionStart + txtInput.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

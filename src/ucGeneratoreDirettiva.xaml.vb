@@ -322,14 +322,15 @@ Public Class ucGeneratoreDirettiva
     Private Sub NumericText_Validate(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
 
         ' Digits pass and any other character except dot or comma is blocked. A typed dot or comma
-        ' is not marked handled, so it is still inserted. Only occurrences of that same character
-        ' already in the text are replaced by separatoreDecimale. Char.IsNumber also accepts
-        ' non-ASCII numeric characters.
+        ' is entered as separatoreDecimale at the caret. Char.IsNumber also accepts non-ASCII
+        ' numeric characters.
         If (Char.IsNumber(e.Text, 0)) = True Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = sender
-            t.Text = Replace(t.Text, e.Text, separatoreDecimale)
+            t.SelectedText = separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -31,7 +31,9 @@ Public Class ucGeneratoreElettrico
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtInput As TextBox = sender
-            txtInput.Text = Replace(txtInput.Text, e.Text, separatoreDecimale)
+            txtInput.SelectedText = separatoreDecimale
+            txtInput.CaretIndex = txtInput.SelectionStart + txtInput.SelectionLength
+            e.Handled = True
         ElseIf e.Text = "-" Then
             e.Handled = False
         Else

@@ -47,11 +47,12 @@ Public Class ucGeneratoreGenerico
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         Else
-            ' Typing "." or "," swaps every earlier occurrence of that character for
-            ' separatoreDecimale. e.Handled stays unset, so the typed character is still inserted.
+            ' Typing "." or "," enters separatoreDecimale at the caret.
             If e.Text = "." Or e.Text = "," Then
                 Dim txtInput As TextBox = sender
-                txtInput.Text = Replace(txtInput.Text, e.Text, separatoreDecimale, , , vbTextCompare)
+                txtInput.SelectedText = separatoreDecimale
+                txtInput.CaretIndex = txtInput.SelectionStart + txtInput.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
             End If

@@ -357,14 +357,15 @@ Public Class ucGeneratorePrecalcolati
     End Sub
     Private Sub NumericText_Validate(sender As Object, e As Input.TextCompositionEventArgs)
         ' Char.IsNumber accepts any Unicode numeric character, not only 0 to 9. A typed '.' or ','
-        ' is not blocked; instead, occurrences of that same character already in the box are
-        ' replaced with separatoreDecimale.
+        ' is entered as separatoreDecimale at the caret.
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         Else
             If e.Text = "." Or e.Text = "," Then
                 Dim text = DirectCast(sender, TextBox)
-                text.Text = Replace(text.Text, e.Text, separatoreDecimale)
+                text.SelectedText = separatoreDecimale
+                text.CaretIndex = text.SelectionStart + text.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
             End If

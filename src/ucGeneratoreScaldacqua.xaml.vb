@@ -104,7 +104,9 @@ Public Class ucGeneratoreScaldacqua
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim sender2 = DirectCast(sender, TextBox)
-            sender2.Text = Replace(sender2.Text, e.Text, separatoreDecimale)
+            sender2.SelectedText = separatoreDecimale
+            sender2.CaretIndex = sender2.SelectionStart + sender2.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

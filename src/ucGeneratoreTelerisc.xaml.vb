@@ -79,11 +79,12 @@ Public Class ucGeneratoreTelerisc
             Return
         End If
 
-        ' The existing text has every typed "." or "," replaced by common.separatoreDecimale.
-        ' e.Handled stays False, so the typed character itself is still inserted as typed.
+        ' A typed "." or "," is entered as common.separatoreDecimale at the caret.
         If e.Text = "." Or e.Text = "," Then
             Dim tb As TextBox = sender
-            tb.Text = Replace(tb.Text, e.Text, common.separatoreDecimale)
+            tb.SelectedText = common.separatoreDecimale
+            tb.CaretIndex = tb.SelectionStart + tb.SelectionLength
+            e.Handled = True
             Return
         End If
 

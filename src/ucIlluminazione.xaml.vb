@@ -182,8 +182,7 @@ Public Class ucIlluminazione
 
     ''' <summary>
     ''' Char.IsNumber accepts any Unicode numeric character, not only 0-9. A typed '.' or ',' is
-    ''' still inserted as typed; only earlier occurrences of that same character are swapped for
-    ''' separatoreDecimale.
+    ''' entered as separatoreDecimale at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
 
@@ -193,7 +192,9 @@ Public Class ucIlluminazione
         End If
         If e.Text = "." Or e.Text = "," Then
             Dim tb As TextBox = sender
-            tb.Text = Replace(tb.Text, e.Text, separatoreDecimale, , , CompareMethod.Text)
+            tb.SelectedText = separatoreDecimale
+            tb.CaretIndex = tb.SelectionStart + tb.SelectionLength
+            e.Handled = True
             Exit Sub
         End If
         e.Handled = True

@@ -665,15 +665,17 @@ Public Class ucOpachi
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
     Public Sub NumericText_Validate(ByVal sender As Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
-        ' Only the first character of the typed text is tested. Digits pass. "." or "," replaces
-        ' that same character in the current text with common.separatoreDecimale and still lets
-        ' the typed character through. Every other character, minus included, is blocked.
+        ' Only the first character of the typed text is tested. Digits pass. "." or "," is entered
+        ' as common.separatoreDecimale at the caret. Every other character, minus included, is
+        ' blocked.
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
             '******************************gestione della virgola come separatore del decimale
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txt As TextBox = CType(sender, TextBox)
-            txt.Text = Replace(txt.Text, e.Text, common.separatoreDecimale, 1, -1, CompareMethod.Text)
+            txt.SelectedText = common.separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+            e.Handled = True
 
         Else
             e.Handled = True

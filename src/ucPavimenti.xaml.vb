@@ -86,9 +86,7 @@ Public Class ucPavimenti
     End Sub
     ''' <summary>
     ''' Filter for PreviewTextInput. Digits pass and other characters are blocked, except "." and
-    ''' ",". For those two, every occurrence of the typed character already in the box is rewritten
-    ''' to separatoreDecimale. e.Handled stays False for them, so the typed character is still
-    ''' inserted.
+    ''' ",". Those two are entered as separatoreDecimale at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(ByVal sender As Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
@@ -99,7 +97,9 @@ Public Class ucPavimenti
         ElseIf ((e.Text = "." Or e.Text = ",")) Then
             Dim txt As TextBox = DirectCast(sender, TextBox)
 
-            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale)
+            txt.SelectedText = separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+            e.Handled = True
 
         Else
             e.Handled = True

@@ -427,12 +427,13 @@ Public Class ucPavimentiTerreno
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         Else
-            ' The typed "." or "," is not handled, so it is still inserted as typed. Only the
-            ' separators already in the box are swapped for separatoreDecimale: with
-            ' separatoreDecimale = ",", "1.5" becomes "1,5" before the new character lands.
+            ' The typed "." or "," is entered as separatoreDecimale at the caret: with
+            ' separatoreDecimale = ",", typing "." after "1" gives "1,".
             If e.Text = "." Or e.Text = "," Then
                 txt = DirectCast(sender, TextBox)
-                txt.Text = Replace(txt.Text, e.Text, separatoreDecimale)
+                txt.SelectedText = separatoreDecimale
+                txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
             End If

@@ -276,9 +276,8 @@ Public Class ucPontiTermici
 
 #Disable Warning IDE1006 ' Convenzioni di denominazione
     ''' <summary>
-    ''' Digits and '-' pass, and every other character is blocked except the separators. For '.' or
-    ''' ',', separators already in the box are rewritten to separatoreDecimale. The typed key is not
-    ''' marked handled, so it is still inserted.
+    ''' Digits and '-' pass, and every other character is blocked except the separators. A typed
+    ''' '.' or ',' is entered as separatoreDecimale at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
 #Enable Warning IDE1006 ' Convenzioni di denominazione
@@ -287,7 +286,9 @@ Public Class ucPontiTermici
         Else
             If e.Text = "." Or e.Text = "," Then
                 Dim textBox As TextBox = DirectCast(sender, TextBox)
-                textBox.Text = Replace(textBox.Text, e.Text, separatoreDecimale, 1, -1)
+                textBox.SelectedText = separatoreDecimale
+                textBox.CaretIndex = textBox.SelectionStart + textBox.SelectionLength
+                e.Handled = True
             ElseIf e.Text = "-" Then
                 e.Handled = False
             Else

@@ -25,7 +25,7 @@ Public Class ucRaffAccumulo
                 If Not xmlElemento Is Nothing Then
                     xmlAccumulo = xmlElemento.GetChildWithTag("Accumulo")
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Raffrescamento" Then
                 xmlElemento = xmlElemento.NewChild("Raffrescamento", "")
             End If
         End If
@@ -73,15 +73,16 @@ Public Class ucRaffAccumulo
     End Sub
 
     ''' <summary>
-    ''' A digit is let through. A typed "." or "," is not blocked, but every earlier occurrence of
-    ''' that character in the box is first replaced with separatoreDecimale.
+    ''' A digit is let through. A typed "." or "," is entered as separatoreDecimale at the caret.
     ''' </summary>
     Private Sub NumericText_Validate(ByVal sender As Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim tb As TextBox = DirectCast(sender, TextBox)
-            tb.Text = Replace(tb.Text, e.Text, separatoreDecimale, 1, -1, CompareMethod.Text)
+            tb.SelectedText = separatoreDecimale
+            tb.CaretIndex = tb.SelectionStart + tb.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

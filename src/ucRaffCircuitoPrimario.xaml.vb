@@ -24,7 +24,7 @@ Public Class ucRaffCircuitoPrimario
                     xmlCircPrimari = xmlElemento.GetChildWithTag("Circuito_Primario")
                 End If
 
-            Else 'Altrimenti ne creo uno nuovo 
+            ElseIf xmlElemento.Tag <> "Raffrescamento" Then 'Altrimenti ne creo uno nuovo
                 ' A new Raffrescamento node has no Circuito_Primario child, so xmlCircPrimari
                 ' stays Nothing and the circuit node is created on save.
                 xmlElemento = xmlElemento.NewChild("Raffrescamento", "")

@@ -666,9 +666,10 @@ Partial Public Class ucRaffDistribuzione
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = CType(sender, TextBox)
-            ' Every "." or "," already in the box is replaced with separatoreDecimale. Handled
-            ' stays False, so the typed character is still inserted.
-            t.Text = Replace(t.Text, e.Text, separatoreDecimale)
+            ' The typed "." or "," is entered as separatoreDecimale at the caret.
+            t.SelectedText = separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

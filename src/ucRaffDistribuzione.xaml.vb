@@ -48,7 +48,7 @@ Partial Public Class ucRaffDistribuzione
                         xmlDistribuz = xmlElemento.NewChild("Distribuzione", "")
                     End If
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Raffrescamento" Then
                 xmlElemento = xmlElemento.NewChild("Raffrescamento", "")
                 xmlDistribuz = xmlElemento.NewChild("Distribuzione", "")
             End If

@@ -20,7 +20,7 @@ Partial Public Class ucRaffEmissione
             If xmlElemento.HasChildWithTag("Raffrescamento") Then
                 xmlElemento = xmlElemento.GetChildWithTag("Raffrescamento")
                 If Not xmlElemento Is Nothing Then xmlEmissione = xmlElemento.GetChildWithTag("Emissione")
-            Else
+            ElseIf xmlElemento.Tag <> "Raffrescamento" Then
                 ' No Emissione child exists yet, so xmlEmissione stays Nothing until
                 ' SalvaXMLEmissione creates it.
                 xmlElemento = xmlElemento.NewChild("Raffrescamento", "")
@@ -98,8 +98,7 @@ Partial Public Class ucRaffEmissione
 
     ''' <summary>
     ''' Only digits and the two separators pass; a minus sign is rejected, so negative values
-    ''' cannot be typed. A typed separator is still inserted, after any existing "." or "," in
-    ''' the text is swapped for separatoreDecimale.
+    ''' cannot be typed. A typed separator is entered as separatoreDecimale at the caret.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
@@ -107,7 +106,9 @@ Partial Public Class ucRaffEmissione
         Else
             If e.Text = "." Or e.Text = "," Then
                 Dim tb As TextBox = CType(sender, TextBox)
-                tb.Text = Replace(tb.Text, e.Text, separatoreDecimale)
+                tb.SelectedText = separatoreDecimale
+                tb.CaretIndex = tb.SelectionStart + tb.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
             End If

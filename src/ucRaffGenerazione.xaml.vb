@@ -21,7 +21,7 @@ Public Class ucRaffGenerazione
                 If xmlElemento IsNot Nothing Then
                     xmlGenerazione = xmlElemento.GetChildWithTag("Generazione")
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Raffrescamento" Then
                 xmlElemento = xmlElemento.NewChild("Raffrescamento", "")
             End If
         End If
@@ -268,8 +268,7 @@ Public Class ucRaffGenerazione
     End Sub
     ''' <summary>
     ''' Filters typed characters only. Digits pass, and anything other than '.' or ',' is dropped.
-    ''' For a separator keystroke, occurrences of that same character already in the box are
-    ''' rewritten to separatoreDecimale, and the keystroke itself is not blocked. ValidateForm still
+    ''' A separator keystroke is entered as separatoreDecimale at the caret. ValidateForm still
     ''' range-checks the values.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs) Handles txtPotenzaNominale.PreviewTextInput, txtFk100.PreviewTextInput, txtFk75.PreviewTextInput, txtFk50.PreviewTextInput, txtFk25.PreviewTextInput, txtFk20.PreviewTextInput, txtFk15.PreviewTextInput, txtFk10.PreviewTextInput, txtFk5.PreviewTextInput, txtFk2.PreviewTextInput, txtFk1.PreviewTextInput, txtGUE.PreviewTextInput, txtCd10.PreviewTextInput, txtCd20.PreviewTextInput, txtCd30.PreviewTextInput, txtCd40.PreviewTextInput, txtCd50.PreviewTextInput, txtCd60.PreviewTextInput, txtCd70.PreviewTextInput, txtCd80.PreviewTextInput, txtCd90.PreviewTextInput, txtCd100.PreviewTextInput, txtPotenzaAusiliari.PreviewTextInput
@@ -279,7 +278,9 @@ Public Class ucRaffGenerazione
         Else
             If (e.Text = "." Or e.Text = ",") Then
                 Dim tNum As TextBox = CType(sender, TextBox)
-                tNum.Text = Replace(tNum.Text, e.Text, separatoreDecimale, , , CompareMethod.Text)
+                tNum.SelectedText = separatoreDecimale
+                tNum.CaretIndex = tNum.SelectionStart + tNum.SelectionLength
+                e.Handled = True
             Else
                 '' Fail
                 e.Handled = True

@@ -26,7 +26,7 @@ Public Class ucRaffRegolazione
                 If Not xmlElemento Is Nothing Then
                     xmlRegolazione = xmlElemento.GetChildWithTag("Regolazione")
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Raffrescamento" Then
                 'creo il tag dei dati di raffrescamento
                 xmlElemento = xmlElemento.NewChild("Raffrescamento", "")
             End If
@@ -128,14 +128,13 @@ Public Class ucRaffRegolazione
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         Else
-            ' Existing occurrences of the typed separator are converted to
-            ' common.separatoreDecimale. The keystroke is not marked handled, so it is still
-            ' inserted.
+            ' The typed separator is entered as common.separatoreDecimale at the caret.
             If e.Text = "." Or e.Text = "," Then
                 With CType(sender, TextBox)
-                    Dim txt As String = .Text
-                    .Text = Replace(txt, e.Text, common.separatoreDecimale)
+                    .SelectedText = common.separatoreDecimale
+                    .CaretIndex = .SelectionStart + .SelectionLength
                 End With
+                e.Handled = True
             Else
                 e.Handled = True
             End If

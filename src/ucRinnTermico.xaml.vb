@@ -50,7 +50,7 @@ Public Class ucRinnTermico
                     xmlGenerazioni = xmlElemento.GetChildWithTag("Generazione")
                     xmlRiscAcs_Generazione = xmlGenerazioni
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Riscaldamento_ACS" Then
                 ' A new Riscaldamento_ACS has no Generazione yet. xmlGenerazioni stays Nothing
                 ' until SalvaXMLTermico creates it.
                 xmlElemento = xmlElemento.NewChild("Riscaldamento_ACS", "")

@@ -59,7 +59,7 @@ Public Class ucRiscAcsAccumulo
 
                 End If
 
-            Else
+            ElseIf xmlElemento.Tag <> "Riscaldamento_ACS" Then
 
                 xmlElemento = xmlElemento.NewChild("Riscaldamento_ACS", "")
                 xmlAccumulo = xmlElemento.NewChild("Accumulo", "")
@@ -308,13 +308,14 @@ Public Class ucRiscAcsAccumulo
 
     Private Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         ' Digits pass. Any character other than a point or comma is swallowed. A typed point or
-        ' comma first rewrites that same character already in the text to separatoreDecimale, and
-        ' the typed character itself is not blocked.
+        ' comma is entered as separatoreDecimale at the caret.
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtSender As TextBox = sender
-            txtSender.Text = Replace(txtSender.Text, e.Text, separatoreDecimale)
+            txtSender.SelectedText = separatoreDecimale
+            txtSender.CaretIndex = txtSender.SelectionStart + txtSender.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -35,7 +35,7 @@ Public Class ucRiscAcsCircuitoPrimario
                     xmlCircPrimari = xmlElemento.GetChildWithTag("Circuito_Primario")
                     If xmlCircPrimari Is Nothing Then xmlCircPrimari = xmlElemento.NewChild("Circuito_Primario", "")
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Riscaldamento_ACS" Then
                 xmlElemento = xmlElemento.NewChild("Riscaldamento_ACS", "")
                 xmlCircPrimari = xmlElemento.NewChild("Circuito_Primario", "")
             End If
@@ -214,7 +214,9 @@ Public Class ucRiscAcsCircuitoPrimario
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txt As TextBox = CType(sender, TextBox)
-            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale, , , CompareMethod.Text)
+            txt.SelectedText = separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

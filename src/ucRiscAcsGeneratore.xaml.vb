@@ -36,7 +36,7 @@ Public Class ucRiscAcsGeneratore
                     ' The same Generazione node is assigned to xmlRiscAcs_Generazione.
                     xmlRiscAcs_Generazione = xmlGenerazioni
                 End If
-            Else 'non ci sono generazioni: crea nodo
+            ElseIf xmlElemento.Tag <> "Riscaldamento_ACS" Then 'non ci sono generazioni: crea nodo
                 xmlElemento = xmlElemento.NewChild("Riscaldamento_ACS", "")
                 xmlGenerazioni = xmlElemento.NewChild("Generazione", "")
                 xmlRiscAcs_Generazione = xmlGenerazioni

@@ -44,7 +44,7 @@ Public Class ucRiscDistribuzione
                         xmlDistribuz = xmlElemento.NewChild("Distribuzione", "")
                     End If
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Riscaldamento" Then
                 xmlElemento = xmlElemento.NewChild("Riscaldamento", "")
                 xmlDistribuz = xmlElemento.NewChild("Distribuzione", "")
             End If
@@ -265,8 +265,8 @@ Public Class ucRiscDistribuzione
     End Sub
 
     ''' <summary>
-    ''' Only digits, "." and "," get through. Typing either separator first replaces any existing
-    ''' occurrence of it with separatoreDecimale, and the keystroke is then let through.
+    ''' Only digits, "." and "," get through. Either separator is entered as separatoreDecimale at
+    ''' the caret.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs) Handles txtEtaD21.PreviewTextInput, TxtEtaD.PreviewTextInput, txtFattoreCorr.PreviewTextInput
         If Char.IsNumber(e.Text, 0) Then
@@ -274,7 +274,9 @@ Public Class ucRiscDistribuzione
         Else
             If (e.Text = "." Or e.Text = ",") Then
                 Dim objFocus As TextBox = sender
-                objFocus.Text = Replace(objFocus.Text, e.Text, separatoreDecimale)
+                objFocus.SelectedText = separatoreDecimale
+                objFocus.CaretIndex = objFocus.SelectionStart + objFocus.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
             End If

@@ -33,7 +33,7 @@ Public Class ucRiscEmissione
                         xmlEmisReg = xmlElemento.NewChild("Emissione_Regolazione", "")
                     End If
                 End If
-            Else
+            ElseIf xmlElemento.Tag <> "Riscaldamento" Then
                 xmlElemento = xmlElemento.NewChild("Riscaldamento", "")
             End If
         End If
@@ -321,15 +321,17 @@ Public Class ucRiscEmissione
     End Sub
 
     ''' <summary>
-    ''' Only digits and the two separators get through. A typed "." or "," is still inserted, after
-    ''' any existing occurrences of that character have been replaced by common.separatoreDecimale.
+    ''' Only digits and the two separators get through. A typed "." or "," is entered as
+    ''' common.separatoreDecimale at the caret.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = CType(sender, TextBox)
-            t.Text = Replace(t.Text, e.Text, common.separatoreDecimale)
+            t.SelectedText = common.separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

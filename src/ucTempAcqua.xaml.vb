@@ -182,15 +182,16 @@ Public Class ucTempAcqua
     End Sub
     ''' <summary>
     ''' Hooked through PreviewTextInput in the XAML. Digits pass through and any other character is
-    ''' blocked. A typed '.' or ',' rewrites the same character already in the box to
-    ''' common.separatoreDecimale.
+    ''' blocked. A typed '.' or ',' is entered as common.separatoreDecimale at the caret.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         If (Char.IsNumber(e.Text, 0)) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim tbx As TextBox = sender
-            tbx.Text = Replace(tbx.Text, e.Text, common.separatoreDecimale)
+            tbx.SelectedText = common.separatoreDecimale
+            tbx.CaretIndex = tbx.SelectionStart + tbx.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -201,7 +201,9 @@ Public Class ucTrasmOpaco
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim c As TextBox = DirectCast(sender, TextBox)
-            c.Text = Replace(c.Text, e.Text, separatoreDecimale)
+            c.SelectedText = separatoreDecimale
+            c.CaretIndex = c.SelectionStart + c.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -83,15 +83,16 @@ Partial Public Class ucTrasmPT
     End Sub
 
     Public Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
-        ' Digits pass through. A typed '.' or ',' is not blocked, but any of that character
-        ' already in the text is converted to separatoreDecimale.
+        ' Digits pass through. A typed '.' or ',' is entered as separatoreDecimale at the caret.
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         Else
             If e.Text = "." Or e.Text = "," Then
                 Dim txtTmp As TextBox
                 txtTmp = DirectCast(sender, TextBox)
-                txtTmp.Text = Replace(txtTmp.Text, e.Text, separatoreDecimale)
+                txtTmp.SelectedText = separatoreDecimale
+                txtTmp.CaretIndex = txtTmp.SelectionStart + txtTmp.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
             End If

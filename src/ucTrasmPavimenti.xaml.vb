@@ -181,9 +181,10 @@ Public Class ucTrasmPavimenti
             '  decidere se il carattere sia un "."" o una "," 
             If e.Text = "." Or e.Text = "," Then
                 With CType(sender, TextBox)
-                    ' Existing occurrences of the typed separator become separatoreDecimale.
-                    ' e.Handled stays False, so the typed character is still inserted.
-                    .Text = Replace(.Text, e.Text, separatoreDecimale, 1, -1, vbTextCompare)
+                    ' The typed separator is entered as separatoreDecimale at the caret.
+                    .SelectedText = separatoreDecimale
+                    .CaretIndex = .SelectionStart + .SelectionLength
+                    e.Handled = True
                 End With
             Else
                 e.Handled = True

@@ -618,7 +618,9 @@ Public Class ucTrasmTrasparente
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtNumber As TextBox = sender
-            txtNumber.Text = Replace(txtNumber.Text, e.Text, separatoreDecimale)
+            txtNumber.SelectedText = separatoreDecimale
+            txtNumber.CaretIndex = txtNumber.SelectionStart + txtNumber.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -741,17 +741,17 @@ Partial Public Class ucTrasmissione
 #End Region
 
     ''' <summary>
-    ''' Digits pass; Char.IsNumber also accepts other Unicode numerals. A typed '.' or ',' is not
-    ''' blocked, and occurrences of it already in the box are replaced with separatoreDecimale. Any
-    ''' other character is rejected.
+    ''' Digits pass; Char.IsNumber also accepts other Unicode numerals. A typed '.' or ',' is
+    ''' entered as separatoreDecimale at the caret. Any other character is rejected.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txbox As TextBox = CType(sender, TextBox)
-            txbox.Text = Replace(txbox.Text, e.Text, separatoreDecimale, , ,
-            CompareMethod.Text)
+            txbox.SelectedText = separatoreDecimale
+            txbox.CaretIndex = txbox.SelectionStart + txbox.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

@@ -197,7 +197,9 @@ Public Class ucTraspMontacarichi
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txt As TextBox = DirectCast(sender, TextBox)
-            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale)
+            txt.SelectedText = separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

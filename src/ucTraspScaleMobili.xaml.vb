@@ -134,10 +134,10 @@ Public Class ucTraspScaleMobili
 
             'Se punto o virgola forzo separatore decimale della macchina
             Dim nuovaTextBox As TextBox = DirectCast(sender, TextBox)
-            ' Rewrites every occurrence of the typed separator already in the box to the machine
-            ' separator; e.Handled stays False, so the typed character itself is still inserted as
-            ' typed.
-            nuovaTextBox.Text = Replace(nuovaTextBox.Text, e.Text, separatoreDecimale, 1, -1, CompareMethod.Text)
+            ' The machine separator is entered at the caret in place of the typed one.
+            nuovaTextBox.SelectedText = separatoreDecimale
+            nuovaTextBox.CaretIndex = nuovaTextBox.SelectionStart + nuovaTextBox.SelectionLength
+            e.Handled = True
 
         Else
 

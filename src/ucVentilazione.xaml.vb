@@ -1052,9 +1052,8 @@ Public Class ucVentilazione
 #Region "Functions"
     ''' <summary>
     ''' Digits pass. Char.IsNumber also accepts other Unicode numerals such as "²", while "-" is
-    ''' rejected, so negative values cannot be typed. A typed "." or "," makes every existing copy
-    ''' of that character in the box become SeparatoreDecimale. The typed character is not handled,
-    ''' so it is still inserted.
+    ''' rejected, so negative values cannot be typed. A typed "." or "," is entered as
+    ''' SeparatoreDecimale at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
         If (Char.IsNumber(e.Text, 0)) Then
@@ -1062,7 +1061,9 @@ Public Class ucVentilazione
         Else
             If e.Text = "." Or e.Text = "," Then
                 Dim txtbox As TextBox = sender
-                txtbox.Text = Replace(txtbox.Text, e.Text, SeparatoreDecimale)
+                txtbox.SelectedText = SeparatoreDecimale
+                txtbox.CaretIndex = txtbox.SelectionStart + txtbox.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
 

@@ -336,10 +336,9 @@ Partial Public Class ucZonaGenerale
     End Sub
 
     ''' <summary>
-    ''' Digits pass and everything else is blocked, except "." and ",". For those, any existing
-    ''' occurrences of that character in the text are first rewritten to separatoreDecimale. The key
-    ''' is not marked handled, so the typed character is still inserted. Char.IsNumber also accepts
-    ''' Unicode numeric characters other than 0-9.
+    ''' Digits pass and everything else is blocked, except "." and ",". Those are entered as
+    ''' separatoreDecimale at the caret. Char.IsNumber also accepts Unicode numeric characters
+    ''' other than 0-9.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
 
@@ -347,7 +346,9 @@ Partial Public Class ucZonaGenerale
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = DirectCast(sender, TextBox)
-            t.Text = Replace(t.Text, e.Text, separatoreDecimale)
+            t.SelectedText = separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If

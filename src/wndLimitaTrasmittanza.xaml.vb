@@ -57,7 +57,9 @@ Public Class wndLimitaTrasmittanza
 
             'Correzione per tastierino Num Lock
             Dim _txt As TextBox = CType(sender, TextBox)
-            _txt.Text = Replace(_txt.Text, e.Text, common.separatoreDecimale)
+            _txt.SelectedText = common.separatoreDecimale
+            _txt.CaretIndex = _txt.SelectionStart + _txt.SelectionLength
+            e.Handled = True
 
         Else
             e.Handled = True
