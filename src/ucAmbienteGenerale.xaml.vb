@@ -95,8 +95,11 @@ Public Class ucAmbienteGenerale
         End If
         If e.Text = "." Or e.Text = "," Then
             With DirectCast(sender, TextBox)
-                .Text = Replace(.Text, e.Text, separatoreDecimale)
+                Dim pos As Integer = .SelectionStart
+                .SelectedText = separatoreDecimale
+                .CaretIndex = pos + Len(separatoreDecimale)
             End With
+            e.Handled = True
             Return
         End If
 
@@ -370,6 +373,7 @@ Public Class ucAmbienteGenerale
 
         cboDestinazione.SelectedIndex = -1
         txtAreaFormula.Text = ""
+        txtAreaValore.Text = ""
         txtAltezza.Text = ""
         txtVolume.Text = ""
         chkPersonalizzato.IsChecked = False
