@@ -75,26 +75,27 @@ Partial Public Class ucAmbientiAdiacenti
                     Exit Sub
                 End If
 
+                cmbOrigineDatiIU.IsEnabled = False
+                cmbOrigineDatiIU.SelectedIndex = 0
+
                 grdDivisorio.RowDefinitions(6).Height = New GridLength(0)
                 grdDivisorio.RowDefinitions(7).Height = New GridLength(0)
 
                 frmTemperature.Visibility = Windows.Visibility.Collapsed
-
-                cmbOrigineDatiIU.IsEnabled = False
-                cmbOrigineDatiIU.SelectedIndex = 0
             Case 2
+                cmbOrigineDatiIU.IsEnabled = False
+                cmbOrigineDatiIU.SelectedIndex = 0
+
                 grdDivisorio.RowDefinitions(6).Height = New GridLength(0)
                 grdDivisorio.RowDefinitions(7).Height = New GridLength(0)
 
                 frmTemperature.Visibility = Windows.Visibility.Collapsed
-
-                cmbOrigineDatiIU.IsEnabled = False
-                cmbOrigineDatiIU.SelectedIndex = 0
             Case Else
                 grdDivisorio.RowDefinitions(6).Height = GridLength.Auto
                 grdDivisorio.RowDefinitions(7).Height = GridLength.Auto
                 frmTemperature.Visibility = Windows.Visibility.Visible
                 cmbOrigineDatiIU.IsEnabled = True
+                GestioneForm()
         End Select
     End Sub
 
@@ -242,7 +243,7 @@ Partial Public Class ucAmbientiAdiacenti
                 T = mGlobalFunctions.LoadNum(XMLValueFromPath(xmlComp, "Dati_Componente|Output|Trasmittanza_Termica"))
             ElseIf tipoComp = "Trasparente" Then
                 T = mGlobalFunctions.LoadNum(XMLValueFromPath(xmlComp, "Dati_Componente|Output|Trasmittanza_Termica"))
-            ElseIf tipoComp = 7 Then
+            ElseIf tipoComp = "Ponte termico" Then
                 T = mGlobalFunctions.LoadNum(XMLValueFromPath(xmlComp, "Dati_Componente|Output|Trasmittanza_Termica"))
             End If
 
@@ -298,7 +299,7 @@ Partial Public Class ucAmbientiAdiacenti
                 txtCodiceStruttura.caricaNONClimatizzati("Opachi", 1)
             Case "Trasparente"
                 txtCodiceStruttura.caricaNONClimatizzati("Trasparenti", 1)
-            Case 7
+            Case "Ponte termico"
                 txtCodiceStruttura.caricaNONClimatizzati("Ponti_Termici", 1)
         End Select
 
