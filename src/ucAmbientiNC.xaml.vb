@@ -30,9 +30,14 @@ Partial Public Class ucAmbientiNC
             'permette anche la punteggiatura decimale
             Dim tmpText As TextBox
             tmpText = CType(sender, TextBox)
-            ' Existing separators of the typed kind are replaced; Handled stays False, so the
-            ' typed character is still inserted.
+            ' Existing separators of the typed kind are replaced; the locale separator is then
+            ' inserted at the caret in place of the typed character.
+            Dim pos As Integer = tmpText.SelectionStart
+            Dim lung As Integer = tmpText.SelectionLength
             tmpText.Text = Replace(tmpText.Text, e.Text, separatoreDecimale)
+            tmpText.Text = tmpText.Text.Remove(pos, lung).Insert(pos, CStr(separatoreDecimale))
+            tmpText.SelectionStart = pos + CStr(separatoreDecimale).Length
+            e.Handled = True
         Else
             e.Handled = True 'il carattere non valido non verrà accettato
         End If
