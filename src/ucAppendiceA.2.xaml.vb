@@ -79,7 +79,12 @@ Partial Public Class ucAppendiceA
                 ''Strato5
                 grdStrati.RowDefinitions(5).Height = New GridLength(0)
             Case 3
-                ''Strato2
+                If grdStrati.RowDefinitions(2).Height = New GridLength(0) Then
+                    ''Strato2
+                    txtSpesStrato2.Text = ""
+                    cboOrigineStrato2.SelectedIndex = -1
+                    txtCondutStrato2.Text = ""
+                End If
                 grdStrati.RowDefinitions(2).Height = GridLength.Auto
                 If grdStrati.RowDefinitions(3).Height = New GridLength(0) Then
                     ''Strato3
@@ -93,9 +98,19 @@ Partial Public Class ucAppendiceA
                 ''Strato5
                 grdStrati.RowDefinitions(5).Height = New GridLength(0)
             Case 4
-                ''Strato2
+                If grdStrati.RowDefinitions(2).Height = New GridLength(0) Then
+                    ''Strato2
+                    txtSpesStrato2.Text = ""
+                    cboOrigineStrato2.SelectedIndex = -1
+                    txtCondutStrato2.Text = ""
+                End If
                 grdStrati.RowDefinitions(2).Height = GridLength.Auto
-                ''Strato3
+                If grdStrati.RowDefinitions(3).Height = New GridLength(0) Then
+                    ''Strato3
+                    txtSpesStrato3.Text = ""
+                    cboOrigineStrato3.SelectedIndex = -1
+                    txtCondutStrato3.Text = ""
+                End If
                 grdStrati.RowDefinitions(3).Height = GridLength.Auto
                 If grdStrati.RowDefinitions(4).Height = New GridLength(0) Then
                     ''Strato4
@@ -107,11 +122,26 @@ Partial Public Class ucAppendiceA
                 ''Strato5
                 grdStrati.RowDefinitions(5).Height = New GridLength(0)
             Case 5
-                ''Strato2
+                If grdStrati.RowDefinitions(2).Height = New GridLength(0) Then
+                    ''Strato2
+                    txtSpesStrato2.Text = ""
+                    cboOrigineStrato2.SelectedIndex = -1
+                    txtCondutStrato2.Text = ""
+                End If
                 grdStrati.RowDefinitions(2).Height = GridLength.Auto
-                ''Strato3
+                If grdStrati.RowDefinitions(3).Height = New GridLength(0) Then
+                    ''Strato3
+                    txtSpesStrato3.Text = ""
+                    cboOrigineStrato3.SelectedIndex = -1
+                    txtCondutStrato3.Text = ""
+                End If
                 grdStrati.RowDefinitions(3).Height = GridLength.Auto
-                ''Strato4
+                If grdStrati.RowDefinitions(4).Height = New GridLength(0) Then
+                    ''Strato4
+                    txtSpesStrato4.Text = ""
+                    cboOrigineStrato4.SelectedIndex = -1
+                    txtCondutStrato4.Text = ""
+                End If
                 grdStrati.RowDefinitions(4).Height = GridLength.Auto
                 If grdStrati.RowDefinitions(5).Height = New GridLength(0) Then
                     'Strato5
