@@ -419,13 +419,13 @@ Partial Public Class ucAppendiceA
     'non funziona
     Public Function CalcoloTrasmittanza1(ByRef trasm As Single) As Boolean
 
-        If cboOrigineDatiTrasmittanza.SelectedIndex = "Inserimento manuale" Then Return True
+        If cboOrigineDatiTrasmittanza.SelectedValue = "Inserimento manuale" Then Return True
         If cboTipoTubazioni.SelectedIndex = 0 And cboPosTubazioni.SelectedIndex <> 8 Then
             Select Case cboPosTubazioni.SelectedIndex
                 Case -1
                     Return False
                 Case 0, 1, 2, 3, 4, 5, 9
-                    If cboTipoCalcolo.SelectedIndex <> "Inserimento manuale" Then
+                    If cboTipoCalcolo.SelectedValue <> "Inserimento manuale" Then
                         Select Case cboTipoCalcolo.SelectedIndex
                             Case 0
                                 txtTrasmittanze.Text = "CALC"
