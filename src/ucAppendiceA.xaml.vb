@@ -207,15 +207,17 @@ Partial Public Class ucAppendiceA
 
 	''' <summary>
 	''' Only the first character of the composed text is tested. Char.IsNumber also accepts Unicode
-	''' digits outside 0-9. Both "." and "," are let through as typed, but any earlier occurrence of
-	''' that same character in the box is first swapped for separatoreDecimale.
+	''' digits outside 0-9. Both "." and "," are entered as separatoreDecimale at the caret,
+	''' replacing any selected text.
 	''' </summary>
 	Private Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
 		If Char.IsNumber(e.Text, 0) Then
 			e.Handled = False
 		ElseIf e.Text = "." Or e.Text = "," Then
 			Dim tBox As TextBox = CType(sender, TextBox)
-			tBox.Text = Replace(tBox.Text, e.Text, separatoreDecimale)
+			tBox.SelectedText = separatoreDecimale
+			tBox.CaretIndex = tBox.SelectionStart + tBox.SelectionLength
+			e.Handled = True
 		Else
 			e.Handled = True
 		End If
@@ -390,7 +392,7 @@ Partial Public Class ucAppendiceA
 		'TUBAZIONE
 		'Utilizzo i valori del materiale isolante di default
 		txtZ.Text = (100.0).ToString("N00")
-		txtLambdaG.Text = (0.7).ToString("N00")
+		txtLambdaG.Text = (0.7).ToString("N02")
 		txtDiametroEst.Text = ""
 		txtInterasse.Text = ""
 		'-----------------------------------------------------------------------------------------
@@ -451,7 +453,7 @@ Partial Public Class ucAppendiceA
 		txtSovratemperaturaMandata.Text = ""
 		txtTempSetPoint.Text = ""
 		txtTMediaTeorica.Text = ""
-		txtSovratemperaturaMandata.Text = ""
+		txtSaltoTermicoPrj.Text = ""
 		chkValvolaMiscelatrice.IsChecked = False
 		txtTempValvola.Text = "5"
 
@@ -574,6 +576,7 @@ Partial Public Class ucAppendiceA
 					grdTempH2OCalc.RowDefinitions(5).Height = GridLength.Auto
 					grdTempH2OCalc.RowDefinitions(6).Height = GridLength.Auto
 					grdTempH2OCalc.RowDefinitions(7).Height = GridLength.Auto
+					grdTempH2OCalc.RowDefinitions(8).Height = New GridLength(0)
 				End If
 			Case 2	'------------Circuiti di tipo ON-OFF-----------
 				grdTempH2OCalc.RowDefinitions(1).Height = GridLength.Auto
