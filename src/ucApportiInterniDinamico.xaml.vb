@@ -22,7 +22,7 @@ Partial Public Class ucApportiInterniDinamico
         Dim errors = 0
 
         ' Se uno dei nessi è in zona non climatizzata
-        mFunctionXml.SiamoInZonaNC(xmlElemento)
+        If mFunctionXml.SiamoInZonaNC(xmlElemento) Then errors += 1
 
         ' Resetto i messaggi
         mVariabili.ucMsg.CancellaMessaggi()
