@@ -441,7 +441,7 @@ Partial Public Class ucAppendiceA
             ' values are written.
             cboCircuito.SelectedIndex = .tempMedia.tipoCircuito
             LayoutTemperature()
-            txtPortata.Text = .tempMedia.portata.ToString("N02")
+            txtPortata.Text = .tempMedia.portata.ToString("F02")
             chkRegolazione.IsChecked = .tempMedia.bRegolazione
             txtPotenzaTerminali.Text = .tempMedia.potenzaTerminali.ToString("N02")
             txtEsponenteCurva.Text = .tempMedia.esponenteCurva.ToString("N02")

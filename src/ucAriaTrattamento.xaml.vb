@@ -164,15 +164,17 @@ Public Class ucAriaTrattamento
 
     ''' <summary>
     ''' Lets digits through and rejects any other single character except "." and ",". Those two
-    ''' trigger a rewrite of the box text using separatoreDecimale.
+    ''' insert separatoreDecimale at the caret instead.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             With CType(sender, TextBox)
-                .Text = Replace(.Text, e.Text, separatoreDecimale)
+                .SelectedText = separatoreDecimale
+                .Select(.SelectionStart + .SelectionLength, 0)
             End With
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -275,15 +277,15 @@ Public Class ucAriaTrattamento
                             txtRendimentoRecuperatore.Value = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Recuperatore|Rendimento_Recuperatore"))
                         End If
                         ' Numbers are shown with two decimals, so a stored 12.5 appears as 12.50.
-                        txtPortataRecuperatore.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Recuperatore|Portata_Nominale")).ToString("N02")
+                        txtPortataRecuperatore.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Recuperatore|Portata_Nominale")).ToString("F02")
                     End If
                 End With
                 With chkBatterie
                     .IsChecked = mGlobalFunctions.LoadBool(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Batterie|Presente"))
                     If .IsChecked = True Then
-                        txtPortata.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Batterie|Portata_Nominale")).ToString("N02")
-                        txtTemperaturaOut.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Batterie|Temperatura_Uscita")).ToString("N02")
-                        txtTemperaturaIN.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Batterie|Temperatura_Ingresso")).ToString("N02")
+                        txtPortata.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Batterie|Portata_Nominale")).ToString("F02")
+                        txtTemperaturaOut.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Batterie|Temperatura_Uscita")).ToString("F02")
+                        txtTemperaturaIN.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Batterie|Temperatura_Ingresso")).ToString("F02")
                     End If
                 End With
                 chkDeumidificazione.IsChecked = mGlobalFunctions.LoadBool(mFunctionXml.XMLValueFromPath(xmlTrattamento, "Umidita_Aria|Deumidificazione"))

@@ -111,8 +111,8 @@ Public Class ucCalcoloWpo
         chkPompe.IsChecked = TpWpo.bPresenti
         cboFvPompa.SelectedIndex = TpWpo.tipoFunzionamento
         cboTipoCalcolo.SelectedIndex = TpWpo.origineDati
-        ' N00 drops decimals, so a flow of 1234.4 shows as 1,234 in an en-US culture.
-        txtPortataH2O.Text = TpWpo.PortataH2O.ToString("N00")
+        ' F00 drops decimals and group separators, so a flow of 1234.4 shows as 1234.
+        txtPortataH2O.Text = TpWpo.PortataH2O.ToString("F00")
         txtHidr.Text = TpWpo.prevalenza.ToString("N02")
         txtWpo.Text = TpWpo.Wpo.ToString("N00")
     End Sub

@@ -273,7 +273,7 @@ Public Class ucCanaliVentilazione
                 ' Combo codes are stored 1-based (SelectedIndex + 1 on save), hence the -1 below.
                 ' The duct type is set before the class because its change handler rebuilds the
                 ' class list and would wipe a class chosen first.
-                txtPortata.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Portata_Effettiva")).ToString("N00")
+                txtPortata.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Portata_Effettiva")).ToString("F00")
 
                 'Tipo di condotta
                 cboTipoCondotta.SelectedIndex = LoadNum(XMLValueFromPath(xlmGeneratore, "Tipo_Condotta|Codice")) - 1
