@@ -45,14 +45,17 @@ Public Class ucCalcoloWpo
 
     Private Sub NumericText_Validate(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
 
-        ' Typing "." or "," rewrites that character already in the box to separatoreDecimale; any
+        ' Typing "." or "," inserts separatoreDecimale at the caret instead; any
         ' other non-digit is blocked.
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         Else
             If e.Text = "." Or e.Text = "," Then
                 Dim box As TextBox = sender
-                box.Text = Replace(box.Text, e.Text, separatoreDecimale, , , vbTextCompare)
+                Dim pos As Integer = box.SelectionStart
+                box.Text = box.Text.Remove(pos, box.SelectionLength).Insert(pos, CStr(separatoreDecimale))
+                box.CaretIndex = pos + CStr(separatoreDecimale).Length
+                e.Handled = True
             Else
                 e.Handled = True
             End If
@@ -100,6 +103,7 @@ Public Class ucCalcoloWpo
         ' three values. Changing SelectedIndex also raises SelectionChanged, which sets row
         ' heights and txtWpo.IsEnabled.
         cboTipoCalcolo.SelectedIndex = 1
+        txtWpo.IsEnabled = abilita
         txtPortataH2O.Text = "0"
         txtHidr.Text = "0"
         txtWpo.Text = "0"
@@ -152,6 +156,8 @@ Public Class ucCalcoloWpo
         txtWpo.Background = Brushes.White
         cboFvPompa.BorderBrush = New SolidColorBrush((System.Windows.Media.Color.FromRgb(172, 172, 172)))
         cboTipoCalcolo.BorderBrush = New SolidColorBrush((System.Windows.Media.Color.FromRgb(172, 172, 172)))
+        cboFvPompa.ClearValue(Control.BorderThicknessProperty)
+        cboTipoCalcolo.ClearValue(Control.BorderThicknessProperty)
 
         If chkPompe.IsChecked Then
             If cboFvPompa.SelectedIndex = -1 Then
