@@ -293,7 +293,7 @@ Public Class ucCanaliVentilazione
                     ' btrx is read only for an unheated space. For outside the box stays empty
                     ' after the reset.
                     If cboAmbiente.SelectedIndex = 1 Then
-                        txtBtrx.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N01")
+                        txtBtrx.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N02")
                     End If
                 End If
 

@@ -154,7 +154,7 @@ Partial Public Class ucRaffDistribuzione
                             txtTempDic.Text = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Analitico|Ubicazione|Temp_Ambiente|" & MeseDesc(12))).ToString("N02")
                         End If
                         If cboAmbiente.SelectedIndex = 1 Then
-                            txtBtrx.Text = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N01")
+                            txtBtrx.Text = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N02")
                         End If
                         If cboAmbiente.SelectedIndex = 3 Then
                             txtAssorbimento.Text = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Analitico|Ubicazione|Coefficiente_Assorbimento_Solare")).ToString("N02")
@@ -186,7 +186,7 @@ Partial Public Class ucRaffDistribuzione
                             cboAltezza.SelectedIndex = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Semplificato|Altezza_Locale"))
                         End If
                         If cboAmbiente.SelectedIndex = 1 Then
-                            txtBtrx.Text = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Semplificato|Ubicazione|btrx")).ToString("N01")
+                            txtBtrx.Text = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Semplificato|Ubicazione|btrx")).ToString("N02")
                         End If
                         If cboAmbiente.SelectedIndex = 3 Then
                             txtAssorbimento.Text = LoadNum(XMLValueFromPath(xmlDistr, "Calcolo_Semplificato|Ubicazione|Coefficiente_Assorbimento_Solare")).ToString("N02")
