@@ -51,7 +51,7 @@ Public Class ucGeneratoreBiomassa
     Private Sub cboTipoGeneratore_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles cboTipoGeneratore.SelectionChanged
         gboxCorrezione.Visibility = Visibility.Visible
 
-        Dim arrayRapportoCamino() As String
+        Dim arrayRapportoCamino() As String = {}
 
         Select Case cboTipoGeneratore.SelectedIndex
             Case 0, 1, 4
@@ -530,6 +530,7 @@ Public Class ucGeneratoreBiomassa
             cboRapportoPotenze.IsEnabled = True
 
             gboxAccumulo.Visibility = Windows.Visibility.Collapsed
+            grdAccumulo.RowDefinitions(2).Height = New GridLength(0)
 
             cboOrigineDatiAccumulo.SelectedIndex = -1
             txtFides.Text = ""
