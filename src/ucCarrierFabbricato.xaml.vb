@@ -470,6 +470,7 @@ Public Class ucCarrierFabbricato
         Dim prossimo As Boolean = False
         xnAmb = XMLPointerToPath(xmlZ, "Ambienti|Ambiente")
         While xnAmb IsNot Nothing
+            prossimo = False
             xnDatiG = XMLPointerToPath(xnAmb, "Dati_Generali")
             If xnDatiG.NumChildren > 0 Then
                 prossimo = Not LoadBool(XMLValueFromPath(xnDatiG, "Dati_Personalizzati")) 'Se sono personalizzati vanno bypassati
