@@ -841,8 +841,8 @@ Public Class ucClimatici
         iNode.NewChild("Valore", ReplaceComma(txtVelocitaVento.Text))
 
         '' SALVO DATI CLIMATICI
-        xmlParametriClimatici.NewChild("LambdaG", ReplaceComma(txtConduttivitaTerreno.Text))
-        xmlParametriClimatici.NewChild("Velocita_Vento", ReplaceComma(txtVelocitaVento.Text))
+        xmlParametriClimatici.UpdateChildContent("LambdaG", ReplaceComma(txtConduttivitaTerreno.Text))
+        xmlParametriClimatici.UpdateChildContent("Velocita_Vento", ReplaceComma(txtVelocitaVento.Text))
         DClimatici.LambdaG = LoadNum(txtConduttivitaTerreno.Text)
         DClimatici.VVento = LoadNum(txtVelocitaVento.Text)
 
@@ -1150,7 +1150,7 @@ Public Class ucClimatici
             txtTemperaturaEsternaProgettoInvernale.Text = Format(Val(XMLValueFromPath(xmlDC, "Temperatura_Progetto_Invernale|Valore")), "0.00")
 
             If xmlDC.FindChild("Stazione_di_Rilevazione") Is Nothing Then
-                cmbOrigineGradiGiorno.Text = 0
+                cmbOrigineGradiGiorno.SelectedIndex = 0
             Else
                 cmbOrigineGradiGiorno.Text = xmlDC.GetChildContent("Origine_Gradi_Giorno")
             End If
@@ -1484,7 +1484,7 @@ Public Class ucClimatici
                 If txtEstTbs.Value < 20 Or txtEstTbs.Value > 100 Then
                     ucMsg.NuovoMessaggio(MsgType.Warning, "Inserire un valore corretto per la temperatura a bulbo secco.")
                     txtEstTbs.Background = brushes.Salmon
-                    Validateform = True
+                    Validateform = False
                 Else
                     calcoloTemperaturaBulboUmido()
 
@@ -1493,26 +1493,26 @@ Public Class ucClimatici
                 If Lat < 0 Or Lat > 90 Then
                     ucMsg.NuovoMessaggio(MsgType.Warning, "Inserire un valore corretto per la latitudine Nord.")
                     txtEstLatitudine.Background = brushes.Salmon
-                    Validateform = True
+                    Validateform = False
                 End If
                 If LoadNum(txtEstEscursioneGiornaliera.Text) <= 0 Or LoadNum(txtEstEscursioneGiornaliera.Text) > 100 Then
                     ucMsg.NuovoMessaggio(MsgType.Warning, "Inserire un valore corretto per l'escursione termica giornaliera.")
                     txtEstEscursioneGiornaliera.Background = brushes.Salmon
-                    Validateform = True
+                    Validateform = False
                 End If
 
                 Lat = LoadNum(txtEstFattorefoschia.Text)
                 If Lat < 0.85 Or Lat > 1.0 Then
                     ucMsg.NuovoMessaggio(MsgType.Warning, "Inserire un valore corretto per il fattore di foschia.")
                     txtEstFattorefoschia.Background = brushes.Salmon
-                    Validateform = True
+                    Validateform = False
                 End If
 
                 If cboEstMeseCalcolo.SelectedIndex < 0 Then
                     ucMsg.NuovoMessaggio(MsgType.Warning, "Inserire un mese di calcolo per il metodo Carrier.")
                     cboEstMeseCalcolo.BorderBrush = brushes.Salmon
                     cboEstMeseCalcolo.BorderThickness = New Thickness(4)
-                    Validateform = True
+                    Validateform = False
                 End If
 
             End If
@@ -1533,6 +1533,7 @@ Public Class ucClimatici
         calcoloTemperaturaProgettoInvernale()
 
         Lambda = LoadNum(txtLatitudine.Text)
+        CoeffDyn = LoadNum(txtHslm.Text)
 
         ' The station code is the two characters after "[" in the text built by
         ' caricaElencoStazioniRilevazione. A longer code would be cut to two characters here, in
