@@ -134,7 +134,10 @@ Public Class ucComp
                 Me.CaricaComponentiTrasparenti(giacitura)
             Case ""
                 Me.CaricaComponentiOpachi(giacitura)
+                Dim opachi As New List(Of CComp)(comp2)
                 Me.CaricaComponentiTrasparenti(giacitura)
+                comp2.InsertRange(0, opachi)
+                dataComponenti.ItemsSource = Nothing
         End Select
 
         Select Case Componente2
@@ -155,7 +158,10 @@ Public Class ucComp
                 Me.CaricaComponentiPT()
             Case ""
                 Me.CaricaComponentiOpachi(giacitura)
+                Dim opachi As New List(Of CComp)(comp2)
                 Me.CaricaComponentiTrasparenti(giacitura)
+                comp2.InsertRange(0, opachi)
+                dataComponenti.ItemsSource = Nothing
         End Select
 
         Select Case Componente2
