@@ -97,7 +97,9 @@ Public Class ucFabbisognoAcs
 
         ElseIf (e.Text = "." Or e.Text = ",") Then
             Dim txb As TextBox = CType(sender, TextBox)
-            txb.Text = Replace(txb.Text, e.Text, separatoreDecimale)
+            txb.SelectedText = separatoreDecimale
+            txb.CaretIndex = txb.SelectionStart + txb.SelectionLength
+            e.Handled = True
 
         Else
             e.Handled = True
@@ -165,11 +167,11 @@ Public Class ucFabbisognoAcs
                     If a IsNot Nothing Then cboACSTipoAttivita.SelectedIndex = CType(LoadNum(a.GetChildContent("Codice")) - 1, Integer)
 
                     txtNumUnita.Value = CType(LoadNum(b.GetChildContent("Numero_Unita")), Integer)
-                    ' "N02" gives two decimals with group separators in the current culture, so
-                    ' 1234.5 is shown with a thousands separator.
-                    txtACSSu.Text = LoadNum(b.GetChildContent("Superficie_Utile")).ToString("N02")
-                    txtACSNumLetti.Text = LoadNum(b.GetChildContent("Numero_Di_Letti")).ToString("N02")
-                    txtACSVw.Text = LoadNum(XMLValueFromPath(b, "Vw")).ToString("N02")
+                    ' "F02" gives two decimals without group separators in the current culture, so
+                    ' 1234.5 is shown without a thousands separator.
+                    txtACSSu.Text = LoadNum(b.GetChildContent("Superficie_Utile")).ToString("F02")
+                    txtACSNumLetti.Text = LoadNum(b.GetChildContent("Numero_Di_Letti")).ToString("F02")
+                    txtACSVw.Text = LoadNum(XMLValueFromPath(b, "Vw")).ToString("F02")
                     a = b.GetChildWithTag("Recupero_Da_Docce")
                     If a IsNot Nothing Then
                         chkRecuperoDocce.IsChecked = LoadBool(a.GetChildContent("Presente"))
@@ -378,10 +380,9 @@ Public Class ucFabbisognoAcs
 
         'N_rec > N_d -> err.
         If Not (isnotvalid) Then
-            ' This runs even when shower recovery is unchecked, using whatever counts remain in
-            ' the hidden fields. It is reached only if every other check passed, and it reports
-            ' through a MsgBox rather than ucMsg.
-            If txtNrec.Value > txtNd.Value Then
+            ' This runs only when shower recovery is checked. It is reached only if every other
+            ' check passed, and it reports through a MsgBox rather than ucMsg.
+            If chkRecuperoDocce.IsChecked = True AndAlso txtNrec.Value > txtNd.Value Then
                 MsgBox("Attenzione! Il numero di docce con recupero non può essere maggiore del numero di docce totali.", MsgBoxStyle.Critical)
                 isnotvalid = True
             End If
@@ -431,11 +432,11 @@ Public Class ucFabbisognoAcs
                 Case 0
                     ' Validation has already required a nonzero unit count for the residential
                     ' case.
-                    txtACSVw.Text = CalcoloVolume(cboACSCalcoloPer.SelectedIndex, LoadNum(txtACSSu.Text), txtNumUnita.Value, cboACSTipoAttivita.SelectedIndex).ToString("N02")
+                    txtACSVw.Text = CalcoloVolume(cboACSCalcoloPer.SelectedIndex, LoadNum(txtACSSu.Text), txtNumUnita.Value, cboACSTipoAttivita.SelectedIndex).ToString("F02")
                 Case 1
                     ' For non-residential, the quantity in txtACSNumLetti takes the place of the
                     ' area and numU is fixed at 1.
-                    txtACSVw.Text = CalcoloVolume(cboACSCalcoloPer.SelectedIndex, LoadNum(txtACSNumLetti.Text), 1, cboACSTipoAttivita.SelectedIndex).ToString("N02")
+                    txtACSVw.Text = CalcoloVolume(cboACSCalcoloPer.SelectedIndex, LoadNum(txtACSNumLetti.Text), 1, cboACSTipoAttivita.SelectedIndex).ToString("F02")
                 ' Manual entry keeps the volume typed in txtACSVw.
                 Case 2
             End Select
