@@ -168,7 +168,7 @@ Public Class ucGenerale
 
     ''' <summary>
     ''' Digits pass. For "." or ",", separators already in the text are rewritten to
-    ''' separatoreDecimale, but Handled stays False, so the typed character is inserted as typed.
+    ''' separatoreDecimale, and separatoreDecimale is inserted at the caret instead of the typed character.
     ''' Char.IsNumber also accepts non-ASCII numeric characters.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As System.Windows.Input.TextCompositionEventArgs)
@@ -176,8 +176,14 @@ Public Class ucGenerale
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             With CType(sender, TextBox)
+                Dim pos As Integer = .SelectionStart
+                Dim lung As Integer = .SelectionLength
                 .Text = Replace(.Text, e.Text, separatoreDecimale)
+                .Select(pos, lung)
+                .SelectedText = separatoreDecimale
+                .CaretIndex = pos + separatoreDecimale.Length
             End With
+            e.Handled = True
 
         Else
             e.Handled = True
@@ -301,10 +307,10 @@ Public Class ucGenerale
         End If
         spfMinPDC = LoadNum(txtSPFmin.Text)
         ' An SPF outside 1..99 does not set flgErr. The field is highlighted and reset to 2.875
-        ' with two decimals, and the save goes on with that value.
+        ' with four decimals, and the save goes on with that value.
         If spfMinPDC < 1 Or spfMinPDC > 99 Then
             txtSPFmin.Background = Brushes.Salmon
-            txtSPFmin.Text = Format(2.875, "0.00")
+            txtSPFmin.Text = Format(2.875, "0.0000")
         End If
 
         Return Not flgErr
@@ -849,7 +855,7 @@ Public Class ucGenerale
             gCalcoloEZero = IIf(chkEdificioQuasiZero.IsChecked, True, False)
             gCalcoloDinamico = IIf(chkMetodoDinamico.IsChecked, True, False)
             ' Here ambitoDiIntervento holds the 0-based index set by Validateform.
-            If ambitoDiIntervento <= 3 Then
+            If ambitoDiIntervento < 3 Then
                 TAG_ED = "Edificio_Riferimento"
             Else
                 TAG_ED = "Edificio_Esistente"
