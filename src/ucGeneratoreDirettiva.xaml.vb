@@ -438,7 +438,7 @@ Public Class ucGeneratoreDirettiva
         ' Service is selected before the temperature data are loaded. Its SelectionChanged handler
         ' initialises the temperature controls, so loading afterwards keeps the stored values.
         cboUtilizzo.SelectedIndex = LoadNum(XMLValueFromPath(xNode, "Utilizzo|Codice")) - 1
-        cboTipoSottosistema.SelectedIndex = LoadNum(XMLValueFromPath(xNode, "Sottosistema_Generazione_Riferimento|Codice")) - 1
+        cboTipoSottosistema.SelectedIndex = LoadNum(XMLValueFromPath(xNode, "Sottosistema_Generazione_Riferimento|Codice")) - If(bRichiestoGeneratoreBiomassa, 4, 1)
 
         xTempAcqua = xNode.FindChild("Vettore_Energetico")
         ' The rest is read only when a Vettore_Energetico child exists. Without it, only
