@@ -82,6 +82,18 @@ Public Class CalcoloTests
     End Sub
 
     <Fact>
+    Public Sub StagioneRaffrescamento_FuoriDalPeriodoDiRiscaldamentoEffettivo()
+        mCalcolo.DatiC = New cDatiCalc
+        ' zone E by law 15 October - 15 April; the project heats 1 November - 15 April, cools 1 May - 31 October
+        mCalcolo.mHeatingP.ds.gOn = 1 : mCalcolo.mHeatingP.ds.mOn = 11 : mCalcolo.mHeatingP.ds.gOff = 15 : mCalcolo.mHeatingP.ds.mOff = 4
+        mCalcolo.mCoolingP.ds.gOn = 1 : mCalcolo.mCoolingP.ds.mOn = 5 : mCalcolo.mCoolingP.ds.gOff = 31 : mCalcolo.mCoolingP.ds.mOff = 10
+        Assert.True(mCalcolo.cLimitiFunzionamento(Nothing, "E"))
+        ' heating runs where both periods allow: 1 November - 15 April, so cooling keeps 31 October
+        Assert.Equal({1, 11, 15, 4}, {mCalcolo.dsinv.gOn, mCalcolo.dsinv.mOn, mCalcolo.dsinv.gOff, mCalcolo.dsinv.mOff})
+        Assert.Equal({1, 5, 31, 10}, {mCalcolo.mCoolingP.ds.gOn, mCalcolo.mCoolingP.ds.mOn, mCalcolo.mCoolingP.ds.gOff, mCalcolo.mCoolingP.ds.mOff})
+    End Sub
+
+    <Fact>
     Public Sub Generazione_EnergiaInIngressoDalRendimentoEConversioneInEnergiaPrimaria()
         mCalcolo.DatiC = New cDatiCalc
         StagioneE()
