@@ -240,6 +240,16 @@ Public Class RegoleTests
     End Sub
 
     <Fact>
+    Public Sub MeseDiAccensione_InterpolatoFinoAlPrimoDelMeseSuccessivo()
+        ' switch-on 15 October, anchor 15 November (6) towards 15 October (10): TAB 31 days,
+        ' TAC 14 (to 1 November), TAD 31 (to 15 October): ((6 + 4·14/31) + (6 + 4·31/31))/2 = 8.903
+        Dim T = New Double() {2, 3, 8, 8, 16, 20, 24, 24, 19, 10, 6, 4}
+        For m = 0 To 11 : mCalcolo.DClimatici.Tmae(m) = T(m) : Next
+        Assert.True(mDatiClimatici.CaricaDatiClimatici(Nothing, 4, 10, 15, 15, 0, 0, 0, 0))
+        Assert.Equal(8.903, mCalcolo.DClimaticiH.Tmae(9), 3)
+    End Sub
+
+    <Fact>
     Public Sub InterpolazioneTabellare_FattoreLuceDiurnaPerLatitudineEMese()
         mCalcolo.DClimatici.platitudine = 42
         Dim fd(11) As Double
