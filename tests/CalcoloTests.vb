@@ -140,6 +140,62 @@ Public Class CalcoloTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub AmbienteNonClimatizzato_BtrAnaliticoDaiDivisoriVersoLEsternoEDallaVentilazione()
+        Dim edificio = Nodo("<Edificio><Zone><Zona><Ambienti><Ambiente><Elementi><Non_Climatizzato><Elemento>" &
+            "<Ambiente_confinante><Descrizione>Non climatizzato</Descrizione></Ambiente_confinante><Livello>0</Livello>" &
+            "<Valore><Riscaldamento>10</Riscaldamento><Raffrescamento>10</Raffrescamento></Valore><Trasmittanza_Termica>0.5</Trasmittanza_Termica><Invernale/><Estivo/>" &
+            "<Fattore_Di_Correzione_Btrx><Origine_Dei_Dati><Descrizione>Analitico</Descrizione></Origine_Dei_Dati><Elementi_Divisori_Tra_Ambiente_Non_Climatizzato_Ed_Esterno>" &
+            "<Elemento><Superficie>20</Superficie><Trasmittanza_Termica>1</Trasmittanza_Termica></Elemento></Elementi_Divisori_Tra_Ambiente_Non_Climatizzato_Ed_Esterno>" &
+            "<Tasso_Ricambio_Aria>0.5</Tasso_Ricambio_Aria><Volume>60</Volume></Fattore_Di_Correzione_Btrx></Elemento>" &
+            "</Non_Climatizzato></Elementi></Ambiente></Ambienti></Zona></Zone></Edificio>")
+
+        Assert.True(CBool(Privata("mDML90", "CalcoloNR", edificio)))
+
+        ' UNI/TS 11300-1 (UNI EN ISO 13789): Hiu = 10·0.5 = 5 W/K; Hue = Htr,ue + Hve,ue of the unheated space
+        ' = 20·1 + 1200·0.5·60/3600 = 30 W/K; btr = Hue/(Hiu + Hue) = 0.8571; Hu = btr·Hiu = 4.2855 W/K
+        Dim el = edificio.FindChild("Zone|Zona|Ambienti|Ambiente|Elementi|Non_Climatizzato|Elemento")
+        Assert.Equal(4.2855, mGlobalFunctions.LoadNum(el.FindChild("Invernale|Hu").Content), 3)
+    End Sub
+
+    <Fact>
+    Public Sub EdificioRiferimento_RinnovabileDelRaffrescamentoDallaSolaGenerazioneDiRiferimento()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        ' July: the zone's cooling Qgnout is 1000 Wh, and its own limit gave Qtotren 188 Wh
+        z.EPcalc.fRaffrescamento.Qgnout(6) = 1000 : z.EPcalc.fRaffrescamento.Qtotren(6) = 188
+        Dim servizi = "<Riscaldamento><Presente>False</Presente><Superficie_Utile>100</Superficie_Utile></Riscaldamento><Raffrescamento><Presente>True</Presente></Raffrescamento>"
+        For Each s In {"Acqua_Calda_Sanitaria", "Ventilazione", "Illuminazione", "Trasporto"}
+            servizi &= "<" & s & "><Presente>False</Presente></" & s & ">"
+        Next
+
+        Privata("mDML90", "CalcoloEpglLimDM90Impianto", Nodo("<Edificio/>"), Nodo("<Edificio><Dati_Generali><Servizi_Inclusi>" & servizi & "</Servizi_Inclusi></Dati_Generali></Edificio>"))
+
+        ' reference generation with EER 2.5: Qgnin = 1000 + round(1000·(1 - 2.5)/2.5) = 400 Wh; renewable share 0.47:
+        ' Qren = 188 Wh, once; EPren = 188/1000/100 m² = 0.0019 kWh/m²
+        Dim raff = mCalcolo.DatiC.IEPcalc.fRaffrescamento
+        Assert.Equal({188.0, 0.0019}, {raff.Qren, raff.Epren})
+    End Sub
+
+    <Fact>
+    Public Sub Illuminazione_LocaleDeiServiziSenzaDatiSaltatoGliAltriSommati()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim illum = "<Illuminazione><Potenza_Installata>200</Potenza_Installata><Fattore_Illuminamento_Costante_FC><FC>1</FC></Fattore_Illuminamento_Costante_FC>" &
+            "<Tempi_Operativita><Tempi_Operativita_Diurna>2000</Tempi_Operativita_Diurna><Tempi_Operativita_Notturna>0</Tempi_Operativita_Notturna></Tempi_Operativita>" &
+            "<Fattore_Dipendenza_Occupazione_FO><FO>1</FO></Fattore_Dipendenza_Occupazione_FO>" &
+            "<Fattore_Utilizzo_FD><Origine_Dei_Dati><Codice>2</Codice></Origine_Dei_Dati><FD>1</FD></Fattore_Utilizzo_FD></Illuminazione>"
+        ' building 1000 holds the service rooms; the first has no lighting data, the second no area (so no parasitic energy)
+        Dim edifici = Nodo("<Edifici><Edificio guid=""1""><Zone/></Edificio><Edificio guid=""1000""><Zone><Zona><Ambienti>" &
+            "<Ambiente><Illuminazione/></Ambiente><Ambiente><Dati_Generali><Area>0</Area></Dati_Generali>" & illum & "</Ambiente>" &
+            "</Ambienti></Zona></Zone></Edificio></Edifici>")
+
+        Assert.True(mIlluminazione.mainCalcoloFabbisognoIlluminazione(edifici.GetChild(0)))
+
+        ' UNI EN 15193: W = Pn·Fc·(tD·Fo·FD + tN·Fo) = 200·2000 = 400000 Wh a year; January 31/365 of it
+        Assert.Equal(33973.0, mCalcolo.DatiC.IIll.Qill(0))
+    End Sub
+
     Private Shared Function Verifiche(intervento As Integer, sv As Double, ht As Double, destinazione As Integer) As Chilkat.Xml
         mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Ambito_Intervento><Codice>" & intervento & "</Codice></Ambito_Intervento></Dati_Generali></Progetto>")
         Dim ris = Nodo("<Output><Scambi_Termici><Zone><Zona guid=""z1"" ApeConvenzionale=""False""><Apporti_Solari>" &
