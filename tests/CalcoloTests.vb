@@ -121,6 +121,25 @@ Public Class CalcoloTests
     End Sub
 
     <Fact>
+    Public Sub Generazione_AcsConPotenzaNominale_ErogatoLimitatoDalleOreDelMese()
+        mCalcolo.DatiC = New cDatiCalc
+        StagioneE()
+        Dim gen = Nodo("<Generazione><Sottosistema guid=""g1""><Tipo><Codice>8</Codice></Tipo><Utilizzo><Codice>1</Codice></Utilizzo>" &
+            "<Rendimento_Stagionale>90</Rendimento_Stagionale><Potenza_Termica_Nominale>1</Potenza_Termica_Nominale><Circuito_Generazione></Circuito_Generazione>" &
+            "</Sottosistema></Generazione>")
+        Dim QH(11), QW(11), auxH(11), auxW(11) As Double
+        QW(0) = 900000
+
+        Assert.True(mGeneratori.calcoloGruppoTermico(QH, QW, gen, auxH, auxW, "Impianto", Nothing, ""))
+
+        ' 1 kW for at most 31·24 = 744 h: 744000 Wh delivered, Qgn,in = 744000/0.9 = 826667 Wh;
+        ' the other 156000 Wh are left to the next generators
+        Dim g = mCalcolo.DatiC.IACS.gt.Gen("g1")
+        Assert.Equal({744000.0, 826667.0}, {g.Q1gnout(0), g.Qgnin(0)})
+        Assert.Equal(156000.0, QW(0))
+    End Sub
+
+    <Fact>
     Public Sub RequisitiMinimi_HtSuperficieDisperdenteEAreaSolareEstiva()
         mFunctionXml.xmlTabelle_DM_RequisitiMinimi.LoadXmlFile(TabelleDir() & "DM_Requisiti_minimi.xml")
         Dim progetto = mFunctionXml.xmlProgetto
