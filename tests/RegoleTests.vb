@@ -206,6 +206,34 @@ Public Class RegoleTests
         Assert.Equal(pn(0), pint(0))
     End Sub
 
+    <Fact>
+    Public Sub Cogenerazione_XcgTraSenzaAccumuloEConAccumulo()
+        ' App. H table, βHW 1.1, one module: xCG 0.285 without storage (α = 0), 1.0 with full storage (α = 1);
+        ' a storage share in between weighs the two: (1 - 0.5)·0.285 + 0.5·1.0 = 0.6425
+        Dim alfa(11) As Double
+        alfa(0) = 0.5 : alfa(2) = 1
+        Dim args() As Object = {Enumerable.Repeat(1.1, 12).ToArray(), alfa, 1, Nothing}
+        Privata("mGeneratori", "wCalcoloXCGAppendiceH", args)
+        Dim x = CType(args(3), Double())
+        Assert.Equal({0.6425, 0.285, 1.0}, {Math.Round(x(0), 6), x(1), x(2)})
+    End Sub
+
+    <Fact>
+    Public Sub Irradianza_OstruzioneSulPercorsoDelSoleEFacciataNordInEstate()
+        ' Hay, vertical wall at 45° N, diffuse 1, beam 1, ground reflectance 0.2 (the ground term 0.2 and the
+        ' sky term 0.5 give 0.7051 with the constant 0.0051): I = 0.7051 + Rb, Rb the beam integral over the
+        ' sunlit hour angles. Checked against a numeric integration of the incidence over the day.
+        ' South wall in January (Rb 2.9023 unshaded): an obstruction 80° high from azimuth 150° to 210° (N = 0°)
+        ' hides the sun from ω = -0.5326 to 0.5326 rad, so Rb falls to 1.4004.
+        Dim sud = Nodo("<Y><Ostruzioni><Numero_Ostruzioni>1</Numero_Ostruzioni><Ostruzione><Azimut_Scomparire>150</Azimut_Scomparire>" &
+            "<Azimut_Apparire>210</Azimut_Apparire><Altezza>80</Altezza></Ostruzione></Ostruzioni></Y>")
+        Assert.Equal(2.10554, mGeneratori.wIrradianza(sud, 0, 1, 1, 0, 45, 0.2, 90), 4)
+        ' North wall in July: the sun is on it early in the morning and late in the evening (a sunlit range
+        ' that wraps past midnight, in two pieces): Rb 0.1831.
+        Dim nord = Nodo("<Y><Ostruzioni><Numero_Ostruzioni>0</Numero_Ostruzioni></Ostruzioni></Y>")
+        Assert.Equal(0.88818, mGeneratori.wIrradianza(nord, 6, 1, 1, 180, 45, 0.2, 90), 4)
+    End Sub
+
 #End Region
 
 #Region "Shared calculation helpers"
