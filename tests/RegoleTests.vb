@@ -379,6 +379,8 @@ Public Class RegoleTests
         ' 610.5·e^(17.269·20/(237.3+20)) = 2337 Pa; below 0 °C over ice: 610.5·e^(21.875·(-5)/(265.5-5)) = 401.2 Pa
         Assert.Equal(2337, mParametriClimatici.Psat(20), 0)
         Assert.Equal(401.2, mParametriClimatici.Psat(-5), 1)
+        ' Mollier (Goff-Gratch over ice, -3.56654·log10(T0/T)): -10 °C at 101325 Pa gives 259.9 Pa
+        Assert.Equal(259.9, Mollier.Pvsf(101325, -10), 1)
     End Sub
 
 #End Region
