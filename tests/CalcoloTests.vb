@@ -215,6 +215,54 @@ Public Class CalcoloTests
         Assert.Equal(33973.0, mCalcolo.DatiC.IIll.Qill(0))
     End Sub
 
+    <Fact>
+    Public Sub Ventilazione_NotturnaMeccanicaInRaffrescamento()
+        Dim zona = Nodo("<Zona><Ventilazione><Tipo_Ventilazione><Codice>2</Codice></Tipo_Ventilazione>" &
+            "<Origine_Tasso_Ricambio><Codice>2</Codice></Origine_Tasso_Ricambio><Tasso_Ricambio_Aria>0.5</Tasso_Ricambio_Aria>" &
+            "<Ventilazione_Meccanica><Ventilazione_Notturna><Stato>True</Stato><Tasso_Ricambio_Aria>2</Tasso_Ricambio_Aria></Ventilazione_Notturna>" &
+            "</Ventilazione_Meccanica></Ventilazione></Zona>")
+        Dim ambiente = Nodo("<Ambiente><Dati_Generali><Volume>300</Volume></Dati_Generali></Ambiente>")
+        Dim HveH, HveC, vmcH, vmcC, natH, natC, supH, supC As Double
+        Assert.True(mVentilazione.wVentilazione(zona, ambiente, HveH, HveC, vmcH, vmcC, natH, natC, supH, supC, 24))
+        ' UNI/TS 11300-1: Hve = ρa·ca·qve = 1200 J/(m³K)·(0.5·300 m³/h)/3600 = 50 W/K; in summer 2/3 of the hours at
+        ' that flow and 1/3 with the night flow 2·300 m³/h raised by 1.5: 1200·(150·0.67 + 1.5·600·0.33)/3600 = 132.5 W/K
+        Assert.Equal({50.0, 132.5}, {HveH, HveC})
+    End Sub
+
+    <Fact>
+    Public Sub Trasporto_ScalaMobileDiTerzaCategoria_PotenzaAVuotoPerAltezza()
+        ' escalator at 0.5 m/s, third category: no-load power 3.3 / 4.4 / 5.4 at heights 30 / 45 / 60, linear in between
+        Assert.Equal(4.9, mTrasporto.CalcoloWcsc(52.5F, 3), 4)
+    End Sub
+
+    <Fact>
+    Public Sub EnergiaPrimaria_TotaliPerCombustibileConVettoreAltro()
+        ' the "*99*" carrier (one not found in the table) stays an entry of its own, in every service
+        Dim c = Function(id As String, q As Double) New consumo With {.combustibileId192 = id, .CombustibileUM = "kWh", .CombustibileConsumo = q, .ApeConvenzionale = q}
+        Dim ep As New EnergiaPrimaria
+        ep.ConsumoH.Add("h", c("1", 100)) : ep.ConsumoW.Add("w", c("1", 40)) : ep.ConsumoC.Add("c", c("*99*", 30))
+        Dim tot = mEnergiaPrimaria.TotaliCombustibile(0, 0, ep).Values
+        Assert.Equal({"*99*:30", "1:140"}, tot.Select(Function(x) x.combustibileId192 & ":" & x.CombustibileConsumo).OrderBy(Function(x) x))
+        Dim h As New EPGlobale, w As New EPGlobale, cc As New EPGlobale
+        h.Consumo.Add("h", c("1", 100)) : cc.Consumo.Add("c", c("*99*", 30))
+        Assert.Equal(2, mEnergiaPrimaria.TotaliCombustibileEpgl(0, 0, h, cc, w).Count)
+    End Sub
+
+    <Fact>
+    Public Sub EnergiaElettrica_CogenerazioneDiZonaDaFebbraio()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone With {.Guid = "z1"}
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        For m = 0 To 11
+            z.Fill.Qill(m) = 1000
+            If m > 0 Then z.Enel.Qelcg(m) = 400
+        Next
+        Assert.True(mEnergiaPrimaria.cFabbisognoEnergiaElettrica(Nothing, False, False))
+        ' no output in January, 400 Wh a month from February: the lighting need takes it, 600 Wh are left to the grid
+        Assert.Equal({0.0, 400.0}, {z.Enel.CG.acQLElAux(0), z.Enel.CG.acQLElAux(1)})
+        Assert.Equal(600.0, z.Enel.QLElAux(1))
+    End Sub
+
     Private Shared Function Verifiche(intervento As Integer, sv As Double, ht As Double, destinazione As Integer) As Chilkat.Xml
         mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Ambito_Intervento><Codice>" & intervento & "</Codice></Ambito_Intervento></Dati_Generali></Progetto>")
         Dim ris = Nodo("<Output><Scambi_Termici><Zone><Zona guid=""z1"" ApeConvenzionale=""False""><Apporti_Solari>" &
