@@ -165,20 +165,19 @@ Public Class uc12831Fabbricato
 
     ''' <summary>
     ''' Digits pass. Char.IsNumber also accepts other Unicode numeric characters, and minus is
-    ''' rejected, so negatives cannot be typed. For '.' or ',' that character in the existing text
-    ''' is replaced by separatoreDecimale. Handled stays False, so the typed character is also
-    ''' inserted.
+    ''' rejected, so negatives cannot be typed. A typed '.' or ',' is entered as separatoreDecimale
+    ''' at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(ByVal sender As Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtBox As TextBox
-            Dim value As String
 
             txtBox = CType(sender, TextBox)
-            value = txtBox.Text
-            txtBox.Text = Replace(value, e.Text, separatoreDecimale)
+            txtBox.SelectedText = separatoreDecimale
+            txtBox.CaretIndex = txtBox.SelectionStart + txtBox.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -471,12 +470,13 @@ Public Class uc12831Fabbricato
                         End If
                     End If
                 End If
+                r = Not pers
             End If
 
-            r = False
-            ' The room loop runs whether or not the zone itself was updated. Rooms that are not
-            ' personalized therefore take the building values even inside a personalized zone.
+            ' The room loop is skipped inside a personalized zone, whose rooms that are not
+            ' personalized keep the zone values.
             N1 = XMLPointerToPath(zne, "Ambienti|Ambiente")
+            If r Then N1 = Nothing
             Do Until N1 Is Nothing
                 N2 = XMLPointerToPath(N1, "Dati_Generali")
                 If N2.NumChildren > 0 Then

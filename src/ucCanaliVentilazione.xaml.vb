@@ -132,15 +132,18 @@ Public Class ucCanaliVentilazione
     End Sub
 
     ''' <summary>
-    ''' Digits pass. A typed '.' or ',' first replaces every existing occurrence of that same
-    ''' character with separatoreDecimale, and is then inserted itself because Handled stays False.
-    ''' Any other character is blocked.
+    ''' Digits pass. A typed '.' or ',' is entered as separatoreDecimale at the caret. Any other
+    ''' character is blocked.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
-            CType(sender, TextBox).Text = Replace(CType(sender, TextBox).Text, e.Text, separatoreDecimale)
+            With CType(sender, TextBox)
+                .SelectedText = separatoreDecimale
+                .CaretIndex = .SelectionStart + .SelectionLength
+            End With
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -270,7 +273,7 @@ Public Class ucCanaliVentilazione
                 ' Combo codes are stored 1-based (SelectedIndex + 1 on save), hence the -1 below.
                 ' The duct type is set before the class because its change handler rebuilds the
                 ' class list and would wipe a class chosen first.
-                txtPortata.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Portata_Effettiva")).ToString("N00")
+                txtPortata.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Portata_Effettiva")).ToString("F00")
 
                 'Tipo di condotta
                 cboTipoCondotta.SelectedIndex = LoadNum(XMLValueFromPath(xlmGeneratore, "Tipo_Condotta|Codice")) - 1
@@ -290,7 +293,7 @@ Public Class ucCanaliVentilazione
                     ' btrx is read only for an unheated space. For outside the box stays empty
                     ' after the reset.
                     If cboAmbiente.SelectedIndex = 1 Then
-                        txtBtrx.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N01")
+                        txtBtrx.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N02")
                     End If
                 End If
 
@@ -352,8 +355,11 @@ Public Class ucCanaliVentilazione
         txtDint.Background = Brushes.White
         txtConduttivita.Background = Brushes.White
         cboAmbiente.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAmbiente.ClearValue(Control.BorderThicknessProperty)
         cboTipoCondotta.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoCondotta.ClearValue(Control.BorderThicknessProperty)
         cboClasse.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboClasse.ClearValue(Control.BorderThicknessProperty)
 
         ' Uniqueness is checked only when the description differs from the one loaded or last
         ' saved, so re-saving a section under its own name does not clash with itself. A clash

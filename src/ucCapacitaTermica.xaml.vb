@@ -339,15 +339,16 @@ Public Class ucCapacitaTermica
 
     ''' <summary>
     ''' Char.IsNumber accepts any Unicode numeric character, not just 0-9, while minus signs and
-    ''' letters are blocked. On "." or ",", existing characters of the typed kind are rewritten to
-    ''' common.separatoreDecimale. The typed character is still inserted, since Handled stays False.
+    ''' letters are blocked. A typed "." or "," is entered as common.separatoreDecimale at the caret.
     ''' </summary>
     Public Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = sender
-            t.Text = Replace(t.Text, e.Text, common.separatoreDecimale)
+            t.SelectedText = common.separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -1082,6 +1083,7 @@ Public Class ucCapacitaTermica
             Do Until xnp Is Nothing
                 ' Both values are cleared for each element, so a non-matching element adds 0.
                 svalueH = 0 : svalueC = 0
+                Dim xnpDopo As Chilkat.Xml = xnp.NextSibling
                 If xnp.GetAttrValue("guid") = guidcorrente Then
                     svalueH = LoadNum(XMLValueFromPath(xnp, "Valore|Riscaldamento"))
                     svalueC = LoadNum(XMLValueFromPath(xnp, "Valore|Raffrescamento"))
@@ -1093,12 +1095,13 @@ Public Class ucCapacitaTermica
                 End If
                 suH += svalueH
                 suC += svalueC
-                xnp = xnp.NextSibling
+                xnp = xnpDopo
             Loop
             If tipo = "Esterno" Then
                 xns = XMLPointerToPath(xna, "Elementi|Serra_Solare|Elemento")
                 Do Until xns Is Nothing
                     svalueH = 0 : svalueC = 0
+                    Dim xnsDopo As Chilkat.Xml = xns.NextSibling
                     If xns.GetAttrValue("guid") = guidcorrente Then
                         svalueH = LoadNum(XMLValueFromPath(xns, "Valore|Riscaldamento"))
                         svalueC = LoadNum(XMLValueFromPath(xns, "Valore|Raffrescamento"))
@@ -1110,13 +1113,14 @@ Public Class ucCapacitaTermica
                     End If
                     suH += svalueH
                     suC += svalueC
-                    xns = xns.NextSibling
+                    xns = xnsDopo
                 Loop
             End If
             If tipo = "Non_Climatizzato" Then
                 xns = XMLPointerToPath(xna, "Elementi|Climatizzato|Elemento")
                 Do Until xns Is Nothing
                     svalueH = 0 : svalueC = 0
+                    Dim xnsDopo As Chilkat.Xml = xns.NextSibling
                     If xns.GetAttrValue("guid") = guidcorrente Then
                         svalueH = LoadNum(XMLValueFromPath(xns, "Valore|Riscaldamento"))
                         svalueC = LoadNum(XMLValueFromPath(xns, "Valore|Raffrescamento"))
@@ -1128,7 +1132,7 @@ Public Class ucCapacitaTermica
                     End If
                     suH += svalueH
                     suC += svalueC
-                    xns = xns.NextSibling
+                    xns = xnsDopo
                 Loop
             End If
             xna = xna.NextSibling

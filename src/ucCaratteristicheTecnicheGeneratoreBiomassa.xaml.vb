@@ -51,7 +51,7 @@ Public Class ucGeneratoreBiomassa
     Private Sub cboTipoGeneratore_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles cboTipoGeneratore.SelectionChanged
         gboxCorrezione.Visibility = Visibility.Visible
 
-        Dim arrayRapportoCamino() As String
+        Dim arrayRapportoCamino() As String = {}
 
         Select Case cboTipoGeneratore.SelectedIndex
             Case 0, 1, 4
@@ -318,9 +318,8 @@ Public Class ucGeneratoreBiomassa
 
     ''' <summary>
     ''' Digits pass; Char.IsNumber also accepts other Unicode numeric characters. A typed "." or ","
-    ''' first turns every existing occurrence of that character into separatoreDecimale, and the
-    ''' typed character itself is not blocked. Everything else, including "-", is rejected. Pasted
-    ''' text does not raise PreviewTextInput, so ValidateForm still range-checks every value.
+    ''' is entered as separatoreDecimale at the caret. Everything else, including "-", is rejected.
+    ''' Pasted text does not raise PreviewTextInput, so ValidateForm still range-checks every value.
     ''' </summary>
     Private Sub NumericText_Validate(sender As Object, e As TextCompositionEventArgs)
         'NumericText_Validate
@@ -329,7 +328,9 @@ Public Class ucGeneratoreBiomassa
         ElseIf e.Text = "." Or e.Text = "," Then
             'correzione
             With CType(sender, TextBox)
-                .Text = Replace(.Text, e.Text, separatoreDecimale)
+                .SelectedText = separatoreDecimale
+                .CaretIndex = .SelectionStart + .SelectionLength
+                e.Handled = True
             End With
         Else
             e.Handled = True
@@ -529,6 +530,7 @@ Public Class ucGeneratoreBiomassa
             cboRapportoPotenze.IsEnabled = True
 
             gboxAccumulo.Visibility = Windows.Visibility.Collapsed
+            grdAccumulo.RowDefinitions(2).Height = New GridLength(0)
 
             cboOrigineDatiAccumulo.SelectedIndex = -1
             txtFides.Text = ""
@@ -913,17 +915,26 @@ Public Class ucGeneratoreBiomassa
 
         '---- Azzera colore del bordo delle ComboBox segnalati come incorrette
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
 
         cboAccumulo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAccumulo.ClearValue(Control.BorderThicknessProperty)
         cboOrigineDatiAccumulo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboOrigineDatiAccumulo.ClearValue(Control.BorderThicknessProperty)
 
         cboValoreDiBase.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboValoreDiBase.ClearValue(Control.BorderThicknessProperty)
         cboRapportoPotenze.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboRapportoPotenze.ClearValue(Control.BorderThicknessProperty)
         cboTemperaturaRitorno.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTemperaturaRitorno.ClearValue(Control.BorderThicknessProperty)
 
         cboTipoGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoGeneratore.ClearValue(Control.BorderThicknessProperty)
 
 
         ' Se la descrizione è vuota / corretto il colore dello sfondo

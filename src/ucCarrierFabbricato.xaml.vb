@@ -93,7 +93,9 @@ Public Class ucCarrierFabbricato
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txt As TextBox = DirectCast(sender, TextBox)
-            txt.Text = Replace(txt.Text, e.Text, separatoreDecimale, 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
+            txt.SelectedText = separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
+            e.Handled = True
             Return
         Else
             e.Handled = True
@@ -468,6 +470,7 @@ Public Class ucCarrierFabbricato
         Dim prossimo As Boolean = False
         xnAmb = XMLPointerToPath(xmlZ, "Ambienti|Ambiente")
         While xnAmb IsNot Nothing
+            prossimo = False
             xnDatiG = XMLPointerToPath(xnAmb, "Dati_Generali")
             If xnDatiG.NumChildren > 0 Then
                 prossimo = Not LoadBool(XMLValueFromPath(xnDatiG, "Dati_Personalizzati")) 'Se sono personalizzati vanno bypassati

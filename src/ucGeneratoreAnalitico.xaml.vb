@@ -88,7 +88,9 @@ Public Class ucGeneratoreAnalitico
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = sender
-            t.Text = Replace(t.Text, e.Text, separatoreDecimale)
+            t.SelectedText = separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -281,6 +283,7 @@ Public Class ucGeneratoreAnalitico
         Next
         For Each c As ComboBox In {cboUtilizzo, cboVettoreEnergetico, cboTipoSottosistema, cboTipologia, cboUbicazione, cboCircolazione, cboTipoFunzionamento}
             c.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+            c.ClearValue(Control.BorderThicknessProperty)
         Next
 
         If DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then bErrori = True

@@ -35,7 +35,9 @@ Public Class ucGeneratoreCogenerazione
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtInput As TextBox = sender
-            txtInput.Text = Replace(txtInput.Text, e.Text, separatoreDecimale)
+            txtInput.SelectedText = separatoreDecimale
+            txtInput.CaretIndex = txtInput.SelectionStart + txtInput.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -122,6 +124,7 @@ Public Class ucGeneratoreCogenerazione
         Next
         For Each c As ComboBox In {cboUtilizzo, cboVettoreEnergetico, cboMetodoCalcolo, cboTipologiaMotore}
             c.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+            c.ClearValue(Control.BorderThicknessProperty)
         Next
 
         If ucGeneratoreAnalitico.DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then isError = True

@@ -322,14 +322,15 @@ Public Class ucGeneratoreDirettiva
     Private Sub NumericText_Validate(ByVal sender As System.Object, ByVal e As System.Windows.Input.TextCompositionEventArgs)
 
         ' Digits pass and any other character except dot or comma is blocked. A typed dot or comma
-        ' is not marked handled, so it is still inserted. Only occurrences of that same character
-        ' already in the text are replaced by separatoreDecimale. Char.IsNumber also accepts
-        ' non-ASCII numeric characters.
+        ' is entered as separatoreDecimale at the caret. Char.IsNumber also accepts non-ASCII
+        ' numeric characters.
         If (Char.IsNumber(e.Text, 0)) = True Then
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim t As TextBox = sender
-            t.Text = Replace(t.Text, e.Text, separatoreDecimale)
+            t.SelectedText = separatoreDecimale
+            t.CaretIndex = t.SelectionStart + t.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -437,7 +438,7 @@ Public Class ucGeneratoreDirettiva
         ' Service is selected before the temperature data are loaded. Its SelectionChanged handler
         ' initialises the temperature controls, so loading afterwards keeps the stored values.
         cboUtilizzo.SelectedIndex = LoadNum(XMLValueFromPath(xNode, "Utilizzo|Codice")) - 1
-        cboTipoSottosistema.SelectedIndex = LoadNum(XMLValueFromPath(xNode, "Sottosistema_Generazione_Riferimento|Codice")) - 1
+        cboTipoSottosistema.SelectedIndex = LoadNum(XMLValueFromPath(xNode, "Sottosistema_Generazione_Riferimento|Codice")) - If(bRichiestoGeneratoreBiomassa, 4, 1)
 
         xTempAcqua = xNode.FindChild("Vettore_Energetico")
         ' The rest is read only when a Vettore_Energetico child exists. Without it, only
@@ -547,11 +548,17 @@ Public Class ucGeneratoreDirettiva
         txtFrazionePerditeCaricoNullo.Background = Brushes.White
 
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
         cboTipoGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoGeneratore.ClearValue(Control.BorderThicknessProperty)
         cboTipoBruciatore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoBruciatore.ClearValue(Control.BorderThicknessProperty)
         cboUbicazioneGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUbicazioneGeneratore.ClearValue(Control.BorderThicknessProperty)
 
 
         'Controllo del campo Descrizione

@@ -31,7 +31,9 @@ Public Class ucGeneratoreElettrico
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim txtInput As TextBox = sender
-            txtInput.Text = Replace(txtInput.Text, e.Text, separatoreDecimale)
+            txtInput.SelectedText = separatoreDecimale
+            txtInput.CaretIndex = txtInput.SelectionStart + txtInput.SelectionLength
+            e.Handled = True
         ElseIf e.Text = "-" Then
             e.Handled = False
         Else
@@ -91,7 +93,9 @@ Public Class ucGeneratoreElettrico
         txtFattorePerdita.Background = Brushes.White
         txtDeltaT.Background = Brushes.White
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
 
         If ucGeneratoreAnalitico.DescrizioneNonValida(txtDescrizione, oldDesc, xmlGenera) Then isError = True
         If ucGeneratoreAnalitico.ComboVuota(cboUtilizzo, "Indicare il Servizio!") Then isError = True

@@ -357,14 +357,15 @@ Public Class ucGeneratorePrecalcolati
     End Sub
     Private Sub NumericText_Validate(sender As Object, e As Input.TextCompositionEventArgs)
         ' Char.IsNumber accepts any Unicode numeric character, not only 0 to 9. A typed '.' or ','
-        ' is not blocked; instead, occurrences of that same character already in the box are
-        ' replaced with separatoreDecimale.
+        ' is entered as separatoreDecimale at the caret.
         If Char.IsNumber(e.Text, 0) Then
             e.Handled = False
         Else
             If e.Text = "." Or e.Text = "," Then
                 Dim text = DirectCast(sender, TextBox)
-                text.Text = Replace(text.Text, e.Text, separatoreDecimale)
+                text.SelectedText = separatoreDecimale
+                text.CaretIndex = text.SelectionStart + text.SelectionLength
+                e.Handled = True
             Else
                 e.Handled = True
             End If
@@ -564,12 +565,19 @@ Public Class ucGeneratorePrecalcolati
         txtRendimentoCombustioneGeneratore.Background = Brushes.White
         txtPotAuxPn.Background = Brushes.White
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoGeneratore.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoGeneratore.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
         cboRapportoPotenze.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboRapportoPotenze.ClearValue(Control.BorderThicknessProperty)
         cboDT.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboDT.ClearValue(Control.BorderThicknessProperty)
         cboTemperaturaRitorno.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTemperaturaRitorno.ClearValue(Control.BorderThicknessProperty)
         Dim descr As String
         descr = Trim(txtDescrizione.Text)
         If descr = "" Then

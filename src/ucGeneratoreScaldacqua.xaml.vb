@@ -104,7 +104,9 @@ Public Class ucGeneratoreScaldacqua
             e.Handled = False
         ElseIf e.Text = "." Or e.Text = "," Then
             Dim sender2 = DirectCast(sender, TextBox)
-            sender2.Text = Replace(sender2.Text, e.Text, separatoreDecimale)
+            sender2.SelectedText = separatoreDecimale
+            sender2.CaretIndex = sender2.SelectionStart + sender2.SelectionLength
+            e.Handled = True
         Else
             e.Handled = True
         End If
@@ -245,10 +247,15 @@ Public Class ucGeneratoreScaldacqua
         mVariabili.ucMsg.CancellaMessaggi()
         txtDescrizione.Background = Brushes.White
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboTipoSottosistema.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoSottosistema.ClearValue(Control.BorderThicknessProperty)
         cboTipoApparecchio.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboTipoApparecchio.ClearValue(Control.BorderThicknessProperty)
         cboVersione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVersione.ClearValue(Control.BorderThicknessProperty)
 
         Dim descrizione As String = Trim(txtDescrizione.Text)                                   '--Descrizione
         If descrizione = "" Then

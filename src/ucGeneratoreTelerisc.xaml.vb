@@ -79,11 +79,12 @@ Public Class ucGeneratoreTelerisc
             Return
         End If
 
-        ' The existing text has every typed "." or "," replaced by common.separatoreDecimale.
-        ' e.Handled stays False, so the typed character itself is still inserted as typed.
+        ' A typed "." or "," is entered as common.separatoreDecimale at the caret.
         If e.Text = "." Or e.Text = "," Then
             Dim tb As TextBox = sender
-            tb.Text = Replace(tb.Text, e.Text, common.separatoreDecimale)
+            tb.SelectedText = common.separatoreDecimale
+            tb.CaretIndex = tb.SelectionStart + tb.SelectionLength
+            e.Handled = True
             Return
         End If
 
@@ -242,9 +243,13 @@ Public Class ucGeneratoreTelerisc
         txtPotenzaNominale.Background = Brushes.White
 
         cboUtilizzo.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUtilizzo.ClearValue(Control.BorderThicknessProperty)
         cboVettoreEnergetico.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVettoreEnergetico.ClearValue(Control.BorderThicknessProperty)
         cboOrigineDati.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboOrigineDati.ClearValue(Control.BorderThicknessProperty)
         cboUbicazioneSottostazione.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboUbicazioneSottostazione.ClearValue(Control.BorderThicknessProperty)
 
         ' -------------------------------
         '   controllo descrizione

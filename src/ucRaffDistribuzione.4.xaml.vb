@@ -185,9 +185,13 @@ Partial Public Class ucRaffDistribuzione
         txtRendimentoDistribuzione.Background = Brushes.White
         ' This restores the grey border that the combo boxes carry before being highlighted.
         cboAmbiente.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAmbiente.ClearValue(Control.BorderThicknessProperty)
         cboFunzionamentoVent.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboFunzionamentoVent.ClearValue(Control.BorderThicknessProperty)
         cboAltezza.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboAltezza.ClearValue(Control.BorderThicknessProperty)
         cboVelocitaPompa.BorderBrush = New SolidColorBrush(Color.FromRgb(172, 172, 172))
+        cboVelocitaPompa.ClearValue(Control.BorderThicknessProperty)
         ' Trim makes a description made only of spaces count as empty.
         If Trim(txtDescrizione.Text) = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")
@@ -354,7 +358,7 @@ Partial Public Class ucRaffDistribuzione
             ' while its tab is visible.
             If cboMetodo.SelectedIndex = 0 Then 'dettagliato
                 If tabAppA.Visibility = Visibility.Visible Then
-                    mErrore = ucAppA.ValidateForm()
+                    mErrore = ucAppA.ValidateForm() Or mErrore
                 End If
             ElseIf cboMetodo.SelectedIndex = 1 Then 'semplificato
                 'Validazione Metodo Semplificato

@@ -82,6 +82,18 @@ Public Class CalcoloTests
     End Sub
 
     <Fact>
+    Public Sub StagioneRaffrescamento_FuoriDalPeriodoDiRiscaldamentoEffettivo()
+        mCalcolo.DatiC = New cDatiCalc
+        ' zone E by law 15 October - 15 April; the project heats 1 November - 15 April, cools 1 May - 31 October
+        mCalcolo.mHeatingP.ds.gOn = 1 : mCalcolo.mHeatingP.ds.mOn = 11 : mCalcolo.mHeatingP.ds.gOff = 15 : mCalcolo.mHeatingP.ds.mOff = 4
+        mCalcolo.mCoolingP.ds.gOn = 1 : mCalcolo.mCoolingP.ds.mOn = 5 : mCalcolo.mCoolingP.ds.gOff = 31 : mCalcolo.mCoolingP.ds.mOff = 10
+        Assert.True(mCalcolo.cLimitiFunzionamento(Nothing, "E"))
+        ' heating runs where both periods allow: 1 November - 15 April, so cooling keeps 31 October
+        Assert.Equal({1, 11, 15, 4}, {mCalcolo.dsinv.gOn, mCalcolo.dsinv.mOn, mCalcolo.dsinv.gOff, mCalcolo.dsinv.mOff})
+        Assert.Equal({1, 5, 31, 10}, {mCalcolo.mCoolingP.ds.gOn, mCalcolo.mCoolingP.ds.mOn, mCalcolo.mCoolingP.ds.gOff, mCalcolo.mCoolingP.ds.mOff})
+    End Sub
+
+    <Fact>
     Public Sub Generazione_EnergiaInIngressoDalRendimentoEConversioneInEnergiaPrimaria()
         mCalcolo.DatiC = New cDatiCalc
         StagioneE()
@@ -109,6 +121,25 @@ Public Class CalcoloTests
     End Sub
 
     <Fact>
+    Public Sub Generazione_AcsConPotenzaNominale_ErogatoLimitatoDalleOreDelMese()
+        mCalcolo.DatiC = New cDatiCalc
+        StagioneE()
+        Dim gen = Nodo("<Generazione><Sottosistema guid=""g1""><Tipo><Codice>8</Codice></Tipo><Utilizzo><Codice>1</Codice></Utilizzo>" &
+            "<Rendimento_Stagionale>90</Rendimento_Stagionale><Potenza_Termica_Nominale>1</Potenza_Termica_Nominale><Circuito_Generazione></Circuito_Generazione>" &
+            "</Sottosistema></Generazione>")
+        Dim QH(11), QW(11), auxH(11), auxW(11) As Double
+        QW(0) = 900000
+
+        Assert.True(mGeneratori.calcoloGruppoTermico(QH, QW, gen, auxH, auxW, "Impianto", Nothing, ""))
+
+        ' 1 kW for at most 31·24 = 744 h: 744000 Wh delivered, Qgn,in = 744000/0.9 = 826667 Wh;
+        ' the other 156000 Wh are left to the next generators
+        Dim g = mCalcolo.DatiC.IACS.gt.Gen("g1")
+        Assert.Equal({744000.0, 826667.0}, {g.Q1gnout(0), g.Qgnin(0)})
+        Assert.Equal(156000.0, QW(0))
+    End Sub
+
+    <Fact>
     Public Sub RequisitiMinimi_HtSuperficieDisperdenteEAreaSolareEstiva()
         mFunctionXml.xmlTabelle_DM_RequisitiMinimi.LoadXmlFile(TabelleDir() & "DM_Requisiti_minimi.xml")
         Dim progetto = mFunctionXml.xmlProgetto
@@ -126,6 +157,110 @@ Public Class CalcoloTests
         Finally
             mFunctionXml.xmlProgetto = progetto
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AmbienteNonClimatizzato_BtrAnaliticoDaiDivisoriVersoLEsternoEDallaVentilazione()
+        Dim edificio = Nodo("<Edificio><Zone><Zona><Ambienti><Ambiente><Elementi><Non_Climatizzato><Elemento>" &
+            "<Ambiente_confinante><Descrizione>Non climatizzato</Descrizione></Ambiente_confinante><Livello>0</Livello>" &
+            "<Valore><Riscaldamento>10</Riscaldamento><Raffrescamento>10</Raffrescamento></Valore><Trasmittanza_Termica>0.5</Trasmittanza_Termica><Invernale/><Estivo/>" &
+            "<Fattore_Di_Correzione_Btrx><Origine_Dei_Dati><Descrizione>Analitico</Descrizione></Origine_Dei_Dati><Elementi_Divisori_Tra_Ambiente_Non_Climatizzato_Ed_Esterno>" &
+            "<Elemento><Superficie>20</Superficie><Trasmittanza_Termica>1</Trasmittanza_Termica></Elemento></Elementi_Divisori_Tra_Ambiente_Non_Climatizzato_Ed_Esterno>" &
+            "<Tasso_Ricambio_Aria>0.5</Tasso_Ricambio_Aria><Volume>60</Volume></Fattore_Di_Correzione_Btrx></Elemento>" &
+            "</Non_Climatizzato></Elementi></Ambiente></Ambienti></Zona></Zone></Edificio>")
+
+        Assert.True(CBool(Privata("mDML90", "CalcoloNR", edificio)))
+
+        ' UNI/TS 11300-1 (UNI EN ISO 13789): Hiu = 10·0.5 = 5 W/K; Hue = Htr,ue + Hve,ue of the unheated space
+        ' = 20·1 + 1200·0.5·60/3600 = 30 W/K; btr = Hue/(Hiu + Hue) = 0.8571; Hu = btr·Hiu = 4.2855 W/K
+        Dim el = edificio.FindChild("Zone|Zona|Ambienti|Ambiente|Elementi|Non_Climatizzato|Elemento")
+        Assert.Equal(4.2855, mGlobalFunctions.LoadNum(el.FindChild("Invernale|Hu").Content), 3)
+    End Sub
+
+    <Fact>
+    Public Sub EdificioRiferimento_RinnovabileDelRaffrescamentoDallaSolaGenerazioneDiRiferimento()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        ' July: the zone's cooling Qgnout is 1000 Wh, and its own limit gave Qtotren 188 Wh
+        z.EPcalc.fRaffrescamento.Qgnout(6) = 1000 : z.EPcalc.fRaffrescamento.Qtotren(6) = 188
+        Dim servizi = "<Riscaldamento><Presente>False</Presente><Superficie_Utile>100</Superficie_Utile></Riscaldamento><Raffrescamento><Presente>True</Presente></Raffrescamento>"
+        For Each s In {"Acqua_Calda_Sanitaria", "Ventilazione", "Illuminazione", "Trasporto"}
+            servizi &= "<" & s & "><Presente>False</Presente></" & s & ">"
+        Next
+
+        Privata("mDML90", "CalcoloEpglLimDM90Impianto", Nodo("<Edificio/>"), Nodo("<Edificio><Dati_Generali><Servizi_Inclusi>" & servizi & "</Servizi_Inclusi></Dati_Generali></Edificio>"))
+
+        ' reference generation with EER 2.5: Qgnin = 1000 + round(1000·(1 - 2.5)/2.5) = 400 Wh; renewable share 0.47:
+        ' Qren = 188 Wh, once; EPren = 188/1000/100 m² = 0.0019 kWh/m²
+        Dim raff = mCalcolo.DatiC.IEPcalc.fRaffrescamento
+        Assert.Equal({188.0, 0.0019}, {raff.Qren, raff.Epren})
+    End Sub
+
+    <Fact>
+    Public Sub Illuminazione_LocaleDeiServiziSenzaDatiSaltatoGliAltriSommati()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim illum = "<Illuminazione><Potenza_Installata>200</Potenza_Installata><Fattore_Illuminamento_Costante_FC><FC>1</FC></Fattore_Illuminamento_Costante_FC>" &
+            "<Tempi_Operativita><Tempi_Operativita_Diurna>2000</Tempi_Operativita_Diurna><Tempi_Operativita_Notturna>0</Tempi_Operativita_Notturna></Tempi_Operativita>" &
+            "<Fattore_Dipendenza_Occupazione_FO><FO>1</FO></Fattore_Dipendenza_Occupazione_FO>" &
+            "<Fattore_Utilizzo_FD><Origine_Dei_Dati><Codice>2</Codice></Origine_Dei_Dati><FD>1</FD></Fattore_Utilizzo_FD></Illuminazione>"
+        ' building 1000 holds the service rooms; the first has no lighting data, the second no area (so no parasitic energy)
+        Dim edifici = Nodo("<Edifici><Edificio guid=""1""><Zone/></Edificio><Edificio guid=""1000""><Zone><Zona><Ambienti>" &
+            "<Ambiente><Illuminazione/></Ambiente><Ambiente><Dati_Generali><Area>0</Area></Dati_Generali>" & illum & "</Ambiente>" &
+            "</Ambienti></Zona></Zone></Edificio></Edifici>")
+
+        Assert.True(mIlluminazione.mainCalcoloFabbisognoIlluminazione(edifici.GetChild(0)))
+
+        ' UNI EN 15193: W = Pn·Fc·(tD·Fo·FD + tN·Fo) = 200·2000 = 400000 Wh a year; January 31/365 of it
+        Assert.Equal(33973.0, mCalcolo.DatiC.IIll.Qill(0))
+    End Sub
+
+    <Fact>
+    Public Sub Ventilazione_NotturnaMeccanicaInRaffrescamento()
+        Dim zona = Nodo("<Zona><Ventilazione><Tipo_Ventilazione><Codice>2</Codice></Tipo_Ventilazione>" &
+            "<Origine_Tasso_Ricambio><Codice>2</Codice></Origine_Tasso_Ricambio><Tasso_Ricambio_Aria>0.5</Tasso_Ricambio_Aria>" &
+            "<Ventilazione_Meccanica><Ventilazione_Notturna><Stato>True</Stato><Tasso_Ricambio_Aria>2</Tasso_Ricambio_Aria></Ventilazione_Notturna>" &
+            "</Ventilazione_Meccanica></Ventilazione></Zona>")
+        Dim ambiente = Nodo("<Ambiente><Dati_Generali><Volume>300</Volume></Dati_Generali></Ambiente>")
+        Dim HveH, HveC, vmcH, vmcC, natH, natC, supH, supC As Double
+        Assert.True(mVentilazione.wVentilazione(zona, ambiente, HveH, HveC, vmcH, vmcC, natH, natC, supH, supC, 24))
+        ' UNI/TS 11300-1: Hve = ρa·ca·qve = 1200 J/(m³K)·(0.5·300 m³/h)/3600 = 50 W/K; in summer 2/3 of the hours at
+        ' that flow and 1/3 with the night flow 2·300 m³/h raised by 1.5: 1200·(150·0.67 + 1.5·600·0.33)/3600 = 132.5 W/K
+        Assert.Equal({50.0, 132.5}, {HveH, HveC})
+    End Sub
+
+    <Fact>
+    Public Sub Trasporto_ScalaMobileDiTerzaCategoria_PotenzaAVuotoPerAltezza()
+        ' escalator at 0.5 m/s, third category: no-load power 3.3 / 4.4 / 5.4 at heights 30 / 45 / 60, linear in between
+        Assert.Equal(4.9, mTrasporto.CalcoloWcsc(52.5F, 3), 4)
+    End Sub
+
+    <Fact>
+    Public Sub EnergiaPrimaria_TotaliPerCombustibileConVettoreAltro()
+        ' the "*99*" carrier (one not found in the table) stays an entry of its own, in every service
+        Dim c = Function(id As String, q As Double) New consumo With {.combustibileId192 = id, .CombustibileUM = "kWh", .CombustibileConsumo = q, .ApeConvenzionale = q}
+        Dim ep As New EnergiaPrimaria
+        ep.ConsumoH.Add("h", c("1", 100)) : ep.ConsumoW.Add("w", c("1", 40)) : ep.ConsumoC.Add("c", c("*99*", 30))
+        Dim tot = mEnergiaPrimaria.TotaliCombustibile(0, 0, ep).Values
+        Assert.Equal({"*99*:30", "1:140"}, tot.Select(Function(x) x.combustibileId192 & ":" & x.CombustibileConsumo).OrderBy(Function(x) x))
+        Dim h As New EPGlobale, w As New EPGlobale, cc As New EPGlobale
+        h.Consumo.Add("h", c("1", 100)) : cc.Consumo.Add("c", c("*99*", 30))
+        Assert.Equal(2, mEnergiaPrimaria.TotaliCombustibileEpgl(0, 0, h, cc, w).Count)
+    End Sub
+
+    <Fact>
+    Public Sub EnergiaElettrica_CogenerazioneDiZonaDaFebbraio()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim z As New Fzone With {.Guid = "z1"}
+        mCalcolo.DatiC.ZoneT.Add("z1", z)
+        For m = 0 To 11
+            z.Fill.Qill(m) = 1000
+            If m > 0 Then z.Enel.Qelcg(m) = 400
+        Next
+        Assert.True(mEnergiaPrimaria.cFabbisognoEnergiaElettrica(Nothing, False, False))
+        ' no output in January, 400 Wh a month from February: the lighting need takes it, 600 Wh are left to the grid
+        Assert.Equal({0.0, 400.0}, {z.Enel.CG.acQLElAux(0), z.Enel.CG.acQLElAux(1)})
+        Assert.Equal(600.0, z.Enel.QLElAux(1))
     End Sub
 
     Private Shared Function Verifiche(intervento As Integer, sv As Double, ht As Double, destinazione As Integer) As Chilkat.Xml
