@@ -3,6 +3,16 @@ Option Compare Text
 Partial Module mEnergiaPrimaria
 
     ''' <summary>
+    ''' Index of a carrier in the per-fuel arrays: "*99*" goes to the separate-entry index 13
+    ''' before it could be converted to an integer (Option Compare Text makes the comparison
+    ''' case-insensitive); any other id is its number.
+    ''' </summary>
+    Private Function IndiceCombustibile(id192 As String) As Integer
+        If id192 = CODICE_VETTORE_ENERGETICO_ALTRO Then Return 13
+        Return id192
+    End Function
+
+    ''' <summary>
     ''' Sums consumption and conventional primary energy per fuel over heating, hot water and
     ''' cooling, adding auxiliary electricity to fuel 0. Fuel ids 0 to 12 are merged into one entry
     ''' each, while every id-13 entry stays a separate item. Any id outside 0 to 13, or a
@@ -22,13 +32,7 @@ Partial Module mEnergiaPrimaria
         Dim AppoConsumo As Consumo
 
         For Each AppoDict In ep.ConsumoH
-            ' Option Compare Text makes this comparison case-insensitive. "*99*" is routed to the
-            ' separate-entry branch before it could be converted to an integer.
-            If AppoDict.Value.combustibileId192 = "*99*" Then
-                intId = 13
-            Else
-                intId = AppoDict.Value.combustibileId192
-            End If
+            intId = IndiceCombustibile(AppoDict.Value.combustibileId192)
             ' Example: heating 100 m3 with APEc 1000 and hot water 40 m3 with APEc 400, both on
             ' fuel 2, give one entry of 140 m3 with APEc 1400.
             dlbAPEc = AppoDict.Value.ApeConvenzionale
@@ -55,11 +59,7 @@ Partial Module mEnergiaPrimaria
         Next
         For Each AppoDict In ep.ConsumoW
             dlbAPEc = AppoDict.Value.ApeConvenzionale
-            If AppoDict.Value.combustibileId192 = "*99*" Then
-                intId = 13
-            Else
-                intId = AppoDict.Value.combustibileId192
-            End If
+            intId = IndiceCombustibile(AppoDict.Value.combustibileId192)
             If intId <> 13 Then
                 vstrCombustibili(intId) = AppoDict.Value.combustibileId192
                 vdlbCmb_Consumo(intId) = vdlbCmb_Consumo(intId) + AppoDict.Value.CombustibileConsumo
@@ -79,11 +79,7 @@ Partial Module mEnergiaPrimaria
         Next
         For Each AppoDict In ep.ConsumoC
             dlbAPEc = AppoDict.Value.ApeConvenzionale
-            If AppoDict.Value.combustibileId192 = "*99*" Then
-                intId = 13
-            Else
-                intId = AppoDict.Value.combustibileId192
-            End If
+            intId = IndiceCombustibile(AppoDict.Value.combustibileId192)
             If intId <> 13 Then
                 vstrCombustibili(intId) = AppoDict.Value.combustibileId192
                 vdlbCmb_Consumo(intId) = vdlbCmb_Consumo(intId) + AppoDict.Value.CombustibileConsumo
@@ -259,11 +255,7 @@ Partial Module mEnergiaPrimaria
         Dim AppoConsumo As Consumo
 
         For Each AppoDict In eph.Consumo
-            If AppoDict.Value.combustibileId192 = "*99*" Then
-                intId = 13
-            Else
-                intId = AppoDict.Value.combustibileId192
-            End If
+            intId = IndiceCombustibile(AppoDict.Value.combustibileId192)
             dlbAPEc = AppoDict.Value.ApeConvenzionale
 
             ' An id outside 0 to 13 fails on the array index. Id 13 entries are copied one by one
@@ -287,11 +279,7 @@ Partial Module mEnergiaPrimaria
         Next
         For Each AppoDict In epw.Consumo
             dlbAPEc = AppoDict.Value.ApeConvenzionale
-            If AppoDict.Value.combustibileId192 = "*99*" Then
-                intId = 13
-            Else
-                intId = AppoDict.Value.combustibileId192
-            End If
+            intId = IndiceCombustibile(AppoDict.Value.combustibileId192)
             If intId <> 13 Then
                 vstrCombustibili(intId) = intId
                 vdlbCmb_Consumo(intId) = vdlbCmb_Consumo(intId) + AppoDict.Value.CombustibileConsumo
@@ -311,11 +299,7 @@ Partial Module mEnergiaPrimaria
         Next
         For Each AppoDict In epc.Consumo
             dlbAPEc = AppoDict.Value.ApeConvenzionale
-            If AppoDict.Value.combustibileId192 = "*99*" Then
-                intId = 13
-            Else
-                intId = AppoDict.Value.combustibileId192
-            End If
+            intId = IndiceCombustibile(AppoDict.Value.combustibileId192)
             If intId <> 13 Then
                 vstrCombustibili(intId) = intId
                 vdlbCmb_Consumo(intId) = vdlbCmb_Consumo(intId) + AppoDict.Value.CombustibileConsumo
