@@ -142,9 +142,7 @@ Partial Module mDML90
 
                                 Xml = xmlProprieta.FindChild("Invernale|Asol")
                                 If Xml Is Nothing Then
-                                    Dim Xpar As Xml = xmlProprieta.FindChild("Invernale")
-                                    If Xpar Is Nothing Then Xpar = xmlProprieta.NewChild("Invernale", Nothing)
-                                    Xml = Xpar.NewChild("Asol", Nothing)
+                                    Xml = MakeSureXMLPathExists(xmlProprieta, "Invernale").NewChild("Asol", Nothing)
                                 Else
                                     Xml.RemoveAllAttributes()
                                 End If
@@ -167,9 +165,7 @@ Partial Module mDML90
 
                                 Xml = xmlProprieta.FindChild("Estivo|Asol")
                                 If Xml Is Nothing Then
-                                    Dim Xpar As Xml = xmlProprieta.FindChild("Estivo")
-                                    If Xpar Is Nothing Then Xpar = xmlProprieta.NewChild("Estivo", Nothing)
-                                    Xml = Xpar.NewChild("Asol", Nothing)
+                                    Xml = MakeSureXMLPathExists(xmlProprieta, "Estivo").NewChild("Asol", Nothing)
                                 Else
                                     Xml.RemoveAllAttributes()
                                 End If
