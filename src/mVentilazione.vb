@@ -722,11 +722,12 @@ Module mVentilazione
 
                     If Not xn.HasAttribute("id") Then
 
-                        If xmlDest.SearchForAttribute(xmlDest.GetSelf(), "Node", "id", xn.FindChild("Riferimento").Content) IsNot Nothing Then
+                        Dim padre As Chilkat.Xml = xmlDest.SearchForAttribute(xmlDest.GetSelf(), "Node", "id", xn.FindChild("Riferimento").Content)
+                        If padre IsNot Nothing Then
 
                             Dim nodo As Chilkat.Xml
 
-                            nodo = xmlDest.SearchForAttribute(xmlDest.GetSelf(), "Node", "id", xn.FindChild("Riferimento").Content).NewChild("Node", Nothing)
+                            nodo = padre.NewChild("Node", Nothing)
                             guidLocale = xn.FindChild("Descrizione").Content
                             nodo.AddAttribute("id", guidLocale)
                             xn.AddAttribute("id", Nothing)
@@ -765,8 +766,6 @@ Module mVentilazione
                 Loop
 
                 If xmlSrcBK.NumChildren = 0 Or xmlSrcBK.NumChildren = nSegmenti Then Exit Do
-
-                Riferimento = guidLocale
 
             Loop
 
