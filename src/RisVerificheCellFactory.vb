@@ -57,7 +57,7 @@ Public Class RisVerificheCellFactory
             ' last. With children [A, B], the result is [B, node], so this reads B.
             Dim tb As TextBlock = TryCast(g.Children(0), TextBlock)
 
-            If tb IsNot Nothing AndAlso tb.Text.Contains("<sub>") AndAlso _regex.IsMatch(tb.Text) Then
+            If tb IsNot Nothing AndAlso _regex.IsMatch(tb.Text) Then
 
 
                 ' The lazy group stops at the first closing tag. Only the first match sets the

@@ -17,7 +17,7 @@ Public Class RowSubscriptCellFactory
 
             Dim txt = TryCast(bdr.Child, TextBlock)
             If (txt IsNot Nothing) Then
-                If (txt.Text.Contains("<sub>") AndAlso _regex.IsMatch(txt.Text)) Then
+                If _regex.IsMatch(txt.Text) Then
                     Dim match = _regex.Match(txt.Text)
                     Dim start = match.Index
                     ' Only the first match is handled. The tags are dropped and their inner text
