@@ -26,6 +26,7 @@ Public Class FormattedTextBehavior
         Dim endTag As String = "</sub>"
         Dim startTag As String = "<sub>"
         Dim subScriptString As String = String.Empty
+        Dim afterString As String = String.Empty
 
         ' The text is cleared first so a null or empty value leaves the block blank.
         textBlock.Text = ""
@@ -39,6 +40,7 @@ Public Class FormattedTextBehavior
         If rawString.Contains(startTag) AndAlso rawString.Contains(endTag) Then
             Dim startIndex As Integer = rawString.IndexOf(startTag) + startTag.Length
             subScriptString = rawString.Substring(startIndex, rawString.IndexOf(endTag) - startIndex)
+            afterString = rawString.Substring(rawString.IndexOf(endTag) + endTag.Length)
         End If
 
         ' The text before the first <sub>, the subscript and the text after the first </sub> are
@@ -54,8 +56,6 @@ Public Class FormattedTextBehavior
         }
 
         textBlock.Inlines.Add(subScriptRun)
-        If rawString.Contains(startTag) AndAlso rawString.Contains(endTag) Then
-            textBlock.Inlines.Add(rawString.Substring(rawString.IndexOf(endTag) + endTag.Length))
-        End If
+        If afterString <> "" Then textBlock.Inlines.Add(afterString)
     End Sub
 End Class

@@ -639,12 +639,14 @@ Module common
         Dim strStartSub As String = "<sub>"
         Dim strEndSub As String = "</sub>"
         Dim strSub As String = String.Empty
+        Dim strDopo As String = String.Empty
         txtBlock.Text = ""
 
         If Not strSymbolText Is Nothing AndAlso strSymbolText <> "" Then
             If strSymbolText.Contains(strStartSub) AndAlso strSymbolText.Contains(strEndSub) Then
                 Dim StartIndex As Integer = strSymbolText.IndexOf(strStartSub) + strStartSub.Length
                 strSub = strSymbolText.Substring(StartIndex, strSymbolText.IndexOf(strEndSub) - StartIndex)
+                strDopo = strSymbolText.Substring(strSymbolText.IndexOf(strEndSub) + strEndSub.Length)
             End If
             Dim arrSTR() As String = strSymbolText.Split(New String() {strStartSub}, StringSplitOptions.None)
             txtBlock.Inlines.Add(arrSTR(0))
@@ -652,9 +654,7 @@ Module common
             subscriptRun.BaselineAlignment = BaselineAlignment.Subscript
             subscriptRun.FontSize = 9
             txtBlock.Inlines.Add(subscriptRun)
-            If strSymbolText.Contains(strStartSub) AndAlso strSymbolText.Contains(strEndSub) Then
-                txtBlock.Inlines.Add(strSymbolText.Substring(strSymbolText.IndexOf(strEndSub) + strEndSub.Length))
-            End If
+            If strDopo <> "" Then txtBlock.Inlines.Add(strDopo)
         End If
     End Sub
 
