@@ -597,15 +597,14 @@ Partial Public Class ucAPE
             cmbFontiUm13.SelectedIndex = -1
         End If
 
-        ' The fourteenth fuel is the free-text "other" source. It goes into three lists. Both
-        ' branches clear the lists first. The If branch enables them and adds one entry each, and
-        ' the Else branch disables them.
+        ' The fourteenth fuel is the free-text "other" source. It goes into three lists, which are
+        ' cleared first. The If branch enables them and adds one entry each, and the Else branch
+        ' disables them.
+        cmbFontiAltro.Items.Clear()
+        cmbFontiVal.Items.Clear()
+        cmbFontiUmAltro.Items.Clear()
         If XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13)) IsNot Nothing Then
             chkFonti14.IsChecked = True
-            cmbFontiAltro.Items.Clear()
-            cmbFontiVal.Items.Clear()
-            cmbFontiUmAltro.Items.Clear()
-
             cmbFontiAltro.IsEnabled = True
             cmbFontiVal.IsEnabled = True
             cmbFontiUmAltro.IsEnabled = True
@@ -614,10 +613,6 @@ Partial Public Class ucAPE
             cmbFontiUmAltro.Items.Add(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|consumoAnnuoUM"))
         Else
             chkFonti14.IsChecked = False
-            cmbFontiAltro.Items.Clear()
-            cmbFontiVal.Items.Clear()
-            cmbFontiUmAltro.Items.Clear()
-
             cmbFontiAltro.IsEnabled = False
             cmbFontiVal.IsEnabled = False
             cmbFontiUmAltro.IsEnabled = False

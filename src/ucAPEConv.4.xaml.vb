@@ -549,14 +549,13 @@ Partial Public Class ucAPEConv
             lblFonti13.Content = ""
             cmbFontiUm13.SelectedIndex = -1
         End If
+        ' The free-text source goes into the item lists of three combos rather than a selection.
+        ' The lists are cleared first, then enabled and filled, or disabled in the Else branch.
+        cmbFontiAltro.Items.Clear()
+        cmbFontiVal.Items.Clear()
+        cmbFontiUmAltro.Items.Clear()
         If Not XMLPointerToPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13)) Is Nothing Then
             chkFonti14.IsChecked = True
-            ' The free-text source goes into the item lists of three combos rather than a
-            ' selection. Here the lists are cleared and enabled before the items are added; in the
-            ' Else branch they are cleared and disabled.
-            cmbFontiAltro.Items.Clear()
-            cmbFontiVal.Items.Clear()
-            cmbFontiUmAltro.Items.Clear()
             cmbFontiAltro.IsEnabled = True
             cmbFontiVal.IsEnabled = True
             cmbFontiUmAltro.IsEnabled = True
@@ -565,9 +564,6 @@ Partial Public Class ucAPEConv
             cmbFontiUmAltro.Items.Add(XMLValueFromPath(xmlAPE, "prestazioneImpianti|" & garraycombustibili(13) & "|consumoAnnuoUM"))
         Else
             chkFonti14.IsChecked = False
-            cmbFontiAltro.Items.Clear()
-            cmbFontiVal.Items.Clear()
-            cmbFontiUmAltro.Items.Clear()
             cmbFontiAltro.IsEnabled = False
             cmbFontiVal.IsEnabled = False
             cmbFontiUmAltro.IsEnabled = False
