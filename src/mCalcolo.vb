@@ -92,7 +92,7 @@ Partial Module mCalcolo
         ' building's results.
         DatiC = Nothing
         DatiC = New cDatiCalc
-        If Not mDML90.DML90STep(pXmlProgetto, xmlzero) Then CDML90 = False Else CDML90 = True
+        CDML90 = mDML90.DML90STep(pXmlProgetto, xmlzero)
 Fine:
 
     End Function
