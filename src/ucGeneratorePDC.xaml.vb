@@ -257,12 +257,11 @@ Partial Public Class ucGeneratorePDC
             If cellSel.Column.DisplayIndex > 0 Then
                 ' ho selezionato una cella che rappresenta una colonna
                 idxColCOPRiscSel = cellSel.Column.DisplayIndex
-                ' The Integer division assignment rounds the result. For example, display index 6
-                ' becomes 7, then 7/4 = 1.75 rounds to 2, and subtracting 1 gives group 1. Indexes
-                ' 1 to 4 give group 0.
+                ' Integer division truncates the result. For example, display index 6 becomes 9,
+                ' then 9\4 = 2, and subtracting 1 gives group 1. Indexes 1 to 4 give group 0.
                 If idxColCOPRiscSel > 1 Then
-                    If idxColCOPRiscSel Mod 4 <> 0 Then idxColCOPRiscSel += 1
-                    idxColCOPRiscSel /= 4
+                    idxColCOPRiscSel += 3
+                    idxColCOPRiscSel \= 4
                 End If
                 idxColCOPRiscSel -= 1
             End If
@@ -867,12 +866,14 @@ Partial Public Class ucGeneratorePDC
             Else
                 brdCOPRisc.Visibility = Visibility.Visible
             End If
+            idxColCOPRiscSel = -1
         End If
     End Sub
 
     Private Sub btnDelRowCOPRisc_Click(sender As Object, e As RoutedEventArgs) Handles btnDelRowCOPRisc.Click
         If idxRowCOPRiscSel <> -1 Then
             listPrestazioni.RemoveAt(idxRowCOPRiscSel)
+            idxRowCOPRiscSel = -1
             grdCOPRiscaldamento.ItemsSource = listPrestazioni
             If listPrestazioni.Count = 0 Then
                 brdCOPRisc.Visibility = Visibility.Hidden
@@ -1430,6 +1431,7 @@ Partial Public Class ucGeneratorePDC
     Private Function ValidateCOP()
         Dim isOK As Boolean = True
         Dim i As Integer, tmpTemp As Integer
+        If listPrestazioni.Count > 0 Then
         For i = 0 To listPrestazioni(0).ValoriAcqua.Count - 1
             tmpTemp = listPrestazioni(0).ValoriAcqua.Item(i).TempAcqua ' il primo elemento è sempre il num massimo di colonne
             If LoadNum(tmpTemp.ToString) = 0 Or tmpTemp.ToString = "" Then
@@ -1437,6 +1439,7 @@ Partial Public Class ucGeneratorePDC
                 isOK = False
             End If
         Next
+        End If
         If listPrestazioni.Count > 1 Then
             For i = 1 To listPrestazioni.Count - 1
                 tmpTemp = LoadNum(listPrestazioni.Item(i).TempAria.ToString)
