@@ -30,7 +30,7 @@ Public Class ucGeneratoreScaldacqua
         Dim id192 As String
         Dim isIdr As Boolean = True
         id192 = ""
-        If sel <> "" Then
+        If cboVettoreEnergetico.SelectedIndex <> -1 Then
             id192 = mFunctionXml.xmlVettoriEnergeticiProgetto.SearchForContent(mFunctionXml.xmlVettoriEnergeticiProgetto, "id", sel).GetParent.FindChild("id192").Content
             isIdr = id192 <> "0"
         End If
