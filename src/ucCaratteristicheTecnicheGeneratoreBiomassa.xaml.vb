@@ -791,14 +791,14 @@ Public Class ucGeneratoreBiomassa
             txtRendimentoCombustioneGeneratore.Text = LoadNum(XMLValueFromPath(xChildRoot, "Rendimento_Combustione_Generatore")).ToString("N02")
 
             xChildRoot = xRoot.SearchForTag(Nothing, "Generatore")
-            txtFipn.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Termica_Utile")).ToString("N02")
-            txtFiPint.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_utile_Intermedia")).ToString("N02")
+            txtFipn.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Termica_Utile")).ToString("F2")
+            txtFiPint.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_utile_Intermedia")).ToString("F2")
             txtQuota.Text = LoadNum(XMLValueFromPath(xChildRoot, "Quota_Energia_Utile")).ToString("N00")
 
             xChildRoot = xRoot.SearchForTag(Nothing, "Ausiliari")
-            txtWauxPn.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Ausiliari_Potenza_Nominale")).ToString("N02")
-            txtWauxPint.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Ausiliari_Potenza_Intermedia")).ToString("N02")
-            txtWauxPo.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Ausiliari_Carico_Nullo")).ToString("N02")
+            txtWauxPn.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Ausiliari_Potenza_Nominale")).ToString("F2")
+            txtWauxPint.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Ausiliari_Potenza_Intermedia")).ToString("F2")
+            txtWauxPo.Text = LoadNum(XMLValueFromPath(xChildRoot, "Potenza_Ausiliari_Carico_Nullo")).ToString("F2")
 
             xChildRoot = xRoot.FindChild("Sottosistemi")
             txtEtaE.Text = LoadNum(XMLValueFromPath(xChildRoot, "Rendimento_Emissione")).ToString("N00")
@@ -819,12 +819,12 @@ Public Class ucGeneratoreBiomassa
 
                 ' Matches SalvaXMLBiomassa, which writes the design demand only for origin 1.
                 If cboOrigineDatiAccumulo.SelectedIndex > 0 Then
-                    txtFides.Text = LoadNum(XMLValueFromPath(xChildRoot, "Fabbisogno_Alla_Temperatura_Progetto")).ToString("N02")
+                    txtFides.Text = LoadNum(XMLValueFromPath(xChildRoot, "Fabbisogno_Alla_Temperatura_Progetto")).ToString("F2")
                 End If
 
                 ' Loaded last, so the saved volume replaces whatever the origin change just
                 ' computed.
-                txtVacc.Text = LoadNum(XMLValueFromPath(xChildRoot, "Volume")).ToString("N02")
+                txtVacc.Text = LoadNum(XMLValueFromPath(xChildRoot, "Volume")).ToString("F2")
 
             End If
 

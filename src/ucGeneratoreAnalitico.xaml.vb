@@ -224,7 +224,7 @@ Public Class ucGeneratoreAnalitico
             c.Item1.SelectedIndex = LoadNum(XMLValueFromPath(xDati, c.Item2 & "|Codice")) - 1
         Next
         For Each t In elencoNumerici()
-            t.Item1.Text = LoadNum(xNode.GetChildContent(t.Item2)).ToString("N02")
+            t.Item1.Text = LoadNum(xNode.GetChildContent(t.Item2)).ToString("F2")
         Next
         txtNumeroModuli.Text = LoadNum(xNode.GetChildContent("Numero_Moduli")).ToString("N00")
         chkCondensazione.IsChecked = LoadNum(xNode.GetChildContent("Funzionamento_In_Condensazione")) <> 0

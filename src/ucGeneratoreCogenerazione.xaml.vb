@@ -93,18 +93,18 @@ Public Class ucGeneratoreCogenerazione
         cboVettoreEnergetico.SelectedItem = XMLValueFromPath(xmlGenera, "Vettore_Energetico|Tipo_Combustibile|Descrizione")
         cboMetodoCalcolo.SelectedIndex = LoadNum(XMLValueFromPath(xmlGenera, "Metodo_Di_Calcolo|Codice")) - 1
         cboTipologiaMotore.SelectedIndex = LoadNum(XMLValueFromPath(xmlGenera, "Tipologia_Motore_Primo|Codice")) - 1
-        txtPotenzaTermica.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Termica_Nominale")).ToString("N02")
-        txtPotenzaElettrica.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Elettrica_Nominale")).ToString("N02")
+        txtPotenzaTermica.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Termica_Nominale")).ToString("F2")
+        txtPotenzaElettrica.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Elettrica_Nominale")).ToString("F2")
         txtRendTermico.Text = LoadNum(XMLValueFromPath(xmlGenera, "Rendimento_Termico_Nominale")).ToString("N03")
         txtRendElettrico.Text = LoadNum(XMLValueFromPath(xmlGenera, "Rendimento_Elettrico_Nominale")).ToString("N03")
         txtMinimoTecnico.Text = LoadNum(XMLValueFromPath(xmlGenera, "Minimo_Tecnico")).ToString("N02")
-        txtPotenzaAusiliari.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Ausiliari_Indipendenti")).ToString("N02")
+        txtPotenzaAusiliari.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Ausiliari_Indipendenti")).ToString("F2")
         txtNumeroModuli.Text = LoadNum(XMLValueFromPath(xmlGenera, "Numero_Moduli")).ToString("N00")
         txtTempIngresso.Text = LoadNum(XMLValueFromPath(xmlGenera, "Temperatura_Acqua_Ingresso")).ToString("N02")
         txtTempUscita.Text = LoadNum(XMLValueFromPath(xmlGenera, "Temperatura_Acqua_Uscita")).ToString("N02")
         Dim sAccumulo As String = XMLValueFromPath(xmlGenera, "Accumulo")
         chkAccumulo.IsChecked = (sAccumulo <> "" And sAccumulo <> "(assente)")
-        txtVolumeAccumulo.Text = LoadNum(XMLValueFromPath(xmlGenera, "Volume_Accumulo")).ToString("N02")
+        txtVolumeAccumulo.Text = LoadNum(XMLValueFromPath(xmlGenera, "Volume_Accumulo")).ToString("F2")
         cboCircuitoGenerazione.SelectedValue = XMLValueFromPath(xmlGenera, "Circuito_Generazione")
         Dim xP As Chilkat.Xml = xmlGenera.FindChild("Profilo_Di_Carico_Mensile")
         If xP IsNot Nothing Then

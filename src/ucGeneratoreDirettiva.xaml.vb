@@ -239,7 +239,7 @@ Public Class ucGeneratoreDirettiva
         Else
             ris = LoadNum(txtPotenzaTermicaUtile.Text) * 1000 * (a / 100) * (LoadNum(txtPotenzaTermicaUtile.Text) ^ b)
         End If
-        txtPerditeCaricoNullo.Text = ris.ToString("N02")
+        txtPerditeCaricoNullo.Text = ris.ToString("F2")
     End Sub
 
     ''' <summary>
@@ -478,15 +478,15 @@ Public Class ucGeneratoreDirettiva
 
             End Select
 
-            txtPotenzaTermicaUtile.Text = LoadNum(xNode.GetChildContent("Potenza_Termica_Utile")).ToString("N02")
+            txtPotenzaTermicaUtile.Text = LoadNum(xNode.GetChildContent("Potenza_Termica_Utile")).ToString("F2")
             txtRendPotenzaNominale.Text = LoadNum(xNode.GetChildContent("Rendimento_Pn")).ToString("N02")
-            txtPotenzaUtileIntermedia.Text = LoadNum(xNode.GetChildContent("Potenza_utile_Intermedia")).ToString("N02")
+            txtPotenzaUtileIntermedia.Text = LoadNum(xNode.GetChildContent("Potenza_utile_Intermedia")).ToString("F2")
             txtRendPotenzaIntermedia.Text = LoadNum(xNode.GetChildContent("Rendimento_Potenza_Intermedia")).ToString("N02")
             txtFrazionePerditeCaricoNullo.Text = LoadNum(xNode.GetChildContent("Frazione_Perdite_Carico_Nullo")).ToString("N02")
-            txtPerditeCaricoNullo.Text = LoadNum(xNode.GetChildContent("Perdite_Carico_Nullo")).ToString("N02")
-            txtPotAuxPn.Text = LoadNum(xNode.GetChildContent("Potenza_Ausiliari_Potenza_Nominale")).ToString("N02")
-            txtPotAuxPint.Text = LoadNum(xNode.GetChildContent("Potenza_Ausiliari_Potenza_Intermedia")).ToString("N02")
-            txtPotAuxPo.Text = LoadNum(xNode.GetChildContent("Potenza_Ausiliari_Carico_Nullo")).ToString("N02")
+            txtPerditeCaricoNullo.Text = LoadNum(xNode.GetChildContent("Perdite_Carico_Nullo")).ToString("F2")
+            txtPotAuxPn.Text = LoadNum(xNode.GetChildContent("Potenza_Ausiliari_Potenza_Nominale")).ToString("F2")
+            txtPotAuxPint.Text = LoadNum(xNode.GetChildContent("Potenza_Ausiliari_Potenza_Intermedia")).ToString("F2")
+            txtPotAuxPo.Text = LoadNum(xNode.GetChildContent("Potenza_Ausiliari_Carico_Nullo")).ToString("F2")
 
             cboCircuitoGenerazione.SelectedValue = XMLValueFromPath(xNode, "Circuito_Generazione")
             xC = Nothing

@@ -73,7 +73,7 @@ Public Class ucGeneratoreElettrico
         txtDescrizione.Text = oldDesc
         cboUtilizzo.SelectedIndex = LoadNum(XMLValueFromPath(xmlGenera, "Utilizzo|Codice")) - 1
         cboVettoreEnergetico.SelectedItem = XMLValueFromPath(xmlGenera, "Vettore_Energetico|Tipo_Combustibile|Descrizione")
-        txtPotenzaTermicaNominale.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Termica_Nominale")).ToString("N02")
+        txtPotenzaTermicaNominale.Text = LoadNum(XMLValueFromPath(xmlGenera, "Potenza_Termica_Nominale")).ToString("F2")
         txtFattorePerdita.Text = LoadNum(XMLValueFromPath(xmlGenera, "Fattore_Di_Perdita")).ToString("N02")
         txtTempMedia.Text = LoadNum(XMLValueFromPath(xmlGenera, "Temp_Media")).ToString("N02")
         txtDeltaT.Text = LoadNum(XMLValueFromPath(xmlGenera, "Delta_T_Generatore_Ambiente")).ToString("N02")

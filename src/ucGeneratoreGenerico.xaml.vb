@@ -122,7 +122,7 @@ Public Class ucGeneratoreGenerico
                 cboVettoreEnergetico.SelectedItem = .XMLValueFromPath("Tipo_Combustibile|Descrizione")
             End With
             ' Potenza termica 
-            txtPotenzaTermicaNominale.Text = LoadNum(.XMLValueFromPath("Potenza_Termica_Nominale")).ToString("N02")
+            txtPotenzaTermicaNominale.Text = LoadNum(.XMLValueFromPath("Potenza_Termica_Nominale")).ToString("F2")
             txtRendStagionale.Text = LoadNum(.XMLValueFromPath("Rendimento_Stagionale")).ToString("N02")
 
             cboCircuitoGenerazione.SelectedValue = .XMLValueFromPath("Circuito_Generazione")

@@ -576,12 +576,12 @@ Partial Public Class ucGeneratorePDC
 
                     Select Case i
                         Case 3
-                            ' Commas become points before LoadNum. The N03/N04 output then follows
-                            ' the current culture.
-                            txtPotDCA.Text = LoadNum(Replace(xnTmp2.GetChild(1).Content, ",", ".")).ToString("N03")
-                            txtPotDCB.Text = LoadNum(Replace(xnTmp2.GetChild(2).Content, ",", ".")).ToString("N04")
-                            txtPotDCC.Text = LoadNum(Replace(xnTmp2.GetChild(3).Content, ",", ".")).ToString("N04")
-                            txtPotDCD.Text = LoadNum(Replace(xnTmp2.GetChild(4).Content, ",", ".")).ToString("N03")
+                            ' Commas become points before LoadNum. The F3/F4 and N03/N04 output then
+                            ' follows the current culture.
+                            txtPotDCA.Text = LoadNum(Replace(xnTmp2.GetChild(1).Content, ",", ".")).ToString("F3")
+                            txtPotDCB.Text = LoadNum(Replace(xnTmp2.GetChild(2).Content, ",", ".")).ToString("F4")
+                            txtPotDCC.Text = LoadNum(Replace(xnTmp2.GetChild(3).Content, ",", ".")).ToString("F4")
+                            txtPotDCD.Text = LoadNum(Replace(xnTmp2.GetChild(4).Content, ",", ".")).ToString("F3")
                         Case 4
                             txtCOPPienoB.Text = LoadNum(Replace(xnTmp2.GetChild(2).Content, ",", ".")).ToString("N04")
                             txtCOPPienoC.Text = LoadNum(Replace(xnTmp2.GetChild(3).Content, ",", ".")).ToString("N04")
@@ -1281,13 +1281,13 @@ Partial Public Class ucGeneratorePDC
                                 Dim xnElm As Xml = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "A")
 
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCA.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCA.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                 End If
 
                                 xnElm = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "B")
 
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCB.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCB.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                     txtCOPPienoB.Text = LoadNum(XMLValueFromPath(xnElm, "COP_CR")).ToString("N04")
                                     txtCOPParzialeB.Text = LoadNum(XMLValueFromPath(xnElm, "COP_DC")).ToString("N04")
                                     txtCRB.Text = LoadNum(XMLValueFromPath(xnElm, "CR")).ToString("N03")
@@ -1295,7 +1295,7 @@ Partial Public Class ucGeneratorePDC
                                 End If
                                 xnElm = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "C")
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCC.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCC.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                     txtCOPPienoC.Text = LoadNum(XMLValueFromPath(xnElm, "COP_CR")).ToString("N04")
                                     txtCOPParzialeC.Text = LoadNum(XMLValueFromPath(xnElm, "COP_DC")).ToString("N04")
                                     txtCRC.Text = LoadNum(XMLValueFromPath(xnElm, "CR")).ToString("N03")
@@ -1303,7 +1303,7 @@ Partial Public Class ucGeneratorePDC
                                 End If
                                 xnElm = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "D")
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCD.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCD.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                     txtCOPPienoD.Text = LoadNum(XMLValueFromPath(xnElm, "COP_CR")).ToString("N04")
                                     txtCOPParzialeD.Text = LoadNum(XMLValueFromPath(xnElm, "COP_DC")).ToString("N04")
                                     txtCRD.Text = LoadNum(XMLValueFromPath(xnElm, "CR")).ToString("N03")
@@ -1319,7 +1319,7 @@ Partial Public Class ucGeneratorePDC
                     cboCircuitoGenerazione.SelectedValue = XMLValueFromPath(xnTmp, "Circuito_Generazione")
                 End If
 
-                txtPotenzaRiscaldamento.Text = LoadNum(XMLValueFromPath(xnTmp, "Potenza_Termica_Utile")).ToString("N02")
+                txtPotenzaRiscaldamento.Text = LoadNum(XMLValueFromPath(xnTmp, "Potenza_Termica_Utile")).ToString("F2")
                 ' Index > 1 is the threshold for the monthly cold-source temperatures. The same
                 ' threshold is used in cboSorgenteFredda_Cambio, ValidateForm and SalvaXMLPDC, so
                 ' all four must change together.

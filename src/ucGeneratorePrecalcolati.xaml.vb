@@ -510,13 +510,13 @@ Public Class ucGeneratorePrecalcolati
             txtTipologiaGeneratore.Text = XMLValueFromPath(xCS, "Tipo_Generatore_Per_Funzionamento")
             txtTipoBruciatore.Text = XMLValueFromPath(xCS, "Tipo_Bruciatore")
             txtFluidoTermovettore.Text = XMLValueFromPath(xCS, "Fluido_Termovettore")
-            ' N02 formats with the current culture's group and decimal separators, e.g. 1234.5
-            ' shows as "1.234,50" under Italian settings.
-            txtPotenzaNominale.Text = LoadNum(XMLValueFromPath(xCS, "Potenza_Termica_Utile")).ToString("N02")
+            ' The powers use F2, with the current culture's decimal separator and no group
+            ' separators, e.g. 1234.5 shows as "1234,50" under Italian settings.
+            txtPotenzaNominale.Text = LoadNum(XMLValueFromPath(xCS, "Potenza_Termica_Utile")).ToString("F2")
             txtRendimento100.Text = LoadNum(XMLValueFromPath(xCS, "Rendimento_Termico_100_Pn")).ToString("N02")
             txtRendimento30.Text = LoadNum(XMLValueFromPath(xCS, "Rendimento_Termico_30_Pn")).ToString("N02")
             txtRendimentoCombustioneGeneratore.Text = LoadNum(XMLValueFromPath(xCS, "Rendimento_Combustione_Generatore")).ToString("N02")
-            txtPotAuxPn.Text = LoadNum(XMLValueFromPath(xCS, "Potenza_Ausiliari_Potenza_Nominale")).ToString("N02")
+            txtPotAuxPn.Text = LoadNum(XMLValueFromPath(xCS, "Potenza_Ausiliari_Potenza_Nominale")).ToString("F2")
             ckPompaPrimaria.IsChecked = LoadBool(XMLValueFromPath(xCS, "Presenza_Pompa_Primaria"))
         End If
         xCS = xG.GetChildWithTag("Fattori_Di_Correzione")

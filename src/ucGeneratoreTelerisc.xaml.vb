@@ -199,9 +199,9 @@ Public Class ucGeneratoreTelerisc
             '   kss
             ' ------------------------------------------------------------------------------------
             If cboOrigineDati.SelectedIndex = 0 Then
-                ' "N02" formats with two decimals in the current culture, e.g. 1234.5 becomes
-                ' "1,234.50" in en-US and "1.234,50" in it-IT.
-                txtKss.Text = LoadNum(mFunctionXml.XMLValueFromPath(xTemp, "Kss")).ToString("N02")
+                ' "F2" formats with two decimals and no group separators in the current culture,
+                ' e.g. 1234.5 becomes "1234.50" in en-US and "1234,50" in it-IT.
+                txtKss.Text = LoadNum(mFunctionXml.XMLValueFromPath(xTemp, "Kss")).ToString("F2")
             End If
 
             '-----------------------------------------------------------------------------------
@@ -212,12 +212,12 @@ Public Class ucGeneratoreTelerisc
             '-----------------------------------------------------------------------------------
             '   temperatura media fluido
             ' ------------------------------------------------------------------------------------
-            txtTempMediaFluido.Text = LoadNum(mFunctionXml.XMLValueFromPath(xTemp, "Temperatura_Media_Fluido")).ToString("N02")
+            txtTempMediaFluido.Text = LoadNum(mFunctionXml.XMLValueFromPath(xTemp, "Temperatura_Media_Fluido")).ToString("F2")
 
             '-----------------------------------------------------------------------------------
             '   potenza  nominale
             ' ------------------------------------------------------------------------------------
-            txtPotenzaNominale.Text = LoadNum(mFunctionXml.XMLValueFromPath(xTemp, "Potenza_Nominale")).ToString("N02")
+            txtPotenzaNominale.Text = LoadNum(mFunctionXml.XMLValueFromPath(xTemp, "Potenza_Nominale")).ToString("F2")
 
             xTemp = Nothing
             xNodeG = Nothing
