@@ -214,9 +214,11 @@ Public Class ucIlluminazione
         common.setButtonLock(imgLockAuto, True)
         txtEnAuto.IsEnabled = False
         txtEnAuto.Text = "5"
+        txtEnAuto.Tag = 5
         common.setButtonLock(imgLockEmerg, True)
         txtEnEmergenza.IsEnabled = False
         txtEnEmergenza.Text = "1"
+        txtEnEmergenza.Tag = 1
     End Sub
     ''' <summary>
     ''' Item order is stored as index + 1 and must not change. Setting SelectedIndex here raises the
@@ -375,8 +377,10 @@ Public Class ucIlluminazione
         'descr perso
         If LoadNum(XMLValueFromPath(elementoXML, "Fattore_Dipendenza_Occupazione_FO|Fattore_Assenza|Origine_Dei_Dati|Codice")) - 1 = 0 Then
             common.setButtonLock(imgLockFA, True)
+            txtFA.IsEnabled = False
         Else
             common.setButtonLock(imgLockFA, False)
+            txtFA.IsEnabled = True
         End If
         ' Selecting the locale type above ran CalcoloFA and, with the lock still on from
         ' inizializza, wrote the computed value. The stored FA replaces it here.
@@ -385,17 +389,21 @@ Public Class ucIlluminazione
 
         If LoadNum(XMLValueFromPath(elementoXML, "Energia_Parassita|Illuminazione_Emergenza|Origine_Dei_Dati|Codice")) - 1 = 0 Then
             common.setButtonLock(imgLockEmerg, True)
+            txtEnEmergenza.IsEnabled = False
             txtEnEmergenza.Text = txtEnEmergenza.Tag
         Else
             common.setButtonLock(imgLockEmerg, False)
+            txtEnEmergenza.IsEnabled = True
         End If
         txtEnEmergenza.Text = LoadNum(XMLValueFromPath(elementoXML, "Energia_Parassita|Illuminazione_Emergenza|Valore"))
 
         If LoadNum(XMLValueFromPath(elementoXML, "Energia_Parassita|Illuminazione_Automatica|Origine_Dei_Dati|Codice")) - 1 = 0 Then
             common.setButtonLock(imgLockAuto, True)
+            txtEnAuto.IsEnabled = False
             txtEnAuto.Text = txtEnAuto.Tag
         Else
             common.setButtonLock(imgLockAuto, False)
+            txtEnAuto.IsEnabled = True
         End If
         txtEnAuto.Text = LoadNum(XMLValueFromPath(elementoXML, "Energia_Parassita|Illuminazione_Automatica|Valore"))
 
@@ -1063,7 +1071,7 @@ Public Class ucIlluminazione
                     cboAccensioneSpegnimento.BorderThickness = New Thickness(4)
                     errore = True
                 End If
-                If getButtonLock(imgLockFA) = False Then
+                If getButtonLock(imgLockFoC) = False Then
                     wVal = LoadNum(txtFOC.Text)
                     If wVal <= 0 Or wVal > 1 Then
                         ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il fattore FoC!")
