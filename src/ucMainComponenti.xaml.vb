@@ -291,6 +291,8 @@ Public Class ucMainComponenti
         If MessageBox.Show("Questa operazione elimina tutti i componenti del progetto. Non sarà possibile il recupero dei dati. Continuare?", "IXDEZA", MessageBoxButton.YesNo, MessageBoxImage.Information) = MessageBoxResult.Yes Then
             ' The whole project tree is replaced by an empty "Strutture" root. The group nodes are
             ' created again on the next add.
+            grdMainComponenti.Children.Clear()
+            uc1 = Nothing
             xmlStrutturePRJ = New Chilkat.Xml()
             xmlStrutturePRJ.Tag = "Strutture"
             caricaComponenti()
@@ -413,8 +415,8 @@ Public Class ucMainComponenti
                 xn = Nothing
             End If
             wndStru.Close()
+            gChanged = True
         End If
-        gChanged = True
     End Sub
     Private Sub btnAggiungiSpeciale_Click(sender As Object, e As RoutedEventArgs) Handles btnAggiungiSpeciale.Click
         Dim xnd As Chilkat.Xml = XMLPointerToPath(xmlStrutturePRJ, "Pavimenti")
@@ -667,7 +669,7 @@ Public Class ucMainComponenti
         xno.AddAttribute("id", id)
         xno.AddAttribute("guid", getGUID)
         xno.AddAttribute("Tipo_Di_Componente", "Ponte_Termico")
-        xno.NewChild("Descrizione", descr)
+        xno.UpdateChildContent("Descrizione", descr)
 
         ' AggiungiDettaglio reads id, guid and type back from xno, so the attributes above must be
         ' written first.
@@ -690,7 +692,7 @@ Public Class ucMainComponenti
         xno.AddAttribute("id", id)
         xno.AddAttribute("guid", getGUID)
         xno.AddAttribute("Tipo_Di_Componente", "Pavimento")
-        xno.NewChild("Descrizione", descr)
+        xno.UpdateChildContent("Descrizione", descr)
 
         Dim Dettaglio As New DettaglioComponente(descr)
         AggiungiDettaglio(xno, Dettaglio, "Layers", "#FF00AE0F")
@@ -712,7 +714,7 @@ Public Class ucMainComponenti
         xno.AddAttribute("id", id)
         xno.AddAttribute("guid", getGUID)
         xno.AddAttribute("Tipo_Di_Componente", "Trasparente")
-        xno.NewChild("Descrizione", descr)
+        xno.UpdateChildContent("Descrizione", descr)
 
         Dim Dettaglio As New DettaglioComponente(descr)
         AggiungiDettaglio(xno, Dettaglio, "Collage", "#FF83A7DC")
