@@ -405,7 +405,7 @@ Partial Public Class ucMainDatiClimatici
                             ncity = mFunctionXml.XMLPointerToPath(nodeCurrent, "village")
                             If ncity Is Nothing Then
                                 ncity = mFunctionXml.XMLPointerToPath(nodeCurrent, "county")
-                                TxtComune.Text = ncity.Content
+                                If ncity IsNot Nothing Then TxtComune.Text = ncity.Content
                             Else
                                 TxtComune.Text = ncity.Content
                             End If
@@ -1072,7 +1072,7 @@ Partial Public Class ucMainDatiClimatici
                 Catch ex As HttpRequestException
                     ResetPage()
                 End Try
-            Catch ex As HttpRequestException
+            Catch ex As Exception
                 ResetPage()
             End Try
         End Using
