@@ -1366,7 +1366,7 @@ Public Class ucMainFabbricato
                 xmlAmb = xmlAmbs.FirstChild
                 Do Until xmlAmb Is Nothing 'aggiorna i guid degli ambienti dentro la zona
                     xmlAmb.UpdateAttribute("guid", common.getGUID)
-                    Dim ArrAmbienti = {"Esterno", "Non_Climatizzato", "Climatizzato", "Pavimenti", "Serra_Solare"}
+                    Dim ArrAmbienti = {"Esterno", "Non_Climatizzato", "Climatizzato", "Terreno", "Serra_Solare"}
                     Dim xMuri As Xml
                     For i As Integer = 0 To 4
                         xMuri = mFunctionXml.XMLPointerToPath(xmlAmb, "Elementi|" & ArrAmbienti(i) & "|Elemento")
