@@ -115,6 +115,12 @@ Partial Public Class ucMainImpianto
                     caricaUcFiglio(figlioSel)
                     RaiseEvent gestTabsZona(Me, e)
                     RaiseEvent fotovoltaicoNo(Me, e)
+                    ' Zones raise fotovoltaicoNo, so a photovoltaic editor is cleared here.
+                    If figlioSel = "FOTOR" Then
+                        gridScheda.Children.Clear()
+                        RaiseEvent titolizza("Impianto : Rinnovabili : ")
+                        uc1 = Nothing
+                    End If
                     If getAccumuloPresente(xNodeSel.GetChildWithTag("Impianto"), "Riscaldamento_ACS") = True Then
                         RaiseEvent circPrimarioRiscSi(Me, e)
                     Else
@@ -126,13 +132,6 @@ Partial Public Class ucMainImpianto
                         End If
                         'fine inserimento
                         RaiseEvent circPrimarioRiscNo(Me, e)
-                        ' Zones raise fotovoltaicoNo, so a photovoltaic editor is cleared here.
-                        ' This check runs only when the zone has no heating/ACS storage.
-                        If figlioSel = "FOTOR" Then
-                            gridScheda.Children.Clear()
-                            RaiseEvent titolizza("Impianto : Riscaldamento+ACS : ")
-                            uc1 = Nothing
-                        End If
                     End If
                     If getAccumuloPresente(xNodeSel.GetChildWithTag("Impianto"), "Raffrescamento") = True Then
                         RaiseEvent circPrimarioRaffSi(Me, e)
