@@ -109,9 +109,10 @@ Public Class ucOpachi
     Private Sub btnAzzera_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnAzzera.Click
         stk.Visibility = Windows.Visibility.Hidden
         grdStratigrafia.ItemsSource = Nothing
-        ' Creates a new list instead of clearing the old one, then rebinds the grid to it.
+        ' Creates a new list instead of clearing the old one, then rebinds both grids to it.
         lstStrati = New ObservableCollection(Of CMat)
         grdStratigrafia.ItemsSource = lstStrati
+        grdLayers.ItemsSource = lstStrati
     End Sub
 
     Private Sub btnLimitaT_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnLimitaT.Click
@@ -546,7 +547,7 @@ Public Class ucOpachi
     Private Sub btnGiu_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim idx = grdStratigrafia.SelectedIndex
         ' The last row stays where it is.
-        If idx + 1 < lstStrati.Count Then
+        If idx <> -1 AndAlso idx + 1 < lstStrati.Count Then
             Dim mat As CMat = lstStrati(idx)
             lstStrati.RemoveAt(idx)
             lstStrati.Insert(idx + 1, mat)
@@ -1120,7 +1121,11 @@ Public Class ucOpachi
             Dim Pointer As Chilkat.Xml = mFunctionXml.XMLPointerToPath(xmlStrutturePRJ, "Opachi")
             x = Pointer.SearchForAttribute(Pointer, "Struttura", "guid", GuidOpaco)
 
-            If x IsNot Nothing Then x.RemoveAllChildren()
+            If x IsNot Nothing Then
+                x.RemoveAllChildren()
+            Else
+                x = Pointer.NewChild("Struttura", "")
+            End If
 
             Salvaxml(x)
             ucMsg.NuovoMessaggio(2, "Dati salvati correttamente!")
@@ -1742,18 +1747,14 @@ Public Class ucOpachi
         ' Alcuni controlli legati solo al valore della risposta
         If cboOrigineDati.SelectedIndex = 0 Then 'By Composizione 
 
-            If cboOrigineDati.SelectedIndex = 0 Then
-
-                CompattaComposizione()
-                ' Controllo griglia composizione
-                ControlloGrigliaComposizione()
-            Else
-                '************** gestione delle risposte provenienti
-                '************* da calcoli esterni
-                controllarisultati()
-                '*****************
-            End If
-
+            CompattaComposizione()
+            ' Controllo griglia composizione
+            If ControlloGrigliaComposizione() = True Then Return False
+        Else
+            '************** gestione delle risposte provenienti
+            '************* da calcoli esterni
+            If controllarisultati() = True Then Return False
+            '*****************
         End If
 
         Return True
@@ -1796,6 +1797,7 @@ Public Class ucOpachi
             End If
             x = CType(lstResult.Item(8).Valore, Single)
             If x <= 0 Or x > 7 Then
+                bErrore = True
                 Avviso(MSG_TXT.MSG_DATO_NON_CORRETTO)
             End If
         End If
@@ -1995,7 +1997,7 @@ Public Class ucOpachi
         End If
 
         If ucVerificheOpachi.tglVIgrometrica.IsChecked = True Then
-            ValidateField = vIgroOpachi.ValidateField
+            If vIgroOpachi.ValidateField = True Then ValidateField = True
         End If
 
     End Function
@@ -2196,7 +2198,7 @@ Public Class ucOpachi
 
                 If ucVerificheOpachi.tglVIgrometrica.IsChecked = True Then
                     Dim matRevisionata As New Collection
-                    If lstStrati.Count > 1 Then
+                    If lstStrati.Count > 0 Then
                         Dim npassi As Integer = lstStrati.Count - 1
                         Dim vetrCondta() As Single = New Single(npassi) {}
                         Dim i As Integer
