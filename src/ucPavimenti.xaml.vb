@@ -106,7 +106,7 @@ Public Class ucPavimenti
         End If
     End Sub
 
-    Private Sub txtid_GotFocus(sender As Object, e As RoutedEventArgs) Handles txtdescr.GotFocus
+    Private Sub txtid_GotFocus(sender As Object, e As RoutedEventArgs) Handles txtid.GotFocus
         Me.txtid.SelectAll()
     End Sub
 
@@ -556,10 +556,11 @@ Public Class ucPavimenti
     ''' <summary>
     ''' Resets the highlights, then marks each field that is missing or out of range. Area and
     ''' perimeter are flagged when read as 0 or above 1e9. Air changes are checked only for type 3,
-    ''' and flagged when 0 or above 1. The returned value comes from ucDatiPav.ValidateField.
+    ''' and flagged when 0 or above 1. The returned value combines ucDatiPav.ValidateField with these checks.
     ''' </summary>
     Public Function ValidateField() As Boolean
         Dim vInd As Integer = Me.cboTipoPavimento.SelectedIndex
+        Dim bErr As Boolean = False
         ucMsg.CancellaMessaggi()
 
         txtid.Background = Brushes.White
@@ -573,14 +574,17 @@ Public Class ucPavimenti
 
         If txtid.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire un codice per il componente!")
+            bErr = True
             txtid.Background = Brushes.Salmon
         End If
         If txtdescr.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire una descrizione per il componente!")
+            bErr = True
             txtdescr.Background = Brushes.Salmon
         End If
         If cboTipoPavimento.SelectedIndex = -1 Then
             ucMsg.NuovoMessaggio(0, "Inserire una tipologia di pavimento!")
+            bErr = True
             cboTipoPavimento.BorderBrush = Brushes.Salmon
             cboTipoPavimento.BorderThickness = New Thickness(4)
         End If
@@ -591,17 +595,21 @@ Public Class ucPavimenti
         nnum = LoadNum(txtAreaPav.Text)
         If nnum = 0 Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore per l'area!")
+            bErr = True
             txtAreaPav.Background = Brushes.Salmon
         ElseIf nnum > 1000000000 Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per l'area!")
+            bErr = True
             txtAreaPav.Background = Brushes.Salmon
         End If
         nnum = LoadNum(txtPerimetroPav.Text)
         If nnum = 0 Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore per il perimetro disperdente!")
+            bErr = True
             txtPerimetroPav.Background = Brushes.Salmon
         ElseIf nnum > 1000000000 Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il perimetro disperdente!")
+            bErr = True
             txtPerimetroPav.Background = Brushes.Salmon
         End If
 
@@ -609,16 +617,18 @@ Public Class ucPavimenti
             nnum = LoadNum(txtRicambi.Text)
             If nnum = 0 Then
                 ucMsg.NuovoMessaggio(0, "Inserire un valore per il numero dei ricambi d'aria del locale non riscaldato!")
+                bErr = True
                 txtRicambi.Background = Brushes.Salmon
             ElseIf nnum > 1 Then
                 ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il numero dei ricambi d'aria del locale non riscaldato!")
+                bErr = True
                 txtRicambi.Background = Brushes.Salmon
             End If
 
         End If
 
 
-        Return ucDatiPav.ValidateField()
+        Return ucDatiPav.ValidateField() Or bErr
 
     End Function
 
@@ -644,6 +654,8 @@ Public Class ucPavimenti
                 ' Salvaxml appends with NewChild, so the existing children must be cleared first
                 ' or every save would duplicate them.
                 Pavimento.RemoveAllChildren()
+            Else
+                Pavimento = xn.NewChild("Struttura", "")
             End If
 
 
