@@ -75,6 +75,7 @@ Public Class ucPontiTermici
         imgPTAbaco.Source = Nothing
         imgPT.Source = Nothing
         grdAbaco.RowDefinitions(2).Height = New GridLength(0)
+        If cboArchetipo.SelectedIndex = -1 Then Exit Sub
         ' The list holds Descrizione strings, but the lookup matches them against the id
         ' attribute. Each catalogue archetype therefore needs an id equal to its Descrizione;
         ' otherwise xno is Nothing and the code read below is empty.
@@ -370,6 +371,8 @@ Public Class ucPontiTermici
         xno = campo.SearchForAttribute(campo, "Struttura", "guid", GuidPT)
         If Not xno Is Nothing Then
             xno.RemoveAllChildren()
+        Else
+            xno = campo.NewChild("Struttura", "")
         End If
         Salvaxml(xno)
         ucMsg.NuovoMessaggio(2, "Dati salvati correttamente!")
@@ -544,6 +547,7 @@ Public Class ucPontiTermici
             campo.Items.Add(garrayCategoriaPT(i))
         Next
         campo = Nothing
+        cboArchetipo.SelectedIndex = -1
         xmlArchetipoCorrente = Nothing
         AzzeraDati()
     End Sub
@@ -591,9 +595,9 @@ Public Class ucPontiTermici
 
         Dim Uad As Single
 
-        ' Without a selected type nothing is computed and the fields keep their previous contents;
-        ' the range check below still runs.
-        If Not xmlPTCorrente Is Nothing Then
+        ' Without a selected type, or with manual origin, nothing is computed and the fields keep
+        ' their previous contents; the range check below still runs.
+        If Not xmlPTCorrente Is Nothing AndAlso cboOrigineDati.SelectedIndex = 0 Then
 
             eccezione = mFunctionXml.XMLValueFromPath(xmlPTCorrente, "Eccezione")
             Select Case eccezione
