@@ -487,11 +487,11 @@ Public Class ucProfessionista
         txtSogtitolo.Text = ""
         txtSogOrdine.Text = ""
         lstSogDich1.SelectedIndex = -1
-        ' Needs loadDichiarazioni to have filled both lists first, because Items(0) on an empty
-        ' list throws.
-        lstSogDich1.ScrollIntoView(lstSogDich1.Items(0))
+        ' The scroll to the first item is skipped when a list has not been filled by
+        ' loadDichiarazioni.
+        If lstSogDich1.Items.Count > 0 Then lstSogDich1.ScrollIntoView(lstSogDich1.Items(0))
         lstSogDich2.SelectedIndex = -1
-        lstSogDich2.ScrollIntoView(lstSogDich2.Items(0))
+        If lstSogDich2.Items.Count > 0 Then lstSogDich2.ScrollIntoView(lstSogDich2.Items(0))
         txtSogInfo.Text = ""
 
         ' riporto tutto in testa
