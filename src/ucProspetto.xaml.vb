@@ -19,10 +19,13 @@ Partial Public Class ucProspetto
         Me.DataContext = captionLabel
         ' stringa must name a layout file in the reports folder before Loaded runs; a missing file
         ' throws here.
-        Dim _s = System.Xml.XmlReader.Create(New IO.StreamReader(mVariabili.PercorsoProspetti & "\" & stringa))
-        ' The file's root element must be a Grid or this assignment fails at runtime.
-        Dim pgrdp As Grid = XamlReader.Load(_s)
-        grdp.Children.Add(pgrdp)
+        Using _sr As New IO.StreamReader(mVariabili.PercorsoProspetti & "\" & stringa)
+            Using _s = System.Xml.XmlReader.Create(_sr)
+                ' The file's root element must be a Grid or this assignment fails at runtime.
+                Dim pgrdp As Grid = XamlReader.Load(_s)
+                grdp.Children.Add(pgrdp)
+            End Using
+        End Using
     End Sub
 End Class
 Public Class strProspetto
