@@ -137,7 +137,7 @@ Public Class ucRaffAccumulo
 
             Dim xmlCalcolo As Xml
             If cboOrigineDati.SelectedIndex = 1 Then
-                txtQls.Text = LoadNum(xmlAccumulo.GetChildContent("Perdite_Orarie_Accumulo")).ToString("N02")
+                txtQls.Text = LoadNum(xmlAccumulo.GetChildContent("Perdite_Orarie_Accumulo")).ToString("F2")
             Else
                 txtTempAcqua.Text = LoadNum(xmlAccumulo.GetChildContent("TMedia_Accumulo")).ToString("N02")
 
@@ -148,7 +148,7 @@ Public Class ucRaffAccumulo
                 If Not xmlCalcolo Is Nothing Then
                     cboOrigineDatiDispersione.SelectedIndex = CInt(Val(XMLValueFromPath(xmlCalcolo, "Origine_Dei_Dati|Codice")) - 1)
                     If cboOrigineDatiDispersione.SelectedIndex = 0 Then
-                        txtSuperficie.Text = LoadNum(xmlCalcolo.GetChildContent("Superficie_Esterna")).ToString("N03")
+                        txtSuperficie.Text = LoadNum(xmlCalcolo.GetChildContent("Superficie_Esterna")).ToString("F3")
 
                         txtSpessore.Text = LoadNum(xmlCalcolo.GetChildContent("Spessore_Isolante_Acc")).ToString("N03")
 
@@ -158,7 +158,7 @@ Public Class ucRaffAccumulo
 
                     ' KBoll is read whatever the dispersion origin. Surface, thickness and
                     ' conductivity are stored only for origin 0.
-                    txtCoeffPerdita.Text = LoadNum(xmlCalcolo.GetChildContent("KBoll")).ToString("N03")
+                    txtCoeffPerdita.Text = LoadNum(xmlCalcolo.GetChildContent("KBoll")).ToString("F3")
                 End If
 
             End If
@@ -236,7 +236,7 @@ Public Class ucRaffAccumulo
             End If
         End If
 
-        If grdDispersioni.RowDefinitions(1).Height = GridLength.Auto Then
+        If grdDati.RowDefinitions(2).Height = GridLength.Auto AndAlso grdDispersioni.RowDefinitions(1).Height = GridLength.Auto Then
             val = LoadNum(txtSuperficie.Text)
             If val = 0 Then
                 ucMsg.NuovoMessaggio(0, "Inserire la Superficie esterna del serbatoio!")
@@ -249,7 +249,7 @@ Public Class ucRaffAccumulo
             End If
         End If
 
-        If grdDispersioni.RowDefinitions(2).Height = GridLength.Auto Then
+        If grdDati.RowDefinitions(2).Height = GridLength.Auto AndAlso grdDispersioni.RowDefinitions(2).Height = GridLength.Auto Then
             val = LoadNum(txtSpessore.Text)
             If val = 0 Then
                 ucMsg.NuovoMessaggio(0, "Inserire lo Spessore dello strato isolante!")
@@ -262,7 +262,7 @@ Public Class ucRaffAccumulo
             End If
         End If
 
-        If grdDispersioni.RowDefinitions(3).Height = GridLength.Auto Then
+        If grdDati.RowDefinitions(2).Height = GridLength.Auto AndAlso grdDispersioni.RowDefinitions(3).Height = GridLength.Auto Then
             val = LoadNum(txtConduttivita.Text)
             If val = 0 Then
                 ucMsg.NuovoMessaggio(0, "Inserire la Conduttività dello strato isolante!")
@@ -275,7 +275,7 @@ Public Class ucRaffAccumulo
             End If
         End If
 
-        If grdDispersioni.RowDefinitions(4).Height = GridLength.Auto Then
+        If grdDati.RowDefinitions(2).Height = GridLength.Auto AndAlso grdDispersioni.RowDefinitions(4).Height = GridLength.Auto Then
             val = LoadNum(txtCoeffPerdita.Text)
             If val = 0 Then
                 ucMsg.NuovoMessaggio(0, "Inserire il Coefficiente di perdita termica!")
