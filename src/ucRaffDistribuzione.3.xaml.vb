@@ -82,10 +82,10 @@ Partial Public Class ucRaffDistribuzione
                         gestTabellaCanali(txtNumCanali.Value)
                         Dim xmlCanali As Chilkat.Xml = XMLPointerToPath(xmlDistr, "Calcolo_Analitico|Canali")
                         Dim xmlCanale As Chilkat.Xml
-                        ' The bound is inclusive, so a count of 3 visits n = 0, 1, 2 and 3; only
+                        ' The bound is one less than the count, so a count of 3 visits n = 0, 1 and 2; only
                         ' positions 0 to 4 have fields, and any other n passes through the Select
                         ' without effect.
-                        For n As Integer? = 0 To txtNumCanali.Value Step 1
+                        For n As Integer? = 0 To txtNumCanali.Value - 1 Step 1
                             xmlCanale = xmlCanali.GetChild(n)
                             Select Case n
                                 Case 0
