@@ -203,9 +203,9 @@ Partial Public Class ucRaffDistribuzione
         If cboTipoDistribuzione.SelectedIndex = 0 Then
             If cboMetodo.SelectedIndex = 0 Then
                 If gboxCanali.Visibility = Visibility.Visible Then
-                    ' .Value.Value needs the up-down to hold a number. Valid counts are 1 to 5,
+                    ' An empty up-down counts as 0. Valid counts are 1 to 5,
                     ' one for each row of duct fields.
-                    mValoreNumerico = txtNumCanali.Value.Value
+                    mValoreNumerico = txtNumCanali.Value.GetValueOrDefault()
                     If mValoreNumerico <= 0 Or mValoreNumerico > 5 Then
                         ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il Numero di canali!")
                         txtNumCanali.Background = Brushes.Salmon
