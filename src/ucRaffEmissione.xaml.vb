@@ -163,9 +163,9 @@ Partial Public Class ucRaffEmissione
             ' the stored efficiency must be read after this line.
             If cboOrigineDati.SelectedIndex = 0 Then cboTipoTerminali.SelectedIndex = LoadNum(XMLValueFromPath(xmlEmissione, "Tipo_Terminali|Codice")) - 1
             txtRendimento.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Rendimento_Emissione")).ToString("N02")
-            txtFabbisogniEle.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Fabbisogni_Elettrici")).ToString("N02")
-            txtPotenzaTotaleTerminali.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Potenza_Totale_Terminali")).ToString("N02")
-            cboFunzionamento.SelectedIndex = 0
+            txtFabbisogniEle.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Fabbisogni_Elettrici")).ToString("F2")
+            txtPotenzaTotaleTerminali.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Potenza_Totale_Terminali")).ToString("F2")
+            cboFunzionamento.SelectedIndex = LoadNum(XMLValueFromPath(xmlEmissione, "Funzionamento_Ventilatore|Codice")) - 1
         End If
     End Sub
 
