@@ -607,9 +607,9 @@ Public Class ucRaffGenerazione
                 ' the groups and may write Cd defaults. The stored Cd values read further down
                 ' then replace those defaults.
                 cboTipoCircuito.SelectedIndex = LoadNum(XMLValueFromPath(xmlGenerazione, "Tipo_Circuito|Codice")) - 1
-                ' N02 formats in the current culture with group separators. For example, 1234.5
-                ' shows as "1.234,50" under an Italian culture.
-                txtPotenzaNominale.Text = LoadNum(XMLValueFromPath(xmlGenerazione, "Potenza_Nominale")).ToString("N02")
+                ' F2 formats with two decimals and no group separators in the current culture,
+                ' e.g. 1234.5 shows as "1234,50" under an Italian culture.
+                txtPotenzaNominale.Text = LoadNum(XMLValueFromPath(xmlGenerazione, "Potenza_Nominale")).ToString("F2")
                 cboModalitaFunzionamento.SelectedIndex = LoadNum(XMLValueFromPath(xmlGenerazione, "Modalita_Funzionamento|Codice")) - 1
                 ''
                 Dim xmlCondiRiferimento As Chilkat.Xml = XMLPointerToPath(xmlGenerazione, "Condizioni_di_Riferimento|Condensatore")
@@ -1256,7 +1256,7 @@ Public Class ucRaffGenerazione
         End If
     End Sub
     ''' <summary>
-    ''' Validates the form. For compression circuits (types 0 and 1) it then fills the six
+    ''' Validates the form. For compression circuits (types 0 and 1) it then fills the locked
     ''' lower-load Fk boxes from the 25 % value. Returns True only when the form is valid, and Salva
     ''' writes the XML only then, so the derived values are always saved together with their inputs.
     ''' </summary>
@@ -1303,12 +1303,12 @@ Public Class ucRaffGenerazione
             Exit Sub
         End If
         ''
-        txtFk20.Text = (Math.Round(xFk25 * Fk(0), 4))
-        txtFk15.Text = (Math.Round(xFk25 * Fk(1), 4))
-        txtFk10.Text = (Math.Round(xFk25 * Fk(2), 4))
-        txtFk5.Text = (Math.Round(xFk25 * Fk(3), 4))
-        txtFk2.Text = (Math.Round(xFk25 * Fk(4), 4))
-        txtFk1.Text = (Math.Round(xFk25 * Fk(5), 4))
+        If getButtonLock(imgLockFk20) Then txtFk20.Text = (Math.Round(xFk25 * Fk(0), 4))
+        If getButtonLock(imgLockFk15) Then txtFk15.Text = (Math.Round(xFk25 * Fk(1), 4))
+        If getButtonLock(imgLockFk10) Then txtFk10.Text = (Math.Round(xFk25 * Fk(2), 4))
+        If getButtonLock(imgLockFk5) Then txtFk5.Text = (Math.Round(xFk25 * Fk(3), 4))
+        If getButtonLock(imgLockFk2) Then txtFk2.Text = (Math.Round(xFk25 * Fk(4), 4))
+        If getButtonLock(imgLockFk1) Then txtFk1.Text = (Math.Round(xFk25 * Fk(5), 4))
     End Sub
     ''' <summary>
     ''' Clears the controls and detaches the stored Generazione node from the project tree.
@@ -1318,6 +1318,7 @@ Public Class ucRaffGenerazione
 
         If xmlGenerazione IsNot Nothing Then
             xmlGenerazione.RemoveFromTree()
+            xmlGenerazione = Nothing
         End If
     End Sub
 End Class

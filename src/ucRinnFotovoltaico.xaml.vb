@@ -1012,13 +1012,14 @@ Public Class ucRinnFotovoltaico
     End Function
 
     ''' <summary>
-    ''' The form is reset and the node is detached from the project tree. xmlGenera still refers to
-    ''' the detached node.
+    ''' The form is reset and the node is detached from the project tree. xmlGenera is cleared, so
+    ''' the next save adds a new sottosistema.
     ''' </summary>
     Public Sub Azzera()
         resettaDati()
         If xmlGenera IsNot Nothing Then
             xmlGenera.RemoveFromTree()
+            xmlGenera = Nothing
         End If
     End Sub
 #End Region
