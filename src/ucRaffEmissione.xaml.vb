@@ -212,11 +212,11 @@ Partial Public Class ucRaffEmissione
             bErrore = True
         End If
 
-        ' Manual mode: the efficiency must lie in (0, 100]. Standard mode only requires a
+        ' Manual mode: the efficiency must lie in (0, 1]. Standard mode only requires a
         ' non-zero value from the table.
         If Not cboOrigineDati.SelectedIndex = 0 Then
             dFloatVal = LoadNum(txtRendimento.Text)
-            If dFloatVal <= 0 Or dFloatVal > 100 Then
+            If dFloatVal <= 0 Or dFloatVal > 1 Then
                 ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il Rendimento!")
                 txtRendimento.Background = Brushes.Salmon
                 bErrore = True

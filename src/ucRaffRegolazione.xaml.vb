@@ -308,7 +308,7 @@ Public Class ucRaffRegolazione
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         If cboOrigineDati.SelectedIndex <> 0 Then
             Dim valore As Single = mGlobalFunctions.LoadNum(txtRendimento.Text)
-            If valore <= 0 Or valore > 100 Then
+            If valore <= 0 Or valore > 1 Then
                 mVariabili.ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il Rendimento!")
                 txtRendimento.Background = Media.Brushes.Salmon
                 errore = True
