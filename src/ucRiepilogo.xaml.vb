@@ -487,7 +487,7 @@ Public Class ucRiepilogo
             '''''''''''''''''''''''''
             xmlRM_Area = XMLPointerToPath(xmlRM_Zona, "Illuminazione")
             xmlRM_Std_Area = XMLPointerToPath(xmlRM_Std_Zona, "Illuminazione")
-            bEseguiVer = XMLValueFromPath(xmlRM_Area, "Incluso")
+            bEseguiVer = IIf(XMLValueFromPath(xmlRM_Area, "Incluso") = "True", True, False)
 
             ''''''''''''''''''''
             ' RISULTATI         '
