@@ -476,9 +476,9 @@ Public Class ucRinnFotovoltaico
 
 
     ''' <summary>
-    ''' Each call changes the list by one row, matching the single step of the up-down control. A
-    ''' difference of zero or less removes the last row. A count of 0 replaces the list and hides
-    ''' grid rows 1 and 2. The grid is rebound because the list object may have been replaced.
+    ''' Each call adds or removes as many rows as needed to match the count. A count of 0 replaces
+    ''' the list and hides grid rows 1 and 2. The grid is rebound because the list object may have
+    ''' been replaced.
     ''' </summary>
     Private Sub gestioneOstruzioni()
         If txtOstruzioni.Value = 0 Then
@@ -489,13 +489,14 @@ Public Class ucRinnFotovoltaico
             grdOstruzioni.RowDefinitions(2).Height = New GridLength(0)
         Else
 
-            Select Case CInt(txtOstruzioni.Value - listOstruzioni.Count)
-                Case Is > 0
+            Dim numDaAgg As Integer = CInt(txtOstruzioni.Value - listOstruzioni.Count)
+            For i As Integer = 1 To numDaAgg
 
-                    listOstruzioni.Add(New Ostruzione With {.AziScomp = 0, .AziAppa = 0, .Altezza = 0})
-                Case Else
-                    listOstruzioni.RemoveAt(listOstruzioni.Count - 1)
-            End Select
+                listOstruzioni.Add(New Ostruzione With {.AziScomp = 0, .AziAppa = 0, .Altezza = 0})
+            Next
+            For i As Integer = 1 To -numDaAgg
+                listOstruzioni.RemoveAt(listOstruzioni.Count - 1)
+            Next
             grdDatiOstruzioni.ItemsSource = listOstruzioni
             grdOstruzioni.RowDefinitions(1).Height = GridLength.Auto
             grdOstruzioni.RowDefinitions(2).Height = GridLength.Auto
@@ -564,7 +565,7 @@ Public Class ucRinnFotovoltaico
 
             cboOrigineDati.SelectedIndex = LoadNum(mFunctionXml.XMLValueFromPath(xmlSolare, "Origine_Dei_Dati|Codice")) - 1
 
-            txtSuperficieApertura.Text = LoadNum(mFunctionXml.XMLValueFromPath(xmlSolare, "Dati_Modulo|Superficie")).ToString("N02")
+            txtSuperficieApertura.Text = LoadNum(mFunctionXml.XMLValueFromPath(xmlSolare, "Dati_Modulo|Superficie")).ToString("F2")
             txtInclinazione.Text = LoadNum(mFunctionXml.XMLValueFromPath(xmlSolare, "Dati_Modulo|Inclinazione")).ToString("N02")
             txtAzimut.Text = LoadNum(mFunctionXml.XMLValueFromPath(xmlSolare, "Dati_Modulo|Azimut")).ToString("N02")
             Dim xmlDatiComuni As Chilkat.Xml = xmlSolare.FindChild("Irradianza")
@@ -592,7 +593,7 @@ Public Class ucRinnFotovoltaico
                 End If
                 xmlDatiComuni = xmlDatiComuni.FindChild("Ostruzioni")
                 If xmlDatiComuni IsNot Nothing Then
-                    ' Setting the count raises ValueChanged, which adds or removes one row in the
+                    ' Setting the count raises ValueChanged, which adds or removes rows in the
                     ' current list. The list is then rebuilt from the stored Ostruzione nodes, so
                     ' only the stored rows remain.
                     txtOstruzioni.Value = LoadNum(mFunctionXml.XMLValueFromPath(xmlDatiComuni, "Numero_Ostruzioni"))
@@ -643,24 +644,24 @@ Public Class ucRinnFotovoltaico
                     xmlAppo = xmlDatiComuni.SearchForTag(Nothing, "Potenza_Picco")
                     If xmlAppo IsNot Nothing Then
                         cboPotenzaPicco.SelectedIndex = Val(mFunctionXml.XMLValueFromPath(xmlAppo, "Origine_Dei_Dati|Codice")) - 1
-                        txtPotenzaPiccoValore.Text = LoadNum(mFunctionXml.XMLValueFromPath(xmlAppo, "Valore")).ToString("N03")
+                        txtPotenzaPiccoValore.Text = LoadNum(mFunctionXml.XMLValueFromPath(xmlAppo, "Valore")).ToString("F3")
                         txtFpv.Text = LoadNum(xmlDatiComuni.GetChildContent("Efficienza")).ToString
                     End If
                 End If
                 xmlDatiComuni = xmlSolare.SearchForTag(Nothing, "Energia_Elettrica_Prodotta")
                 If xmlDatiComuni IsNot Nothing Then
-                    txtRisultGen.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(0))).ToString("N02")
-                    txtRisultFeb.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(1))).ToString("N02")
-                    txtRisultMar.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(2))).ToString("N02")
-                    txtRisultApr.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(3))).ToString("N02")
-                    txtRisultMag.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(4))).ToString("N02")
-                    txtRisultGiu.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(5))).ToString("N02")
-                    txtRisultLug.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(6))).ToString("N02")
-                    txtRisultAgo.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(7))).ToString("N02")
-                    txtRisultSet.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(8))).ToString("N02")
-                    txtRisultOtt.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(9))).ToString("N02")
-                    txtRisultNov.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(10))).ToString("N02")
-                    txtRisultDic.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(11))).ToString("N02")
+                    txtRisultGen.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(0))).ToString("F2")
+                    txtRisultFeb.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(1))).ToString("F2")
+                    txtRisultMar.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(2))).ToString("F2")
+                    txtRisultApr.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(3))).ToString("F2")
+                    txtRisultMag.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(4))).ToString("F2")
+                    txtRisultGiu.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(5))).ToString("F2")
+                    txtRisultLug.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(6))).ToString("F2")
+                    txtRisultAgo.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(7))).ToString("F2")
+                    txtRisultSet.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(8))).ToString("F2")
+                    txtRisultOtt.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(9))).ToString("F2")
+                    txtRisultNov.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(10))).ToString("F2")
+                    txtRisultDic.Text = LoadNum(xmlDatiComuni.GetAttrValue(gMonthDesc(11))).ToString("F2")
                 End If
             End If
         End If
@@ -724,7 +725,7 @@ Public Class ucRinnFotovoltaico
             ' before the surface was typed. Example: surface 20 with monocrystalline silicon gives
             ' 0.15 × 20 = 3.000.
             If cboPotenzaPicco.SelectedIndex <> 0 Then
-                txtPotenzaPiccoValore.Text = calcoloPotenzaDiPicco.ToString("N03")
+                txtPotenzaPiccoValore.Text = calcoloPotenzaDiPicco.ToString("F3")
             End If
         End If
 

@@ -196,9 +196,11 @@ Public Class ucRinnTermico
                 lstElementi.Items.Refresh()
 
                 'modifica xml
-                Dim xmlTmp As Chilkat.Xml
+                Dim xmlTmp As Chilkat.Xml = Nothing
                 ' Deletion uses selectedGuid, which tracks the selected entry.
-                xmlTmp = xmlGenerazioni.GetChildWithAttr("Sottosistema", "guid", selectedGuid)
+                If Not xmlGenerazioni Is Nothing Then
+                    xmlTmp = xmlGenerazioni.GetChildWithAttr("Sottosistema", "guid", selectedGuid)
+                End If
                 If Not xmlTmp Is Nothing Then
                     xmlTmp.RemoveFromTree()
                     xmlTmp = Nothing
@@ -224,10 +226,17 @@ Public Class ucRinnTermico
             Dim res As MessageBoxResult = MessageBox.Show("Sei sicuro di voler eliminare tutti gli Elementi?", "IXDEZA", MessageBoxButton.YesNo, MessageBoxImage.Information)
             If res = System.Windows.MessageBoxResult.Yes Then
 
-                ' Removes every child of Generazione, not only the subsystems with Tipo|Codice 1
-                ' that LeggiTermici lists.
-                xmlElemento.GetChildWithTag("Generazione").RemoveAllChildren()
+                ' Removes only the subsystems with Tipo|Codice 1 that LeggiTermici lists.
                 xmlGenerazioni = xmlElemento.GetChildWithTag("Generazione")
+                If Not xmlGenerazioni Is Nothing Then
+                    Dim xCur As Chilkat.Xml = xmlGenerazioni.FirstChild
+                    Dim xNext As Chilkat.Xml
+                    Do Until xCur Is Nothing
+                        xNext = xCur.NextSibling
+                        If CInt(LoadNum(XMLValueFromPath(xCur, "Tipo|Codice"))) = 1 Then xCur.RemoveFromTree()
+                        xCur = xNext
+                    Loop
+                End If
                 selectedGuid = ""
                 resettaDati()
                 lstElementi.SelectedIndex = -1
@@ -879,17 +888,17 @@ Public Class ucRinnTermico
             grdOstruzioni.RowDefinitions.Item(2).Height = New GridLength(0)
         Else
 
-            ' Adds or removes a single row per call, so each ValueChanged is expected to differ
-            ' from the row count by one. A difference of 0 also removes one row.
+            ' Adds or removes as many rows as needed to match the spinner value.
             Dim numDaAgg As Integer = txtOstruzioni.Value - listOstruzioni.Count
-            If numDaAgg > 0 Then
+            For i As Integer = 1 To numDaAgg
 
                 listOstruzioni.Add(New Ostruzione With {.AziScomp = 0,
                                                         .AziAppa = 0, .Altezza = 0
                         })
-            Else
+            Next
+            For i As Integer = 1 To -numDaAgg
                 listOstruzioni.RemoveAt(listOstruzioni.Count - 1)
-            End If
+            Next
             grdDatiOstruzioni.ItemsSource = listOstruzioni
             grdOstruzioni.RowDefinitions.Item(1).Height = GridLength.Auto
             grdOstruzioni.RowDefinitions.Item(2).Height = GridLength.Auto
@@ -972,12 +981,16 @@ Public Class ucRinnTermico
                 cboUtilizzo.SelectedIndex = LoadNum(XMLValueFromPath(xmlgenera, "Utilizzo|Codice")) - 1
                 cboOrigineDati.SelectedIndex = LoadNum(XMLValueFromPath(xmlgenera, "Origine_Dei_Dati|Codice")) - 1
 
-                txtSuperficieApertura.Text = LoadNum(XMLValueFromPath(xmlgenera, "Dati_Collettore|Superficie")).ToString("N02")
+                txtSuperficieApertura.Text = LoadNum(XMLValueFromPath(xmlgenera, "Dati_Collettore|Superficie")).ToString("F2")
                 txtInclinazione.Text = LoadNum(XMLValueFromPath(xmlgenera, "Dati_Collettore|Inclinazione")).ToString("N02")
                 txtAzimut.Text = LoadNum(XMLValueFromPath(xmlgenera, "Dati_Collettore|Azimut")).ToString("N02")
-                ' Reflectance and obstructions are read from Y, the node that also receives IAM on
-                ' save.
-                xTmp = xmlgenera.FindChild("Y")
+                ' Reflectance and obstructions are read from Irradianza for manual origin, otherwise
+                ' from Y, the node that also receives IAM on save.
+                If cboOrigineDati.SelectedIndex = 0 Then
+                    xTmp = xmlgenera.FindChild("Irradianza")
+                Else
+                    xTmp = xmlgenera.FindChild("Y")
+                End If
                 If Not xTmp Is Nothing Then
                     xTmp2 = xTmp.FindChild("Riflettanza")
                     If Not xTmp2 Is Nothing Then
@@ -1004,8 +1017,8 @@ Public Class ucRinnTermico
 
                     xTmp2 = xTmp.FindChild("Ostruzioni")
                     If Not xTmp2 Is Nothing Then
-                        listOstruzioni = New ObservableCollection(Of Ostruzione)
                         txtOstruzioni.Value = LoadNum(XMLValueFromPath(xTmp2, "Numero_Ostruzioni"))
+                        listOstruzioni = New ObservableCollection(Of Ostruzione)
                         Dim xTmp3 As Chilkat.Xml
                         xTmp3 = xTmp2.FindChild("Ostruzione")
                         Do Until xTmp3 Is Nothing
@@ -1223,7 +1236,7 @@ Public Class ucRinnTermico
             ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")
             txtDescrizione.Background = Brushes.Salmon
             ValidateForm = True
-        ElseIf Not xml_check_descrizioneGenerazione(txtDescrizione.Text, xmlgenera.GetAttrValue("guid")) Then
+        ElseIf Not xml_check_descrizioneGenerazione(txtDescrizione.Text, If(xmlgenera Is Nothing, selectedGuid, xmlgenera.GetAttrValue("guid"))) Then
             'Non è Univoca
             ucMsg.NuovoMessaggio(0, "Inserire una Descrizione univoca!")
             txtDescrizione.Background = Brushes.Salmon
@@ -1727,7 +1740,7 @@ Public Class ucRinnTermico
         Dim nPosNew As Integer
         xTmp = XMLPointerToPath(xmlGenerazioni, "Sottosistema")
         Do Until xTmp Is Nothing
-            If XMLValueFromPath(xTmp, "Tipo| Codice") = 1 Then
+            If CInt(LoadNum(XMLValueFromPath(xTmp, "Tipo|Codice"))) = 1 Then
                 xmlGenerazioni.InsertChildTreeBefore(nPosNew, xTmp)
                 nPosNew = nPosNew + 1
             End If

@@ -116,11 +116,13 @@ Public Class ucRiscAcsGeneratore
             Dim xnodo As Chilkat.Xml
             If xmlGenerazioni IsNot Nothing Then
                 ' Each next sibling is read before its node is detached. A removed node no longer
-                ' leads to the rest of the children.
+                ' leads to the rest of the children. Codes 1 and 2, which CaricaDati does not list,
+                ' are kept.
                 xnodo = xmlGenerazioni.FirstChild
                 Do Until xnodo Is Nothing
                     Dim xnext As Chilkat.Xml = xnodo.NextSibling
-                    xnodo.RemoveFromTree()
+                    Dim gcod As Integer = LoadNum(XMLValueFromPath(xnodo, "Tipo|Codice"))
+                    If gcod <> 1 And gcod <> 2 Then xnodo.RemoveFromTree()
                     xnodo = xnext
                 Loop
             End If
