@@ -259,12 +259,12 @@ Public Class ucRinnTermico
             If Not wnd.generatoreSel Is Nothing Then
                 Dim oGMC As String = wnd.generatoreSel.Codice
                 Dim elemTmp As New cTermico
-                ' A catalogue entry without a guid gets one, so the list entry and the XML node
-                ' share a key.
+                ' A catalogue entry without a guid gets one. Each imported entry gets its own new
+                ' guid as the key of its list entry and XML node, so repeated imports stay separate.
                 If wnd.generatoreSel.Guid = "" Then
                     wnd.generatoreSel.Guid = getGUID()
                 End If
-                elemTmp.Guid = wnd.generatoreSel.Guid
+                elemTmp.Guid = getGUID()
                 elemTmp.Descrizione = wnd.generatoreSel.Descrizione
                 elemTmp.Image = "SolarPanel"
                 elemTmp.bRisc = False

@@ -149,10 +149,10 @@ Public Class ucRiscAcsGeneratore
             If wndGen.generatoreSel IsNot Nothing Then
                 Dim sCodice$ = wndGen.generatoreSel.Codice
                 Dim genNew As New IXDEZA.Generatore
-                ' A catalogue entry without a Guid gets a new one before it is used as the pairing
-                ' key.
+                ' A catalogue entry without a Guid gets a new one. Each imported generator gets its
+                ' own new Guid as the pairing key, so repeated imports stay separate.
                 If wndGen.generatoreSel.Guid = "" Then wndGen.generatoreSel.Guid = getGUID()
-                genNew.sGuid = wndGen.generatoreSel.Guid
+                genNew.sGuid = getGUID()
                 genNew.Descrizione = wndGen.generatoreSel.Descrizione
                 genNew.Tipo = wndGen.generatoreSel.Tipo
                 Select Case genNew.Tipo
@@ -767,7 +767,7 @@ Public Class ucRiscAcsGeneratore
                 codTipolog = 6
             Case "Combustibile fossile (gas metano, gasolio, ...)"
                 codTipolog = 7
-            Case "Generico"
+            Case "Generico", "Generico / Simulazione no generatore"
                 codTipolog = 8
             Case "Recupero da Pompa di Calore"
                 codTipolog = 9
