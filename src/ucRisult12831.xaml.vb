@@ -981,6 +981,10 @@ Public Class ucRisult12831
         Dim xmlComponente As New Chilkat.Xml
         Dim xmlTipoComponente As New Chilkat.Xml
 
+        serieTipoComp.Points.Clear()
+        serieComponenti.Points.Clear()
+        serieEsposizioni.Points.Clear()
+
         xmlElementi = xmlSelezioneElementi(dblTotQT)
         xmlRaggruppamento(xmlEsposizione, xmlComponente, xmlTipoComponente, xmlElementi)
 
