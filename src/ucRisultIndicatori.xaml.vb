@@ -958,7 +958,7 @@ Public Class ucRisultIndicatori
                         End If
 
                         objGroupRow.Item(3) = ""
-                        objGroupRow.Item(4) = LoadNum(CStr(XMLValueFromPath(xmlEdifOttim, "Raffrescamento|Etagms"))).ToString("N04")
+                        objGroupRow.Item(4) = ""
 
                     End If
                 End If
@@ -1128,7 +1128,7 @@ Public Class ucRisultIndicatori
 
                     'COMPONENTE ::: VENTILAZIONE
                 End If
-                xmlTemp = xmlImp.FindChild("Edificio")
+                If guidZona = "" Then xmlTemp = xmlImp.FindChild("Edificio")
                 If Not xmlTemp Is Nothing Then xmlSuc = xmlTemp.FindChild("Ventilazione")
                 If Not xmlSuc Is Nothing Then
 
@@ -1523,7 +1523,7 @@ Public Class ucRisultIndicatori
                     objGroupRow.Level = 1
                     objGroupRow.Item(0) = "Coefficiente medio globale di scambio termico H'<sub>T</sub>"
                     objGroupRow.Item(1) = ""
-                    objGroupRow.Item(2) = LoadNum(CStr(XMLValueFromPath(xmlServ, "Globale|Altre_Verifiche|VerificaH1T|Valore")))
+                    objGroupRow.Item(2) = LoadNum(CStr(XMLValueFromPath(xmlServ, "Globale|Altre_Verifiche|VerificaH1T|Valore"))).ToString("N02")
                     objGroupRow.Item(3) = ""
 
                     objGroupRow.Item(4) = LoadNum(CStr(XMLValueFromPath(xmlServ, "Globale|Altre_Verifiche|VerificaH1T|Limite"))).ToString("N02")
@@ -1783,10 +1783,11 @@ Public Class ucRisultIndicatori
 
                 End If
                 'emissioni elec
-                xmlSuc = xmlTemp.FindChild("Globale")
+                If Not xmlTemp Is Nothing Then xmlSuc = xmlTemp.FindChild("Globale") Else xmlSuc = Nothing
                 'COMPONENTE ::: CONSUMI
+                If Not xmlSuc Is Nothing Then
                 objGroupRow = New C1.WPF.FlexGrid.GroupRow
-                ' The Consumi header is always added once the EP node exists, whichever services
+                ' The Consumi header is always added once the Globale node exists, whichever services
                 ' are included.
                 grdIndicatori.Rows.Add(objGroupRow)
                 objGroupRow.Background = Brushes.Green
@@ -2038,6 +2039,8 @@ Public Class ucRisultIndicatori
                         If xmlCurr.NextSibling2 = False Then xmlCurr = Nothing
 
                     Loop
+
+                End If
 
                 End If
 
