@@ -234,11 +234,11 @@ Public Class ucRisultIndicatori
                     ' xmlServ holds the minimum-requirement data for the same level: limits,
                     ' verification verdicts, quality grade and energy class. It is the source for
                     ' most Limite cells and for every colour flag.
-                    xmlServ = xmlReq.SearchForAttribute(xmlReq, "Zona", "guid", guidZona)
+                    If xmlReq IsNot Nothing Then xmlServ = xmlReq.SearchForAttribute(xmlReq, "Zona", "guid", guidZona)
                 Else
                     ' Without a zone guid, the requirements come from the first Edificio child of
                     ' Requisiti_Minimi.
-                    xmlServ = xmlReq.FindChild("Edificio")
+                    xmlServ = XMLPointerToPath(xmlReq, "Edificio")
                 End If
 
 

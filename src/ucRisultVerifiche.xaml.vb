@@ -117,7 +117,7 @@ Partial Public Class ucRisultVerifiche
         ' A zone is picked by its guid attribute. With no zone set, the Edificio node supplies the
         ' whole-building values.
         If guidZona <> "" Then
-            xmlTmp = xmlRis.SearchForAttribute(xmlRis, "Zona", "guid", guidZona)
+            If xmlRis IsNot Nothing Then xmlTmp = xmlRis.SearchForAttribute(xmlRis, "Zona", "guid", guidZona)
         Else
             xmlTmp = XMLPointerToPath(xmlRis, "Edificio")
         End If
