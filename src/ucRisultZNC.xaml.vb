@@ -80,7 +80,7 @@ Public Class ucRisultZNC
                 myRow(1) = ""
                 myRow(2) = ""
 
-                xmlZone = xmlZnCond.GetChildWithTag("Zona")
+                xmlZone = If(xmlZnCond Is Nothing, Nothing, xmlZnCond.GetChildWithTag("Zona"))
                 If xmlZone IsNot Nothing Then
                     Do Until xmlZone Is Nothing
                         myRow = New GroupRow
@@ -131,7 +131,7 @@ Public Class ucRisultZNC
 
                 ' The zone walk restarts from the first "Zona" child, so every zone appears under
                 ' both heating and cooling, in the same order.
-                xmlZone = xmlZnCond.GetChildWithTag("Zona")
+                xmlZone = If(xmlZnCond Is Nothing, Nothing, xmlZnCond.GetChildWithTag("Zona"))
                 If xmlZone IsNot Nothing Then
                     Do Until xmlZone Is Nothing
                         myRow = New GroupRow
@@ -217,7 +217,7 @@ Public Class ucRisultZNC
         dlg.DefaultExt = "pdf"
         If dlg.ShowDialog().GetValueOrDefault() Then
             ' save using selected file format
-            Dim s As Stream = dlg.OpenFile()
+            Using s As Stream = dlg.OpenFile()
             ' The format is chosen by extension, so a name typed without a listed extension writes
             ' nothing.
             Dim ext As String = Path.GetExtension(dlg.SafeFileName).ToLower()
@@ -231,6 +231,7 @@ Public Class ucRisultZNC
                 SavePdf(s)
             ElseIf ext = ".xlsx" Then
             End If
+            End Using
 
         End If
     End Sub
