@@ -444,7 +444,7 @@ Partial Public Class ucRisultati
         If xNodeTmp IsNot Nothing Then
             list = New List(Of String)
             For i = 0 To 11
-                list.Add(LoadNum(xNodeTmp.GetAttributeValue(i)).ToString("N00"))
+                list.Add(LoadNum(xNodeTmp.GetAttributeValue(i)).ToString("N04"))
             Next
         End If
         For i = 0 To 11
