@@ -507,7 +507,7 @@ Partial Public Class ucRisultati
             row(4) = ""
             _dati = New List(Of String)({"", "", "", "", "", "", "", "", "", "", "", "", ""})
             dTot = 0.0
-            xNodetxt = mFunctionXml.XMLPointerToPath(xNode0, "Qgnout")
+            xNodetxt = mFunctionXml.XMLPointerToPath(xNode0, "Q1gnout")
             If xNodetxt Is Nothing = False Then
                 _dati = New List(Of String)
                 For i = 0 To 11
