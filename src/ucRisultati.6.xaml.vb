@@ -143,7 +143,7 @@ Partial Public Class ucRisultati
                     lstValues.Add(Rendimento.ToString("N02"))
                 Next
             End If
-            For Ip As Integer = 0 To 11
+            For Ip As Integer = 0 To lstValues.Count - 1
                 r(Ip + 5) = lstValues(Ip)
             Next
             idx += 1
