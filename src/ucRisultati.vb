@@ -413,7 +413,7 @@ Partial Public Class ucRisultati
             riga.Background = System.Windows.Media.Brushes.White
             riga(0) = idx.ToString()
             riga(1) = "Energia termica recuperata"
-            riga(2) = "Q<sub>aux,gn,rl</sub>"
+            riga(2) = "Q<sub>gn,rl</sub>"
             riga(3) = "[Wh]"
             riga(4) = ""
             valori = New List(Of String)
