@@ -80,7 +80,6 @@ Class ucSerraSolare
 
     Private Sub grdComp_PreviewMouseWheel(sender As Object, e As System.Windows.Input.MouseWheelEventArgs) Handles grdComp.PreviewMouseWheel
 
-        If Not bCarica Then bSaved = False
         ' Wheel-down gives a negative Delta (-120 per notch), which raises the offset by 120 and
         ' scrolls down.
         scr.ScrollToVerticalOffset(scr.ContentVerticalOffset - e.Delta)
@@ -169,7 +168,7 @@ Class ucSerraSolare
 
     Private Function ValidateForm() As Boolean
         Dim bFrm As Boolean = False
-        If uc1.ValidateForm Then
+        If uc1 Is Nothing OrElse uc1.ValidateForm Then
 
             If livello = 0 Then
                 If cmbSerraSolare.SelectedIndex = -1 Then
