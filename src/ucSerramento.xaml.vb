@@ -473,7 +473,7 @@ Public Class ucSerramento
     ''' </summary>
     Public Function RitornaEmissivita(ByVal idx As Integer) As Single
         Dim emissivita As Single = 0
-        If idx > -1 And idx < lstVetri.Count - 1 Then
+        If idx > -1 And idx * 2 < lstVetri.Count Then
             If Not lstVetri(idx) Is Nothing Then
                 emissivita = lstVetri(idx * 2).Emissivita
             End If
@@ -1240,7 +1240,7 @@ Public Class ucSerramento
             End If
         End If
 
-        If Me.cboOrigineDatiTelaio.SelectedIndex = 0 Then
+        If Me.cboOrigineDatiPannelli.SelectedIndex = 0 Then
             errValue = LoadNum(txtUp.Text)
             If LoadNum(txtAp.Text) > 0 AndAlso errValue = 0 Then
                 ValidateField = True
@@ -1254,7 +1254,7 @@ Public Class ucSerramento
             End If
         End If
 
-        If cbonumLastre.SelectedIndex > 1 Then
+        If cbonumLastre.SelectedIndex > 0 Then
             If cboOrigineDatiDistanziatore.SelectedIndex = 1 Then
                 errValue = LoadNum(txtUd.Text)
                 If LoadNum(txtLg.Text) > 0 AndAlso errValue = 0 Then
