@@ -13,14 +13,20 @@ Partial Public Class ucTrasmPT
     Public bSaved As Boolean = True
     Dim TrasmittanzaEffettiva As Single
     Private bCarica As Boolean
+    Private bInizializzato As Boolean
 
     Private Sub ucTrasmissionePT_Loaded(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' While bCarica is True, the change handlers do not mark the panel dirty. Filling the
         ' controls during load would otherwise set bSaved to False.
         bCarica = True
         inizializza()
-        AddHandler txtCodiceStruttura.CaricaComponenti, AddressOf CaricaCodPT
-        AddHandler txtCodiceStruttura.CaricaDati, AddressOf CaricaDatiCodPT
+        ' ucAmbientiNC and ucAmbientiAdiacenti re-add the same instance on every reset, which
+        ' raises Loaded again; the handlers are attached only the first time.
+        If Not bInizializzato Then
+            AddHandler txtCodiceStruttura.CaricaComponenti, AddressOf CaricaCodPT
+            AddHandler txtCodiceStruttura.CaricaDati, AddressOf CaricaDatiCodPT
+            bInizializzato = True
+        End If
 
         CaricaDati()
         bCarica = False
@@ -372,14 +378,22 @@ Partial Public Class ucTrasmPT
             Errore = True
         End If
 
+        If Trim(txtFormula.Text) = "" Then
+            ucMsg.NuovoMessaggio(0, "La formula inserita non è valida!")
+            txtFormula.Background = Brushes.Salmon
+            Errore = True
+        Else
+            ' The length is recomputed from the formula before the range check below. The length
+            ' saved next therefore always follows the formula text.
+            txtLunghezza.Text = CalcoloFormula(txtFormula.Text)
+        End If
+
         rvalue = LoadNum(txtLunghezza.Text)
         ' The length must be strictly positive and no more than maxlun.
         If rvalue <= 0 Or rvalue > maxlun Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la lunghezza!")
             txtLunghezza.Background = Brushes.Salmon
             Errore = True
-        Else
-            txtLunghezza.Text = LoadNum(txtLunghezza.Text).ToString("N02")
         End If
 
         If cboOrigineDatiStruttura.SelectedIndex = -1 Then
@@ -399,16 +413,6 @@ Partial Public Class ucTrasmPT
                 txtCodiceStruttura.txtBoxCodice.Background = Brushes.Salmon
                 Errore = True
             End If
-        End If
-
-        If Trim(txtFormula.Text) = "" Then
-            ucMsg.NuovoMessaggio(0, "La formula inserita non è valida!")
-            txtFormula.Background = Brushes.Salmon
-            Errore = True
-        Else
-            ' The length is recomputed from the formula after the range check above. The length
-            ' saved next therefore always follows the formula text.
-            txtLunghezza.Text = CalcoloFormula(txtFormula.Text)
         End If
 
         Return (Not Errore)
