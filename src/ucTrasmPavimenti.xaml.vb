@@ -54,7 +54,7 @@ Public Class ucTrasmPavimenti
                 grdDati.RowDefinitions(5).Height = New GridLength(0)
 
                 txtDescrizione.IsEnabled = False
-                txtformula.IsEnabled = False
+                statoBtnArea()
                 txtTrasmittanza.IsEnabled = False
                 txtHG.IsEnabled = False
                 btnAreaLocked.Visibility = Windows.Visibility.Visible
@@ -435,14 +435,6 @@ Public Class ucTrasmPavimenti
             bErr = True
         End If
 
-        '--- Controllo superificie
-        nAppo = loadNum(txtSuperficie.Text)
-        If nAppo <= 0 Or nAppo > maxSuperficie Then
-            ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la superficie disperdente del pavimento!")
-            txtSuperficie.Background = Brushes.Salmon
-            bErr = True
-        End If
-
         If cmbOrigineTrasmittanzaNew.SelectedIndex = 1 Then
             'carica da struttura
 
@@ -463,9 +455,16 @@ Public Class ucTrasmPavimenti
             txtformula.Background = Brushes.Salmon
             bErr = True
         Else
-            ' The area was range-checked above against the value shown before this recompute from
-            ' the formula.
+            ' The area is range-checked below against the value recomputed from the formula.
             txtSuperficie.Text = CalcoloFormula(txtformula.Text)
+        End If
+
+        '--- Controllo superificie
+        nAppo = loadNum(txtSuperficie.Text)
+        If nAppo <= 0 Or nAppo > maxSuperficie Then
+            ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la superficie disperdente del pavimento!")
+            txtSuperficie.Background = Brushes.Salmon
+            bErr = True
         End If
 
         Return bErr
