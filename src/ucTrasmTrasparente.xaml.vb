@@ -1410,7 +1410,7 @@ Public Class ucTrasmTrasparente
     ''' True on any error, and the function returns its negation. Ranges: count 1 to 9999, areas
     ''' above 0 up to 9999999, transmittance above 0 up to 7 (checked unless the data comes from the
     ''' archive), resistance above 0 up to 99 (checked only with closures), and emissivity, ggl,
-    ''' Fgl+sh and Fr above 0 up to 1.
+    ''' Fgl+sh and Fr above 0 up to 1. Fr may be 0 when the exposure locks the field.
     ''' </summary>
     Public Function ValidateForm() As Boolean
 
@@ -1450,8 +1450,14 @@ Public Class ucTrasmTrasparente
             bRet = True
         End If
 
-        ' This check reads the area as it stands before the formula is recomputed below. The zero
-        ' check at the end uses the recomputed value.
+        If Trim(txtFormula.Text) = "" Then
+            Call ucMsg.NuovoMessaggio(livelloMessaggio.ERRORE, "La formula inserita non è valida!")
+            txtFormula.Background = Brushes.Salmon
+            bRet = True
+        Else
+            txtSuperficieSerramento.Text = CalcoloFormula(txtFormula.Text)
+        End If
+
         valore = LoadNum(txtSuperficieSerramento.Text)
 
         If valore <= 0 Or valore > 9999999 Then
@@ -1462,14 +1468,6 @@ Public Class ucTrasmTrasparente
             Call ucMsg.NuovoMessaggio(livelloMessaggio.ERRORE, "La superficie del serramento non può essere inferiore della superficie vetrata!")
             txtSuperficieVetro.Background = Brushes.Salmon
             bRet = True
-        End If
-
-        If Trim(txtFormula.Text) = "" Then
-            Call ucMsg.NuovoMessaggio(livelloMessaggio.ERRORE, "La formula inserita non è valida!")
-            txtFormula.Background = Brushes.Salmon
-            bRet = True
-        Else
-            txtSuperficieSerramento.Text = CalcoloFormula(txtFormula.Text)
         End If
 
         If cmbOrigineTrasmittanza.SelectedIndex <> 2 Then
@@ -1526,7 +1524,7 @@ Public Class ucTrasmTrasparente
         End If
 
         valore = LoadNum(txtFr.Text)
-        If valore <= 0 Or valore > 1 Then
+        If valore < 0 Or valore > 1 Or (valore = 0 And txtFr.IsEnabled) Then
             Call ucMsg.NuovoMessaggio(livelloMessaggio.ERRORE, "Inserire un valore valido per il fattore di forma tra componente e volta celeste!")
             txtFr.Background = Brushes.Salmon
             bRet = True
