@@ -620,11 +620,13 @@ Partial Public Class ucTrasmissione
                     ' For a subtraction, only the matching row under its owner is removed, then
                     ' the owner's net surfaces are recomputed.
                     confidx = elementSel.Confinante
+                    Dim owner As AmbienteConfinante = Nothing
                     Select Case confidx
                         Case 1
                             For i As Integer = 0 To elencoEsterno.Confinanti.Count - 1
                                 For j As Integer = 0 To elencoEsterno.Confinanti(i).Sottrazioni.Count - 1
                                     If elementSel.sGuid = elencoEsterno.Confinanti(i).Sottrazioni(j).sGuid Then
+                                        owner = elencoEsterno.Confinanti(i)
                                         elencoEsterno.Confinanti(i).Sottrazioni.RemoveAt(j)
                                         Exit For
                                     End If
@@ -634,6 +636,7 @@ Partial Public Class ucTrasmissione
                             For i As Integer = 0 To elencoTerreno.Confinanti.Count - 1
                                 For j As Integer = 0 To elencoTerreno.Confinanti(i).Sottrazioni.Count - 1
                                     If elementSel.sGuid = elencoTerreno.Confinanti(i).Sottrazioni(j).sGuid Then
+                                        owner = elencoTerreno.Confinanti(i)
                                         elencoTerreno.Confinanti(i).Sottrazioni.RemoveAt(j)
                                         Exit For
                                     End If
@@ -643,6 +646,7 @@ Partial Public Class ucTrasmissione
                             For i As Integer = 0 To elencoNoClima.Confinanti.Count - 1
                                 For j As Integer = 0 To elencoNoClima.Confinanti(i).Sottrazioni.Count - 1
                                     If elementSel.sGuid = elencoNoClima.Confinanti(i).Sottrazioni(j).sGuid Then
+                                        owner = elencoNoClima.Confinanti(i)
                                         elencoNoClima.Confinanti(i).Sottrazioni.RemoveAt(j)
                                         Exit For
                                     End If
@@ -652,6 +656,7 @@ Partial Public Class ucTrasmissione
                             For i As Integer = 0 To elencoClima.Confinanti.Count - 1
                                 For j As Integer = 0 To elencoClima.Confinanti(i).Sottrazioni.Count - 1
                                     If elementSel.sGuid = elencoClima.Confinanti(i).Sottrazioni(j).sGuid Then
+                                        owner = elencoClima.Confinanti(i)
                                         elencoClima.Confinanti(i).Sottrazioni.RemoveAt(j)
                                         Exit For
                                     End If
@@ -661,6 +666,7 @@ Partial Public Class ucTrasmissione
                             For i As Integer = 0 To elencoSerre.Confinanti.Count - 1
                                 For j As Integer = 0 To elencoSerre.Confinanti(i).Sottrazioni.Count - 1
                                     If elementSel.sGuid = elencoSerre.Confinanti(i).Sottrazioni(j).sGuid Then
+                                        owner = elencoSerre.Confinanti(i)
                                         elencoSerre.Confinanti(i).Sottrazioni.RemoveAt(j)
                                         Exit For
                                     End If
@@ -668,7 +674,7 @@ Partial Public Class ucTrasmissione
                             Next
                     End Select
 
-                    CalcolaAreaResidua(xNodeSel, elementSel)
+                    CalcolaAreaResidua(getElementoSelezionato(owner.sGuid, RicavaTagDaConfinante(confidx)), owner)
                     AggiornaTreeview()
                 End If
 
@@ -957,7 +963,6 @@ Partial Public Class ucTrasmissione
                         If confTmp3.Tipo = 3 Then
                             confTmp3.UMTrasmittanza = "Trasmittanza [W/(m)•K]"
                             confTmp3.Misura = "ArrowLeftRight"
-                            confTmp3.Misura = "ArrowAll"
                             confTmp3.UMisura = "[m]: "
                             confTmp3.TipMisura = "Lunghezza [m]"
                         Else
@@ -1626,20 +1631,24 @@ Partial Public Class ucTrasmissione
             If offset > 0 Then
                 If elemSel.Livello = "0" Then
                     If elemSel.Sottrazioni.Count > 0 Then
-                        ' iPos0 becomes the index just before the next level-0 row, which is the
-                        ' last of this element's own subtractions. For A, a1, a2, B it is 2.
+                        ' iPos0 becomes one less than the index of the last row of the next
+                        ' element's group. For A, a1, a2, B it is 2; for A, a1, a2, B, b1 it is 3.
+                        Dim bNext As Boolean = False
                         For i As Integer = iElemento + 1 To xdisp.NumChildren - 1
                             xtmp = xdisp.GetChild(i)
                             If xtmp.GetChildContent("Livello").ToString = "0" Then
+                                If bNext Then Exit For
                                 iPos0 = i - 1
-                                Exit For
+                                bNext = True
+                            ElseIf bNext Then
+                                iPos0 += 1
                             End If
                         Next
                     Else
                         ' With no own subtractions, iPos0 is moved past the level-1 rows that
                         ' follow the next element. For A, B, b1, b2, C it ends at 3.
                         iPos0 = iElemento + 1
-                        If iElemento + 2 < xdisp.NumChildren - 1 Then
+                        If iElemento + 2 <= xdisp.NumChildren - 1 Then
                             For i As Integer = iElemento + 2 To xdisp.NumChildren - 1
                                 xtmp = xdisp.GetChild(i)
                                 If xtmp.GetChildContent("Livello").ToString = "0" Then Exit For
@@ -1658,7 +1667,7 @@ Partial Public Class ucTrasmissione
                 xtmp = xdisp.GetChild(iElemento)
                 If Not xtmp Is Nothing Then
                     ' After RemoveFromTree every later child moves up one index, so the child at
-                    ' iPos0 is now the next level-0 row. For A, a1, a2, B the owner goes after B.
+                    ' iPos0 is now the last row of the next element's group. For A, a1, a2, B the owner goes after B.
                     ' Each subtraction is then taken again at index iElemento and put after iPos0,
                     ' giving B, A, a1, a2 with the order kept.
                     xtmp.RemoveFromTree()
@@ -1757,8 +1766,8 @@ Partial Public Class ucTrasmissione
             btnAggClim.IsEnabled = True
             btnAggSerra.IsEnabled = True
         Else
-            btnAggExt.IsEnabled = False
-            btnAggTerr.IsEnabled = False
+            btnAggExt.IsEnabled = True
+            btnAggTerr.IsEnabled = True
             btnAggNClim.IsEnabled = False
             btnAggClim.IsEnabled = False
             btnAggSerra.IsEnabled = False
