@@ -405,7 +405,7 @@ Public Class ucTraspAscensore
         txtP.Text = LoadNum(XMLValueFromPath(xmlElem, "Portata")).ToString("F2")
         ' N02 keeps the two decimals that SalvaXMLAscensore writes with N02.
         txtCorsa.Text = LoadNum(XMLValueFromPath(xmlElem, "Corsa")).ToString("N02")
-        txtCorsaMedia.Text = LoadNum(XMLValueFromPath(xmlElem, "Corsa_Media")).ToString("N00")
+        txtCorsaMedia.Text = LoadNum(XMLValueFromPath(xmlElem, "Corsa_Media")).ToString("F2")
 
         '//////////////////////////////////////
         '			Tipo_Impianto

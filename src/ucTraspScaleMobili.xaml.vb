@@ -253,10 +253,10 @@ Public Class ucTraspScaleMobili
             cboCategoria.SelectedIndex = mGlobalFunctions.LoadNum( _
                                         mFunctionXml.XMLValueFromPath(xmlElem, "Categoria|Codice")) - 1
             txtNumPasseggeri.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Numero_Passeggeri")).ToString
-            ' Waiting and auto-start times are shown with no decimals, so a fractional stored
-            ' value is rounded for display; the other times keep two decimals.
-            txtTAttesa.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Tempo_Attesa")).ToString("N00")
-            txtTAuto.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Tempo_Auto")).ToString("N00")
+            ' Waiting and auto-start times are shown as stored, without rounding; the other times
+            ' keep two decimals.
+            txtTAttesa.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Tempo_Attesa")).ToString
+            txtTAuto.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Tempo_Auto")).ToString
             txtTbv.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Tempo_BV")).ToString("N02")
             txtTav.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Tempo_AV")).ToString("N02")
             txtVelocita.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Velocita")).ToString("N02")
@@ -265,7 +265,7 @@ Public Class ucTraspScaleMobili
             txtH.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Altezza")).ToString("N02")
             txtL.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Lunghezza")).ToString("N02")
             cboTipoImpianto.SelectedIndex = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Tipo_Impianto|Codice")) - 1
-            txtEAltri.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Altri_Sistemi")).ToString("N00")
+            txtEAltri.Text = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "Altri_Sistemi")).ToString("F2")
 
             ' FC is stored as a fraction of 1; 0.25 is shown as 250 thousandths.
             txtFc.Text = (mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElem, "FC")) * 1000).ToString
