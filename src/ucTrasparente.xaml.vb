@@ -56,6 +56,12 @@ Public Class ucTrasparente
 
         'richiamo la user per le varifiche
         ucVerificheTrasparenti.Inizializza("Trasparenti")
+        RemoveHandler ucVerificheTrasparenti.LeggiTrasmittanza, AddressOf LeggiTrasmittanzaTrasparenti
+        RemoveHandler ucVerificheTrasparenti.LeggiVerificheIgro, AddressOf LeggiVIgroTrasparenti
+        RemoveHandler ucVerificheTrasparenti.MostraNascondiTAB, AddressOf MostraNascondiTab
+        RemoveHandler ucserr1.RecuperaEmissivita, AddressOf CaricaEmissivita
+        RemoveHandler ucserr1.AbilitaEmissivita, AddressOf AbilitaEmissivita
+        RemoveHandler ucserr1.AbilitaTelaio, AddressOf AbilitaTelaioC
         AddHandler ucVerificheTrasparenti.LeggiTrasmittanza, AddressOf LeggiTrasmittanzaTrasparenti
         AddHandler ucVerificheTrasparenti.LeggiVerificheIgro, AddressOf LeggiVIgroTrasparenti
         AddHandler ucVerificheTrasparenti.MostraNascondiTAB, AddressOf MostraNascondiTab
@@ -297,7 +303,7 @@ Public Class ucTrasparente
 
     End Sub
 
-    Private Sub txtid_GotFocus(sender As Object, e As RoutedEventArgs) Handles txtdescr.GotFocus
+    Private Sub txtid_GotFocus(sender As Object, e As RoutedEventArgs) Handles txtid.GotFocus
         txtid.SelectAll()
     End Sub
 
@@ -512,6 +518,7 @@ Public Class ucTrasparente
                         x11.NewChild("Kf", ReplaceComma(txtRUf2.Text))
                         x11.NewChild("Kp", ReplaceComma(txtRUp2.Text))
                         x11.NewChild("Kl", ReplaceComma(txtRPg2.Text))
+                        x11.NewChild("Kw", ReplaceComma(txtRUw2.Text))
 
                     End If
             End Select
@@ -532,9 +539,9 @@ Public Class ucTrasparente
 
             If cboTipo.SelectedIndex <> 1 Then
                 If ControlloEsistenzaVerificavetri() Then
-                    x4.NewChild("Verifica_Vetri", "")
-                    xn.NewChild("Limite_Di_Legge", ReplaceComma(ucVerificheTrasparenti.lblTLim.Text))
-                    xn.NewChild("Verifica", ucVerificheTrasparenti.lblVTrasm.Text)
+                    x5 = x4.NewChild("Verifica_Vetri", "")
+                    x5.NewChild("Limite_Di_Legge", ReplaceComma(ucVerificheTrasparenti.lblTLim.Text))
+                    x5.NewChild("Verifica", ucVerificheTrasparenti.lblVTrasm.Text)
                 End If
             End If
         End If
@@ -760,10 +767,11 @@ Public Class ucTrasparente
         txtRse.Text = ""
         txtDistTelai.Text = ""
 
+        RemoveHandler ucserr1.RecuperaRsiRse, AddressOf CaricaRsiRse
         AddHandler ucserr1.RecuperaRsiRse, AddressOf CaricaRsiRse
 
-        grdSerramento1.Children.Add(ucserr1)
-        grdSerramento2.Children.Add(ucserr2)
+        If Not grdSerramento1.Children.Contains(ucserr1) Then grdSerramento1.Children.Add(ucserr1)
+        If Not grdSerramento2.Children.Contains(ucserr2) Then grdSerramento2.Children.Add(ucserr2)
 
         ucserr1.Inizializza()
         ucserr2.Inizializza()
@@ -779,27 +787,33 @@ Public Class ucTrasparente
         Next
         cboGiacitura.SelectedIndex = -1
 
+        cboEmiss.Items.Clear()
         cboEmiss.Items.Add(0.837)
         cboEmiss.Items.Add(0.4)
         cboEmiss.Items.Add(0.2)
         cboEmiss.Items.Add(0.1)
 
+        cmbOrigineGgln.Items.Clear()
         For i As Integer = 0 To UBound(garrayOrigineTrasmittanzaEnSolare)
             cmbOrigineGgln.Items.Add(garrayOrigineTrasmittanzaEnSolare(i))
         Next
         ' Index 1 starts with the glass type row hidden.
         cmbOrigineGgln.SelectedIndex = 1
 
+        cboTipoVetro.Items.Clear()
         For i As Integer = 0 To UBound(garrayTipoVetro)
             cboTipoVetro.Items.Add(garrayTipoVetro(i))
         Next
 
+        cboOrigineDatiTapparelle.Items.Clear()
         cboOrigineDatiTapparelle.Items.Add("UNI/TS 11300-1:2014 Prospetto B.4")
         cboOrigineDatiTapparelle.Items.Add("Inserimento manuale")
         ' Starts on manual entry, with the table rows hidden.
         cboOrigineDatiTapparelle.SelectedIndex = 1
 
         If regularPROVersion Then chkTelaio.IsEnabled = True
+        cboPermeabilita.Items.Clear()
+        cboTipotapparella.Items.Clear()
         cboTipotapparella.Items.Add("Chiusure avvolgibili in alluminio")
         cboTipotapparella.Items.Add("Chiusure avvolgibili in legno e plastica senza riempimento in schiuma")
         cboTipotapparella.Items.Add("Chiusure avvolgibili in plastica con riempimento in schiuma")
@@ -873,8 +887,9 @@ Public Class ucTrasparente
     End Sub
 
     Private Sub CaricaRsiRse(Rsi As Single, rse As Single)
-        Rsi = LoadNum(txtRsi.Text)
-        rse = LoadNum(txtRse.Text)
+        ' The event passes its arguments by value, so the requester's own fields are written.
+        ucserr1.RSi = LoadNum(txtRsi.Text)
+        ucserr1.RSe = LoadNum(txtRse.Text)
     End Sub
 
     ''' <summary>
@@ -996,7 +1011,11 @@ Public Class ucTrasparente
             x2 = XMLPointerToPath(xmlStrutturePRJ, "Trasparenti")
 
             xn = x2.SearchForAttribute(x2, "Struttura", "guid", GuidTrasparente)
-            If Not xn Is Nothing Then xn.RemoveAllChildren()
+            If Not xn Is Nothing Then
+                xn.RemoveAllChildren()
+            Else
+                xn = x2.NewChild("Struttura", "")
+            End If
 
             Salvaxml(xn)
             ucMsg.NuovoMessaggio(2, "Dati salvati correttamente!")
