@@ -57,6 +57,7 @@ Public Class ucTrasporto
             ' row enables Duplica and Elimina and opens an editor. A header, or any other item,
             ' leaves tipoSel empty and clears the panel.
             If e.NewValue.ToString = "IXDEZA.cTrasporto" Then
+                panDati.Visibility = Visibility.Visible
                 btnElimina.IsEnabled = True
                 btnDuplica.IsEnabled = True
                 ' Tipo must equal the container tag ("Ascensori", "Montascale", "MontaCarichi",
@@ -766,8 +767,8 @@ Public Class ucTrasporto
     End Sub
     Public Function Applica() As Boolean
         Dim OK As Boolean = False
-        ' The result is simply the editor's own Applica result.
-        If uc1.Applica() Then
+        ' The result is the editor's own Applica result, or False when no editor is loaded.
+        If uc1 IsNot Nothing AndAlso uc1.Applica() Then
             OK = True
         End If
         Return OK
@@ -777,6 +778,6 @@ Public Class ucTrasporto
     ''' transport.
     ''' </summary>
     Public Sub Azzera()
-        uc1.Azzera()
+        If uc1 IsNot Nothing Then uc1.Azzera()
     End Sub
 End Class
