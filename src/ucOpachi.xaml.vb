@@ -460,6 +460,7 @@ Public Class ucOpachi
 
     Private Sub grdStratigrafia_PrepareCellForEdit(ByVal sender As Object, ByVal e As C1.WPF.FlexGrid.CellEditEventArgs) Handles grdStratigrafia.PrepareCellForEdit
         If TypeOf e.Editor Is Border Then
+            focusChanged = False
             ' Columns 10 and 11 get CheckLostFocus, which sets focusChanged without capturing any
             ' text. Every other column stores its text through KeyboardLostFocus.
             If e.Column <> 10 And e.Column <> 11 Then
@@ -512,7 +513,7 @@ Public Class ucOpachi
     Private Sub grdResult_PrepareCellForEdit(ByVal sender As Object, ByVal e As C1.WPF.FlexGrid.CellEditEventArgs) Handles grdResult.PrepareCellForEdit
         If TypeOf e.Editor Is Border Then
             Dim b = TryCast(TryCast(e.Editor, System.Windows.Controls.Border).Child, System.Windows.Controls.TextBox)
-
+            focusChanged = False
             AddHandler b.LostKeyboardFocus, AddressOf KeyboardLostFocus
 
         End If

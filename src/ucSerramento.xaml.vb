@@ -124,6 +124,7 @@ Public Class ucSerramento
     Private Sub grdVetri_PrepareCellForEdit(sender As Object, e As CellEditEventArgs) Handles grdVetri.PrepareCellForEdit
         If TypeOf e.Editor Is Border Then
             Dim tb = TryCast((TryCast(e.Editor, Border)).Child, TextBox)
+            focusChanged = False
             AddHandler tb.LostKeyboardFocus, AddressOf KeyboardLostFocus
         End If
 

@@ -247,6 +247,7 @@ Public Class ucTrasparente
     Private Sub grdResult_PrepareCellForEdit(sender As Object, e As C1.WPF.FlexGrid.CellEditEventArgs) Handles grdResult.PrepareCellForEdit
         If TypeOf e.Editor Is Border Then
             Dim txtBox As TextBox = TryCast(TryCast(e.Editor, Border).Child, TextBox)
+            focusChanged = False
             AddHandler txtBox.LostKeyboardFocus, AddressOf KeyboardLostFocus
         End If
 

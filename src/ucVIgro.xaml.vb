@@ -412,6 +412,7 @@ Public Class ucVIgro
             ' We use a template, retrieving the TextBox from our custom template (check "PrepareCellForEdit" below)
             Dim text As TextBox = TryCast(TryCast(e.Editor, Border).Child, TextBox)
             ' Keeps the typed text when the editor loses focus, for CellEditEnding to use.
+            focusChanged = False
             AddHandler text.LostKeyboardFocus, AddressOf KeyboardLostFocus
 
         End If
@@ -1338,9 +1339,9 @@ Public Class ucVIgro
                 .TI = New Single(11) {}
                 .Frsi = New Single(11) {}
                 .Tsi = New Single(11) {}
-                ' Component type 1 stores one value per quantity instead of twelve; only slot 0 is
+                ' A light structure stores one value per quantity instead of twelve; only slot 0 is
                 ' filled and the grid shows one row.
-                If tipoComponente = 1 Then
+                If chkStrutturaLeggera.IsChecked Then
                     cCell = 0
                     .Te(0) = Format(LoadNum(XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Superficiale|Temperatura_Esterna")), "0.00")
                     .pe(0) = Format(LoadNum(XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Superficiale|Pressione_Esterna")), "0")
@@ -1351,7 +1352,8 @@ Public Class ucVIgro
                     ' θi for this case comes from iVTI.TempAmbiente, not from the file.
                     .TI(0) = iVTI.TempAmbiente
                     .Frsi(0) = Format(LoadNum(XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Superficiale|fRsi")), "0.000")
-                    .fRsiMax = Format(LoadNum(XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Superficiale|fRsi")), "0.000")
+                    .fRsiMax = Format(LoadNum(XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Superficiale|Esito|fRsi_Max")), "0.000")
+                    .fRsiL = Format(LoadNum(XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Superficiale|Esito|fRsi")), "0.000")
                     .Tsi(0) = Format(LoadNum(XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Superficiale|Tsi")), "0.000")
                     .MeseCritico = 1
 
@@ -1571,10 +1573,10 @@ Public Class ucVIgro
 
                 Else
                     strPath = XMLValueFromPath(xn2, "Verifica_Igrometrica|Condensa_Interstiziale|Esito|Descrizione")
-                    ' Only an exact match of the stored description gives result 1; case is
+                    ' Only an exact match of one of the stored descriptions gives result 1; case is
                     ' ignored under Option Compare Text. Any other positive text gives 2, and
                     ' anything but 'Positiva' gives 3.
-                    If strPath = "Non si verifica condensazione in nessuna interfaccia per nessun mese.<br>Il componente non è soggetto a fenomeni di condensa interstiziale." Then
+                    If strPath = "Non si verifica condensazione in nessuna interfaccia per nessun mese.<br>Il componente non è soggetto a fenomeni di condensa interstiziale." OrElse strPath = "Non si verifica condensazione in nessuna interfaccia per nessun mese. Il componente non è soggetto a fenomeni di condensa interstiziale." Then
                         oVTI.RisultatoVerifica = 1
                     Else
 
