@@ -1919,7 +1919,7 @@ Public Class ucVentilazione
         xNodeChildDES.NewChild("Codice", cmbDestinazioneUso.SelectedIndex + 1)
         xNodeChildDES.NewChild("Descrizione", cmbDestinazioneUso.SelectedValue)
         'Fattore Bve
-        xchild1.NewChild("Bve", 1)
+        xchild1.NewChild("Bve", ReplaceComma(LoadNum(txtBve.Value.ToString)))
 
         ' Origine dati Qve
         xchildnode = xchild1.NewChild("Origine_Tasso_Ricambio", "")
@@ -1985,7 +1985,7 @@ Public Class ucVentilazione
 
     ''' <summary>
     ''' Copies the reference rate to the 12831 rate when the 12831 origin is 0. Outside ZonaNC this
-    ''' happens only for uses above 2 or non-natural types. For uses 0 to 2 with natural
+    ''' happens only for uses above 1 or non-natural types. For uses 0 and 1 with natural
     ''' ventilation, origin 0 means the NA.7 table and nothing is copied.
     ''' </summary>
     Private Sub ScriviRicambio12831()
@@ -1995,7 +1995,7 @@ Public Class ucVentilazione
                 txtRicambio12831.Text = txtTassoRicambio.Text
             End If
         Else
-            If cmbDestinazioneUso.SelectedIndex > 2 Then
+            If cmbDestinazioneUso.SelectedIndex > 1 Then
                 If cboOrigineDati12831.SelectedIndex = 0 Then
                     txtRicambio12831.Text = txtTassoRicambio.Text
                 End If
@@ -2497,8 +2497,6 @@ Public Class ucVentilazione
         If ValidateForm() Then
             If cmbOrigineDatoQve.SelectedIndex < My.Enumeration.OrigineDatoQve.Progetto Then
                 CalcolaQve(0, cmbAmbiente.SelectedIndex, cmbDestinazioneUso.SelectedIndex, cmbOrigineDatoQve.SelectedIndex)
-            Else
-                txtRicambiNaturale.Text = "CALC"
             End If
 
             ret = True
