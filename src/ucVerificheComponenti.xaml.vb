@@ -359,6 +359,7 @@ Public Class ucVerificheComponenti
             lblMassaLim.Visibility = Visibility.Hidden
             lblMassa.Text = Nothing
             lblMassaLim.Text = Nothing
+            lblVMassa.Text = "Non richiesta"
         End If
     End Sub
 
@@ -500,6 +501,7 @@ Public Class ucVerificheComponenti
             lblTPLim.Visibility = Visibility.Hidden
             lblTP.Text = Nothing
             lblTPLim.Text = Nothing
+            lblVTperiodica.Text = "Non richiesta"
 
         End If
     End Sub
