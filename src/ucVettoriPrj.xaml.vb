@@ -69,8 +69,9 @@ Public Class ucVettoriPrj
         Loop
         '-------------------------------------------------
         xmlVettori = XMLPointerToPath(xmlVettoriEnergeticiProgetto, "Vettore_Energetico")
+        DictGuid.Clear()
         Do Until xmlVettori Is Nothing
-            DictGuid.Add(XMLValueFromPath(xmlVettori, "id"), XMLValueFromPath(xmlVettori, "Descrizione"))
+            DictGuid(XMLValueFromPath(xmlVettori, "id")) = XMLValueFromPath(xmlVettori, "Descrizione")
             xmlVettori = xmlVettori.NextSibling
         Loop
         '-------------------------------------------------
@@ -151,7 +152,7 @@ Public Class ucVettoriPrj
                 row.Background = New BrushConverter().ConvertFromString(colorIncluso)
             End If
             '--- resetta dataview
-            grdVettoriA.Items.SortDescriptions.Add(New System.ComponentModel.SortDescription("Includi", System.ComponentModel.ListSortDirection.Ascending))
+            OrdinaDati()
 
         End If
     End Sub
@@ -171,6 +172,7 @@ Public Class ucVettoriPrj
         Else
             grdVettoriA.ItemsSource = Nothing
             grdVettoriA.ItemsSource = cvettoriA
+            grdVettoriA.Items.SortDescriptions.Clear()
             If sortDesc = "Codice" Then
                 grdVettoriA.Items.SortDescriptions.Add(New System.ComponentModel.SortDescription("Codice", System.ComponentModel.ListSortDirection.Ascending))
             Else
