@@ -705,7 +705,7 @@ Partial Public Class ucZonaGenerale
             If Not chkClimatizzato.IsChecked.GetValueOrDefault Then
                 txtCorrezione.Text = LoadNum(Elemento.GetChildContent("btrx"))
                 chkSerra.IsChecked = IIf(Elemento.GetChildContent("Serra_Solare") = "True", True, False)
-                cboSerra.SelectedIndex = 0
+                cboSerra.SelectedIndex = Math.Max(0, LoadNum(XMLValueFromPath(Elemento, "Tipo_Serra|Codice")) - 1)
 
                 'Correzione manuale
             End If
