@@ -523,7 +523,7 @@ Partial Public Class wndInfissi
         listaOrd.Sort()
         listaOrd.Reverse()
 
-        For i = listaOrd.Count - 1 To 0 Step -1
+        For i = 0 To listaOrd.Count - 1
             ante.RemoveAt(listaOrd(i))
         Next
 
