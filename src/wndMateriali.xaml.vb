@@ -330,7 +330,7 @@ Partial Public Class wndMateriali
     '*************************************************************************************************
     Sub Cerca(ByVal strcerca As String, ByVal strenabled As Boolean, ByVal tipoGrd As Integer)
 
-        Dim Cosa As String = strcerca
+        Dim Cosa As String = LCase(strcerca)
 
         ' A new CollectionViewSource is built on every call, so each search replaces the previous
         ' filter instead of stacking on it.
