@@ -123,7 +123,7 @@ Partial Public Class wndStrutture
         If Not bPrimo Then
             xmlCmp = New Chilkat.Xml
             ' A new archive invalidates any earlier selection and any result already prepared.
-            opacoSel = New cOpaco
+            opacoSel = Nothing
 
             tipoStrutImport = 0
             codOpaco = ""
@@ -143,7 +143,7 @@ Partial Public Class wndStrutture
     Private Sub cboTrArchivio_SelectionChanged(sender As System.Object, e As System.Windows.Controls.SelectionChangedEventArgs) Handles cboTrArchivio.SelectionChanged
         If Not bPrimo Then
             xmlCmp = New Chilkat.Xml
-            trasparenteSel = New cTrasparente
+            trasparenteSel = Nothing
 
             tipoStrutImport = 0
             codOpaco = ""
@@ -164,8 +164,8 @@ Partial Public Class wndStrutture
     End Sub
 
     Private Sub grdOpachi_SelectionChanged(sender As System.Object, e As C1.WPF.FlexGrid.CellRangeEventArgs) Handles grdOpachi.SelectionChanged
-        ' When no row is selected, the field holds an empty instance rather than Nothing.
-        opacoSel = New cOpaco
+        ' When no row is selected, the field holds Nothing.
+        opacoSel = Nothing
         If Me.grdOpachi.SelectedItem IsNot Nothing Then
             opacoSel = TryCast(Me.grdOpachi.SelectedItem, cOpaco)
         End If
@@ -176,7 +176,7 @@ Partial Public Class wndStrutture
     End Sub
 
     Private Sub grdTrasparenti_SelectionChanged(sender As System.Object, e As C1.WPF.FlexGrid.CellRangeEventArgs) Handles grdTrasparenti.SelectionChanged
-        trasparenteSel = New cTrasparente
+        trasparenteSel = Nothing
         If Me.grdTrasparenti.SelectedItem IsNot Nothing Then
             trasparenteSel = TryCast(Me.grdTrasparenti.SelectedItem, cTrasparente)
         End If
@@ -194,7 +194,9 @@ Partial Public Class wndStrutture
         End If
 
         ' carico Xml degli opachi
-        xmlCmp.LoadXmlFile(nomeXml)
+        If Not xmlCmp.LoadXmlFile(nomeXml) Then
+            xmlCmp = New Chilkat.Xml
+        End If
 
         ' carico gli opachi salvati precedentemente
         If xmlCmp IsNot Nothing Then
@@ -285,7 +287,9 @@ Partial Public Class wndStrutture
         End If
 
         ' carico Xml dei trasparenti
-        xmlCmp.LoadXmlFile(nomeXml)
+        If Not xmlCmp.LoadXmlFile(nomeXml) Then
+            xmlCmp = New Chilkat.Xml
+        End If
 
         ' carico i trasparenti salvati precedentemente
         If xmlCmp IsNot Nothing Then
