@@ -269,6 +269,10 @@ Public Class ucMainElaborati
             ' was read from the project-level fallback.
             If xmlImmagineEdificio Is Nothing Then
                 Dim xDatiGen = XMLPointerToPath(xmlProgetto, "Edifici|Edificio|Dati_Generali")
+                If xDatiGen Is Nothing Then
+                    caricaNoFoto()
+                    Exit Sub
+                End If
                 xmlImmagineEdificio = xDatiGen.NewChild("fotoEdificio", "")
             End If
 
