@@ -35,12 +35,14 @@ Public Class ucPavimentiTerreno
     ''' loading from a user edit.
     ''' </summary>
     Private bCarica As Boolean
+    Private bGestoriLoaded As Boolean
+    Private bGestoriAzzera As Boolean
 
     ''' <summary>
     ''' These handlers come on top of those added in AzzeraVideata. One CaricaDati event from a code
     ''' box runs both the CaricaDatiCod... routine here and the CaricaDati... routine there, and
     ''' each normalises and looks up the code. Loaded fires again whenever the control re-enters the
-    ''' visual tree, and each time these handlers are added once more.
+    ''' visual tree, but these handlers are added only the first time.
     ''' </summary>
     Private Sub ucPavimentiTerreno_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
 
@@ -54,15 +56,18 @@ Public Class ucPavimentiTerreno
         End If
 
         ' set up event handlers
-        AddHandler txtCodicePavimento.CaricaComponenti, AddressOf CaricaComponentiCodPavimento
-        AddHandler txtCodicePavimentoTerr.CaricaComponenti, AddressOf CaricaComponentiCodPavimentoTerr
-        AddHandler txtCodiceMuroVe.CaricaComponenti, AddressOf CaricaComponentiCodMuroVE
-        AddHandler txtCodicePT.CaricaComponenti, AddressOf CaricaComponentiCodPT
+        If Not bGestoriLoaded Then
+            AddHandler txtCodicePavimento.CaricaComponenti, AddressOf CaricaComponentiCodPavimento
+            AddHandler txtCodicePavimentoTerr.CaricaComponenti, AddressOf CaricaComponentiCodPavimentoTerr
+            AddHandler txtCodiceMuroVe.CaricaComponenti, AddressOf CaricaComponentiCodMuroVE
+            AddHandler txtCodicePT.CaricaComponenti, AddressOf CaricaComponentiCodPT
 
-        AddHandler txtCodicePavimento.CaricaDati, AddressOf CaricaDatiCodPavimento
-        AddHandler txtCodicePavimentoTerr.CaricaDati, AddressOf CaricaDatiCodPavimentoTerr
-        AddHandler txtCodiceMuroVe.CaricaDati, AddressOf CaricaDatiCodMuroVE
-        AddHandler txtCodicePT.CaricaDati, AddressOf CaricaDatiCodPT
+            AddHandler txtCodicePavimento.CaricaDati, AddressOf CaricaDatiCodPavimento
+            AddHandler txtCodicePavimentoTerr.CaricaDati, AddressOf CaricaDatiCodPavimentoTerr
+            AddHandler txtCodiceMuroVe.CaricaDati, AddressOf CaricaDatiCodMuroVE
+            AddHandler txtCodicePT.CaricaDati, AddressOf CaricaDatiCodPT
+            bGestoriLoaded = True
+        End If
 
     End Sub
 
@@ -721,10 +726,12 @@ Public Class ucPavimentiTerreno
         ' The item order fixes the indices 0–3 used by every Select Case on cboTipoPavimento. It
         ' also fixes the stored Tipo_Pavimento code (index + 1) that LeggiPavimento reads.
         With cboTipoPavimento
-            .Items.Add("Su terreno(UNI EN ISO 13370:2007 par. 9.1)")
-            .Items.Add("Su spazio aerato (UNI EN ISO 13370:2007 par. 9.2)")
-            .Items.Add("Piano interrato (UNI EN ISO 13370:2007 par. 9.3)")
-            .Items.Add("Su piano interrato non riscaldato (UNI EN ISO 13370:2007 par. 9.4)")
+            If .Items.Count = 0 Then
+                .Items.Add("Su terreno(UNI EN ISO 13370:2007 par. 9.1)")
+                .Items.Add("Su spazio aerato (UNI EN ISO 13370:2007 par. 9.2)")
+                .Items.Add("Piano interrato (UNI EN ISO 13370:2007 par. 9.3)")
+                .Items.Add("Su piano interrato non riscaldato (UNI EN ISO 13370:2007 par. 9.4)")
+            End If
         End With
 
 
@@ -754,23 +761,26 @@ Public Class ucPavimentiTerreno
             .Items.Add("Inserimento manuale")
         End With
 
-        AddHandler txtCodiceMuroVe.CaricaComponenti, AddressOf CaricaComponentiMuroVe
-        AddHandler txtCodicePavimento.CaricaComponenti, AddressOf CaricaComponentiPavimento
-        AddHandler txtCodicePavimentoTerr.CaricaComponenti, AddressOf CaricaComponentiPavimentoTerr
-        AddHandler txtCodicePT.CaricaComponenti, AddressOf CaricaComponentiPT
+        If Not bGestoriAzzera Then
+            AddHandler txtCodiceMuroVe.CaricaComponenti, AddressOf CaricaComponentiMuroVe
+            AddHandler txtCodicePavimento.CaricaComponenti, AddressOf CaricaComponentiPavimento
+            AddHandler txtCodicePavimentoTerr.CaricaComponenti, AddressOf CaricaComponentiPavimentoTerr
+            AddHandler txtCodicePT.CaricaComponenti, AddressOf CaricaComponentiPT
 
-        AddHandler txtcodIsoOR.CaricaComponenti, AddressOf CaricaComponentiIsoOR
-        AddHandler txtcodIsoVE.CaricaComponenti, AddressOf CaricaComponentiIsoVE
+            AddHandler txtcodIsoOR.CaricaComponenti, AddressOf CaricaComponentiIsoOR
+            AddHandler txtcodIsoVE.CaricaComponenti, AddressOf CaricaComponentiIsoVE
 
 
-        ' set up event handlers
-        AddHandler txtCodiceMuroVe.CaricaDati, AddressOf CaricaDatiMuroVe
-        AddHandler txtCodicePavimento.CaricaDati, AddressOf CaricaDatiPavimento
-        AddHandler txtCodicePavimentoTerr.CaricaDati, AddressOf CaricaDatiPavimentoTerr
-        AddHandler txtCodicePT.CaricaDati, AddressOf CaricaDatiPT
+            ' set up event handlers
+            AddHandler txtCodiceMuroVe.CaricaDati, AddressOf CaricaDatiMuroVe
+            AddHandler txtCodicePavimento.CaricaDati, AddressOf CaricaDatiPavimento
+            AddHandler txtCodicePavimentoTerr.CaricaDati, AddressOf CaricaDatiPavimentoTerr
+            AddHandler txtCodicePT.CaricaDati, AddressOf CaricaDatiPT
 
-        AddHandler txtcodIsoOR.CaricaDati, AddressOf CaricaDatiIsoOR
-        AddHandler txtcodIsoVE.CaricaDati, AddressOf CaricaDatiIsoVE
+            AddHandler txtcodIsoOR.CaricaDati, AddressOf CaricaDatiIsoOR
+            AddHandler txtcodIsoVE.CaricaDati, AddressOf CaricaDatiIsoVE
+            bGestoriAzzera = True
+        End If
 
         Dim immTmp As String
         immTmp = mVariabili.PercorsoImmagini & "\Pavimenti\PavAerato.gif"
@@ -875,8 +885,8 @@ Public Class ucPavimentiTerreno
         ' bCarica is raised first so that chkMuroPav_Unchecked keeps the bridge origin, code and
         ' value when the loaded data clears the bridge checkbox. It is lowered again at the end of
         ' this method.
-        bCarica = True
         If xTmp Is Nothing Then Exit Sub
+        bCarica = True
 
 
         ' The stored floor type is 1-based and the combo index 0-based. A Codice of 3 gives T = 2,
@@ -1226,7 +1236,7 @@ Public Class ucPavimentiTerreno
     ''' <summary>
     ''' This acts only for floor type 0 with the box checked. An empty code re-enables the manual
     ''' conductivity box. Any code locks the box and fills it when ControllaCodiceIsolante accepts
-    ''' the material. The return value is never assigned, so it is always False.
+    ''' the material. It returns True when a code is given and ControllaCodiceIsolante rejects it.
     ''' </summary>
     Private Function CaricaDatiIsoOR() As Boolean
         If cboTipoPavimento.SelectedIndex = 0 Then
@@ -1241,6 +1251,8 @@ Public Class ucPavimentiTerreno
                         txtConduttivitaIsoOR.IsEnabled = False
                         If ControllaCodiceIsolante(conduttivita, txtcodIsoOR.txtBoxCodice.Text) Then
                             txtConduttivitaIsoOR.Text = conduttivita
+                        Else
+                            CaricaDatiIsoOR = True
                         End If
                 End Select
             End If
@@ -1259,6 +1271,8 @@ Public Class ucPavimentiTerreno
                         txtConduttivitaIsoVE.IsEnabled = False
                         If ControllaCodiceIsolante(conduttivita, txtcodIsoVE.txtBoxCodice.Text) Then
                             txtConduttivitaIsoVE.Text = conduttivita
+                        Else
+                            CaricaDatiIsoVE = True
                         End If
                 End Select
             End If
@@ -1777,7 +1791,7 @@ Exit_Function:
                 txtCodiceMuroVe.txtBoxCodice.Background = Brushes.Salmon
                 hasError = True
             Else
-                Call CaricaDatiMuroVe()
+                If ControllaMuroVe() Then hasError = True
             End If
         End If
 
@@ -1920,7 +1934,7 @@ Exit_Function:
                     txtCodicePT.txtBoxCodice.Background = Brushes.Salmon
                     hasError = True
                 Else
-                    Call CaricaDatiPT()
+                    If CaricaDatiPT() Then hasError = True
                 End If
             End If
 
@@ -1962,7 +1976,7 @@ Exit_Function:
                     codice = txtcodIsoOR.txtBoxCodice.Text
 
                     If codice <> "" Then
-                        Call CaricaDatiIsoOR()
+                        If CaricaDatiIsoOR() Then hasError = True
                     End If
 
                     ' A conductivity is required only when no material code is given. With a code,
@@ -2021,7 +2035,7 @@ Exit_Function:
                     codice = txtcodIsoVE.txtBoxCodice.Text
 
                     If codice <> "" Then
-                        Call CaricaDatiIsoVE()
+                        If CaricaDatiIsoVE() Then hasError = True
                     End If
 
                     If codice = "" Then
@@ -2063,14 +2077,12 @@ Exit_Function:
             Case 1 'spazio aerato
                 codice = txtCodicePavimentoTerr.txtBoxCodice.Text
 
-                If codice = "" Then
-                    If cboOrigineDatiORTerr.SelectedIndex = 0 Then
-                        ucMsg.NuovoMessaggio(MessaggioIcona.AVVISO, "Inserire il codice del componente orizzontale contro terra!")
-                        txtCodicePavimentoTerr.txtBoxCodice.Background = Brushes.Salmon
-                        hasError = True
-                    Else
-                        Call CaricaDatiPavimentoTerr()
-                    End If
+                If codice = "" And cboOrigineDatiORTerr.SelectedIndex = 0 Then
+                    ucMsg.NuovoMessaggio(MessaggioIcona.AVVISO, "Inserire il codice del componente orizzontale contro terra!")
+                    txtCodicePavimentoTerr.txtBoxCodice.Background = Brushes.Salmon
+                    hasError = True
+                Else
+                    If CaricaDatiPavimentoTerr() Then hasError = True
                 End If
 
                 If cboOrigineDatiORTerr.SelectedIndex = 1 Then
@@ -2319,6 +2331,7 @@ Exit_Function:
                     .NewChild("Resistenza", ReplaceComma(txtResParete.Text))
                     .NewChild("Rsi", ReplaceComma(txtRsiVE.Text))
                     .NewChild("Rse", ReplaceComma(txtRseVE.Text))
+                    .NewChild("Capacita_Termica", ReplaceComma(txtCapTermicaVE.Text))
                     .NewChild("Altezza", ReplaceComma(txtHPav.Text))
                     .NewChild("Profondita", ReplaceComma(txtZ.Text))
                     .NewChild("Perimetro_VE", ReplaceComma(txtLunghezzaVE.Text))
