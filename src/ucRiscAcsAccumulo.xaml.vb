@@ -528,20 +528,20 @@ Public Class ucRiscAcsAccumulo
                 Dim xnOrigineDatiPerdite As Chilkat.Xml = xn0.GetChildWithTag("Origine_Dei_Dati")
                 If xnOrigineDatiPerdite IsNot Nothing Then cboOrigineDati.SelectedIndex = LoadNum(xnOrigineDatiPerdite.GetChildContent("Codice")) - 1
 
-                ' N02 adds group separators. Under an English culture, 1234.5 shows as "1,234.50".
-                txtTempAcqua.Text = LoadNum(xn0.GetChildContent("TMedia_Accumulo")).ToString("N02")
-                txtTempLocale.Text = LoadNum(xn0.GetChildContent("T_Ambiente")).ToString("N02")
-                txtQls.Text = LoadNum(xn0.GetChildContent("Perdite_Orarie_Accumulo")).ToString("N02")
+                ' F2 adds no group separators. Under an English culture, 1234.5 shows as "1234.50".
+                txtTempAcqua.Text = LoadNum(xn0.GetChildContent("TMedia_Accumulo")).ToString("F2")
+                txtTempLocale.Text = LoadNum(xn0.GetChildContent("T_Ambiente")).ToString("F2")
+                txtQls.Text = LoadNum(xn0.GetChildContent("Perdite_Orarie_Accumulo")).ToString("F2")
                 chkAmbienteRisc.IsChecked = LoadBool(xn0.GetChildContent("In_Ambiente_Non_Risc"))
 
                 xnUtilizzo = xn0.GetChildWithTag("Calcolo_KBoll")
                 If xnUtilizzo IsNot Nothing Then
                     xnOrigineDati = xnUtilizzo.GetChildWithTag("Origine_Dei_Dati")
                     If xnOrigineDati IsNot Nothing Then cboOrigineDatiDispersione.SelectedIndex = LoadNum(xnOrigineDati.GetChildContent("Codice")) - 1
-                    txtSuperficie.Text = LoadNum(xnUtilizzo.GetChildContent("Superficie_Esterna")).ToString("N03")
-                    txtSpessore.Text = LoadNum(xnUtilizzo.GetChildContent("Spessore_Isolante_Acc")).ToString("N03")
-                    txtConduttivita.Text = LoadNum(xnUtilizzo.GetChildContent("Conduttivita_Isolante")).ToString("N03")
-                    txtCoeffPerdita.Text = LoadNum(xnUtilizzo.GetChildContent("KBoll")).ToString("N03")
+                    txtSuperficie.Text = LoadNum(xnUtilizzo.GetChildContent("Superficie_Esterna")).ToString("F3")
+                    txtSpessore.Text = LoadNum(xnUtilizzo.GetChildContent("Spessore_Isolante_Acc")).ToString("F3")
+                    txtConduttivita.Text = LoadNum(xnUtilizzo.GetChildContent("Conduttivita_Isolante")).ToString("F3")
+                    txtCoeffPerdita.Text = LoadNum(xnUtilizzo.GetChildContent("KBoll")).ToString("F3")
                 End If
 
             End If
