@@ -84,6 +84,7 @@ Partial Public Class ucRaffDistribuzione
             If tmpcDist IsNot Nothing Then
                 selectedGuid = tmpcDist.Guid
                 If selectedGuid <> "" Then
+                    resettaDati()
                     caricaDati()
                     tabDati.Visibility = Visibility.Visible
                 End If
@@ -108,6 +109,7 @@ Partial Public Class ucRaffDistribuzione
             If tmpcDist IsNot Nothing Then
                 selectedGuid = tmpcDist.Guid
                 If selectedGuid <> "" Then
+                    resettaDati()
                     caricaDati()
                     tabDati.Visibility = Visibility.Visible
                 End If

@@ -69,6 +69,7 @@ Public Class ucRiscAcsCircuitoPrimario
             If circSel IsNot Nothing Then
                 selectedGuid = circSel.Guid
                 If Not selectedGuid = "" Then
+                    ResettaDati()
                     CaricaDati()
                     tabDati.Visibility = Windows.Visibility.Visible
                 End If
@@ -380,7 +381,7 @@ Public Class ucRiscAcsCircuitoPrimario
                     cboDistanzaSerbGenCP.SelectedIndex = LoadNum(xn1.GetChildContent("Codice")) - 1
                 End If
                 ' The power is shown with three decimals whether or not the tag exists.
-                txtPotenzaScambiatore.Text = LoadNum(xn0.GetChildContent("Potenza_Termica")).ToString("N03")
+                txtPotenzaScambiatore.Text = LoadNum(xn0.GetChildContent("Potenza_Termica")).ToString("F3")
 
                 ' Appendix A data is read only when the connection index is above 0, the same
                 ' condition under which SalvaXMLCircuitoPrimario writes it.
@@ -547,7 +548,7 @@ Public Class ucRiscAcsCircuitoPrimario
         ' The text is rewritten to three decimals before the check. For example, 12.5 becomes
         ' 12.500, with the culture's separator.
         Dim potenzaTemp As Single = LoadNum(txtPotenzaScambiatore.Text)
-        txtPotenzaScambiatore.Text = (potenzaTemp).ToString("N03")
+        txtPotenzaScambiatore.Text = (potenzaTemp).ToString("F3")
         If potenzaTemp < 0 Then
             ucMsg.NuovoMessaggio(enMsgColor.rosso, "Inserire la Potenza termica dello scambiatore!")
             txtPotenzaScambiatore.Background = Brushes.Salmon
@@ -612,7 +613,7 @@ Public Class ucRiscAcsCircuitoPrimario
             ' The description is taken from the array by combo index. ValidateForm rejects index
             ' -1 before Salva reaches this point.
             xn2.NewChild("Descrizione", gArrayCPDistanzaSerbatoioGen(cboDistanzaSerbGenCP.SelectedIndex))
-            xn0.NewChild("Potenza_Termica", ReplaceComma(LoadNum(txtPotenzaScambiatore.Text).ToString("N03")))
+            xn0.NewChild("Potenza_Termica", ReplaceComma(LoadNum(txtPotenzaScambiatore.Text).ToString("F3")))
             If cboDistanzaSerbGenCP.SelectedIndex > 0 Then
                 ucAppA.SalvaXML(xn0)
             End If
