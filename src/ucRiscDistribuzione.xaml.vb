@@ -533,7 +533,7 @@ Public Class ucRiscDistribuzione
                             distTmp.Lunghezza = "--"
                             distTmp.PosTubi = "--"
                         Case 1
-                            distTmp.Trasmittanza = "0"
+                            distTmp.Trasmittanza = LoadNum(XMLValueFromPath(xnRend, "Appendice_A|Trasmittanza_Tubazioni_Dati_Calcolo|Trasmittanza_Elementi")).ToString("N03")
                             distTmp.Lunghezza = LoadNum(XMLValueFromPath(xnRend, "Appendice_A|Lunghezza_Elementi")).ToString("N02")
                             distTmp.PosTubi = gArrayPosTubazioni(LoadNum(XMLValueFromPath(xnRend, "Appendice_A|Posizione_Tubazioni|Codice")) - 1)
                         Case 2
