@@ -623,8 +623,8 @@ Public Class ucTrasmOpaco
         Dim t As Single
 
         'controllo trasmittanza manuale
-        If cmbOrigineTrasmittanzaNew.SelectedIndex = 1 Then
-            ' Valid transmittance is in (0, 7]. It is checked only for origin index 1.
+        If cmbOrigineTrasmittanzaNew.SelectedIndex <> 1 Then
+            ' Valid transmittance is in (0, 7]. It is checked for every origin other than index 1.
             t = LoadNum(txtTrasmittanza.Text)
             If t <= 0 Or t > 7 Then
                 ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la trasmittanza!")
@@ -643,8 +643,10 @@ Public Class ucTrasmOpaco
             txtSuperficie.Text = CalcoloFormula(txtFormula.Text)
         End If
 
-        ' Both horizontal exposures skip the range check and write 0 into Fr.
-        If cboEsposizione.Text = "Orizzontale (copertura)" Or cboEsposizione.Text = "Orizzontale (pavimento)" Then
+        ' Both horizontal exposures skip the range check: a roof writes 1 into Fr and a floor 0.
+        If cboEsposizione.Text = "Orizzontale (copertura)" Then
+            txtFr.Text = (1).ToString("N02")
+        ElseIf cboEsposizione.Text = "Orizzontale (pavimento)" Then
             txtFr.Text = 0
         Else
             'controllo fattore di forma
