@@ -642,9 +642,9 @@ Public Class ucTraspMontacarichi
         xmlElem.NewChild("Collegati", IIf(chkCollegati.IsChecked, "True", "False"))
         xmlElem.NewChild("Portata", ReplaceComma(txtP.Text))
 
-        ' "N02" formats with two decimals using the current culture's separators before
+        ' "F02" and "N02" format with two decimals using the current culture's separators before
         ' ReplaceComma runs.
-        xmlElem.NewChild("Numero_Corse", ReplaceComma(LoadNum(txtNumCorse.Text).ToString("N02")))
+        xmlElem.NewChild("Numero_Corse", ReplaceComma(LoadNum(txtNumCorse.Text).ToString("F02")))
         xmlElem.NewChild("Corsa", ReplaceComma(LoadNum(txtCorsa.Text).ToString("N02")))
         xmlElem.NewChild("Corsa_Media", ReplaceComma(LoadNum(txtCorsamedia.Text).ToString("N02")))
 
