@@ -257,12 +257,11 @@ Partial Public Class ucGeneratorePDC
             If cellSel.Column.DisplayIndex > 0 Then
                 ' ho selezionato una cella che rappresenta una colonna
                 idxColCOPRiscSel = cellSel.Column.DisplayIndex
-                ' The Integer division assignment rounds the result. For example, display index 6
-                ' becomes 7, then 7/4 = 1.75 rounds to 2, and subtracting 1 gives group 1. Indexes
-                ' 1 to 4 give group 0.
+                ' Integer division truncates the result. For example, display index 6 becomes 9,
+                ' then 9\4 = 2, and subtracting 1 gives group 1. Indexes 1 to 4 give group 0.
                 If idxColCOPRiscSel > 1 Then
-                    If idxColCOPRiscSel Mod 4 <> 0 Then idxColCOPRiscSel += 1
-                    idxColCOPRiscSel /= 4
+                    idxColCOPRiscSel += 3
+                    idxColCOPRiscSel \= 4
                 End If
                 idxColCOPRiscSel -= 1
             End If
@@ -577,12 +576,12 @@ Partial Public Class ucGeneratorePDC
 
                     Select Case i
                         Case 3
-                            ' Commas become points before LoadNum. The N03/N04 output then follows
-                            ' the current culture.
-                            txtPotDCA.Text = LoadNum(Replace(xnTmp2.GetChild(1).Content, ",", ".")).ToString("N03")
-                            txtPotDCB.Text = LoadNum(Replace(xnTmp2.GetChild(2).Content, ",", ".")).ToString("N04")
-                            txtPotDCC.Text = LoadNum(Replace(xnTmp2.GetChild(3).Content, ",", ".")).ToString("N04")
-                            txtPotDCD.Text = LoadNum(Replace(xnTmp2.GetChild(4).Content, ",", ".")).ToString("N03")
+                            ' Commas become points before LoadNum. The F3/F4 and N03/N04 output then
+                            ' follows the current culture.
+                            txtPotDCA.Text = LoadNum(Replace(xnTmp2.GetChild(1).Content, ",", ".")).ToString("F3")
+                            txtPotDCB.Text = LoadNum(Replace(xnTmp2.GetChild(2).Content, ",", ".")).ToString("F4")
+                            txtPotDCC.Text = LoadNum(Replace(xnTmp2.GetChild(3).Content, ",", ".")).ToString("F4")
+                            txtPotDCD.Text = LoadNum(Replace(xnTmp2.GetChild(4).Content, ",", ".")).ToString("F3")
                         Case 4
                             txtCOPPienoB.Text = LoadNum(Replace(xnTmp2.GetChild(2).Content, ",", ".")).ToString("N04")
                             txtCOPPienoC.Text = LoadNum(Replace(xnTmp2.GetChild(3).Content, ",", ".")).ToString("N04")
@@ -867,12 +866,14 @@ Partial Public Class ucGeneratorePDC
             Else
                 brdCOPRisc.Visibility = Visibility.Visible
             End If
+            idxColCOPRiscSel = -1
         End If
     End Sub
 
     Private Sub btnDelRowCOPRisc_Click(sender As Object, e As RoutedEventArgs) Handles btnDelRowCOPRisc.Click
         If idxRowCOPRiscSel <> -1 Then
             listPrestazioni.RemoveAt(idxRowCOPRiscSel)
+            idxRowCOPRiscSel = -1
             grdCOPRiscaldamento.ItemsSource = listPrestazioni
             If listPrestazioni.Count = 0 Then
                 brdCOPRisc.Visibility = Visibility.Hidden
@@ -1280,13 +1281,13 @@ Partial Public Class ucGeneratorePDC
                                 Dim xnElm As Xml = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "A")
 
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCA.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCA.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                 End If
 
                                 xnElm = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "B")
 
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCB.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCB.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                     txtCOPPienoB.Text = LoadNum(XMLValueFromPath(xnElm, "COP_CR")).ToString("N04")
                                     txtCOPParzialeB.Text = LoadNum(XMLValueFromPath(xnElm, "COP_DC")).ToString("N04")
                                     txtCRB.Text = LoadNum(XMLValueFromPath(xnElm, "CR")).ToString("N03")
@@ -1294,7 +1295,7 @@ Partial Public Class ucGeneratorePDC
                                 End If
                                 xnElm = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "C")
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCC.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCC.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                     txtCOPPienoC.Text = LoadNum(XMLValueFromPath(xnElm, "COP_CR")).ToString("N04")
                                     txtCOPParzialeC.Text = LoadNum(XMLValueFromPath(xnElm, "COP_DC")).ToString("N04")
                                     txtCRC.Text = LoadNum(XMLValueFromPath(xnElm, "CR")).ToString("N03")
@@ -1302,7 +1303,7 @@ Partial Public Class ucGeneratorePDC
                                 End If
                                 xnElm = xnPrestazioni.SearchForAttribute(Nothing, "Elemento", "id", "D")
                                 If xnElm IsNot Nothing Then
-                                    txtPotDCD.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("N03")
+                                    txtPotDCD.Text = LoadNum(XMLValueFromPath(xnElm, "DC")).ToString("F3")
                                     txtCOPPienoD.Text = LoadNum(XMLValueFromPath(xnElm, "COP_CR")).ToString("N04")
                                     txtCOPParzialeD.Text = LoadNum(XMLValueFromPath(xnElm, "COP_DC")).ToString("N04")
                                     txtCRD.Text = LoadNum(XMLValueFromPath(xnElm, "CR")).ToString("N03")
@@ -1318,7 +1319,7 @@ Partial Public Class ucGeneratorePDC
                     cboCircuitoGenerazione.SelectedValue = XMLValueFromPath(xnTmp, "Circuito_Generazione")
                 End If
 
-                txtPotenzaRiscaldamento.Text = LoadNum(XMLValueFromPath(xnTmp, "Potenza_Termica_Utile")).ToString("N02")
+                txtPotenzaRiscaldamento.Text = LoadNum(XMLValueFromPath(xnTmp, "Potenza_Termica_Utile")).ToString("F2")
                 ' Index > 1 is the threshold for the monthly cold-source temperatures. The same
                 ' threshold is used in cboSorgenteFredda_Cambio, ValidateForm and SalvaXMLPDC, so
                 ' all four must change together.
@@ -1430,6 +1431,7 @@ Partial Public Class ucGeneratorePDC
     Private Function ValidateCOP()
         Dim isOK As Boolean = True
         Dim i As Integer, tmpTemp As Integer
+        If listPrestazioni.Count > 0 Then
         For i = 0 To listPrestazioni(0).ValoriAcqua.Count - 1
             tmpTemp = listPrestazioni(0).ValoriAcqua.Item(i).TempAcqua ' il primo elemento è sempre il num massimo di colonne
             If LoadNum(tmpTemp.ToString) = 0 Or tmpTemp.ToString = "" Then
@@ -1437,6 +1439,7 @@ Partial Public Class ucGeneratorePDC
                 isOK = False
             End If
         Next
+        End If
         If listPrestazioni.Count > 1 Then
             For i = 1 To listPrestazioni.Count - 1
                 tmpTemp = LoadNum(listPrestazioni.Item(i).TempAria.ToString)

@@ -163,9 +163,9 @@ Partial Public Class ucRaffEmissione
             ' the stored efficiency must be read after this line.
             If cboOrigineDati.SelectedIndex = 0 Then cboTipoTerminali.SelectedIndex = LoadNum(XMLValueFromPath(xmlEmissione, "Tipo_Terminali|Codice")) - 1
             txtRendimento.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Rendimento_Emissione")).ToString("N02")
-            txtFabbisogniEle.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Fabbisogni_Elettrici")).ToString("N02")
-            txtPotenzaTotaleTerminali.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Potenza_Totale_Terminali")).ToString("N02")
-            cboFunzionamento.SelectedIndex = 0
+            txtFabbisogniEle.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Fabbisogni_Elettrici")).ToString("F2")
+            txtPotenzaTotaleTerminali.Text = LoadNum(XMLValueFromPath(xmlEmissione, "Potenza_Totale_Terminali")).ToString("F2")
+            cboFunzionamento.SelectedIndex = LoadNum(XMLValueFromPath(xmlEmissione, "Funzionamento_Ventilatore|Codice")) - 1
         End If
     End Sub
 
@@ -212,11 +212,11 @@ Partial Public Class ucRaffEmissione
             bErrore = True
         End If
 
-        ' Manual mode: the efficiency must lie in (0, 100]. Standard mode only requires a
+        ' Manual mode: the efficiency must lie in (0, 1]. Standard mode only requires a
         ' non-zero value from the table.
         If Not cboOrigineDati.SelectedIndex = 0 Then
             dFloatVal = LoadNum(txtRendimento.Text)
-            If dFloatVal <= 0 Or dFloatVal > 100 Then
+            If dFloatVal <= 0 Or dFloatVal > 1 Then
                 ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il Rendimento!")
                 txtRendimento.Background = Brushes.Salmon
                 bErrore = True

@@ -116,11 +116,13 @@ Public Class ucRiscAcsGeneratore
             Dim xnodo As Chilkat.Xml
             If xmlGenerazioni IsNot Nothing Then
                 ' Each next sibling is read before its node is detached. A removed node no longer
-                ' leads to the rest of the children.
+                ' leads to the rest of the children. Codes 1 and 2, which CaricaDati does not list,
+                ' are kept.
                 xnodo = xmlGenerazioni.FirstChild
                 Do Until xnodo Is Nothing
                     Dim xnext As Chilkat.Xml = xnodo.NextSibling
-                    xnodo.RemoveFromTree()
+                    Dim gcod As Integer = LoadNum(XMLValueFromPath(xnodo, "Tipo|Codice"))
+                    If gcod <> 1 And gcod <> 2 Then xnodo.RemoveFromTree()
                     xnodo = xnext
                 Loop
             End If
@@ -147,10 +149,10 @@ Public Class ucRiscAcsGeneratore
             If wndGen.generatoreSel IsNot Nothing Then
                 Dim sCodice$ = wndGen.generatoreSel.Codice
                 Dim genNew As New IXDEZA.Generatore
-                ' A catalogue entry without a Guid gets a new one before it is used as the pairing
-                ' key.
+                ' A catalogue entry without a Guid gets a new one. Each imported generator gets its
+                ' own new Guid as the pairing key, so repeated imports stay separate.
                 If wndGen.generatoreSel.Guid = "" Then wndGen.generatoreSel.Guid = getGUID()
-                genNew.sGuid = wndGen.generatoreSel.Guid
+                genNew.sGuid = getGUID()
                 genNew.Descrizione = wndGen.generatoreSel.Descrizione
                 genNew.Tipo = wndGen.generatoreSel.Tipo
                 Select Case genNew.Tipo
@@ -765,7 +767,7 @@ Public Class ucRiscAcsGeneratore
                 codTipolog = 6
             Case "Combustibile fossile (gas metano, gasolio, ...)"
                 codTipolog = 7
-            Case "Generico"
+            Case "Generico", "Generico / Simulazione no generatore"
                 codTipolog = 8
             Case "Recupero da Pompa di Calore"
                 codTipolog = 9
