@@ -355,7 +355,7 @@ Fine:
             ' If none has 0, the last vector's values remain.
             tEL.fpel = fpNrenEl
             tEL.fpelren = fprenEl
-            tEL.femel = 0.4332
+            tEL.femel = FATTORE_EMISSIONE_CO2_ELETTRICO
             Dim xmlv As Chilkat.Xml
             xmlv = xmlVettoriEnergeticiArchivio.FindChild("Vettore_Energetico")
             Dim ti_id192 As String

@@ -129,7 +129,7 @@ Partial Module mTrasmissione
                                 '
                                 'Calcola il termine 1200*Volume/3600
                                 '
-                                Hiu = 1200 * mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElementi, "Fattore_Di_Correzione_Btrx|Tasso_Ricambio_Aria"))
+                                Hiu = PaCa * mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElementi, "Fattore_Di_Correzione_Btrx|Tasso_Ricambio_Aria"))
                                 Hiu = Hiu * mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlElementi, "Fattore_Di_Correzione_Btrx|Volume"))
                                 sngHiu_u = sngHiu_u + (Hiu / 3600)
 
