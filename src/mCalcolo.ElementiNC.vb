@@ -387,13 +387,13 @@ nextChild:
                                 ' calcolo_Hiu_Area_vs_NC. Code 3 also requires the origin
                                 ' description "Zona non climatizzata".
                                 Select Case CInt(xnToCopy.FindChild("Ambiente_confinante|Codice").Content)
-                                    Case 3
+                                    Case INDEX_AC_NONCLIMATIZZATO
                                         If xnToCopy.FindChild("Livello").Content = "0" Then
                                             If XMLValueFromPath(xnToCopy, "Fattore_Di_Correzione_Btrx|Origine_Dei_Dati|Descrizione") = "Zona non climatizzata" Then
                                                 ElaboraElementoNC(xnToCopy, xNodeElemento, XNodeHiu, xnHiu)
                                             End If
                                         End If
-                                    Case 5
+                                    Case INDEX_AC_SERRA_SOLARE
                                         If xnToCopy.FindChild("Livello").Content = "0" Then
                                             ElaboraElementoNC(xnToCopy, xNodeElemento, XNodeHiu, xnHiu)
                                         End If
@@ -432,7 +432,7 @@ Lcontinue:
         ambienteConf = xmlel.FindChild("Ambiente_confinante|Codice").Content
         ' ambienteConf is a String. Option Strict Off converts it to a number for this comparison,
         ' so non-numeric text throws.
-        If ambienteConf = 5 Then
+        If ambienteConf = INDEX_AC_SERRA_SOLARE Then
             zoneNonCli = zoneNonCli + XMLValueFromPath(xmlel, "Serra_Solare|Descrizione")
         Else
             zoneNonCli = zoneNonCli + XMLValueFromPath(xmlel, "Fattore_Di_Correzione_Btrx|Zona_Non_Climatizzata")
@@ -449,7 +449,7 @@ Lcontinue:
             xnHiu = xnHiu.NewChild("Ambiente", Nothing)
             xnHiu.AddAttribute("id", xmla.GetAttrValue("id"))
             xnHiu.AddAttribute("key", zoneNonCli)
-            If ambienteConf = 5 Then
+            If ambienteConf = INDEX_AC_SERRA_SOLARE Then
                 xnHiu.AddAttribute("idu", XMLValueFromPath(xmlel, "Serra_Solare|Descrizione"))
             Else
                 xnHiu.AddAttribute("idu", xmlel.FindChild("Fattore_Di_Correzione_Btrx|Zona_Non_Climatizzata").Content)
@@ -460,7 +460,7 @@ Lcontinue:
                 hiu = 0.0R
                 area = 0.0R
                 If xmlel.FindChild(ms).Content = "True" Then
-                    If ambienteConf = 5 Then
+                    If ambienteConf = INDEX_AC_SERRA_SOLARE Then
                         calcolo_Hiu_Area_vs_NC(xmlel, ms, "SS", hiu, area)
                     Else
                         hiu = LoadNum(XMLValueFromPath(xmlel, mserv & "|Hiu"))
@@ -492,7 +492,7 @@ Lcontinue:
                 area = 0.0R
                 ' When the service is off, the existing node is left unchanged.
                 If xmlel.FindChild(ms).Content = "True" Then
-                    If ambienteConf = 5 Then
+                    If ambienteConf = INDEX_AC_SERRA_SOLARE Then
                         calcolo_Hiu_Area_vs_NC(xmlel, ms, "SS", hiu, area)
                     Else
                         hiu = LoadNum(xmlel.FindChild(mserv & "|Hiu").Content)

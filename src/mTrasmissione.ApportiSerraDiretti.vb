@@ -64,7 +64,7 @@ Partial Module mTrasmissione
             ' Nodes without children are skipped. Only elements with bordering-environment code 5,
             ' active in at least one season and of type OP or TR, are computed.
             If lPointX.NumChildren > 0 Then
-                If CInt(XMLValueFromPath(lPointX, "Ambiente_confinante|Codice")) = 5 AndAlso (XMLValueFromPath(lPointX, "Riscaldamento") = "True" Or XMLValueFromPath(lPointX, "Raffrescamento") = "True") Then
+                If CInt(XMLValueFromPath(lPointX, "Ambiente_confinante|Codice")) = INDEX_AC_SERRA_SOLARE AndAlso (XMLValueFromPath(lPointX, "Riscaldamento") = "True" Or XMLValueFromPath(lPointX, "Raffrescamento") = "True") Then
                     lSerraSolare = XMLValueFromPath(lPointX, "Tipo_Di_Componente|Acronimo")
 
                     ' Under Option Compare Text these comparisons ignore case. So do the "True"

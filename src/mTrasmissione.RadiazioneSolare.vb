@@ -153,8 +153,8 @@ Partial Module mTrasmissione
                     If XMLValueFromPath(XmlCology, "Riscaldamento") = "True" Or _
                         XMLValueFromPath(XmlCology, "Raffrescamento") = "True" Then
                         ' Only elements whose bordering-space code is 1 or 2 contribute.
-                        If (LoadNum(XMLValueFromPath(XmlCology, "Ambiente_confinante|Codice")) = 1 Or _
-                            LoadNum(XMLValueFromPath(XmlCology, "Ambiente_confinante|Codice")) = 2) Then
+                        If (LoadNum(XMLValueFromPath(XmlCology, "Ambiente_confinante|Codice")) = INDEX_AC_ESTERNO Or _
+                            LoadNum(XMLValueFromPath(XmlCology, "Ambiente_confinante|Codice")) = INDEX_AC_TERRENO) Then
 
                             tipocomp = XMLValueFromPath(XmlCology, "Tipo_Di_Componente|Acronimo")
 

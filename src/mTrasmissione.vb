@@ -362,7 +362,7 @@ Partial Module mTrasmissione
                         ' It is an active component
 
                         ' Only surrounding type "1"
-                        If LoadNum(XMLValueFromPath(wkXml1, "Ambiente_confinante|Codice")) = 1 Then
+                        If LoadNum(XMLValueFromPath(wkXml1, "Ambiente_confinante|Codice")) = INDEX_AC_ESTERNO Then
 
                             MCITipoComponente_Acronimo = XMLValueFromPath(wkXml1, "Tipo_Di_Componente|Acronimo")
 
