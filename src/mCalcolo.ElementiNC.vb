@@ -538,7 +538,7 @@ Lcontinue:
 
             If xmlElem.GetChildContent(pServizio) = True Then
 
-                'bug numero 232, the surface must be weighted
+                'the surface must be weighted
                 supe = LoadNum(xmlElem.FindChild("Valore|" & pServizio).Content)
                 trasm = LoadNum(xmlElem.FindChild("Trasmittanza_Termica").Content)
 

@@ -1100,7 +1100,6 @@ Partial Module mTrasmissione
                 mCalcolo.mCooling.qht(i) = somqnd_v + mCalcolo.mCooling.Qve(i)
 
                 ' 20170802: variabili di appoggio per la verifica con ventilazione vmc.
-                ' bug 1357
                 If Hve_vmc_v > 0 Then
                     ' c'è VMC
                     mCalcolo.mCooling.Qht_eff(i) = somqnd_v + mCalcolo.mCooling.Qve_vmc(i)
