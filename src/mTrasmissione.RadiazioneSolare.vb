@@ -125,7 +125,7 @@ Partial Module mTrasmissione
         Dim bolass As Integer, i As Integer
 
 
-        Dim XmlCology As Chilkat.Xml
+        Dim xmlElemento As Chilkat.Xml
         Dim w(11) As Double
         Dim phiilluminazioneH(11) As Double
         Dim phiilluminazioneC(11) As Double
@@ -144,19 +144,19 @@ Partial Module mTrasmissione
         For bolass = 0 To 1
 
             ' Imposta il puntatore al primo Elemento del tipo assegnato
-            XmlCology = XMLPointerToPath(xmlIn, "Elementi|" & bolas(bolass) & "|Elemento")
+            xmlElemento = XMLPointerToPath(xmlIn, "Elementi|" & bolas(bolass) & "|Elemento")
 
-            Do While Not XmlCology Is Nothing
+            Do While Not xmlElemento Is Nothing
 
-                If (XmlCology.NumChildren > 0) Then
+                If (xmlElemento.NumChildren > 0) Then
 
-                    If XMLValueFromPath(XmlCology, "Riscaldamento") = "True" Or _
-                        XMLValueFromPath(XmlCology, "Raffrescamento") = "True" Then
+                    If XMLValueFromPath(xmlElemento, "Riscaldamento") = "True" Or _
+                        XMLValueFromPath(xmlElemento, "Raffrescamento") = "True" Then
                         ' Only elements whose bordering-space code is 1 or 2 contribute.
-                        If (LoadNum(XMLValueFromPath(XmlCology, "Ambiente_confinante|Codice")) = INDEX_AC_ESTERNO Or _
-                            LoadNum(XMLValueFromPath(XmlCology, "Ambiente_confinante|Codice")) = INDEX_AC_TERRENO) Then
+                        If (LoadNum(XMLValueFromPath(xmlElemento, "Ambiente_confinante|Codice")) = INDEX_AC_ESTERNO Or _
+                            LoadNum(XMLValueFromPath(xmlElemento, "Ambiente_confinante|Codice")) = INDEX_AC_TERRENO) Then
 
-                            tipocomp = XMLValueFromPath(XmlCology, "Tipo_Di_Componente|Acronimo")
+                            tipocomp = XMLValueFromPath(xmlElemento, "Tipo_Di_Componente|Acronimo")
 
                             ' Only OP and PV components are summed here. Other types are skipped
                             ' without error.
@@ -165,7 +165,7 @@ Partial Module mTrasmissione
                                 '*************************
                                 'calcolo dell'apporto dei componenti opachi
                                 '*************************
-                                If Not wApportiSolariElemento(XmlCology, _
+                                If Not wApportiSolariElemento(xmlElemento, _
                                                              phiilluminazioneH, _
                                                              phiilluminazioneC, _
                                                              phiXtraH, _
@@ -207,7 +207,7 @@ Partial Module mTrasmissione
 
                 End If
 
-                XmlCology = XmlCology.NextSibling()
+                xmlElemento = xmlElemento.NextSibling()
 
             Loop
 
