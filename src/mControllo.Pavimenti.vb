@@ -590,7 +590,7 @@ Partial Module mControllo
             If rispv.DG > 0 Then
                 ' Example: lambda 2, B1 5 and DG 1 give 4 / 16.708 * ln(16.708), about 0.674. A DG
                 ' of zero or less leaves Ug at 0.
-                rispv.Ug = CSng(2 * lambda / (3.14159265358979 * rispv.B1 + rispv.DG) * Math.Log(3.14159265358979 * rispv.B1 / rispv.DG + 1))
+                rispv.Ug = CSng(2 * lambda / (pi * rispv.B1 + rispv.DG) * Math.Log(pi * rispv.B1 / rispv.DG + 1))
             End If
         End If
         rispv.Ux = 0
@@ -625,7 +625,7 @@ Partial Module mControllo
         ' gives 2 / 1.957, about 1.022. When a guard fails the result is 0.
         If DT + z / 2 < B1 Then
             If B1 > 0 AndAlso DT + z > 0 Then
-                Ubf = CSng(2 * lambda / (3.14159265358979 * B1 + DT + z / 2) * Math.Log(3.14159265358979 * B1 / (DT + z / 2) + 1))
+                Ubf = CSng(2 * lambda / (pi * B1 + DT + z / 2) * Math.Log(pi * B1 / (DT + z / 2) + 1))
             End If
         Else
             Dim denominatore As Single = CSng(0.457 * B1 + DT + z / 2)

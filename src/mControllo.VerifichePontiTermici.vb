@@ -553,7 +553,7 @@ Partial Module mControllo
     End Sub
     Public Function CalcoloCompluviDispluvi(eccezione As String, USol As Single, alfa As Single, Lsol As Single, dimensioni As Integer) As Single
         ' Degrees to radians. At 45°, tan is 1, so tcp equals Lsol.
-        Dim angR As Single = (alfa * 3.14159265358979) / 180
+        Dim angR As Single = (alfa * pi) / 180
         Dim tcp As Double = Lsol * Math.Tan(angR)
         Dim val As Double
         Select Case eccezione
