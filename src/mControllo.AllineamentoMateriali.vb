@@ -31,8 +31,6 @@ Partial Module mControllo
         Dim sNote As String
         Dim sVerificaLimitiLeggeY12 As String
         Dim sVerificaIrraMChieste As String
-        ' Set to False only right before a return.
-        Dim bEsito As Boolean = True
 
         Dim iPos As Integer
 
@@ -298,8 +296,7 @@ Partial Module mControllo
                 Else
                     ' A Layers node without a Layer child is a blocking error for the whole run.
                     cNuovoMessaggio(0, "Il componente " & sCod & " non è correttamente definito! Inserire almeno un materiale.")
-                    bEsito = False
-                    Return bEsito
+                    Return False
                 End If
 
                 CalcoloOpachi(uStrutOpacaIN, uRisStrutturaOp)
@@ -329,8 +326,7 @@ Partial Module mControllo
                 ' the component is left partly updated.
                 If iChild3 Is Nothing Then
                     cNuovoMessaggio(0, "E' stata rilevata un'incongruenza nell'elaborazione del componente con codice: " & sCod & "! Verificare i dati inseriti ed eseguire il salvataggio del componente.")
-                    bEsito = False
-                    Return bEsito
+                    Return False
                 End If
 
                 iChild3.UpdateChildContent("Value", ReplaceComma(Round(uRisStrutturaOp.Y12Value, 3)))
@@ -393,8 +389,7 @@ Partial Module mControllo
                 If Not sGiacitura = "" Then
                     If VerificaCongruenzaGiacituraXlimiti("Opaco", sGiacitura) = False Then
                         cNuovoMessaggio(0, "Verificare la giacitura per le verifiche di legge per il componente " & sCod & "!")
-                        bEsito = False
-                        Return bEsito
+                        Return False
                     End If
                 End If
 
@@ -407,8 +402,7 @@ Partial Module mControllo
                     ' An empty climate zone stops the whole run, not just this component.
                     If sZona = "" Then
                         cNuovoMessaggio(0, "Attenzione! Mancano i dati climatici!")
-                        bEsito = False
-                        Return bEsito
+                        Return False
                     End If
 
                     dMin = VerificaLimTrasmittanza("Opaco", sGiacitura, sZona)
@@ -432,8 +426,7 @@ Partial Module mControllo
 
                     If sZona = "" Then
                         cNuovoMessaggio(0, "Attenzione! Mancano i dati climatici!")
-                        bEsito = False
-                        Return bEsito
+                        Return False
                     End If
 
                     ' Sheet components never run CalcoloOpachi, so Y12 and surface mass are read
@@ -471,8 +464,7 @@ Partial Module mControllo
 
                     If sZona = "" Then
                         cNuovoMessaggio(0, "Attenzione! Mancano i dati climatici!")
-                        bEsito = False
-                        Return bEsito
+                        Return False
                     End If
 
                     If iTipoDati = 2 Then
@@ -575,8 +567,7 @@ Partial Module mControllo
                                         ' An unknown glass code is a blocking error for the whole
                                         ' run.
                                         cNuovoMessaggio(0, "Il componente " & sCod & " non è correttamente definito!")
-                                        bEsito = False
-                                        Return bEsito
+                                        Return False
                                     End If
                                 End If
 
@@ -714,8 +705,7 @@ Partial Module mControllo
                                         iChild2.UpdateChildContent("ConduttivitaCalcolo", ReplaceComma(Round(fConduttività, 3)))
                                     Else
                                         cNuovoMessaggio(0, "Il componente " & sCod & " non è correttamente definito!")
-                                        bEsito = False
-                                        Return bEsito
+                                        Return False
                                     End If
                                 End If
 
@@ -793,8 +783,7 @@ Partial Module mControllo
                                         iChild2.UpdateChildContent("ConduttivitaCalcolo", ReplaceComma(Round(fConduttività, 3)))
                                     Else
                                         cNuovoMessaggio(0, "Il componente " & sCod & " non è correttamente definito!")
-                                        bEsito = False
-                                        Return bEsito
+                                        Return False
                                     End If
                                 End If
 
@@ -1012,8 +1001,7 @@ Partial Module mControllo
                     If Not sGiacitura = "" Then
                         If VerificaCongruenzaGiacituraXlimiti("Trasparente", sGiacitura) = False Then
                             cNuovoMessaggio(0, "Verificare la giacitura per le verifiche di legge per il componente " & sCod & "!")
-                            bEsito = False
-                            Return bEsito
+                            Return False
                         End If
                     End If
                 End If
@@ -1024,8 +1012,7 @@ Partial Module mControllo
 
                     If sZona = "" Then
                         cNuovoMessaggio(0, "Attenzione! Mancano i dati climatici!")
-                        bEsito = False
-                        Return bEsito
+                        Return False
                     End If
 
                     ' Read again without a null check, so Giacitura must exist when the
@@ -1090,8 +1077,7 @@ Partial Module mControllo
 
 
         ' Reached only if no component hit a blocking error. Warnings do not affect the result.
-        bEsito = True
-        Return bEsito
+        Return True
     End Function
 
 

@@ -8,7 +8,6 @@ Partial Module mControllo
     ''' must have both Min and Max children.
     ''' </summary>
     Public Function CampoDiValidita(xmlptcorr As Chilkat.Xml, ByVal Uad As Single, ByVal SPIl As Single, ByVal LambdaEq As Single, ByVal trasmParete As Single, ByVal spessore As Single, ByVal trasmPilastro As Single, ByVal angolo As Single, ByVal codPT As String) As Boolean
-        Dim cv As Boolean = False
         Dim xmlCampo As Chilkat.Xml
         Dim xmlTemp As Chilkat.Xml, min As Single, max As Single, numero As Single
         xmlCampo = xmlptcorr.FindChild("Campo_Validita")
@@ -85,7 +84,7 @@ Partial Module mControllo
                 cNuovoMessaggio(target.calcolo, "L'angolo di inclinazione non rispetta il campo di validità (" & min & " - " & max & ") per il ponte termico " & codPT & "  di tipo " & xmlptcorr.GetAttrValue("id") & "!")
             End If
         End If
-        Return cv
+        Return False
     End Function
 
 

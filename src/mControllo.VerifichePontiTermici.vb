@@ -439,12 +439,11 @@ Partial Module mControllo
     ''' (type code 1).
     ''' </summary>
     Public Function CaricaComponente1(codice As String, ByRef lambda As Single, ByRef trasmittanza As Single, ByRef spessore As Single, codPT As String) As Boolean
-        Dim esito As Boolean = True
         If Not ControlloComponenteOpaco(codice, codPT) Then
             Return False
         End If
         CalcolaValoriPerParete(codice, lambda, trasmittanza, spessore, codPT)
-        Return esito
+        Return True
     End Function
     Private Function ControlloComponenteOpaco(codice As String, codPT As String) As Boolean
 
