@@ -29,7 +29,7 @@ Partial Module mControllo
         Dim sZona, sGiacitura, sVerificaLimMassaS, sVerificaLimMassaF As String
         Dim dMin, dMinIrradianza, dMinMassaS, dMinMassaF, dVerificaResistenza As Single
         Dim sNote As String
-        Dim sVerificaLimitiLeggeY12 As String
+        Dim sNodoSerramento As String
         Dim sVerificaIrraMChieste As String
 
         Dim iPos As Integer
@@ -40,7 +40,7 @@ Partial Module mControllo
 
         Dim xmlNode_Us, xmlNode_Uw As Chilkat.Xml
         Dim fRsi, fRse As Single
-        Dim dSpessI, dDistanza As Single
+        Dim dEmissivita, dDistanza As Single
         Dim fVetri As New RisultatiCF
         Dim uStrutturaIN As New mAltro.StrutturaCFInput
 
@@ -750,7 +750,7 @@ Partial Module mControllo
                         ''fine serramento interno
 
                         'Serramento ESTERNO
-                        dSpessI = 0
+                        dEmissivita = 0
                         uStrutturaIN.numlastre = LoadNum(XMLValueFromPath(iChild1, "Serramento_Esterno|Numero_Lastre")) - 1
                         ' Type 3 skips this step, and the node is null-checked because it may be
                         ' absent.
@@ -825,9 +825,9 @@ Partial Module mControllo
                         Else
                             'Da dati della scheda di calcolo
                             fVetri.KVetro2 = LoadNum(XMLValueFromPath(iChild1, "Serramento_Esterno|Vetro|Trasmittanza_Termica"))
-                            ' A sheet-sourced outer glass sets dSpessI to a fixed value, so the
+                            ' A sheet-sourced outer glass sets dEmissivita to a fixed value, so the
                             ' branch below that fills it from emissivity is skipped.
-                            dSpessI = 0.837
+                            dEmissivita = 0.837
                         End If
 
                         ' The distance between the two windows feeds both combination formulas
@@ -909,10 +909,10 @@ Partial Module mControllo
                             iChild2.UpdateChildContent("Trasmittanza_Totale", ReplaceComma(Round(fVetri.Kws, 3)))
                         Else
 
-                            ' When dSpessI is still 0, it takes the emissivity of the last outer
+                            ' When dEmissivita is still 0, it takes the emissivity of the last outer
                             ' pane, at index numlastre.
-                            If dSpessI = 0 Then 'Serramento DA AGGIUNGERE esternamente
-                                dSpessI = uStrutturaIN.arrEmiss(uStrutturaIN.numlastre)
+                            If dEmissivita = 0 Then 'Serramento DA AGGIUNGERE esternamente
+                                dEmissivita = uStrutturaIN.arrEmiss(uStrutturaIN.numlastre)
                             End If
 
                             ' Kg keeps the inner glass Ug, as the screen stores it; the glass
@@ -921,7 +921,7 @@ Partial Module mControllo
                             iChild2.UpdateChildContent("Kg", ReplaceComma(Round(fVetri.KVetro1, 3)))
 
                             'Trasm. del vetro DOPPIA FINESTRA
-                            fVetri.KVetro1 = CalcoloVetroAccoppiata(fVetri.KVetro1, fVetri.KVetro2, fRsi, fRse, dDistanza, dSpessI)
+                            fVetri.KVetro1 = CalcoloVetroAccoppiata(fVetri.KVetro1, fVetri.KVetro2, fRsi, fRse, dDistanza, dEmissivita)
 
 
                             Dim element As Chilkat.Xml = iChild1.FindChild("Output|Serramento_Interno")
@@ -1043,13 +1043,13 @@ Partial Module mControllo
 
                         Select Case iTipoSerramento
                             Case 1
-                                sVerificaLimitiLeggeY12 = "Serramento"
+                                sNodoSerramento = "Serramento"
                             Case 3
-                                sVerificaLimitiLeggeY12 = "Serramento_Interno"
+                                sNodoSerramento = "Serramento_Interno"
                         End Select
 
                         ' Kg is read back from the Output node, not taken from fVetri.
-                        fVetri.KVetro1 = LoadNum(iChild1.FindChild("Output|" & sVerificaLimitiLeggeY12 & "|Kg").Content)
+                        fVetri.KVetro1 = LoadNum(iChild1.FindChild("Output|" & sNodoSerramento & "|Kg").Content)
 
                         If VerificaLimiti(dMin, fVetri.KVetro1) = True Then
                             iChild4 = iChild1.FindChild("Output|Verifica_Vetri")

@@ -289,8 +289,8 @@ Partial Module mControllo
     ''' </summary>
     Public Function CaricaDatiStrutturaPT(idStruttura As String, ByRef DatiPT As PontiTermici, ByRef xNodeStruttura As Xml) As Boolean
         Dim tipoC As Integer
-        Dim funziona As Boolean
-        funziona = True
+        Dim nonTrovato As Boolean
+        nonTrovato = True
         If VerificaCodiceEsistente(idStruttura, xNodeStruttura, "Ponti_Termici") = True Then
             Dim xtmp As Xml = xNodeStruttura.FindChild("Dati_Componente")
             tipoC = Math.Round(LoadNum(xNodeStruttura.FindChild("Tipo_Di_Componente|Codice").Content))
@@ -306,10 +306,10 @@ Partial Module mControllo
                 ' Rounded to three decimals, so 0.12345 becomes 0.123. Math.Round uses banker's
                 ' rounding at midpoints.
                 DatiPT.trasmittanza = Math.Round(LoadNum(xtmp.FindChild("Trasmittanza_Termica").Content), 3)
-                funziona = False
+                nonTrovato = False
             End If
         End If
-        Return funziona
+        Return nonTrovato
     End Function
 
     ''' <summary>

@@ -17,13 +17,13 @@ Partial Module mControllo
 
         Dim xmlListaZone As Chilkat.Xml
         Dim xmlStruttura As Chilkat.Xml
-        Dim xmlColonna As Chilkat.Xml
+        Dim xmlZona As Chilkat.Xml
         Dim xmlRiga As Chilkat.Xml
         Dim dblTrasmittanzaTermica As Single
         Dim dblFattoreAssorbimento As Single
         Dim strDescrizione As String
-        Dim contatoreStruttura As Integer
-        Dim contatoreColonna As Integer
+        Dim contatoreZona As Integer
+        Dim contatoreAmbiente As Integer
         Dim contatoreRiga As Integer
         Dim PonteTermico As PontiTermici
         Dim XmlAbaco As Chilkat.Xml
@@ -86,17 +86,17 @@ Partial Module mControllo
                 Return False
             End If
         End If
-        ' The building is expected to have a Zone child. contatoreStruttura counts zones,
-        ' contatoreColonna counts rooms and contatoreRiga counts component rows. Messages show
+        ' The building is expected to have a Zone child. contatoreRiga counts the component rows
+        ' of each room list. Messages show
         ' contatoreRiga + 1 as the 1-based row number.
         xmlListaZone = XmlI.FindChild("Zone")
-        For contatoreStruttura = 0 To xmlListaZone.NumChildren - 1
+        For contatoreZona = 0 To xmlListaZone.NumChildren - 1
 
-            xmlColonna = xmlListaZone.GetChild(contatoreStruttura)
+            xmlZona = xmlListaZone.GetChild(contatoreZona)
             If XmlI.GetAttrValue("guid") <> "1000" Then
                 ' Migrazione da 1.3.4
-                If xmlColonna.FindChild("Dati_Generali|Distribuzione_ERIF") Is Nothing Then
-                    cNuovoMessaggio(2, "Attenzione! Definire il tipo di ditribuzione per l'edificio di riferimento in Fabbricato - " & xmlColonna.GetAttrValue("id"))
+                If xmlZona.FindChild("Dati_Generali|Distribuzione_ERIF") Is Nothing Then
+                    cNuovoMessaggio(2, "Attenzione! Definire il tipo di ditribuzione per l'edificio di riferimento in Fabbricato - " & xmlZona.GetAttrValue("id"))
                     Return False
                 End If
             End If
@@ -105,15 +105,15 @@ Partial Module mControllo
             RiferimentoRiga = 0
             ' The zone and room names are wrapped in single quotes once here, ready to be inserted
             ' into messages.
-            strNomeZona = "'" & xmlColonna.GetAttrValue("id") & "'"
+            strNomeZona = "'" & xmlZona.GetAttrValue("id") & "'"
 
             Dim xmlListaAmbienti As Chilkat.Xml
             Dim xmlListaComponenti As Chilkat.Xml
 
-            xmlListaAmbienti = xmlColonna.FindChild("Ambienti")
+            xmlListaAmbienti = xmlZona.FindChild("Ambienti")
             If xmlListaAmbienti IsNot Nothing Then
-                For contatoreColonna = 0 To xmlListaAmbienti.NumChildren - 1
-                    xmlRiga = xmlListaAmbienti.GetChild(contatoreColonna)
+                For contatoreAmbiente = 0 To xmlListaAmbienti.NumChildren - 1
+                    xmlRiga = xmlListaAmbienti.GetChild(contatoreAmbiente)
                     If xmlRiga IsNot Nothing Then
                         strAmbiente = "'" & xmlRiga.GetAttrValue("id") & "'"
 
@@ -1170,7 +1170,7 @@ Partial Module mControllo
             ' Each zone must have a Capacita_Termica node. The id_Origine attribute chooses the
             ' mode: "1" leaves the data as it is, "2" realigns manual rows and "3" rebuilds the
             ' automatic rows.
-            xmlSCT_Formula = xmlColonna.FindChild("Capacita_Termica")
+            xmlSCT_Formula = xmlZona.FindChild("Capacita_Termica")
             Select Case xmlSCT_Formula.GetAttrValue("id_Origine")
                 Case "1"
                     ' Stop: non viene compilata la scheda
@@ -1236,8 +1236,8 @@ Partial Module mControllo
                 Case "3"
                     ' Automatico
                     xmlSCT_Formula.RemoveAllAttributes()
-                    xmlRiga = xmlColonna.FindChild("Capacita_Termica")
-                    xmlStruttura = xmlColonna.FindChild("Capacita_Termica|Elemento")
+                    xmlRiga = xmlZona.FindChild("Capacita_Termica")
+                    xmlStruttura = xmlZona.FindChild("Capacita_Termica|Elemento")
                     Do While xmlStruttura IsNot Nothing
                         ' Only rows marked Auto "True" are removed. Rows entered by hand are
                         ' checked like in the manual mode and matched by the origin Descrizione
@@ -1291,7 +1291,7 @@ Partial Module mControllo
                     ' xmlRiga now holds the Capacita_Termica node and not a room. The automatic
                     ' rows are regenerated for this zone only after the manual rows have been
                     ' checked.
-                    AutoImportaCTA(xmlColonna, xmlRiga)
+                    AutoImportaCTA(xmlZona, xmlRiga)
             End Select
 
         Next

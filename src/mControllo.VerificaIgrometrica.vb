@@ -37,8 +37,9 @@ Partial Module mControllo
         InizializzaVariabiliIgro()
         Dim VTI As VTIin
 
-        ' The code is stored one-based and i0 is zero-based, so Codice 1 gives i0 = 0.
-        Dim i0 As Integer = CInt(LoadNum(xn.FindChild("Tipo_Di_Componente|Codice").Content) - 1)
+        ' The code is stored one-based and iTipoComponente is zero-based, so Codice 1 gives
+        ' iTipoComponente = 0.
+        Dim iTipoComponente As Integer = CInt(LoadNum(xn.FindChild("Tipo_Di_Componente|Codice").Content) - 1)
         Dim xDC As Chilkat.Xml = xn.FindChild("Dati_Componente|Verifica_Igrometrica")
         Dim xContornoI As Chilkat.Xml = xDC.FindChild("Condizioni_Al_Contorno|Interno")
         Dim xContornoE As Chilkat.Xml = xDC.FindChild("Condizioni_Al_Contorno|Esterno")
@@ -144,7 +145,7 @@ Partial Module mControllo
         VTI.MeseSpegnimento = CInt(Mid$(mCalcolo.DClimatici.spegnimento, InStr(1, mCalcolo.DClimatici.spegnimento, "/") + 1, 2))
         ' Example: 2.34567 is rounded to 2.346 before the check.
         resistenza = Math.Round(resistenza, 3)
-        Call CalcolaVerificaTermoigrometrica(resistenza, VTI, i0, sVerifica, VTIOutSup, fRsi)
+        Call CalcolaVerificaTermoigrometrica(resistenza, VTI, iTipoComponente, sVerifica, VTIOutSup, fRsi)
 
 
         'verifica superficiale esterna
@@ -214,7 +215,7 @@ Partial Module mControllo
         xRamo.UpdateChildContent("Verifica", sVerifica)
 
         'verifica condensa interstiziale
-        If i0 <> 1 AndAlso Not VTI.blnStrutturaLeggera Then 'se non contatto col terreno o componente simmetrico
+        If iTipoComponente <> 1 AndAlso Not VTI.blnStrutturaLeggera Then 'se non contatto col terreno o componente simmetrico
 
             Dim VTIUT As New UNI13788
             Dim VTIUTOutCond As VTIInterstizialeOut
