@@ -503,7 +503,7 @@ Partial Module mEnergiaPrimaria
             For Each c As KeyValuePair(Of String, consumo) In consumi
                 Dim id As String = c.Value.combustibileId192
                 If id Is Nothing Then id = ""
-                If id = "*99*" Then
+                If id = CODICE_VETTORE_ENERGETICO_ALTRO Then
                     If c.Value.CombustibileConsumo > 0 Then risultato.Add(common.getGUID(), copiaConsumo(c.Value))
                 ElseIf perVettore.ContainsKey(id) Then
                     perVettore(id).CombustibileConsumo += c.Value.CombustibileConsumo
