@@ -135,9 +135,7 @@ Partial Module mDML90
     ''' For example, Hiu 30 and btrx 0.7 give Hu 21.
     ''' </summary>
     Public Function calcolaHu(Hiu As Single, btrx As Single) As Single
-        Dim Hu As Single
-        Hu = Hiu * btrx
-        calcolaHu = Hu
+        Return Hiu * btrx
     End Function
     ''' <summary>
     ''' Computes btr = (Ht + Hv) / (Hiu + Ht + Hv), rounded to 4 decimals. For example, Ht 20, Hv 50

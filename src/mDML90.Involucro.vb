@@ -193,9 +193,7 @@ Partial Module mDML90
     End Function
 
     Public Function calcolaHr(ByVal emissivita As Double) As Double
-        Dim hr As Double
-        hr = emissivita * 5
-        Return hr
+        Return emissivita * 5
     End Function
     ''' <summary>
     ''' Each month is fshgl * ggl * (1 - FF) * area, rounded to five decimals. For example 1 *
