@@ -26,10 +26,10 @@ Partial Module mCreaXMLRes
         ' Option Compare Text makes this test case-insensitive, so "zona" or "ZONA" also takes the
         ' zone branch; any other value writes the building-level services.
         If sezione = "Zona" Then
-            Dim AA = XMLPointerToPath(xmlProgetto, "Edifici|Edificio|Zone")
+            Dim xnZone = XMLPointerToPath(xmlProgetto, "Edifici|Edificio|Zone")
             ' The zone is found by its guid attribute; if none matches, xZona is Nothing and the
             ' GetXml call below throws.
-            Dim xZona = AA.SearchForAttribute(AA, "Zona", "guid", sguid)
+            Dim xZona = xnZone.SearchForAttribute(xnZone, "Zona", "guid", sguid)
             Dim xZonaS As New Chilkat.Xml
             ' The zone is loaded into its own Xml object, so the Dati_Generali path below is
             ' searched from that zone's root and not from the project tree.

@@ -275,19 +275,19 @@ Partial Module mCreaXMLRes
     'crea doc xml CALCOLO FABBISOGNO RAFFRESCAMENTO
     Private Sub CreaFabbRaffrescamento(ByVal xn4 As Xml, ByVal item As FRaff, ByVal presente As Boolean, erif As Boolean)
 
-        Dim xSimulator4x As Xml
+        Dim xM As Xml
 
         ' Qc, written here, and Qgnout further down are written whatever presente is. Everything
         ' else in this method is written only when presente is True.
-        xSimulator4x = xn4.NewChild("Qc", "")
+        xM = xn4.NewChild("Qc", "")
         For j As Int32 = 0 To 11
             ' Math.Round with 0 digits rounds half to even: 2.5 becomes 2 and 3.5 becomes 4.
-            xSimulator4x.AddAttribute(common.gMonthDesc(j), mFunctionXml.ReplaceComma(CStr(Math.Round(item.Qc(j), 0))))
+            xM.AddAttribute(common.gMonthDesc(j), mFunctionXml.ReplaceComma(CStr(Math.Round(item.Qc(j), 0))))
         Next
         If presente = True Then
-            xSimulator4x = xn4.NewChild("Qc1", "")
+            xM = xn4.NewChild("Qc1", "")
             For j As Int32 = 0 To 11
-                xSimulator4x.AddAttribute(common.gMonthDesc(j), mFunctionXml.ReplaceComma(CStr(Math.Round(item.Qc1(j), 0))))
+                xM.AddAttribute(common.gMonthDesc(j), mFunctionXml.ReplaceComma(CStr(Math.Round(item.Qc1(j), 0))))
             Next
 
             mFunctionXml.XMLSaveArray12N(xn4, "Qve_vmc", item.Qvmc)
