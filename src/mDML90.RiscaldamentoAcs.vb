@@ -18,8 +18,8 @@ Partial Module mDML90
         Dim Ng(11) As Double
         Dim sommaCarichiT As Double
 
-        Dim SWContinua As Boolean
-        Dim perditaModuloThS As Double
+        Dim ApeConvenzionaleV As Boolean
+        Dim QMXElV As Double
 
         Dim SommaPh(11) As Double
         Dim SmmaPw(11) As Double
@@ -143,17 +143,17 @@ Partial Module mDML90
                 ' also goes through XMLValueFromPath.
                 ImpAutonomoV = IIf(XMLValueFromPath(iiz, "Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo") = "True", True, False)
                 'aperturaestiva
-                SWContinua = IIf(XMLValueFromPath(iiz, "Dati_Generali|ApeConvenzionale") = "True", True, False)
-                perditaModuloThS = LoadNum(XMLValueFromPath(iiz, "Dati_Generali|QM_XEl"))
+                ApeConvenzionaleV = IIf(XMLValueFromPath(iiz, "Dati_Generali|ApeConvenzionale") = "True", True, False)
+                QMXElV = LoadNum(XMLValueFromPath(iiz, "Dati_Generali|QM_XEl"))
 
                 DatiC.ZoneT(guidZ).FabbACS.Guid = iiz.GetAttrValue("guid")
                 DatiC.ZoneT(guidZ).FabbACS.Id = iiz.GetChildContent("Descrizione")
                 ImpAutonomoV = IIf(XMLValueFromPath(iiz, "Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo") = "True", True, False)
                 DatiC.ZoneT(guidZ).FabbACS.Impianto_Autonomo = ImpAutonomoV
                 'aperturaestiva
-                SWContinua = IIf(XMLValueFromPath(iiz, "Dati_Generali|ApeConvenzionale") = "True", True, False)
-                perditaModuloThS = LoadNum(XMLValueFromPath(iiz, "Dati_Generali|QM_XEl"))
-                DatiC.ZoneT(guidZ).QMXEL = perditaModuloThS
+                ApeConvenzionaleV = IIf(XMLValueFromPath(iiz, "Dati_Generali|ApeConvenzionale") = "True", True, False)
+                QMXElV = LoadNum(XMLValueFromPath(iiz, "Dati_Generali|QM_XEl"))
+                DatiC.ZoneT(guidZ).QMXEL = QMXElV
                 '---
                 zvW = zvWt / totTV
                 DatiC.ZoneT(guidZ).FabbACS.ZVw = zvW
@@ -185,16 +185,16 @@ Partial Module mDML90
                 guidZ = iiz.GetAttrValue("guid")
                 DatiC.ZoneT(guidZ).Guid = guidZ
                 ImpAutonomoV = IIf(XMLValueFromPath(iiz, "Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Impianto_Autonomo") = "True", True, False)
-                SWContinua = False
-                SWContinua = IIf(XMLValueFromPath(iiz, "Dati_Generali|ApeConvenzionale") = "True", True, False)
-                perditaModuloThS = 0
-                perditaModuloThS = LoadNum(XMLValueFromPath(iiz, "Dati_Generali|QM_XEl"))
+                ApeConvenzionaleV = False
+                ApeConvenzionaleV = IIf(XMLValueFromPath(iiz, "Dati_Generali|ApeConvenzionale") = "True", True, False)
+                QMXElV = 0
+                QMXElV = LoadNum(XMLValueFromPath(iiz, "Dati_Generali|QM_XEl"))
 
                 DatiC.ZoneT(guidZ).FabbACS.Guid = iiz.GetAttrValue("guid")
                 DatiC.ZoneT(guidZ).FabbACS.Id = iiz.GetChildContent("Descrizione")
                 DatiC.ZoneT(guidZ).FabbACS.Impianto_Autonomo = ImpAutonomoV
                 'aperturaestiva
-                DatiC.ZoneT(guidZ).FabbACS.ApeConvenzionale = SWContinua
+                DatiC.ZoneT(guidZ).FabbACS.ApeConvenzionale = ApeConvenzionaleV
                 '----- 
 
                 'calcolo il volume di acqua riferito alla zona
@@ -595,7 +595,7 @@ fineCalcolocarichiTermiciACSdm90:
 
             sottosistema = pRiscaldamento.FindChild("Riscaldamento|Rendimento_Complessivo")
 
-            Dim RGpIdem53 As Single
+            Dim RendimentoComplessivo As Single
 
             tRiscER.QlH = Nothing
             tRiscER.EtaH = Nothing
@@ -603,12 +603,12 @@ fineCalcolocarichiTermiciACSdm90:
             tRiscER.EtaH = New Single(11) {}
             tRiscER.Qhr = New Double(11) {}
             Do Until sottosistema Is Nothing
-                RGpIdem53 = LoadNum(sottosistema.FindChild("Valore").Content)
+                RendimentoComplessivo = LoadNum(sottosistema.FindChild("Valore").Content)
 
                 For i = 0 To 11
-                    EtaAccH(i) = CSng(Math.Round(tRiscER.Qh(i) * ((1 - RGpIdem53) / RGpIdem53)))
+                    EtaAccH(i) = CSng(Math.Round(tRiscER.Qh(i) * ((1 - RendimentoComplessivo) / RendimentoComplessivo)))
                     tRiscER.QlH(i) = tRiscER.QlH(i) + EtaAccH(i)
-                    tRiscER.EtaH(i) = RGpIdem53
+                    tRiscER.EtaH(i) = RendimentoComplessivo
                 Next
 
                 sottosistema = sottosistema.NextSibling()
