@@ -28,17 +28,17 @@ Partial Module mDML90
         Dim PNGen(11) As Single
         Dim PWGen(11) As Single
         Dim Qcg(11) As Double
-        Dim gjre As Double
-        Dim P_Focolare(11) As Double
-        Dim fP_R17(11) As Double
-        Dim H_CompensoElettrico_cg(11) As Double
-        Dim CompensaOutWHMembro As Boolean
+        Dim QuotaEnergiaUtile As Double
+        Dim fabbProvv(11) As Double
+        Dim QAuxH(11) As Double
+        Dim QAuxW(11) As Double
+        Dim SaltaRendimentoGeneratore As Boolean
         Dim PnTotale As Double
         Dim Potenza As Double
         Dim Qelcgren(11) As Double
         Dim QelPv(11) As Double
         xmlG = xmlSistemaGenerazione
-        CompensaOutWHMembro = False
+        SaltaRendimentoGeneratore = False
         ' Runs before the loop, so PNGen and PWGen are taken from the demand as it arrives, before
         ' any generator has reduced it.
         wRapportoFabbisogno(QgnOutH, QgnOutW, PNGen, PWGen, 3)
@@ -58,7 +58,7 @@ Partial Module mDML90
         Do Until xmlGen1 Is Nothing
             ' Reset for each generator; otherwise a flag set by one generator would also skip the
             ' efficiency calculation of the next.
-            CompensaOutWHMembro = False
+            SaltaRendimentoGeneratore = False
             CodTipo = LoadNum(XMLValueFromPath(xmlGen1, "Tipo|Codice"))
             CodTipoS = LoadNum(XMLValueFromPath(xmlGen1, "Specifica_Tecnica_Calcolo|Codice"))
             CodUtilizzo = LoadNum(XMLValueFromPath(xmlGen1, "Utilizzo|Codice"))
@@ -86,14 +86,14 @@ Partial Module mDML90
                                 If CodUtilizzo = 2 Or CodUtilizzo = 3 Or CodUtilizzo = 4 Then
                                     PnTotale += Potenza
                                 End If
-                                gjre = LoadNum((xmlGen1.FindChild("Generatore|Quota_Energia_Utile")).Content) / 100
+                                QuotaEnergiaUtile = LoadNum((xmlGen1.FindChild("Generatore|Quota_Energia_Utile")).Content) / 100
                                 ' A heating-only biomass generator with air as fluid follows the
                                 ' precalculated biomass path. The flag keeps it out of the generic
                                 ' efficiency calculation.
                                 If CodUtilizzo = 2 And (xmlGen1.FindChild("Dati_Generali|Fluido_Termovettore")).Content = "Aria" Then
-                                    CompensaOutWHMembro = True
-                                    CalcoloSottosistemiBiomassaAria(pxml, P_Focolare, True, pOggetto, sguid)
-                                    gPrecalcolatoBiomassa(xmlGen1, P_Focolare, QgnOutW, fP_R17, H_CompensoElettrico_cg, pOggetto, True, sguid)
+                                    SaltaRendimentoGeneratore = True
+                                    CalcoloSottosistemiBiomassaAria(pxml, fabbProvv, True, pOggetto, sguid)
+                                    gPrecalcolatoBiomassa(xmlGen1, fabbProvv, QgnOutW, QAuxH, QAuxW, pOggetto, True, sguid)
                                 End If
                             Case 2
                                 Potenza = LoadNum((xmlGen1.FindChild("Potenza_Termica_Utile")).Content)
@@ -147,14 +147,14 @@ Partial Module mDML90
                     Case 9
                         ' Type 9 only sets the flag, so it gets no efficiency calculation here at
                         ' all.
-                        CompensaOutWHMembro = True
+                        SaltaRendimentoGeneratore = True
                     Case 11
-                        CompensaOutWHMembro = True
-                        gCaldaiaElettrica(xmlGen1, QgnOutH, QgnOutW, fP_R17, H_CompensoElettrico_cg, pOggetto, sguid)
+                        SaltaRendimentoGeneratore = True
+                        gCaldaiaElettrica(xmlGen1, QgnOutH, QgnOutW, QAuxH, QAuxW, pOggetto, sguid)
                 End Select
                 ' Every type without the flag lands here, including codes not listed in the Select
                 ' above.
-                If CompensaOutWHMembro = False Then
+                If SaltaRendimentoGeneratore = False Then
                     rendimentoGeneratoreDM90(CodTipo, xmlGen1, QgnOutH, QgnOutW, Qcg, pOggetto, sguid)
                 End If
             End If
@@ -211,7 +211,7 @@ Partial Module mDML90
         Dim QsolAuxH(11) As Double 'solo solar.termico Qaux
         Dim QsolAuxW(11) As Double 'solo solar.termico Qaux
         Dim Qaux(11) As Double
-        Dim HRarAAux(11) As Double
+        Dim QauxH(11) As Double
         Dim QsolstlsH(11) As Double 'qsolstls
         Dim QsolstlsW(11) As Double 'qsolstls
         Dim QbustlsH(11) As Double
@@ -233,17 +233,17 @@ Partial Module mDML90
         Dim fCO2 As Double
         Dim fpren As Double
         Dim fpnren As Double
-        Dim Qabbinc As Double
+        Dim Inclinazione As Double
         Dim Supcesp As Double
         Dim AzimutRadX As Double
-        Dim RiflessloHB() As Double
+        Dim Riflettanza() As Double
         Dim NomeVETTORE As String
         Dim CanaleCollettori As Chilkat.Xml
         Dim Q1gneffH(11) As Double
         Dim Q1gneffW(11) As Double
         Dim Qgnin(11) As Double
         Dim Qgnot() As Double
-        Dim P_RendRif As Double
+        Dim Latitudine As Double
 
 
         ' A generator without a guid gets one written back onto its XML node, so later reads of
@@ -326,40 +326,40 @@ Partial Module mDML90
         QsolAuxW = New Double(11) {}
         HdH = New Double(11) {}
         Hbh = New Double(11) {}
-        RiflessloHB = New Double(11) {}
+        Riflettanza = New Double(11) {}
         Qgnot = New Double(11) {}
-        P_RendRif = mCalcolo.DClimatici.platitudine
+        Latitudine = mCalcolo.DClimatici.platitudine
         For i = 0 To 11
             HdH(i) = mCalcolo.DClimatici.HdH(i)
             Hbh(i) = mCalcolo.DClimatici.Hbh(i)
         Next
         Supcesp = 0
-        Qabbinc = 0
+        Inclinazione = 0
         AzimutRadX = 0
         CanaleCollettori = xmlG.FindChild("Dati_Collettore")
         ' Without Dati_Collettore the area stays 0, so every monthly yield is 0; only a message is
         ' raised.
         If Not CanaleCollettori Is Nothing Then
             Supcesp = LoadNum(CanaleCollettori.FindChild("Superficie").Content)
-            Qabbinc = LoadNum(CanaleCollettori.FindChild("Inclinazione").Content)
+            Inclinazione = LoadNum(CanaleCollettori.FindChild("Inclinazione").Content)
             AzimutRadX = LoadNum(CanaleCollettori.FindChild("Azimut").Content)    '(pag 158 def.az.radx-senso antiorario)
         Else
             cNuovoMessaggio(0, "Generatore solare termico: " & Descrizione & " non correttamente definito!")
         End If
         ' Reflectance stays 0 unless Y|Riflettanza|Valore exists; its monthly values are read from
         ' attributes named by gMonthDesc.
-        RiflessloHB = Nothing : RiflessloHB = New Double(11) {}
+        Riflettanza = Nothing : Riflettanza = New Double(11) {}
         CanaleCollettori = xmlG.FindChild("Y")
         If Not CanaleCollettori Is Nothing Then
             CanaleCollettori = xmlG.FindChild("Y|Riflettanza|Valore")
             If Not CanaleCollettori Is Nothing Then
                 For k = 0 To 11
-                    RiflessloHB(k) = LoadNum(CanaleCollettori.GetAttrValue(gMonthDesc(k)))
+                    Riflettanza(k) = LoadNum(CanaleCollettori.GetAttrValue(gMonthDesc(k)))
                 Next
             End If
         End If
         For k = 0 To 11
-            Dim wI_KWh As Double = wIrradianza(xmlG.FindChild("Y"), k, HdH(k), Hbh(k), AzimutRadX, P_RendRif, RiflessloHB(k), Qabbinc)
+            Dim wI_KWh As Double = wIrradianza(xmlG.FindChild("Y"), k, HdH(k), Hbh(k), AzimutRadX, Latitudine, Riflettanza(k), Inclinazione)
             ' Example: 10 from wIrradianza over GGMese = 30 gives 300 / 3.6 = 83.33. With 4 m²
             ' that is 333.3, times 1000 is 333,333. With efficiency 0.5 and Ph 1, QsolOutH becomes
             ' 166,667.
@@ -429,7 +429,7 @@ Partial Module mDML90
             gen1.QPren(k) = QsolAuxH(k)
             gen1.QPtot(k) = QsolAuxH(k)
             gen1.CO2emdel(k) = Qgnin(k)
-            gen1.Qaux(k) = HRarAAux(k)
+            gen1.Qaux(k) = QauxH(k)
             gen1.CO2emaux(k) = QsolstlsH(k)
             gen1.Combustibile_Consumo(k) = Qgnot(k)
             gen1.Energia_da_rete(k) = Qgnin(k)
