@@ -41,16 +41,16 @@ Partial Module mDML90
             bRaffrImpianto_Autonomo = IIf(XMLValueFromPath(obj, "Dati_Generali|Servizi_Inclusi|Raffrescamento|Impianto_Autonomo") = "True", True, False)
             bApeConv = IIf(XMLValueFromPath(obj, "Dati_Generali|ApeConvenzionale") = "True", True, False)
 
-            Dim fSup As Single
+            Dim Qmel As Single
 
-            fSup = LoadNum(XMLValueFromPath(obj, "Dati_Generali|QM_XEl"))
+            Qmel = LoadNum(XMLValueFromPath(obj, "Dati_Generali|QM_XEl"))
 
             DatiC.ZoneT(sGuid).FabbRaff.Guid = sGuid
             DatiC.ZoneT(sGuid).FabbRaff.Id = obj.GetAttrValue("Descrizione")
 
             DatiC.ZoneT(sGuid).FabbRaff.Impianto_Autonomo = bRaffrImpianto_Autonomo
             DatiC.ZoneT(sGuid).FabbRaff.ApeConvenzionale = bApeConv
-            DatiC.ZoneT(sGuid).FabbRaff.Qmel = fSup
+            DatiC.ZoneT(sGuid).FabbRaff.Qmel = Qmel
 
             For it As Integer = 0 To 11
                 DatiC.ZoneT(sGuid).FabbRaff.Qc(it) = DatiC.ZoneT(sGuid).ScambiC.QIdronico(it)
@@ -146,12 +146,12 @@ Partial Module mDML90
         Dim bBoiler As Boolean
         Dim idComb As String
 
-        Dim Qc_di_progetto As Single
+        Dim TempProgettoEstiva As Single
         Dim Qc_idr_tot_limite As Double, Qc_tot_limite As Double
 
         ' 20190622
         Dim k As Integer
-        Dim BTNKC As Boolean
+        Dim bImpiantoRaff As Boolean
         Dim obj4 As Xml
         Dim objVettoreLocal As Xml = New Xml()
 
@@ -164,7 +164,7 @@ Partial Module mDML90
                 np(im) = rifco
             Next
 
-            Qc_di_progetto = DClimatici.temperaturaEsternaProgettoEstiva
+            TempProgettoEstiva = DClimatici.temperaturaEsternaProgettoEstiva
             For im As Integer = 0 To 11
 
                 ore(im) = DClimatici.Hor(im)
@@ -195,17 +195,17 @@ Partial Module mDML90
             obj = xmlIn.FindChild("Raffrescamento")
 
             ' A Raffrescamento node with no children counts as having no cooling system.
-            BTNKC = False
+            bImpiantoRaff = False
             If Not obj Is Nothing Then
                 If obj.NumChildren > 0 Then
-                    BTNKC = True
+                    bImpiantoRaff = True
                 End If
             End If
 
             ' With no system there are no losses and no efficiency: generator output equals the
             ' hydronic demand, and the ventilation demand is not added. Qgn_in_estivo stays zero,
             ' so consumption and CO2 come out zero.
-            If BTNKC = False Then
+            If bImpiantoRaff = False Then
                 '    no impianto di climatizzazione
                 For im As Integer = 0 To 11
                     Qgn_out_estivo(im) = Qc_idr_tot(im)
