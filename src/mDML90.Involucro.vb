@@ -24,7 +24,7 @@ Partial Module mDML90
         Dim fshsgl As Double()
         Dim FF As Double
         Dim Asol(11) As Double
-        Dim passo As Double
+        Dim ggl As Double
         Dim Esposizione As String
         '
         xmlZone = XmlI.FindChild("Zone")
@@ -72,14 +72,14 @@ Partial Module mDML90
                             Case "2" 'trasparente
 
                                 Esposizione = xmlProprieta.FindChild("Esposizione|Descrizione").Content
-                                passo = LoadNum(xmlProprieta.FindChild("Trasmittanza_Energia_Solare|Ggl").Content)
+                                ggl = LoadNum(xmlProprieta.FindChild("Trasmittanza_Energia_Solare|Ggl").Content)
                                 ' The glazing count is fixed at 2 here, so the double-glazing
                                 ' table of fattoreEsposizioneFw is always the one used for
                                 ' transparent elements.
                                 ftfs = fattoreEsposizioneFw(Esposizione, 2)
                                 Dim i As Integer
                                 For i = 0 To 11
-                                    aGgl(i) = passo * ftfs(i)
+                                    aGgl(i) = ggl * ftfs(i)
                                 Next
                                 Dim Schermatura_perm_Fgl As Double
                                 Schermatura_perm_Fgl = LoadNum(xmlProprieta.FindChild("Schermatura_Permanente|Fglsh").Content)
@@ -121,7 +121,7 @@ Partial Module mDML90
                                 If EdRif Then
                                     ggl_valsh = 0.35
                                 Else
-                                    ggl_valsh = Math.Round(Schermatura_perm_Fgl * passo * 0.9, 2)
+                                    ggl_valsh = Math.Round(Schermatura_perm_Fgl * ggl * 0.9, 2)
                                 End If
                                 Xml = xmlProprieta.FindChild("Schermatura_Mobile")
                                 If Not Xml Is Nothing Then
