@@ -38,9 +38,9 @@ Partial Module mDML90
 
             '' ''ELEMENTI
             '' ''Componenti ambienti
-            Dim xRuota As Chilkat.Xml
-            xRuota = xNode.FindChild("Ambienti|Ambiente")
-            Do While Not xRuota Is Nothing
+            Dim xAmbiente As Chilkat.Xml
+            xAmbiente = xNode.FindChild("Ambienti|Ambiente")
+            Do While Not xAmbiente Is Nothing
 
                 Dim a As Integer
                 Dim Esp As Single
@@ -48,7 +48,7 @@ Partial Module mDML90
                 ' Each section is walked sibling by sibling from its first Elemento. An empty
                 ' section is skipped.
                 For a = 0 To 4
-                    xnel = xRuota.FindChild("Elementi|" & Strutture(a) & "|Elemento")
+                    xnel = xAmbiente.FindChild("Elementi|" & Strutture(a) & "|Elemento")
                     Do While Not xnel Is Nothing
                         Dim d As String
                         Dim xEd As Chilkat.Xml
@@ -178,9 +178,9 @@ Partial Module mDML90
 
                 Next
 
-                ModificaIlluminazioneDM90(xRuota)
+                ModificaIlluminazioneDM90(xAmbiente)
 
-                xRuota = xRuota.NextSibling
+                xAmbiente = xAmbiente.NextSibling
             Loop
 
             ' Impianti
