@@ -46,10 +46,10 @@ Partial Module mDML90
 
 		' The stored codes are 1-based, so subtracting 1 gives the 0-based index passed to
 		' CalcoloFDS and CalcoloFDC.
-		Dim MillGest2 As Integer = LoadNum(xmlill.FindChild("Fattore_Utilizzo_FD|Illuminamento_Mantenuto|Codice").Content) - 1
-		Dim tipoContrllo As Integer = LoadNum(xmlill.FindChild("Fattore_Utilizzo_FD|Penetrazione_Luce_Diurna|Codice").Content) - 1
-		Dim PotenzaPicco As Single = DClimatici.platitudine - 1
-		Dim preso As Integer = 1
+		Dim Illuminamento As Integer = LoadNum(xmlill.FindChild("Fattore_Utilizzo_FD|Illuminamento_Mantenuto|Codice").Content) - 1
+		Dim Penetrazione As Integer = LoadNum(xmlill.FindChild("Fattore_Utilizzo_FD|Penetrazione_Luce_Diurna|Codice").Content) - 1
+		Dim gamma As Single = DClimatici.platitudine - 1
+		Dim Controllo As Integer = 1
 
 		' The data origin and control type are overwritten to manual entry and automatic control
 		' before FD is computed, so any value already in the file is replaced.
@@ -63,8 +63,8 @@ Partial Module mDML90
 			.UpdateChildContent("Descrizione", "Automatico")
 		End With
 
-		Dim FDS As Single = mIlluminazione.CalcoloFDS(MillGest2, tipoContrllo, PotenzaPicco)
-		Dim FDC As Single = mIlluminazione.CalcoloFDC(preso, tipoContrllo)
+		Dim FDS As Single = mIlluminazione.CalcoloFDS(Illuminamento, Penetrazione, gamma)
+		Dim FDC As Single = mIlluminazione.CalcoloFDC(Controllo, Penetrazione)
 
 		' For example, FDS = 0.5 and FDC = 0.8 give FD = 1 - 0.4 = 0.6.
 		FD = Math.Round(1 - FDS * FDC, 4)
