@@ -276,13 +276,13 @@ Partial Module mDML90
 
         Dim xmlOUTZERO As New Chilkat.Xml
 
-        Dim erroreVerificaEZero As Boolean = False
+        Dim CalcoloEseguito As Boolean = False
         If xmlprogetto.FindChild("Dati_Generali|Edificio_Energia_Quasi_Zero").Content = "True" Then
             Call mFunctionXml.XMLPointerToPath(xmlPERif2019, "Edifici|Edificio")
 
             Dim xmlScalaEpglLim As Chilkat.Xml = xmlOUTEr.FindChild("Edificio_Riferimento_Standard")
             Dim xmlRequisitiMinimi As Chilkat.Xml = xmlOUTEr.FindChild("Requisiti_Minimi")
-            erroreVerificaEZero = EdificioEnergiaQuasiZero(xmlPERif2019, xmlprogetto, xmlScalaEpglLim, xmlOUTZERO, xmlRequisitiMinimi)
+            CalcoloEseguito = EdificioEnergiaQuasiZero(xmlPERif2019, xmlprogetto, xmlScalaEpglLim, xmlOUTZERO, xmlRequisitiMinimi)
         End If
 
         ' Edificio_Zero always gets a child. When the calculation is skipped, that child is the
@@ -292,7 +292,7 @@ Partial Module mDML90
 
         mCalcolo.cNuovoMessaggio(2, "Calcolo edificio energia quasi zero eseguito!")
 
-        Return erroreVerificaEZero
+        Return CalcoloEseguito
     End Function
 
 
