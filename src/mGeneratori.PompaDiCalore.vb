@@ -157,7 +157,7 @@ Partial Module mGeneratori
         kem = fpcorr + fp
         ' 1.15 applies unless id192 is "0" (electric). In that case the project-wide SPF replaces
         ' it.
-        SPF = CDbl(1.15)
+        SPF = 1.15
         If id192 = "0" Then '(elettrico)
             SPF = mFunctionXml.XMLValueFromPath(mFunctionXml.xmlProgetto, "Dati_Generali|Rendimento_Trasformazione_SPF")
         End If
