@@ -155,18 +155,14 @@ Partial Public Class ucAppendiceA
     Private Function CalcoloLunghezzaEqStaffe(lunghezza As Single) As Single
         'ai fini della valutazione della potreza dei pezzi speciali viene considerata una
         'lunghezza equivalente ridotta di 10 volte rispetto a quella di progetto
-        Dim LEqStaffe As Single
         ' Example: 25 m of design length counts as 2.5 m for the brackets.
-        LEqStaffe = lunghezza / 10
-        Return LEqStaffe
+        Return lunghezza / 10
     End Function
     Private Function CalcoloLunghezzaEqCT(NPompe As Integer, NValvole As Integer, NFlange As Integer) As Single
         'ai fini della valutazione della potreza dei pezzi speciali viene considerata una
         'lunghezza equivalente in C.T. per ogni pompa, valvola e flangia
-        Dim LEqCT As Single
         ' Example: 2 pumps, 3 valves and 4 flanges give 0.6 + 1.8 + 0.4 = 2.8 m.
-        LEqCT = NPompe * 0.3 + NValvole * 0.6 + NFlange * 0.1
-        Return LEqCT
+        Return NPompe * 0.3 + NValvole * 0.6 + NFlange * 0.1
     End Function
     ''' <summary>
     ''' Temav is filled in place for indexes 0 to 11, and Weigth(12) is never used. With FemRef = 0
