@@ -182,7 +182,7 @@ Partial Module mGeneratori
 
             ' The two 1000 factors cancel: stored energy = Volume * 1.162 * (Tout - Tin). Example:
             ' 500 * 1.162 * 20 = 11620.
-            Dim Qp_stoe As Double = (1000 * Volume_acqua * 1.162 * (Tacq_usc - Tacq_ing)) / 1000
+            Dim Qp_stoe As Double = (MASSA_VOLUMICA_ACQUA * Volume_acqua * CALORE_SPECIFICO_ACQUA * (Tacq_usc - Tacq_ing)) / 1000
             For indh = 0 To 11
                 QH_EL(indh) = Qp_stoe
                 ' QC_EL is the alfa index, storage energy over daily demand. It stays 0 without
