@@ -136,16 +136,16 @@ Partial Public Class ucAppendiceA
                             .numStratiIso = 0
                             .originedatiLambdaG = 0
                             .origineDatiZ = 0
-                            .lambdaG = 0.7
-                            .Z = 0.1
+                            .lambdaG = LAMBDA_G
+                            .Z = PROFONDITA_Z
                             ' Any IntEst other than "Interno", including an unset one, gives 10.
                             .aAir = IIf(IntEst = INTERNO, 4, 10)
                         Case 2
                             .aAir = IIf(IntEst = INTERNO, 4, 10)
                             .originedatiLambdaG = 0
                             .origineDatiZ = 0
-                            .lambdaG = 0.7
-                            .Z = 0.1
+                            .lambdaG = LAMBDA_G
+                            .Z = PROFONDITA_Z
                         Case 3, 5
                             '...origine dei dati per la lamdaG
                             .originedatiLambdaG = cboOrigineDatiLambdaG.SelectedIndex
@@ -218,8 +218,8 @@ Partial Public Class ucAppendiceA
                     .numStratiIso = 0
                     .originedatiLambdaG = 0
                     .origineDatiZ = 0
-                    .lambdaG = 0.7
-                    .Z = 0.1
+                    .lambdaG = LAMBDA_G
+                    .Z = PROFONDITA_Z
                     .interasseTubo = 0
                 End If
             End With

@@ -276,8 +276,8 @@ Partial Public Class ucAppendiceA
 				.numStratiIso = 1
 				.originedatiLambdaG = 0.0F
 				.origineDatiZ = 0.0F
-				.lambdaG = 0.7F
-				.Z = 0.1F
+				.lambdaG = LAMBDA_G
+				.Z = PROFONDITA_Z
 				.interasseTubo = 0.0F
 				.kappa = Nothing
 				' ReDim gives a fresh array of 12 elements, indexes 0 to 11, all zero.
@@ -392,7 +392,7 @@ Partial Public Class ucAppendiceA
 		'TUBAZIONE
 		'Utilizzo i valori del materiale isolante di default
 		txtZ.Text = (100.0).ToString("N00")
-		txtLambdaG.Text = (0.7).ToString("N02")
+		txtLambdaG.Text = LAMBDA_G.ToString("N02")
 		txtDiametroEst.Text = ""
 		txtInterasse.Text = ""
 		'-----------------------------------------------------------------------------------------
