@@ -129,7 +129,7 @@ Partial Public Class ucAppendiceA
                     ' A value outside 1..6 matches no case. lambdaG, Z, aAir and their origins
                     ' then stay as they were, and only interasseTubo is zeroed.
                     Select Case SceltaTubazione
-                        Case 1
+                        Case NON_ISO_ARIA
                             ' This overrides the layer count read above. Together with the
                             ' SceltaTubazione <> 1 test, it means case 1 never carries insulation
                             ' layers.
@@ -140,13 +140,13 @@ Partial Public Class ucAppendiceA
                             .Z = PROFONDITA_Z
                             ' Any IntEst other than "Interno", including an unset one, gives 10.
                             .aAir = IIf(IntEst = INTERNO, 4, 10)
-                        Case 2
+                        Case ISO_ARIA
                             .aAir = IIf(IntEst = INTERNO, 4, 10)
                             .originedatiLambdaG = 0
                             .origineDatiZ = 0
                             .lambdaG = LAMBDA_G
                             .Z = PROFONDITA_Z
-                        Case 3, 5
+                        Case SING_MURO, SING_TERRA
                             '...origine dei dati per la lamdaG
                             .originedatiLambdaG = cboOrigineDatiLambdaG.SelectedIndex
                             '...origine dati della Z
@@ -157,7 +157,7 @@ Partial Public Class ucAppendiceA
                             .Z = LoadNum(txtZ.Text) / 1000
                         ' Only cases 4 and 6 set a centre distance. All other cases keep the 0
                         ' assigned above.
-                        Case 4, 6
+                        Case COPPIA_MURO, COPPIA_TERRA
                             '...origine dei dati per la lamdaG
                             .originedatiLambdaG = cboOrigineDatiLambdaG.SelectedIndex
                             '...origine dati della Z
@@ -170,7 +170,7 @@ Partial Public Class ucAppendiceA
                             .interasseTubo = LoadNum(txtInterasse.Text) / 1000
                     End Select
                     '...spessori e lambda degli isolanti se tubazione isolata
-                    If SceltaTubazione <> 1 Then
+                    If SceltaTubazione <> NON_ISO_ARIA Then
                         ' With no pipe type selected, the layers are not read and the list stays
                         ' as gestTabellaStrati left it.
                         If cboTipoTubazioni.SelectedIndex <> -1 Then

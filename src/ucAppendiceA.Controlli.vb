@@ -107,7 +107,7 @@ Partial Public Class ucAppendiceA
             End If
 
             ' Values above 2 need ground data: Lambda G, depth and their origins.
-            If SceltaTubazione > 2 Then
+            If SceltaTubazione > ISO_ARIA Then
                 If cboOrigineDatiLambdaG.SelectedIndex = -1 Then
                     ucMsg.NuovoMessaggio(WARNING, "Indicare Origine dei dati Lambda G!")
                     cboOrigineDatiLambdaG.BorderBrush = Brushes.Salmon
@@ -155,7 +155,7 @@ Partial Public Class ucAppendiceA
 
 
             ' Only values 4 and 6 need the centre distance between pipes.
-            If SceltaTubazione = 4 Or SceltaTubazione = 6 Then
+            If SceltaTubazione = COPPIA_MURO Or SceltaTubazione = COPPIA_TERRA Then
                 n = LoadNum(txtInterasse.Text)
                 If n = 0 Then
                     ucMsg.NuovoMessaggio(WARNING, "Inserire l' Interasse delle tubazioni!")
@@ -330,7 +330,7 @@ Partial Public Class ucAppendiceA
             ' Not binds looser than =, so this reads (Not SceltaTubazione = 1) And SceltaTubazione
             ' <> 0. Layer checks and the transmittance calculation are skipped when
             ' SceltaTubazione is 0 or 1.
-            If Not SceltaTubazione = 1 And SceltaTubazione <> 0 Then
+            If Not SceltaTubazione = NON_ISO_ARIA And SceltaTubazione <> 0 Then
                 For i = 0 To appA.calcTrasm.strato.Count - 1
                     ControllaStratiTrasmittanza(i)
                 Next

@@ -383,7 +383,7 @@ Partial Public Class ucAppendiceA
 
                 ' Layer values reach the form only when SceltaTubazione > 1. Layers beyond the
                 ' fifth have no row and are not shown.
-                If SceltaTubazione > 1 Then
+                If SceltaTubazione > NON_ISO_ARIA Then
                     For i As Integer = 0 To .strato.Count - 1
                         Select Case i
                             Case 0

@@ -475,7 +475,7 @@ Partial Public Class ucAppendiceA
 				grdTrasm.RowDefinitions(1).Height = GridLength.Auto
 
 				'tabella stati
-				If SceltaTubazione = 1 Or SceltaTubazione = 0 Then
+				If SceltaTubazione = NON_ISO_ARIA Or SceltaTubazione = 0 Then
 					'sparisce la tabellina nella quale inserire i dati dello strato di isolante
 					grdTabellaStrati.Visibility = Windows.Visibility.Collapsed
 				Else
@@ -483,14 +483,14 @@ Partial Public Class ucAppendiceA
 				End If
 
 				'interasse
-				If SceltaTubazione = 6 Or SceltaTubazione = 4 Then
+				If SceltaTubazione = COPPIA_TERRA Or SceltaTubazione = COPPIA_MURO Then
 					grdInterasse.Visibility = Windows.Visibility.Visible
 				Else
 					grdInterasse.Visibility = Windows.Visibility.Collapsed
 				End If
 
 				'Lambda e Z (se il tubo è in acciaio zincato nudo i nei casi particolare il valore di lambdag e quello di z sono indifferenti
-				If SceltaTubazione > 2 Then
+				If SceltaTubazione > ISO_ARIA Then
 					grdLambdZ.Visibility = Windows.Visibility.Visible
 				Else
 					'se la tubazione non è un tubo in acciaio (zincato nudo verniciato) non ho il fattore Z da inserire ed il valore di lambdag è però 0.4 ma del rame  quindi non lo faccio inserire
