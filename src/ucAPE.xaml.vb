@@ -336,8 +336,8 @@ Partial Public Class ucAPE
             Dim lung As Integer = box.SelectionLength
             box.Text = Replace(box.Text, e.Text, separatoreDecimale)
             box.Select(pos, lung)
-            box.SelectedText = CStr(separatoreDecimale)
-            box.Select(pos + CStr(separatoreDecimale).Length, 0)
+            box.SelectedText = separatoreDecimale
+            box.Select(pos + separatoreDecimale.Length, 0)
             e.Handled = True
         Else
             e.Handled = True

@@ -45,7 +45,7 @@ Partial Public Class ucAPEConv
             End If
             datiGenerali.NewChild("destinazioneUso", i)
             ' Always 1, whatever the screen shows.
-            datiGenerali.NewChild("classificazioneDPR412", CInt(1))
+            datiGenerali.NewChild("classificazioneDPR412", 1)
 
             ' Option 1, 2 or 3 gives 0, 1 or 2. With no option checked the value is 0.
             i = 0
