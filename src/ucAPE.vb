@@ -996,9 +996,8 @@ Partial Public Class ucAPE
                 ' decryption. When it returns False the image stays empty.
                 If xnImmagineEdificio.SaveBinaryContent(strData, False, False, "") = True Then
                     Dim cvt1 As New System.Windows.Media.ImageSourceConverter
-                    Dim s10 As String = strData
                     imgFoto.Source = Nothing
-                    imgFoto.Source = cvt1.ConvertFrom(System.IO.File.ReadAllBytes(s10))
+                    imgFoto.Source = cvt1.ConvertFrom(System.IO.File.ReadAllBytes(strData))
                 End If
                 System.IO.File.Delete(strData)
                 System.IO.File.Delete(strTmp)

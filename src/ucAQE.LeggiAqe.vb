@@ -85,9 +85,8 @@ Partial Class ucAQE
             If pXmlC IsNot Nothing AndAlso pXmlC.Content <> "" AndAlso pXmlC.SaveBinaryContent(s, False, False, "") Then
                 ' The converter decodes the picture from the bytes of the file just written.
                 Dim ic = New ImageSourceConverter()
-                Dim stmp As String = s
                 imgFoto.Source = Nothing
-                imgFoto.Source = ic.ConvertFrom(IO.File.ReadAllBytes(stmp))
+                imgFoto.Source = ic.ConvertFrom(IO.File.ReadAllBytes(s))
             End If
             IO.File.Delete(s)
         End If
