@@ -833,14 +833,14 @@ Partial Public Class ucAPE
         xNode.NewChild("tipologiaEdilizia", XMLValueFromPath(xmlProgetto, "Dati_Generali|Tipologia_Edilizia"))
         xNode.NewChild("tipologiaCostruttiva", XMLValueFromPath(xmlProgetto, "Dati_Generali|Tipologia_Costruttiva"))
 
-        Dim xNodeProgetto8weather, xNodeReference As Chilkat.Xml
+        Dim xNodeScala, xNodeReference As Chilkat.Xml
         xNodeReference = XMLPointerToPath(xmlResPEr, "Edificio_Riferimento_Standard")
         ' Works on a fresh object loaded from the GetXml text rather than inserting the node
         ' itself. This keeps the tree in xmlResPEr from being attached to this document.
-        xNodeProgetto8weather = New Chilkat.Xml
+        xNodeScala = New Chilkat.Xml
         xNode = XMLPointerToPath(xNodeReference, "Calcolo_Edificio_Riferimento_Standard|Edificio|Scala")
         If Not xNode Is Nothing Then
-            xNodeProgetto8weather.LoadXml(xNode.GetXml)
+            xNodeScala.LoadXml(xNode.GetXml)
         End If
 
         ' "Dati_Aggiuntivi" is a child of xmlapez1, not of ape2015. It sits beside the
@@ -849,7 +849,7 @@ Partial Public Class ucAPE
         xNode.NewChild("Destinazione_Uso", lblDestUso.Text)
         ' Inserts the copied "Scala" tree after the first child, Destinazione_Uso. When the
         ' reference path is missing, the empty Chilkat.Xml created above is inserted instead.
-        xNode.InsertChildTreeAfter(0, xNodeProgetto8weather)
+        xNode.InsertChildTreeAfter(0, xNodeScala)
 
         ' Writes an empty string when the exported energy is zero, otherwise a fixed description.
         ' The number itself stays in datiEnergetici.

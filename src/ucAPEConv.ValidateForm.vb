@@ -19,7 +19,7 @@ Partial Public Class ucAPEConv
     ''' check runs, even after a failure, so the user sees all problems at once.
     ''' </summary>
     Public Function ValidateForm() As Boolean
-        Dim Evento As Boolean = False
+        Dim errore As Boolean = False
         Dim num As Single
 
         ' Clears earlier messages and highlights first, or fields fixed since the last run would
@@ -48,41 +48,41 @@ Partial Public Class ucAPEConv
             If num = 0 Then
                 ucMsg.NuovoMessaggio(0, "Inserire il Numero di unità immobiliari!")
                 txtNumUnita.Background = Brushes.Salmon
-                Evento = True
+                errore = True
             End If
         End If
         If optMotivazione6.IsChecked AndAlso txtAltro.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire Altro!")
             txtAltro.BorderBrush = Brushes.Salmon
             txtAltro.BorderThickness = New Thickness(4.0)
-            Evento = True
+            errore = True
         End If
         ' The text is not trimmed, so a field holding only spaces passes this and the other
         ' empty-text checks.
         If txtIndirizzo.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire l'Indirizzo!")
             txtIndirizzo.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
         If txtPiano.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire il Piano!")
             txtPiano.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
         If txtInterno.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire l'Interno!")
             txtInterno.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
         If txtLatGis.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire la Latidudine coordinate GIS!")
             txtLatGis.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
         If txtLongGIS.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire la Longitudine coordinate GIS!")
             txtLongGIS.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
 
         num = LoadNum(txtAnno.Text)
@@ -90,7 +90,7 @@ Partial Public Class ucAPEConv
         If num < 1000 Or num > 2100 Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per l'Anno!")
             txtAnno.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
 
         num = LoadNum(txtCAP.Text)
@@ -98,12 +98,12 @@ Partial Public Class ucAPEConv
         If num = 0 Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il CAP!")
             txtCAP.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
         If txtComune.Text = "" Then
             ucMsg.NuovoMessaggio(0, "Inserire il Comune catasto!")
             txtComune.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
 
         ' An inspection date is required only when the first entry of the combo box is selected.
@@ -114,14 +114,14 @@ Partial Public Class ucAPEConv
             If InStr(1, s, "/") = 0 Then
                 ucMsg.NuovoMessaggio(0, "Data non valida! Inserire la data con questo formato: gg/mm/aaaa!")
                 txtDataSopral.Background = Brushes.Salmon
-                Evento = True
+                errore = True
             End If
         End If
 
         If InStr(1, txtData.Text, "/") = 0 Then
             ucMsg.NuovoMessaggio(0, "Data non valida! Inserire la data con questo formato: gg/mm/aaaa!")
             txtData.Background = Brushes.Salmon
-            Evento = True
+            errore = True
         End If
 
         ' Generator checks run only for the services enabled by the common flags. The matching
@@ -136,13 +136,13 @@ Partial Public Class ucAPEConv
                     ' field counts as empty, and a zero nominal power counts as undefined.
                     If lstRiscaldamento(i).ServizioH = "" Or lstRiscaldamento(i).Impianto = "" Or lstRiscaldamento(i).Vettore = "" Or lstRiscaldamento(i).PotNom = 0 Then
                         ucMsg.NuovoMessaggio(0, "Attenzione: i generatori per il riscaldamento non sono stati correttamente definiti!")
-                        Evento = True
+                        errore = True
                         Exit For
                     End If
                 Next
             Else
                 ucMsg.NuovoMessaggio(0, "Attenzione: non sono stati inseriti generatori per il riscaldamento!")
-                Evento = True
+                errore = True
             End If
         End If
 
@@ -151,13 +151,13 @@ Partial Public Class ucAPEConv
                 For i As Integer = 0 To lstAcs.Count - 1
                     If lstAcs(i).ServizioW = "" Or lstAcs(i).Impianto = "" Or lstAcs(i).Vettore = "" Or lstAcs(i).PotNom = 0 Then
                         ucMsg.NuovoMessaggio(0, "Attenzione: i generatori per l'acqua calda sanitaria non sono stati correttamente definiti!")
-                        Evento = True
+                        errore = True
                         Exit For
                     End If
                 Next
             Else
                 ucMsg.NuovoMessaggio(0, "Attenzione: non sono stati inseriti generatori per l'acqua calda sanitaria!")
-                Evento = True
+                errore = True
             End If
         End If
 
@@ -166,17 +166,17 @@ Partial Public Class ucAPEConv
                 For i As Integer = 0 To lstRaffrescamento.Count - 1
                     If lstRaffrescamento(i).ServizioC = "" Or lstRaffrescamento(i).Impianto = "" Or lstRaffrescamento(i).Vettore = "" Or lstRaffrescamento(i).PotNom = 0 Then
                         ucMsg.NuovoMessaggio(0, "Attenzione: i generatori per il raffrescamento non sono stati correttamente definiti!")
-                        Evento = True
+                        errore = True
                         Exit For
                     End If
                 Next
             Else
                 ucMsg.NuovoMessaggio(0, "Attenzione: non sono stati inseriti generatori per il raffrescamento!")
-                Evento = True
+                errore = True
             End If
         End If
 
-        Return Evento
+        Return errore
     End Function
 
     ''' <summary>
