@@ -767,16 +767,16 @@ Partial Public Class ucRaffDistribuzione
     ''' </summary>
     Private Function getElementoSelezionato(ByVal sGuid As String) As Xml
         getElementoSelezionato = Nothing
-        Dim xEmissivo As Xml
+        Dim xSottosistema As Xml
         If xmlDistribuz IsNot Nothing Then
 
-            xEmissivo = xmlDistribuz.GetChildWithAttr("Sottosistema", "guid", sGuid)
-            If xEmissivo IsNot Nothing Then
-                getElementoSelezionato = xEmissivo
+            xSottosistema = xmlDistribuz.GetChildWithAttr("Sottosistema", "guid", sGuid)
+            If xSottosistema IsNot Nothing Then
+                getElementoSelezionato = xSottosistema
             End If
 
         End If
-        xEmissivo = Nothing
+        xSottosistema = Nothing
     End Function
 
 
