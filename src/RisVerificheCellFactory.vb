@@ -120,7 +120,7 @@ Public Class RisVerificheCellFactory
             r.SetValue(Grid.ColumnSpanProperty, 2)
             g.Children.Add(r)
             ' add vertical connector from last column of parent
-            r = CreateConnector(_connThickness, DirectCast(row, C1.WPF.FlexGrid.Row).ActualHeight / 2)
+            r = CreateConnector(_connThickness, row.ActualHeight / 2)
             r.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
             r.VerticalAlignment = System.Windows.VerticalAlignment.Top
             r.SetValue(Grid.ColumnProperty, row.Level - 1)
@@ -129,7 +129,7 @@ Public Class RisVerificheCellFactory
             If row.HasChildren AndAlso Not row.IsCollapsed Then
                 ' The lower half-height line in this row's own column leads down to the visible
                 ' children.
-                r = CreateConnector(_connThickness, DirectCast(row, C1.WPF.FlexGrid.Row).ActualHeight / 2)
+                r = CreateConnector(_connThickness, row.ActualHeight / 2)
                 r.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                 r.VerticalAlignment = System.Windows.VerticalAlignment.Bottom
                 r.SetValue(Grid.ColumnProperty, row.Level)
@@ -140,7 +140,7 @@ Public Class RisVerificheCellFactory
         ' add vertical connectors for siblings
         For index As Integer = row.Level To 1 Step -1
             If CheckNodeAfter(row, index) Then
-                Dim r As Rectangle = CreateConnector(_connThickness, DirectCast(row, C1.WPF.FlexGrid.Row).ActualHeight)
+                Dim r As Rectangle = CreateConnector(_connThickness, row.ActualHeight)
                 r.HorizontalAlignment = System.Windows.HorizontalAlignment.Center
                 r.VerticalAlignment = System.Windows.VerticalAlignment.Top
                 r.SetValue(Grid.ColumnProperty, index - 1)

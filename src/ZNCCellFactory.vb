@@ -16,7 +16,7 @@ Public Class RisZNCCellFactory
         Dim r As C1.WPF.FlexGrid.Row = grid.Rows(range.Row)
         If TypeOf (r) Is C1.WPF.FlexGrid.GroupRow Then
             ' Top-level groups are drawn without a border.
-            If DirectCast(TryCast(r, C1.WPF.FlexGrid.GroupRow), C1.WPF.FlexGrid.GroupRow).Level = 0 Then
+            If TryCast(r, C1.WPF.FlexGrid.GroupRow).Level = 0 Then
 
                 bdr.BorderThickness = _emptyThickness
             End If
@@ -99,9 +99,9 @@ Public MustInherit Class RisServizioCell
                 ' Heating service rows are red and every other service is blue, both with white
                 ' text.
                 If z.Servizio.ToUpper() = "RISCALDAMENTO" Then
-                    DirectCast(row, C1.WPF.FlexGrid.RowCol).Background = Brushes.Red
+                    row.Background = Brushes.Red
                 Else
-                    DirectCast(row, C1.WPF.FlexGrid.RowCol).Background = Brushes.Blue
+                    row.Background = Brushes.Blue
 
                 End If
                 Me.BindCellServizio(row.DataItem)
@@ -112,7 +112,7 @@ Public MustInherit Class RisServizioCell
             'Zona
             If z.Zona <> "" Then
                 Me.BindCellZona(row.DataItem)
-                DirectCast(row, C1.WPF.FlexGrid.RowCol).Background = Brushes.White
+                row.Background = Brushes.White
                 txtBlock.Foreground = Brushes.Black
             End If
 
