@@ -7,7 +7,7 @@ Public Class CategoriegConverter
 
     Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         ' The value must be a non-null String; Nothing or another type throws here.
-        Return DirectCast(value, String).ToString.ToUpper
+        Return DirectCast(value, String).ToUpper
     End Function
 
     Public Function ConvertBack(value As Object, targetType As Type, parameter As Object, culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack

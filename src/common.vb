@@ -706,14 +706,14 @@ Module common
 
         Dim glcDx As New GridLengthConverter
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panMainDx", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panMainDx", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
             panMainDx = CType(glcDx.ConvertFromString(s), GridLength)
         End If
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panSxTop", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panSxTop", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then
                 s = s.Replace("*", "")
@@ -722,21 +722,21 @@ Module common
             panSxTop = CType(glcDx.ConvertFromString(s), GridLength)
         End If
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panDxTop", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panDxTop", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
             panDxTop = CType(glcDx.ConvertFromString(s), GridLength)
         End If
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panCompTree", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panCompTree", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
             panCompTree = CType(glcDx.ConvertFromString(s), GridLength)
 
         End If
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panTrasmTree", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panTrasmTree", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
