@@ -814,7 +814,7 @@ Module mRaffrescamento
             For j = 0 To recTmp.NumChildren - 1
                ' Valore is a percentage turned into a fraction to line up with fk: 75 becomes
                ' 0.75.
-               iLinInt.AddItem(CDbl(recTmp.GetChild(j).FindChild("Valore").Content) / 100, CDbl(LoadNum(recTmp.GetChild(j).FindChild("EER").Content)))
+               iLinInt.AddItem(CDbl(recTmp.GetChild(j).FindChild("Valore").Content) / 100, LoadNum(recTmp.GetChild(j).FindChild("EER").Content))
             Next
          End If
 
@@ -1700,8 +1700,8 @@ Module mRaffrescamento
       ' -- appoggio le curve per il successivo calcolo di Y = Y(X1, Y1), Y = Y(X2, Y2)
       iLinInt.Clear()
 
-      iLinInt.AddItem(CDbl(XS), CDbl(curvaInf))
-      iLinInt.AddItem(CDbl(XR), CDbl(curvaSop))
+      iLinInt.AddItem(XS, curvaInf)
+      iLinInt.AddItem(XR, curvaSop)
 
       wCoefficienteAppendiceC = iLinInt.ResValue(x)
 
