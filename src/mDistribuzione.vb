@@ -158,8 +158,7 @@ Module mDistribuzione
         Else
             term2 = Math.Log(Math.Sqrt(1 + (4 * z * z) / (e * e)))
         End If
-        Dim doppioMuro As Single = term1 * term2
-        Return doppioMuro
+        Return term1 * term2
 
 
     End Function

@@ -297,9 +297,7 @@ Module mFunctionXml
     ''' Only swaps commas for points, with no LoadNum and no separator removal; "3,5" becomes "3.5".
     ''' </summary>
     Public Function ReplaceCommastr(ByVal s As String) As String
-        Dim str As String
-        str = Replace(s, ",", ".",,, CompareMethod.Text)
-        Return str
+        Return Replace(s, ",", ".",,, CompareMethod.Text)
     End Function
     ''' <summary>
     ''' Order matters. The group separator is stripped before the comma becomes a point. Example
@@ -308,11 +306,9 @@ Module mFunctionXml
     ''' </summary>
     Public Function ReplaceComma(ByVal s As String) As String
 
-        Dim str As String
         s = LoadNum(s)
         s = s.Replace(separatoreMigliaia, "")
-        str = Replace(s, ",", ".",,, CompareMethod.Text)
-        Return str
+        Return Replace(s, ",", ".",,, CompareMethod.Text)
     End Function
     ''' <summary>
     ''' Writes one child with 12 attributes named gMonthDesc(0..11) in that order. A Nothing array

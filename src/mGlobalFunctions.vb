@@ -79,17 +79,13 @@ Module mGlobalFunctions
         ' separator, "3$7" and "3.7" both read back as "3,7".
         s = Replace(s, ".", separatoreDecimale)
         s = Replace(s, ",", separatoreDecimale)
-        Dim ritorno As String
-        ritorno = Replace(s, "$", separatoreDecimale)
-        Return ritorno
+        Return Replace(s, "$", separatoreDecimale)
     End Function
 
     Public Function ReplaceSeparatoreDecimale(s As String) As String
-        Dim ritorno As String
         ' Swaps the current decimal separator for "$", so the stored text does not depend on the
         ' locale. With "," as separator, "3,7" becomes "3$7".
-        ritorno = Replace(s, separatoreDecimale, "$")
-        Return ritorno
+        Return Replace(s, separatoreDecimale, "$")
     End Function
 
     Public Function LongMonthDesc(mese As Integer) As String
