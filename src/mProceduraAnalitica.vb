@@ -11,7 +11,7 @@ Imports IXDEZA.mDatiCalcolo
 Module mProceduraAnalitica
     ''' <summary>
     ''' Module-level recovery factors. Procedures below declare parameters with the same names,
-    ''' which hide these inside their bodies. CalcoloAnaliticoB3 passes the literal 0.8 for both.
+    ''' which hide these inside their bodies. CalcoloAnaliticoB3 passes these two.
     ''' </summary>
     Private Const Kbr As Double = 0.8
     Private Const Kaf As Double = 0.8
@@ -1187,8 +1187,7 @@ Module mProceduraAnalitica
 
         Select Case datigen.tipoGeneratorePerFunzionamento
             Case 0 ' Monostadio
-                ' The two literal 0.8 arguments are Kbr and Kaf.
-                ProceduraMonostadio(datigen.FiCn, Qgnout, datigen.P1chOn, resG.TgnwPn, datigen.TgnTest, datigen.ParametroN, recuperoPn, datigen.P1gnEnv, datigen.KgnEnv, datigen.TaGn, datigen.TaTest, datigen.ParametroM, datigen.P1chOff, datigen.ParametroP, datigen.Wbr, 0.8, datigen.TGn, datigen.waf, 0.8, datigen.FiRef, resG.Qgnin, resG.Qgnlt, resG.QgnAux, resG.QgnAuxRl, resG.Qbr, resG.Qaf, ErroreGeneratore, datigen.ArrayFattoreCaricoManuale, datigen.FattoreCaricoManuale)
+                ProceduraMonostadio(datigen.FiCn, Qgnout, datigen.P1chOn, resG.TgnwPn, datigen.TgnTest, datigen.ParametroN, recuperoPn, datigen.P1gnEnv, datigen.KgnEnv, datigen.TaGn, datigen.TaTest, datigen.ParametroM, datigen.P1chOff, datigen.ParametroP, datigen.Wbr, Kbr, datigen.TGn, datigen.waf, Kaf, datigen.FiRef, resG.Qgnin, resG.Qgnlt, resG.QgnAux, resG.QgnAuxRl, resG.Qbr, resG.Qaf, ErroreGeneratore, datigen.ArrayFattoreCaricoManuale, datigen.FattoreCaricoManuale)
             Case 1 'Multistadio
                 ProceduraMultistadio(datigen.Wbr, _
                                      datigen.FiCn, _
@@ -1210,10 +1209,10 @@ Module mProceduraAnalitica
                                      datigen.ParametroM, _
                                      datigen.P1chOff, _
                                      datigen.ParametroP, _
-                                     0.8, _
+                                     Kbr, _
                                      datigen.TGn, _
                                      datigen.waf, _
-                                     0.8, _
+                                     Kaf, _
                                      datigen.FiRef, _
                                      resG.TgnwPmin, _
                                      resG.Qgnin, _
@@ -1247,10 +1246,10 @@ Module mProceduraAnalitica
                                   datigen.ParametroM, _
                                   datigen.P1chOff, _
                                   datigen.ParametroP, _
-                                  0.8, _
+                                  Kbr, _
                                   datigen.TGn, _
                                   datigen.waf, _
-                                  0.8, _
+                                  Kaf, _
                                   (datigen.FiRef), _
                                   resG.TgnwPmin, _
                                   ErroreGeneratore, _
