@@ -153,7 +153,7 @@ Module mVentilazione
                         coeffH = 1 ' al netto dei rendimenti
                         ' 1200 J/(m³K) times flow in m3/s gives W/K. Example: 237 m3/h gives 79
                         ' W/K.
-                        QveH = 1200 * coeffH * (Qvne / 3600)
+                        QveH = PaCa * coeffH * (Qvne / 3600)
                         'QveH = qve del form.2.44 (w)
                         'ql di cui al form 2.11 in funzione del mese e versa riscald passo per passo
 
@@ -163,8 +163,8 @@ Module mVentilazione
                         If XMLValueFromPath(ventMeccanica, "Ventilazione_Notturna|Stato") = "True" Then
                             Dim Qven As Double
                             Qven = LoadNum(XMLValueFromPath(ventMeccanica, "Ventilazione_Notturna|Tasso_Ricambio_Aria")) * volumePar
-                            QveC = 1200 * coeffH * Qvne * 0.67 / 3600 ' 2/3 di ore notturne
-                            QveC = QveC + 1200 * coeffH * 1.5 * Qven * 0.33 / 3600
+                            QveC = PaCa * coeffH * Qvne * 0.67 / 3600 ' 2/3 di ore notturne
+                            QveC = QveC + PaCa * coeffH * 1.5 * Qven * 0.33 / 3600
 
                         Else
                             QveC = QveH
@@ -236,7 +236,7 @@ Module mVentilazione
                                 Qvitot = Qvesp * (1 - Tweight) + (Qvei * coeffH * coeffFcve + Qvee) * Tweight
                             End If
 
-                            QvisH = 1200 * coeffH * (Qvitot / 3600)
+                            QvisH = PaCa * coeffH * (Qvitot / 3600)
                             QvisC = QvisH
 
                             ' Natural-only rooms leave qvesupH and qvesupC as the caller passed
@@ -1368,7 +1368,7 @@ Module mVentilazione
                         If fGiorniFunzionamentoMeseRiscaldamento(g) > 0 Then
                             ' 1200·Qv·ΔT·hours/3600 gives Wh per month, rounded to whole. Example:
                             ' Qv 237, ΔT 4.5, 30 days gives 255960 Wh.
-                            QVIC = System.Math.Round(1200 * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
+                            QVIC = System.Math.Round(PaCa * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
                         Else
                             QVIC = 0
                         End If
@@ -1466,7 +1466,7 @@ Module mVentilazione
                 For g = 0 To 11
 
                     If fGiorniFunzionamentoMeseRiscaldamento(g) > 0 Then
-                        QVIC = System.Math.Round(1200 * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
+                        QVIC = System.Math.Round(PaCa * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
                     Else
                         QVIC = 0
                     End If
