@@ -1894,7 +1894,7 @@ Module common
             End If
             If IsIconic(t) Then
                 'minmizzato 
-                ShowWindow(t, 9)
+                ShowWindow(t, SW_RESTORE)
             Else
                 'non minimizzato
                 BringWindowToTop(t)
