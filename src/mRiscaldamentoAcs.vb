@@ -265,9 +265,9 @@ Partial Module mRiscaldamentoAcs
     ''' from showers. Vw in l/G.
     ''' </summary>
     Public Sub calcoloFabbisognoACS(ByVal zvW As Single, ByRef FabbTermico() As Double, ByVal recDocce As Single)
-        Dim rho As Double = LoadNum(ACSMassaH2O)
-        Dim c As Double = LoadNum(ACSCaloreSpecH2O)
-        Dim dT As Double = LoadNum(ACSTempErogazione) - LoadNum(ACSTempIngresso)
+        Dim rho As Double = MASSA_VOLUMICA_ACQUA
+        Dim c As Double = CALORE_SPECIFICO_ACQUA
+        Dim dT As Double = TEMP_EROGAZIONE_ACS - TEMP_INGRESSO_ACS
         If FabbTermico Is Nothing Then FabbTermico = New Double(11) {}
         For m As Integer = 0 To 11
             FabbTermico(m) = Math.Round(rho * c * (zvW / 1000.0) * dT * GGMese(m) * (1 - recDocce), 0)
@@ -433,7 +433,7 @@ Partial Module mRiscaldamentoAcs
         Dim Qrh(11) As Double
         Dim Qaux(11) As Double
         Dim eta As Double
-        Dim Ter As Double = LoadNum(ACSTempErogazione)
+        Dim Ter As Double = TEMP_EROGAZIONE_ACS
 
         azzeraSottosistemiACS(rAcs)
 
@@ -566,7 +566,7 @@ Partial Module mRiscaldamentoAcs
             Dim Tmt As Double = LoadNum(XMLValueFromPath(xD, "Temperatura_Media_Teorica"))
             Dim Tf As Double = LoadNum(XMLValueFromPath(xD, "Temperatura_Mandata"))
             Dim portata As Double = LoadNum(XMLValueFromPath(xD, "Portata_Acqua"))
-            Dim cAcqua As Double = LoadNum(ACSCaloreSpecH2O)
+            Dim cAcqua As Double = CALORE_SPECIFICO_ACQUA
             Dim fc As Double
             For m = 0 To 11
                 fc = 0
@@ -656,7 +656,7 @@ Partial Module mRiscaldamentoAcs
         Dim par As Double = LoadNum(XMLValueFromPath(xmlIn, "Ambiente_confinante|Parametro"))
         Dim P As Double = LoadNum(XMLValueFromPath(xmlIn, "Percentuale_Di_Utilizzo_Recupero"))
         Dim V As Double = Math.PI * d * d / 4 * L
-        Dim rhoc As Double = LoadNum(ACSMassaH2O) * LoadNum(ACSCaloreSpecH2O)
+        Dim rhoc As Double = MASSA_VOLUMICA_ACQUA * CALORE_SPECIFICO_ACQUA
         Dim Ta As Double
         For m As Integer = 0 To 11
             Select Case codAmb
