@@ -44,7 +44,7 @@ Public Class Class1
         errCalc = True
         If res Then
             xmlres.NewChild("Data_Elaborazione", Now)
-            xmlres.NewChild("Versione", "3.4.0.10")
+            xmlres.NewChild("Versione", Versione_Soft_IXDEZA)
             cNuovoMessaggio(EnumTipoMsg.attenzione, "Controllo/Calcolo ok!")
             xmlrisultatiP.AddChildTree(xmlres)
             xmlrisultatiER.AddChildTree(xmlresER)
