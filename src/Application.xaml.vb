@@ -56,7 +56,7 @@ Class Application
                 strLicense = " CE/PE"
         End Select
         titoloSftw = "IXDEZA ver. " & version & strLicense
-        CERTIFICATO_SOFTWARE = "75"
+        CERTIFICATO_SOFTWARE = CERTIFICATO_CTI_N
 
         Dim wSplash As New splashScreenWnd
         wSplash.bDaProgramma = False
