@@ -35,8 +35,8 @@ Partial Public Class ucAmbientiNC
             Dim pos As Integer = tmpText.SelectionStart
             Dim lung As Integer = tmpText.SelectionLength
             tmpText.Text = Replace(tmpText.Text, e.Text, separatoreDecimale)
-            tmpText.Text = tmpText.Text.Remove(pos, lung).Insert(pos, CStr(separatoreDecimale))
-            tmpText.SelectionStart = pos + CStr(separatoreDecimale).Length
+            tmpText.Text = tmpText.Text.Remove(pos, lung).Insert(pos, separatoreDecimale)
+            tmpText.SelectionStart = pos + separatoreDecimale.Length
             e.Handled = True
         Else
             e.Handled = True 'il carattere non valido non verrà accettato

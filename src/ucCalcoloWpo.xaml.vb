@@ -53,8 +53,8 @@ Public Class ucCalcoloWpo
             If e.Text = "." Or e.Text = "," Then
                 Dim box As TextBox = sender
                 Dim pos As Integer = box.SelectionStart
-                box.Text = box.Text.Remove(pos, box.SelectionLength).Insert(pos, CStr(separatoreDecimale))
-                box.CaretIndex = pos + CStr(separatoreDecimale).Length
+                box.Text = box.Text.Remove(pos, box.SelectionLength).Insert(pos, separatoreDecimale)
+                box.CaretIndex = pos + separatoreDecimale.Length
                 e.Handled = True
             Else
                 e.Handled = True
