@@ -650,7 +650,7 @@ Partial Public Class MainWindow
         ' Running a calculation marks the project as changed, so closing will ask to save.
         gChanged = True
 
-        calc = New Class1
+        calc = New cCalcolo
         calc.LoadDocument(xmlPrj)
 
         calc.Vai()

@@ -1,7 +1,7 @@
 Imports Chilkat
 Imports System.Collections.ObjectModel
 Module mVariabili
-    Public calc As New Class1
+    Public calc As New cCalcolo
     Public ucMsg As New ucMessaggi
     Public itemsMsg As New ObservableCollection(Of Messaggi)
 

@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Windows
 Imports System.Windows.Input
 
-Public Class Class1
+Public Class cCalcolo
 
     Public xmlrisultatiP As New Chilkat.Xml
     Public xmlrisultatiER As New Chilkat.Xml
