@@ -31,8 +31,8 @@ Public Class UNI13788
         Dim Pi As Single
         Dim RicambioCostante As Single
         Dim RicambioVariabile As Single
-        Dim UmiditaInterna As Single
-        Dim ratioUmidita As Single
+        Dim tsimin As Single
+        Dim fRsi As Single
         Dim dp As Single
         Dim produzioneVapore As Single
         Dim ricambioVariabilePar As Single
@@ -97,26 +97,25 @@ Public Class UNI13788
         '-------------------------------------------------------------------
         If Pi > 0 Then
             ' Inverts Psat to a dew point; the 610.5 threshold is Psat(0), so the branch matches
-            ' the water or ice branch Psat used. UmiditaInterna holds this temperature in °C, not
-            ' a humidity.
+            ' the water or ice branch Psat used.
             If Pi >= 610.5 Then
                 '---------------------------------------------------------------
                 'uso se T>0°C
-                UmiditaInterna = Math.Round((237.3 * Math.Log(Pi / 610.5)) / (17.269 - Math.Log(Pi / 610.5)), 2)
+                tsimin = Math.Round((237.3 * Math.Log(Pi / 610.5)) / (17.269 - Math.Log(Pi / 610.5)), 2)
                 '---------------------------------------------------------------
 
             Else
                 '---------------------------------------------------------------
                 'uso se T<0°C
-                UmiditaInterna = Math.Round((265.5 * Math.Log(Pi / 610.5)) / (21.875 - Math.Log(Pi / 610.5)), 2)
+                tsimin = Math.Round((265.5 * Math.Log(Pi / 610.5)) / (21.875 - Math.Log(Pi / 610.5)), 2)
                 '---------------------------------------------------------------
             End If
         End If
 
-        ratioUmidita = 0
+        fRsi = 0
         ' fRsi = (dew point - outside)/(inside - outside). Example: 12 °C dew point, 0 outside, 20
         ' inside gives 0.6. It stays 0 when inside equals outside.
-        If iVTI.TempAmbiente - iVTI.MediaTEstMin <> 0 Then ratioUmidita = Math.Round((UmiditaInterna - iVTI.MediaTEstMin) / (iVTI.TempAmbiente - iVTI.MediaTEstMin), 3)
+        If iVTI.TempAmbiente - iVTI.MediaTEstMin <> 0 Then fRsi = Math.Round((tsimin - iVTI.MediaTEstMin) / (iVTI.TempAmbiente - iVTI.MediaTEstMin), 3)
 
         '-------------------------------------------------------------------
         'passaggio dati al contenitore VTISup
@@ -133,10 +132,10 @@ Public Class UNI13788
         iVTISup.pi(0) = Pi
 
         iVTISup.Psattsi(0) = Pi
-        iVTISup.tsimin(0) = UmiditaInterna
+        iVTISup.tsimin(0) = tsimin
         iVTISup.TI(0) = iVTI.TempAmbiente
-        iVTISup.Frsi(0) = ratioUmidita
-        iVTISup.fRsiMax = ratioUmidita
+        iVTISup.Frsi(0) = fRsi
+        iVTISup.fRsiMax = fRsi
         ' fRsiL must already be set on iVTISup, because the ReDims above do not touch it.
         iVTISup.Tsi(0) = iVTISup.fRsiL * (iVTISup.TI(0) - iVTISup.Te(0)) + iVTISup.Te(0)
 
@@ -149,7 +148,7 @@ Public Class UNI13788
     Friend Function fRsiStrutture(ByRef iVTI As m_UNI13788.VTIin, ByRef iVTISup As m_UNI13788.VTISuperficialeOut) As Boolean
 
         Dim Tp(0 To 11) As Single
-        Dim PpSatI_TeMaxEStBy(0 To 11) As Single
+        Dim Psattsi(0 To 11) As Single
         Dim UmiditaMax As Single
         Dim m As Integer
         Dim dp(0 To 11) As Single, n(0 To 11) As Single
@@ -166,27 +165,27 @@ Public Class UNI13788
             If UmiditaMax > 0 Then
                 ' Lowest saturation pressure that keeps surface humidity at UmiditaMax. Example:
                 ' 1200 Pa at 80% gives 1500 Pa, about 13.0 °C.
-                PpSatI_TeMaxEStBy(m) = Math.Round(iVTI.pi(m) / UmiditaMax, 0)
+                Psattsi(m) = Math.Round(iVTI.pi(m) / UmiditaMax, 0)
             Else
-                PpSatI_TeMaxEStBy(m) = 0
+                Psattsi(m) = 0
             End If
 
             'legge uni-en 15026
             '---------------------------------------------------------------
             'calcolo temperatura superficie interna minima a.t.
             '---------------------------------------------------------------
-            If PpSatI_TeMaxEStBy(m) > 0 Then
+            If Psattsi(m) > 0 Then
 
-                If PpSatI_TeMaxEStBy(m) >= 610.5 Then
+                If Psattsi(m) >= 610.5 Then
                     '---------------------------------------------------------------
                     'uso se T>0°C
-                    Tp(m) = Math.Round((237.3 * Math.Log(PpSatI_TeMaxEStBy(m) / 610.5)) / (17.269 - Math.Log(PpSatI_TeMaxEStBy(m) / 610.5)), 2)
+                    Tp(m) = Math.Round((237.3 * Math.Log(Psattsi(m) / 610.5)) / (17.269 - Math.Log(Psattsi(m) / 610.5)), 2)
                     '---------------------------------------------------------------
 
                 Else
                     '---------------------------------------------------------------
                     'uso se T<0°C
-                    Tp(m) = Math.Round((265.5 * Math.Log(PpSatI_TeMaxEStBy(m) / 610.5)) / (21.875 - Math.Log(PpSatI_TeMaxEStBy(m) / 610.5)), 2)
+                    Tp(m) = Math.Round((265.5 * Math.Log(Psattsi(m) / 610.5)) / (21.875 - Math.Log(Psattsi(m) / 610.5)), 2)
                     '---------------------------------------------------------------
                 End If
 
@@ -229,7 +228,7 @@ Public Class UNI13788
             iVTISup.n(m) = n(m)
             iVTISup.dp(m) = dp(m)
             iVTISup.pi(m) = iVTI.pi(m)
-            iVTISup.Psattsi(m) = PpSatI_TeMaxEStBy(m)
+            iVTISup.Psattsi(m) = Psattsi(m)
             iVTISup.tsimin(m) = Tp(m)
             iVTISup.TI(m) = iVTI.TI(m)
 
@@ -254,7 +253,7 @@ Public Class UNI13788
         Dim b As Integer, sdc As Single
         Dim sTeorica As Single, sdeEst As Double, sdeInt As Double
 
-        Dim DeltaPortataTot As Double, sumDeltaP As Single
+        Dim sdt As Double, spessoreTot As Single
         Dim DeltapAE As Single
         Dim deltaP As Single
         Dim stringaPs As String, stringaGc As String, stringaCondensa As String, stringaPit As String, stringaPev As String
@@ -364,13 +363,13 @@ Public Class UNI13788
             somma3 = somma3 + wcMat(si1).r
         Next
 
-        DeltaPortataTot = 0
-        sumDeltaP = 0
+        sdt = 0
+        spessoreTot = 0
 
         For si1 = 0 To b
 
-            DeltaPortataTot = DeltaPortataTot + wcMat(si1).sd
-            sumDeltaP = sumDeltaP + wcMat(si1).d
+            sdt = sdt + wcMat(si1).sd
+            spessoreTot = spessoreTot + wcMat(si1).d
 
         Next
 
@@ -379,7 +378,7 @@ Public Class UNI13788
         'calcolo Sd Cumulative
         For si1 = 1 To b
             ' Cumulative sd from the outside: sde of position k is the sum over 0..k. Both
-            ' surfaces have sd 0, so si(b).sde equals DeltaPortataTot.
+            ' surfaces have sd 0, so si(b).sde equals sdt.
             si(si1).sde = si(si1 - 1).sde + wcMat(si1).sd
         Next
 
@@ -413,7 +412,7 @@ Public Class UNI13788
                 Else
                     ' Vapour pressure is linear in cumulative sd between outdoor and indoor
                     ' pressure.
-                    si(mc1).pv(c1) = iVTI.pe(c1) + ((DeltapAE * si(mc1).sde) / DeltaPortataTot)
+                    si(mc1).pv(c1) = iVTI.pe(c1) + ((DeltapAE * si(mc1).sde) / sdt)
                 End If
 
                 ' Caps the vapour pressure at saturation and flags the plane as condensing.
@@ -491,7 +490,7 @@ Public Class UNI13788
                     '------------------------------------------------------------------
                     'assegnazione psVapore
                     pAepi = iVTI.pi(mc1 - 1)
-                    sdeInt = DeltaPortataTot
+                    sdeInt = sdt
 
                     ' Inner pressure bound is the nearest condensing plane toward the inside,
                     ' searched only up to b-2, or the indoor pressure.
@@ -509,7 +508,7 @@ Public Class UNI13788
 
                     If si(mc).bCondensazione(mc1 - 1) Then
 
-                        If DeltaPortataTot - si(mc).sde <> 0 Then
+                        If sdt - si(mc).sde <> 0 Then
                             ' Vapour flow arriving from the inside minus flow leaving to the
                             ' outside. A positive result adds condensate; a negative one removes
                             ' it.
@@ -646,8 +645,8 @@ Public Class UNI13788
         Next
 
         oVTI.sd = stringaCondensa
-        oVTI.sdt = DeltaPortataTot
-        oVTI.DT = sumDeltaP
+        oVTI.sdt = sdt
+        oVTI.DT = spessoreTot
 
         For mcx = 0 To b
 
@@ -673,7 +672,7 @@ Public Class UNI13788
 
         oVTI.RisultatoVerifica = 1
         oVTI.SituazioneCondensa = ""
-        Dim BorderoCondensa As Single = 0
+        Dim CondensaMax As Single = 0
         If oVTI.mesePartenza > 0 Then
             deltaP = 0
             For mese = 0 To 11
@@ -719,8 +718,8 @@ Public Class UNI13788
 
                 ' Strict > keeps the earliest month with the largest positive total.
                 ' MeseCondensaMax is 1-based.
-                If deltaP > BorderoCondensa Then
-                    BorderoCondensa = deltaP
+                If deltaP > CondensaMax Then
+                    CondensaMax = deltaP
 
                     stringaCondensa = ""
                     For mcx = 1 To b
