@@ -47,10 +47,10 @@ Public MustInherit Class CustomCell
 
     ' bind cell to row data item
     Private Sub BindCell(ByVal dataItem As Object)
-        Dim blog As Binding = New Binding("Categoria")
+        Dim bind As Binding = New Binding("Categoria")
         ' The source is set directly, so the text does not follow the DataContext.
-        blog.Source = dataItem
-        TextBlock.SetBinding(TextBlock.TextProperty, blog)
+        bind.Source = dataItem
+        TextBlock.SetBinding(TextBlock.TextProperty, bind)
 
     End Sub
 
