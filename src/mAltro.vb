@@ -437,21 +437,21 @@ Module mAltro
     ''' </summary>
     Public Function CalcUw(Ug As Single, struCF As StrutturaCFInput) As Single
 
-        Dim AF As Single = struCF.Ag + struCF.Af + struCF.Ap
+        Dim Atot As Single = struCF.Ag + struCF.Af + struCF.Ap
         Dim coeffT As Single
-        Dim Test As Single = struCF.Ag * struCF.Ug + struCF.Af * struCF.Uf + struCF.Lg * struCF.Ul + struCF.Ap * struCF.Up
+        Dim ris As Single = struCF.Ag * struCF.Ug + struCF.Af * struCF.Uf + struCF.Lg * struCF.Ul + struCF.Ap * struCF.Up
 
-        If AF > 0 Then
-            coeffT = CSng(Test / AF)
+        If Atot > 0 Then
+            coeffT = ris / Atot
         End If
-        Test = 0
+        ris = 0
         If coeffT > 0 Then
-            Test = CSng(Math.Round(coeffT, 3))
+            ris = CSng(Math.Round(coeffT, 3))
         End If
 
         ' struCF is a structure passed ByVal, so this assignment changes only the local copy;
         ' callers must use the return value.
-        struCF.Uw = Test
+        struCF.Uw = ris
         Return struCF.Uw
 
     End Function
