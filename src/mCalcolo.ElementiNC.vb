@@ -202,7 +202,7 @@ Partial Module mCalcolo
     ''' </summary>
     Private Function wTrasmissione(ByVal xmlIn As Chilkat.Xml, ByRef pHdH As Double, ByRef pHdC As Double, ByRef pAwH As Single, ByRef pAwC As Single, ByVal sd As Single, ByVal Ag As Single, ByVal Ht As Double, ByVal s As Double, ByVal mheatingZ As mDatiCalcolo) As Boolean
         Wtrasmissione = False
-        Dim xDeltaT As Double
+        Dim xArea As Double
         Dim Dt As Double
         Dim xHd As Double
         Dim mxHd As Double
@@ -235,21 +235,21 @@ Partial Module mCalcolo
                         ' With Option Strict Off, the child text is converted to Boolean. "True"
                         ' and "False" work, but empty or other text throws InvalidCastException.
                         If xnNode.GetChildContent("Riscaldamento") Then
-                            xDeltaT = LoadNum(xnNode.FindChild("Valore|Riscaldamento").Content)
+                            xArea = LoadNum(xnNode.FindChild("Valore|Riscaldamento").Content)
                             If Not xnNode.FindChild("Ht") Is Nothing Then
                                 If xnNode.FindChild("Ht").Content = "True" Then
-                                    s = s + xDeltaT
+                                    s = s + xArea
                                     Ht = Ht + xHd
                                 End If
                             End If
 
-                            xHd = wTr * xDeltaT
+                            xHd = wTr * xArea
                             pHdH = pHdH + xHd
-                            sd = sd + xDeltaT
+                            sd = sd + xArea
                         End If
                         If xnNode.GetChildContent("Raffrescamento") Then
-                            xDeltaT = LoadNum(xnNode.FindChild("Valore|Raffrescamento").Content)
-                            xHd = wTr * xDeltaT
+                            xArea = LoadNum(xnNode.FindChild("Valore|Raffrescamento").Content)
+                            xHd = wTr * xArea
                             pHdC = pHdC + xHd
                         End If
                         '================ TRASPARENTE ================
@@ -279,36 +279,36 @@ Partial Module mCalcolo
 
                         End If
                         If xnNode.GetChildContent("Riscaldamento") Then
-                            xDeltaT = LoadNum(xnNode.FindChild("Valore|Riscaldamento").Content)
+                            xArea = LoadNum(xnNode.FindChild("Valore|Riscaldamento").Content)
 
 
                             If Not xnNode.FindChild("Ht") Is Nothing Then
                                 If xnNode.FindChild("Ht").Content = "True" Then
-                                    s = s + xDeltaT
+                                    s = s + xArea
                                     Ht = Ht + xHd
                                 End If
                             End If
                             xSuperfVetro = LoadNum(xnNode.FindChild("Superficie_Vetro_Totale|Riscaldamento").Content)
-                            xHd = wTr * xDeltaT
+                            xHd = wTr * xArea
                             pHdH = pHdH + xHd
-                            pAwH = pAwH + xDeltaT
+                            pAwH = pAwH + xArea
                             Ag = Ag + xSuperfVetro
-                            sd = sd + xDeltaT
+                            sd = sd + xArea
                         End If
                         If xnNode.GetChildContent("Raffrescamento") Then
-                            xDeltaT = LoadNum(xnNode.FindChild("Valore|Raffrescamento").Content)
+                            xArea = LoadNum(xnNode.FindChild("Valore|Raffrescamento").Content)
                             xSuperfVetro = LoadNum(xnNode.FindChild("Superficie_Vetro_Totale|Raffrescamento").Content)
-                            xHd = wTr * xDeltaT
+                            xHd = wTr * xArea
                             pHdC = pHdC + xHd
-                            pAwC = pAwC + xDeltaT
+                            pAwC = pAwC + xArea
                         End If
 
 
                     Case "PT"
                         wTr = LoadNum(xnNode.FindChild("Trasmittanza_Termica").Content)
                         If xnNode.GetChildContent("Riscaldamento") Then
-                            xDeltaT = LoadNum(xnNode.FindChild("Valore|Riscaldamento").Content)
-                            xHd = wTr * xDeltaT
+                            xArea = LoadNum(xnNode.FindChild("Valore|Riscaldamento").Content)
+                            xHd = wTr * xArea
                             If Not xnNode.FindChild("Ht") Is Nothing Then
                                 If xnNode.FindChild("Ht").Content = "True" Then
                                     Ht = Ht + xHd
@@ -317,8 +317,8 @@ Partial Module mCalcolo
                             pHdH = pHdH + xHd
                         End If
                         If xnNode.GetChildContent("Raffrescamento") Then
-                            xDeltaT = LoadNum(xnNode.FindChild("Valore|Raffrescamento").Content)
-                            xHd = wTr * xDeltaT
+                            xArea = LoadNum(xnNode.FindChild("Valore|Raffrescamento").Content)
+                            xHd = wTr * xArea
                             pHdC = pHdC + xHd
                         End If
                 End Select
