@@ -25,7 +25,7 @@ Partial Module mCalcolo
         Dim qrTOT As Double = 0
         Dim QRW As Double
 
-        Dim xCentroStorico As Xml
+        Dim xProcedura As Xml
         Dim EdificioCentroStorico As Double = 0
         Dim EdificioPubblico As Double = 0
 
@@ -34,21 +34,21 @@ Partial Module mCalcolo
         Dim Qht As Double
         Dim Qw As Double
         Dim Qc As Double
-        Dim QWren As Double
+        Dim Qhren As Double
 
         ' Limits come from the FER procedure with id_proc 0. If that node has an id_base
         ' attribute, the procedure it names is used instead. If neither is found, qrACS and qrTOT
         ' stay 0, so any non-negative share passes both checks.
-        xCentroStorico = xmlTabelle_DM_RequisitiMinimi.FindChild("Limiti|FER").SearchForAttribute(Nothing, "Procedura", "id_proc", 0)
+        xProcedura = xmlTabelle_DM_RequisitiMinimi.FindChild("Limiti|FER").SearchForAttribute(Nothing, "Procedura", "id_proc", 0)
 
-        If Not (xCentroStorico Is Nothing) Then
-            If xCentroStorico.HasAttribute("id_base") Then
-                xCentroStorico = xmlTabelle_DM_RequisitiMinimi.FindChild("Limiti|FER").SearchForAttribute(Nothing, "Procedura", "id_proc", xCentroStorico.GetAttrValue("id_base"))
+        If Not (xProcedura Is Nothing) Then
+            If xProcedura.HasAttribute("id_base") Then
+                xProcedura = xmlTabelle_DM_RequisitiMinimi.FindChild("Limiti|FER").SearchForAttribute(Nothing, "Procedura", "id_proc", xProcedura.GetAttrValue("id_base"))
             End If
 
-            If Not (xCentroStorico Is Nothing) Then
+            If Not (xProcedura Is Nothing) Then
                 quotaRinnovabile = LoadNum(XMLValueFromPath(xProgetto, "Dati_Generali|Quota_Rinnovabile|Codice"))
-                xScaglione = xCentroStorico.FindChild("Scaglioni|Scaglione")
+                xScaglione = xProcedura.FindChild("Scaglioni|Scaglione")
                 While Not (xScaglione Is Nothing)
 
                     ' The first Scaglione whose Codice equals the project's quota code sets both
@@ -63,8 +63,8 @@ Partial Module mCalcolo
                     xScaglione = xScaglione.NextSibling
                 End While
 
-                EdificioCentroStorico = LoadNum(XMLValueFromPath(xCentroStorico, "Edificio_Centro_Storico"))
-                EdificioPubblico = LoadNum(XMLValueFromPath(xCentroStorico, "Edificio_Pubblico"))
+                EdificioCentroStorico = LoadNum(XMLValueFromPath(xProcedura, "Edificio_Centro_Storico"))
+                EdificioPubblico = LoadNum(XMLValueFromPath(xProcedura, "Edificio_Pubblico"))
 
                 ' Under Option Compare Text this comparison ignores case, so "true" also counts.
                 If XMLValueFromPath(xProgetto, "Dati_Generali|Edificio_Centro_Storico") = "True" Then
@@ -139,12 +139,12 @@ Partial Module mCalcolo
             denominatore = Qht + Qw + Qc
 
             'valuto FER
-            QWren = DatiC.ZoneT(guidz).Fer.Qphren
+            Qhren = DatiC.ZoneT(guidz).Fer.Qphren
             ' Qw and Qc are reused here to hold the renewable parts. The totals were already
             ' summed into denominatore.
             Qw = DatiC.ZoneT(guidz).Fer.Qpwren
             Qc = DatiC.ZoneT(guidz).Fer.Qpcren
-            numeratore = QWren + Qw + Qc
+            numeratore = Qhren + Qw + Qc
 
             ' When the total is 0, qrt stays at its initial 0. The check then passes only if qrTOT
             ' is also 0.
@@ -194,10 +194,10 @@ Partial Module mCalcolo
             denominatore = Qht + Qw + Qc
 
             'valuto FER
-            QWren = DatiC.IFer.Qphren
+            Qhren = DatiC.IFer.Qphren
             Qw = DatiC.IFer.Qpwren
             Qc = DatiC.IFer.Qpcren
-            numeratore = QWren + Qw + Qc
+            numeratore = Qhren + Qw + Qc
 
             ' Same rule as the zone branch: with no total energy, qrt is 0.
             If denominatore > 0 Then qrt = Math.Round((numeratore / denominatore) * 100, 4)
