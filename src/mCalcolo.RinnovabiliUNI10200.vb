@@ -328,12 +328,12 @@ Partial Module mCalcolo
                                 Qgnin = XMLSumArrayOfAttributes(XMLPointerToPath(xVetemp, "Qgnin")) / 1000
                                 If Qgnin > 0 Then Etagn = Qgnout / Qgnin
 
-                                Dim xRise As Xml = xVet.NewChild("Riscaldamento", "")
+                                Dim xRisc As Xml = xVet.NewChild("Riscaldamento", "")
 
-                                xRise.NewChild("Presente", "True")
-                                xRise.NewChild("Qgnout", ReplaceComma(Qgnout))
-                                xRise.NewChild("Qgnin", ReplaceComma(Qgnin))
-                                xRise.NewChild("Etagn", ReplaceComma(Etagn))
+                                xRisc.NewChild("Presente", "True")
+                                xRisc.NewChild("Qgnout", ReplaceComma(Qgnout))
+                                xRisc.NewChild("Qgnin", ReplaceComma(Qgnin))
+                                xRisc.NewChild("Etagn", ReplaceComma(Etagn))
                                 xVet.NewChild("Acqua_Calda_Sanitaria", "").NewChild("Presente", "False")
                                 Riscaldamento = True
                                 Exit While
@@ -358,12 +358,12 @@ Partial Module mCalcolo
                                 Qgnin = XMLSumArrayOfAttributes(XMLPointerToPath(xVetemp, "Qgnin")) / 1000
                                 If Qgnin > 0 Then Etagn = Qgnout / Qgnin
 
-                                Dim xRise As Xml = xVet.NewChild("Riscaldamento", "")
+                                Dim xRisc As Xml = xVet.NewChild("Riscaldamento", "")
 
-                                xRise.NewChild("Presente", "True")
-                                xRise.NewChild("Qgnout", ReplaceComma(Qgnout))
-                                xRise.NewChild("Qgnin", ReplaceComma(Qgnin))
-                                xRise.NewChild("Etagn", ReplaceComma(Etagn))
+                                xRisc.NewChild("Presente", "True")
+                                xRisc.NewChild("Qgnout", ReplaceComma(Qgnout))
+                                xRisc.NewChild("Qgnin", ReplaceComma(Qgnin))
+                                xRisc.NewChild("Etagn", ReplaceComma(Etagn))
 
                                 Riscaldamento = True
                                 Exit While
