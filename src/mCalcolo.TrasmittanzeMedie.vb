@@ -175,12 +175,12 @@ Partial Module mCalcolo
                                     ' Exposure code 1 goes to roof, 2 to floor, and any other code
                                     ' to walls.
                                     If confinante = "D" Then
-                                        Dim seconfinante As String = XMLValueFromPath(puntaxElemento, "Esposizione|Codice")
-                                        If seconfinante = "1" Then
+                                        Dim codEsposizione As String = XMLValueFromPath(puntaxElemento, "Esposizione|Codice")
+                                        If codEsposizione = "1" Then
                                             xCopertura.add(ValoreProgetto)
                                             xCoperturaPes.addWeighted(ValoreProgetto, ValorePesato)
                                             If LoadNum(XMLValueFromPath(puntaxElemento, "Livello")) = 0 Then puntatoreSuParametro = xCoperturaPes
-                                        ElseIf seconfinante = "2" Then
+                                        ElseIf codEsposizione = "2" Then
                                             xBasamento.add(ValoreProgetto)
                                             xBasamentoPes.addWeighted(ValoreProgetto, ValorePesato)
                                             If LoadNum(XMLValueFromPath(puntaxElemento, "Livello")) = 0 Then puntatoreSuParametro = xBasamentoPes
@@ -274,25 +274,25 @@ Partial Module mCalcolo
                 End While
 
                 ' A Zona node is written for every zone, even one with no heated elements.
-                Dim pareteO = xmlTEMP.NewChild("Zona", Nothing)
-                pareteO.AddAttribute("guid", puntaxZona.GetAttrValue("guid"))
-                pareteO.AddAttribute("Descrizione", puntaxZona.GetAttrValue("id"))
-                Dim puntaxpar = pareteO.NewChild("Pareti_Opache", Nothing)
+                Dim xZonaOut = xmlTEMP.NewChild("Zona", Nothing)
+                xZonaOut.AddAttribute("guid", puntaxZona.GetAttrValue("guid"))
+                xZonaOut.AddAttribute("Descrizione", puntaxZona.GetAttrValue("id"))
+                Dim puntaxpar = xZonaOut.NewChild("Pareti_Opache", Nothing)
                 ' Zone values are written rounded to two decimals and re-read as text below. The
                 ' building figures therefore depend on LoadNum parsing what ReplaceComma writes.
                 puntaxpar.NewChild("Valore", ReplaceComma(Round(xPareti.arithmeticMean(), 2)))
                 puntaxpar.NewChild("Valore_Pesato", ReplaceComma(Round(xParetiPes.weightedMean(), 2)))
-                Dim puntaxCopertura = pareteO.NewChild("Copertura", Nothing)
+                Dim puntaxCopertura = xZonaOut.NewChild("Copertura", Nothing)
                 puntaxCopertura.NewChild("Valore", ReplaceComma(Round(xCopertura.arithmeticMean(), 2)))
                 puntaxCopertura.NewChild("Valore_Pesato", ReplaceComma(Round(xCoperturaPes.weightedMean(), 2)))
-                Dim puntaxbasc = pareteO.NewChild("Basamento", Nothing)
+                Dim puntaxbasc = xZonaOut.NewChild("Basamento", Nothing)
                 puntaxbasc.NewChild("Valore", ReplaceComma(Round(xBasamento.arithmeticMean(), 2)))
                 puntaxbasc.NewChild("Valore_Pesato", ReplaceComma(Round(xBasamentoPes.weightedMean(), 2)))
-                Dim puntaxinf = pareteO.NewChild("Infissi", Nothing)
+                Dim puntaxinf = xZonaOut.NewChild("Infissi", Nothing)
                 puntaxinf.NewChild("Valore", ReplaceComma(Round(xInfissi.arithmeticMean(), 2)))
                 puntaxinf.NewChild("Valore_Pesato", ReplaceComma(Round(xInfissiPes.weightedMean(), 2)))
                 puntaxinf.NewChild("Superficie", ReplaceComma(Round(supInfissiZona, 2)))
-                Dim puntaxopa = pareteO.NewChild("Opachi", Nothing)
+                Dim puntaxopa = xZonaOut.NewChild("Opachi", Nothing)
                 puntaxopa.NewChild("Valore", ReplaceComma(Round(xOpachi.arithmeticMean(), 2)))
                 puntaxopa.NewChild("Valore_Pesato", ReplaceComma(Round(xOpachiPes.weightedMean(), 2)))
                 puntaxopa.NewChild("Superficie", ReplaceComma(Round(supOpachiZona, 2)))
