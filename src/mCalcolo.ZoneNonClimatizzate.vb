@@ -18,8 +18,8 @@ Partial Module mCalcolo
         Dim xmlZona As Xml
         Dim xmlAmbiente As Xml
 
-        Dim wOrientamentoTC As Double
-        Dim wFFe As Single
+        Dim wHve As Double
+        Dim wArea As Single
 
         Dim wQint_liquidoH As Double
         Dim wQint_liquidoC As Double
@@ -44,14 +44,14 @@ Partial Module mCalcolo
         Dim wAreaOrig As Double
         Dim wStringa As String
 
-        Dim xmlover As Xml
+        Dim xmlSerraSolare As Xml
 
         Dim Zona As String
         Dim Ambiente As String
         Dim key As String
 
-        Dim BTR_Riscaldamento As String
-        Dim BTR_Raffrescamento As String
+        Dim sHiu_Riscaldamento As String
+        Dim sHiu_Raffrescamento As String
         Dim Hiu_Riscaldamento As Double
         Dim Hiu_Raffrescamento As Double
         Dim Hue_Riscaldamento As Double
@@ -151,7 +151,7 @@ Partial Module mCalcolo
         Dim Qsol_OSSerra(11) As Double
         Dim Qsol_M_OP(11) As Double
 
-        Dim Qsol_liquido_ApportoSolareH(11) As Double
+        Dim Qint_liquido(11) As Double
         Dim Qsol_liquido_ApportoSolareC(11) As Double
         Dim Qsol_op_liquido_ApportoSolareC(11) As Double
         Dim Qsol_os_liquido_ApportoSolareC(11) As Double
@@ -225,19 +225,19 @@ Partial Module mCalcolo
 
                         ' Each of ventilation, transmission and ground adds its own wHiu and wHue,
                         ' which is why they are zeroed before every call.
-                        If Not wVentilazione(xmlZona, xmlAmbiente, wHiu, wHue, wOrientamentoTC, wOrientamentoTC, wOrientamentoTC, wOrientamentoTC, wOrientamentoTC, wOrientamentoTC, 0) Then Exit Function
+                        If Not wVentilazione(xmlZona, xmlAmbiente, wHiu, wHue, wHve, wHve, wHve, wHve, wHve, wHve, 0) Then Exit Function
                         Hiu = Hiu + wHiu
                         Hue = Hue + wHue
 
                         wHiu = 0
                         wHue = 0
-                        If Not wTrasmissione(xmlAmbiente, wHiu, wHue, wFFe, wFFe, wFFe, wFFe, 0, 0, Dati_Calcolo) Then Exit Function
+                        If Not wTrasmissione(xmlAmbiente, wHiu, wHue, wArea, wArea, wArea, wArea, 0, 0, Dati_Calcolo) Then Exit Function
                         Hiu = Hiu + wHiu
                         Hue = Hue + wHue
 
                         wHiu = 0
                         wHue = 0
-                        If Not wTerreno(xmlAmbiente, wHiu, wHue, wFFe, 0, 0, Dati_Calcolo) Then Exit Function
+                        If Not wTerreno(xmlAmbiente, wHiu, wHue, wArea, 0, 0, Dati_Calcolo) Then Exit Function
                         Hiu = Hiu + wHiu
                         Hue = Hue + wHue
 
@@ -353,7 +353,7 @@ Partial Module mCalcolo
                     End While
 
 
-                    If Not wApportiInterni(xmlZona, wQint_liquidoH, wQint_liquidoC, wFFe, wFFe) Then Exit Function
+                    If Not wApportiInterni(xmlZona, wQint_liquidoH, wQint_liquidoC, wArea, wArea) Then Exit Function
 
 
                     If wSerraSolare Then
@@ -362,16 +362,15 @@ Partial Module mCalcolo
 
                     For ontz = 1 To 2 'RISCALDAMENTO = 1; RAFFRESCAMENTO = 2
 
-                        Qsol_liquido_ApportoSolareH = Nothing
+                        Qint_liquido = Nothing
                         Qsol_liquido_ApportoSolareC = Nothing
                         Qsol_op_liquido_ApportoSolareC = Nothing
                         Qsol_os_liquido_ApportoSolareC = Nothing
                         Qxs_liquido_ApportoSolareC = Nothing
 
-                        ' Despite its name, Qsol_liquido_ApportoSolareH holds the internal gains
-                        ' written as Qint, and Qsol_liquido_ApportoSolareC holds the summed solar
+                        ' Despite its name, Qsol_liquido_ApportoSolareC holds the summed solar
                         ' gains for whichever season ontz selects.
-                        Qsol_liquido_ApportoSolareH = New Double(11) {}
+                        Qint_liquido = New Double(11) {}
                         Qsol_liquido_ApportoSolareC = New Double(11) {}
                         Qsol_op_liquido_ApportoSolareC = New Double(11) {}
                         Qsol_os_liquido_ApportoSolareC = New Double(11) {}
@@ -432,9 +431,9 @@ Partial Module mCalcolo
                             ' wQint_liquidoH 100 then gives a Qint of 267.84.
                             wFattoreMese = wGGMese * GGMese(ei)
                             If ontz = 1 Then
-                                Qsol_liquido_ApportoSolareH(ei) = Math.Round(wQint_liquidoH * wFattoreMese, 3)
+                                Qint_liquido(ei) = Math.Round(wQint_liquidoH * wFattoreMese, 3)
                             Else
-                                Qsol_liquido_ApportoSolareH(ei) = Math.Round(wQint_liquidoC * wFattoreMese, 3)
+                                Qint_liquido(ei) = Math.Round(wQint_liquidoC * wFattoreMese, 3)
                             End If
                         Next
 
@@ -442,7 +441,7 @@ Partial Module mCalcolo
                         xmlAmbienteSera = xmlVettore.NewChild(wStringa, Nothing)
 
                         xmlAmbienteSera.NewChild("Hue", ReplaceComma(Hiu))
-                        XMLSaveArray12N(xmlAmbienteSera, "Qint", Qsol_liquido_ApportoSolareH)
+                        XMLSaveArray12N(xmlAmbienteSera, "Qint", Qint_liquido)
                         XMLSaveArray12N(xmlAmbienteSera, "Qsol", Qsol_liquido_ApportoSolareC)
                         XMLSaveArray12N(xmlAmbienteSera, "Qsol_OP", Qsol_op_liquido_ApportoSolareC)
                         XMLSaveArray12N(xmlAmbienteSera, "Qsol_os", Qsol_os_liquido_ApportoSolareC)
@@ -495,8 +494,8 @@ Partial Module mCalcolo
 
                 ' Both season Hiu nodes must exist on every IU Ambiente, or FindChild returns
                 ' Nothing and reading Content fails.
-                BTR_Riscaldamento = xmlAmbienteIU.FindChild("Riscaldamento|Hiu").Content
-                BTR_Raffrescamento = xmlAmbienteIU.FindChild("Raffrescamento|Hiu").Content
+                sHiu_Riscaldamento = xmlAmbienteIU.FindChild("Riscaldamento|Hiu").Content
+                sHiu_Raffrescamento = xmlAmbienteIU.FindChild("Raffrescamento|Hiu").Content
 
                 ' The second aggregation is keyed on idu alone, so rows for the same unheated zone
                 ' coming from different zones are summed into one Hiu per season.
@@ -505,15 +504,15 @@ Partial Module mCalcolo
                 If xmlZna Is Nothing Then
                     xmlAmbienteZnz = xmlVettoreIU.NewChild("Zona", Nothing)
                     xmlAmbienteZnz.AddAttribute("id", Ambiente)
-                    xmlAmbienteZnz.NewChild("Riscaldamento", Nothing).NewChild("Hiu", BTR_Riscaldamento)
-                    xmlAmbienteZnz.NewChild("Raffrescamento", Nothing).NewChild("Hiu", BTR_Raffrescamento)
+                    xmlAmbienteZnz.NewChild("Riscaldamento", Nothing).NewChild("Hiu", sHiu_Riscaldamento)
+                    xmlAmbienteZnz.NewChild("Raffrescamento", Nothing).NewChild("Hiu", sHiu_Raffrescamento)
                 Else
 
                     Hiu_Riscaldamento = LoadNum(xmlZna.FindChild("Riscaldamento|Hiu").Content)
                     Hiu_Raffrescamento = LoadNum(xmlZna.FindChild("Raffrescamento|Hiu").Content)
 
-                    Hiu_Riscaldamento = Hiu_Riscaldamento + LoadNum(BTR_Riscaldamento)
-                    Hiu_Raffrescamento = Hiu_Raffrescamento + LoadNum(BTR_Raffrescamento)
+                    Hiu_Riscaldamento = Hiu_Riscaldamento + LoadNum(sHiu_Riscaldamento)
+                    Hiu_Raffrescamento = Hiu_Raffrescamento + LoadNum(sHiu_Raffrescamento)
 
                     xmlZna.FindChild("Riscaldamento").UpdateChildContent("Hiu", ReplaceComma(Hiu_Riscaldamento))
                     xmlZna.FindChild("Raffrescamento").UpdateChildContent("Hiu", ReplaceComma(Hiu_Raffrescamento))
@@ -582,10 +581,10 @@ Partial Module mCalcolo
                 Next
             End If
 
-            xmlover = xmlZna.FindChild("Serra_Solare")
-            If Not xmlover Is Nothing Then
+            xmlSerraSolare = xmlZna.FindChild("Serra_Solare")
+            If Not xmlSerraSolare Is Nothing Then
                 ' This puts Serra_Solare first among the zone's children.
-                xmlZna.InsertChildTreeBefore(0, xmlover)
+                xmlZna.InsertChildTreeBefore(0, xmlSerraSolare)
             End If
 
             xmlZna = xmlZna.NextSibling
