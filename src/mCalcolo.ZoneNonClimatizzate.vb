@@ -661,12 +661,12 @@ Partial Module mCalcolo
         Dim totSeC As Double
         Dim FFe_totH As Double
         Dim FFe_totC As Double
-        Dim Alone As Double
+        Dim superficie As Double
         Dim gValue As Double
 
-        Dim qgV(11) As Single
-        Dim qgA(11) As Single
-        Dim qFsh(11) As Single
+        Dim Fhor(11) As Single
+        Dim Fov(11) As Single
+        Dim Ffin(11) As Single
 
         Dim ei As Integer
 
@@ -726,26 +726,26 @@ Partial Module mCalcolo
                             If xmlElemento.GetChildContent("Riscaldamento") = "True" Then
                                 wRiscaldamento = True
 
-                                Alone = LoadNum(xmlElemento.FindChild("Superficie_Vetro_Totale|Riscaldamento").Content)
+                                superficie = LoadNum(xmlElemento.FindChild("Superficie_Vetro_Totale|Riscaldamento").Content)
                                 ' totSeH collects the element area minus its glass area, and
                                 ' FFe_totH collects the glass area alone.
-                                totSeH = totSeH + LoadNum(xmlElemento.FindChild("Valore|Riscaldamento").Content) - Alone
+                                totSeH = totSeH + LoadNum(xmlElemento.FindChild("Valore|Riscaldamento").Content) - superficie
 
-                                FFe_totH = FFe_totH + Alone
+                                FFe_totH = FFe_totH + superficie
 
                                 gValue = LoadNum(xmlElemento.FindChild("Trasmittanza_Energia_Solare|Ggl").Content)
                                 ' Elements with g not above 0 are left out of the g average, but
                                 ' they still count in the frame and shading sums.
                                 If gValue > 0 Then
-                                    MediaFatt.addWeighted(gValue, Alone)
+                                    MediaFatt.addWeighted(gValue, superficie)
                                 End If
 
-                                Call fattoriDiOmbreggiaturaElemento(xmlElemento, qgV, qgA, qFsh)
+                                Call fattoriDiOmbreggiaturaElemento(xmlElemento, Fhor, Fov, Ffin)
 
                                 For ei = 0 To 11
                                     ' The monthly shading value is the product of the three
                                     ' factors, weighted by glass area.
-                                    MediaFsh(ei).addWeighted(qgV(ei) * qgA(ei) * qFsh(ei), Alone)
+                                    MediaFsh(ei).addWeighted(Fhor(ei) * Fov(ei) * Ffin(ei), superficie)
 
                                 Next
 
@@ -757,19 +757,19 @@ Partial Module mCalcolo
                                 ' counts, both seasons' averages are taken.
                                 wRiscaldamento = True
 
-                                Alone = LoadNum(xmlElemento.FindChild("Superficie_Vetro_Totale|Raffrescamento").Content)
-                                totSeC = totSeC + LoadNum(xmlElemento.FindChild("Valore|Raffrescamento").Content) - Alone
+                                superficie = LoadNum(xmlElemento.FindChild("Superficie_Vetro_Totale|Raffrescamento").Content)
+                                totSeC = totSeC + LoadNum(xmlElemento.FindChild("Valore|Raffrescamento").Content) - superficie
 
-                                FFe_totC = FFe_totC + Alone
+                                FFe_totC = FFe_totC + superficie
 
                                 gValue = LoadNum(xmlElemento.FindChild("Trasmittanza_Energia_Solare|Ggl").Content)
                                 If gValue > 0 Then
-                                    MediaFatt1.addWeighted(gValue, Alone)
+                                    MediaFatt1.addWeighted(gValue, superficie)
                                 End If
-                                Call fattoriDiOmbreggiaturaElemento(xmlElemento, qgV, qgA, qFsh)
+                                Call fattoriDiOmbreggiaturaElemento(xmlElemento, Fhor, Fov, Ffin)
 
                                 For ei = 0 To 11
-                                    MediaFsh1(ei).addWeighted(qgV(ei) * qgA(ei) * qFsh(ei), Alone)
+                                    MediaFsh1(ei).addWeighted(Fhor(ei) * Fov(ei) * Ffin(ei), superficie)
                                 Next
 
                             End If
@@ -787,18 +787,18 @@ Partial Module mCalcolo
         pFFeH = 0
         pFFeC = 0
 
-        Alone = FFe_totH + totSeH
+        superficie = FFe_totH + totSeH
 
-        If Alone > 0 And FFe_totH > 0 Then
+        If superficie > 0 And FFe_totH > 0 Then
             ' The frame fraction is non-glass area over total area. Example: an element area of
             ' 2.0 with 1.6 of glass gives 0.4 / 2.0 = 0.2.
-            pFFeH = Math.Round(totSeH / Alone, 3)
+            pFFeH = Math.Round(totSeH / superficie, 3)
         End If
 
-        Alone = FFe_totC + totSeC
+        superficie = FFe_totC + totSeC
 
-        If Alone > 0 And FFe_totC > 0 Then
-            pFFeC = Math.Round(totSeC / Alone, 3)
+        If superficie > 0 And FFe_totC > 0 Then
+            pFFeC = Math.Round(totSeC / superficie, 3)
         End If
 
         If wRiscaldamento Then
