@@ -776,9 +776,8 @@ Module mCalcolo12831
     End Function
     '
     ' carica i parametri di progetto per un dato locale
-    Private Function getPotenzaDiRipresa(ByRef ptrImpianto As Xml, ByRef ptrZona As Xml, ByRef ptrAmbiente As Xml) As Double
-        ' Precedence is room custom data first, then zone custom data, then the building passed as
-        ' ptrImpianto.
+    Private Function getPotenzaDiRipresa(ByRef ptrEdificio As Xml, ByRef ptrZona As Xml, ByRef ptrAmbiente As Xml) As Double
+        ' Precedence is room custom data first, then zone custom data, then the building.
         Dim Pri As Double = 0.0 ' Watt / mq
         ' se il dato e' personalizzato redirige indirizzando verso quello:
         If (XMLValueFromPath(ptrAmbiente, "Dati_Generali|Dati_Personalizzati") = "True") Then
@@ -788,7 +787,7 @@ Module mCalcolo12831
             If (XMLValueFromPath(ptrZona, "Dati_Generali|Dati_Personalizzati") = "True") Then
                 Pri = LoadNum(XMLValueFromPath(ptrZona, "Dati_Generali|Dati_12831|Fattore_Di_Ripresa|Valore"))
             Else
-                Pri = LoadNum(XMLValueFromPath(ptrImpianto, "Dati_Generali|Dati_12831|Fattore_Di_Ripresa|Valore"))
+                Pri = LoadNum(XMLValueFromPath(ptrEdificio, "Dati_Generali|Dati_12831|Fattore_Di_Ripresa|Valore"))
             End If
         End If
 
