@@ -1959,7 +1959,7 @@ fineCalcolo:
 
         Dim irraggiamento As Chilkat.Xml
         Dim acr, st As String
-        Dim Azzero(23) As CarLoc, kappa, esse, xIsola, pes, x1 As Single
+        Dim Azzero(23) As CarLoc, kappa, esse, area, pes, x1 As Single
         Dim flagSch As Boolean
         Dim numr As Integer
         Dim xnB, xnC, xnE, xnElem, xn1 As Chilkat.Xml
@@ -2025,7 +2025,7 @@ fineCalcolo:
 
                             'Inserita gestione dello XmlStruttura per componente estivo con schermo
                             z = XMLValueFromPath(xnE, "Esposizione|Acronimo")
-                            xIsola = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
+                            area = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
                             kappa = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Termica"))
                             Select Case st
 
@@ -2045,7 +2045,7 @@ fineCalcolo:
                                         esse = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Energia_Solare|Ggl"))
                                         x1 = LoadNum(XMLValueFromPath(xnE, "Schermatura_Permanente|Fglsh"))
                                         ' Solar factor is Ggl × Fglsh, × 1.17 with a metal frame.
-                                        ' It is passed to cVetri as c, while xIsola goes in as
+                                        ' It is passed to cVetri as c, while area goes in as
                                         ' esse.
                                         esse = esse * x1
 
@@ -2059,9 +2059,9 @@ fineCalcolo:
                                         ' elements and the room Irraggiamento and Trasmissione
                                         ' rows are skipped, and clocale keeps what was added so
                                         ' far.
-                                        If Not cTrasmissione(Azzero, temploc, kappa, xIsola, orefun) Then GoTo fineElementi
+                                        If Not cTrasmissione(Azzero, temploc, kappa, area, orefun) Then GoTo fineElementi
                                         'provvede al calcolo degli irraggiamenti dei vetri...
-                                        If Not cVetri(flagSch, esse, Azzero, z, xIsola, pes, orefun, xnE) Then Exit Sub
+                                        If Not cVetri(flagSch, esse, Azzero, z, area, pes, orefun, xnE) Then Exit Sub
 
 
                                     Else
@@ -2093,12 +2093,12 @@ fineCalcolo:
                                             ' calcolo elementi pesanti...
 
                                             If z = "OR(P)" Then
-                                                If Not cTetti("O", Azzero, temploc, kappa, xIsola, pes, esse, xnE) Then Exit Sub
+                                                If Not cTetti("O", Azzero, temploc, kappa, area, pes, esse, xnE) Then Exit Sub
                                             Else
                                                 If z = "OR(C)" Then
-                                                    If Not cTetti("S", Azzero, temploc, kappa, xIsola, pes, esse, xnE) Then Exit Sub
+                                                    If Not cTetti("S", Azzero, temploc, kappa, area, pes, esse, xnE) Then Exit Sub
                                                 Else
-                                                    If Not cMuri(z, Azzero, temploc, kappa, xIsola, pes, esse, xnE) Then Exit Sub
+                                                    If Not cMuri(z, Azzero, temploc, kappa, area, pes, esse, xnE) Then Exit Sub
 
                                                 End If
 
@@ -2109,7 +2109,7 @@ fineCalcolo:
 
                                             rse = LoadNum(XMLValueFromPath(xnElem, "Dati_Componente|Rse"))
 
-                                            If Not cElemLeggeri(xnE, Azzero, temploc, rse, kappa, xIsola) Then Exit Sub
+                                            If Not cElemLeggeri(xnE, Azzero, temploc, rse, kappa, area) Then Exit Sub
                                         End If
 
                                     Else
@@ -2129,7 +2129,7 @@ fineCalcolo:
                             Select Case XMLValueFromPath(xnE, "Tipo_Di_Componente|Acronimo")
                                 Case "TR", "OP"
                                     ' componente verso locale non climatizzato
-                                    xIsola = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
+                                    area = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
                                     kappa = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Termica"))
 
                                     ' Exposure code 2 adds no transmission here.
@@ -2137,17 +2137,17 @@ fineCalcolo:
                                         ' cLocConfinante receives TempAc, read from
                                         ' Temperatura_Edificio_Adiacente. cLocAdiacNC below
                                         ' receives TempAd, read from Temperatura_Locali_NC.
-                                        cLocConfinante(xnE, Azzero, orefun, temploc, kappa, xIsola, TempAc)
+                                        cLocConfinante(xnE, Azzero, orefun, temploc, kappa, area, TempAc)
                                     End If
 
                             End Select
                         Case "U"
                             Select Case XMLValueFromPath(xnE, "Tipo_Di_Componente|Acronimo")
                                 Case "TR", "OP"
-                                    xIsola = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
+                                    area = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
                                     kappa = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Termica"))
 
-                                    cLocAdiacNC(xnE, Azzero, TempAd, temploc, kappa, xIsola)
+                                    cLocAdiacNC(xnE, Azzero, TempAd, temploc, kappa, area)
 
                             End Select
 
