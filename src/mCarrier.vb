@@ -1056,7 +1056,7 @@ fineCalcolo:
     ''' </summary>
     Private Function IrrMassimo(orientamento As String, latitudine As Single, MeseRif As Integer) As Single
         'irraggiamento solare massimo TAB 13 UNI 10349
-        Dim meno As Integer
+        Dim indiceOrie As Integer
         Dim o1 As Integer
         Dim mese(11), orie(8) As String
         Dim n(9), m(9) As Single, temp(23) As Single
@@ -1081,20 +1081,20 @@ fineCalcolo:
 
         ' cerca orientamento
         Dim orientamentoalto As String
-        meno = -1
+        indiceOrie = -1
         orientamentoalto = UCase(orientamento)
         For i = 0 To 8
             If LTrim(RTrim(orientamentoalto)) = LTrim(RTrim(orie(i))) Then
-                meno = i
+                indiceOrie = i
                 Exit For
             End If
         Next
-        If meno = -1 Then
+        If indiceOrie = -1 Then
             Exit Function
         End If
 
 
-        If meno >= 0 Then
+        If indiceOrie >= 0 Then
             o1 = 0
             orCur = xmlCarrier.SearchForAttribute(Nothing, "Tabella", "id", "13")
 
@@ -1104,7 +1104,7 @@ fineCalcolo:
                 n(o1) = ce.GetAttrValue("id")
                 ce = ce.FindChild(mese(MeseRif - 1))
 
-                m(o1) = LoadNum(ce.GetAttrValue(orie(meno)))
+                m(o1) = LoadNum(ce.GetAttrValue(orie(indiceOrie)))
 
             Next
 
