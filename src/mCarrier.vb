@@ -2416,7 +2416,7 @@ continueElem:
     Private Function cTetti(orient As String, c24() As CarLoc, temploc As Single, kappa As Single, esse As Single, peso As Single, colore As Single, xnEEl As Chilkat.Xml) As Boolean
         Dim matrixcol(4, 23), temp(23) As Single
         Dim np1, np2, xn, xn1 As Chilkat.Xml
-        Dim peknob As String
+        Dim classeColore As String
         Dim xls(4), xls1(4, 23), xls2(4, 23), tempnuda(23), pesiconf(4), tmp(23) As Single
         Dim indice, i, ii As Integer
         Dim Fshob(11) As Single, ombrett As Single
@@ -2457,11 +2457,11 @@ continueElem:
         ' keeps 7/9, and above 0.6 keeps all of it.
         Select Case colore
             Case Is <= 0.3
-                peknob = "C"
+                classeColore = "C"
             Case Is <= 0.6
-                peknob = "M"
+                classeColore = "M"
             Case Is <= 0.9
-                peknob = "S"
+                classeColore = "S"
 
         End Select
 
@@ -2475,12 +2475,12 @@ continueElem:
                 matrixcol(i, ii) = xls2(i, ii) + irrM * ombrett / irrE * (xls1(i, ii) - xls2(i, ii))
             Next
 
-            If peknob = "C" Then
+            If classeColore = "C" Then
                 For ii = 0 To 23
                     matrixcol(i, ii) = xls2(i, ii) + (5 / 9) * (matrixcol(i, ii) - xls2(i, ii))
                 Next
             Else
-                If peknob = "M" Then
+                If classeColore = "M" Then
                     For ii = 0 To 23
                         matrixcol(i, ii) = xls2(i, ii) + (7 / 9) * (matrixcol(i, ii) - xls2(i, ii))
                     Next
@@ -2542,7 +2542,7 @@ continueElem:
     Private Function cMuri(orient As String, c24() As CarLoc, temploc As Single, kappa As Single, esse As Single, peso As Single, colore As Single, xnEEl As Chilkat.Xml) As Boolean
         Dim matrixcol(4, 23), temp(23) As Single
         Dim np1, np2, xn, xn1 As Chilkat.Xml
-        Dim peknob As String
+        Dim classeColore As String
         Dim xls(4), xls1(3, 23), xls2(3, 23), tempnuda(23), pesiconf(3), tmp(23) As Single
         Dim indice, i, ii As Integer
         Dim Fshob(11) As Single, ombrett As Single
@@ -2583,11 +2583,11 @@ continueElem:
 
         Select Case colore
             Case Is <= 0.3
-                peknob = "C"
+                classeColore = "C"
             Case Is <= 0.6
-                peknob = "M"
+                classeColore = "M"
             Case Is <= 0.9
-                peknob = "S"
+                classeColore = "S"
         End Select
 
 
@@ -2600,12 +2600,12 @@ continueElem:
                 matrixcol(i, ii) = xls2(i, ii) + irrM * ombrett / irrE * (xls1(i, ii) - xls2(i, ii))
             Next
 
-            If peknob = "C" Then
+            If classeColore = "C" Then
                 For ii = 0 To 23
                     matrixcol(i, ii) = xls2(i, ii) + (5 / 9) * (matrixcol(i, ii) - xls2(i, ii))
                 Next
             Else
-                If peknob = "M" Then
+                If classeColore = "M" Then
 
                     For ii = 0 To 23
                         matrixcol(i, ii) = xls2(i, ii) + (7 / 9) * (matrixcol(i, ii) - xls2(i, ii))
