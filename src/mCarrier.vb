@@ -285,7 +285,7 @@ Module mCarrier
         Dim rsv, varC As String
         Dim i, ii, j, k, m As Integer
         Dim ncur, nCurU As Integer
-        Dim Cursore, ritperc, sc As String
+        Dim Cursore, oreFunz, sc As String
         Dim jj As Integer
         Dim mesi(11), orie(11) As String
         Dim tb(19), temp2(19), tb2(19), temp3(19) As Single
@@ -795,9 +795,9 @@ Module mCarrier
                                 sc = Mid(Cursore, jj * 3 - 2, 2)
                                 xn10 = xn10s.NewChild(sc, "")
                                 xn10.AddAttribute("Ore", "24")
-                                ritperc = "24"
+                                oreFunz = "24"
 
-                                ReadTab(rsv, sc, Tdefb, CSng(ritperc))
+                                ReadTab(rsv, sc, Tdefb, CSng(oreFunz))
 
                                 If nP <> 0 Then
                                     GoTo fineCalcolo
@@ -826,9 +826,9 @@ Module mCarrier
                                 Next
 
 
-                                ritperc = "16"
+                                oreFunz = "16"
 
-                                ReadTab(rsv, sc, Tdefb, CSng(ritperc))
+                                ReadTab(rsv, sc, Tdefb, CSng(oreFunz))
 
                                 If nP <> 0 Then
                                     GoTo fineCalcolo
@@ -865,8 +865,8 @@ Module mCarrier
                                     Next ii
                                 Next
 
-                                ritperc = "12"
-                                ReadTab(rsv, sc, Tdefb, CSng(ritperc))
+                                oreFunz = "12"
+                                ReadTab(rsv, sc, Tdefb, CSng(oreFunz))
 
                                 If nP <> 0 Then
                                     GoTo fineCalcolo
