@@ -1327,7 +1327,7 @@ fineCalcolo:
     ''' </summary>
     Private Sub cInterni(Sensibile() As Single, Latente() As Single, xnA As Chilkat.Xml)
         Dim x, y, Sens, Lat, UnS As Single
-        Dim k, nop, opa, pow, ora As Integer
+        Dim k, nop, opa, oraEff, ora As Integer
         Dim xr As Chilkat.Xml
 
         For k = 0 To 23
@@ -1353,10 +1353,10 @@ fineCalcolo:
         ' 24 fills the whole day once.
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
+            oraEff = OraEffettiva(ora, opa)
 
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
-            Latente(pow - 1) = Latente(pow - 1) + Trunc(y, 2)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
+            Latente(oraEff - 1) = Latente(oraEff - 1) + Trunc(y, 2)
             opa = opa - 1
         Loop
 
@@ -1370,8 +1370,8 @@ fineCalcolo:
         x = Sens * UnS
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            oraEff = OraEffettiva(ora, opa)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
 
@@ -1385,8 +1385,8 @@ fineCalcolo:
 
         x = Sens * UnS
         Do While opa > 0 And opa <= 24
-            pow = OraEffettiva(ora, opa)
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            oraEff = OraEffettiva(ora, opa)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
         Loop
@@ -1401,8 +1401,8 @@ fineCalcolo:
 
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            oraEff = OraEffettiva(ora, opa)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
         Loop
@@ -1420,13 +1420,13 @@ fineCalcolo:
 
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
+            oraEff = OraEffettiva(ora, opa)
 
             x = Sens * UnS
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             x = Lat * UnS
-            Latente(pow - 1) = Latente(pow - 1) + Trunc(x, 2)
+            Latente(oraEff - 1) = Latente(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
         Loop
