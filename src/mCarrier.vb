@@ -1468,13 +1468,13 @@ fineCalcolo:
 
         Dim NRicxVol As Single
         Dim xnS As Chilkat.Xml
-        Dim tInt(23) As Single, carlat(23) As Single
+        Dim carsens(23) As Single, carlat(23) As Single
 
-        cInterni(tInt, carlat, xnA)
+        cInterni(carsens, carlat, xnA)
 
         xnS = xmlOut.NewChild("Carichi_Interni_Sensibile", "")
         For i = 0 To 23
-            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(tInt(i), 0)))
+            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(carsens(i), 0)))
         Next
         xnS = xmlOut.NewChild("Carichi_Interni_Latente", "")
         For i = 0 To 23
@@ -1484,25 +1484,25 @@ fineCalcolo:
         'write to array
         For i = 0 To 23
             c(i).CarichiLat = carlat(i)
-            c(i).CarichiSens = tInt(i)
+            c(i).CarichiSens = carsens(i)
         Next
 
         ' The arrays are zeroed first because cInfiltrazioni exits without writing when the room
         ' has no air change. Without this, the internal gains would be stored again as
         ' infiltration.
         For i = 0 To 23
-            tInt(i) = 0
+            carsens(i) = 0
             carlat(i) = 0
         Next
 
         ' Example: volume 250 with 0.5 air changes gives 125.
         NRicxVol = Voll * infiltr
         ' parametri infiltrazione
-        cInfiltrazioni(xnA, NRicxVol, tInt, carlat, temploc, UmRel, orefun)
+        cInfiltrazioni(xnA, NRicxVol, carsens, carlat, temploc, UmRel, orefun)
 
         xnS = xmlOut.NewChild("Infiltrazioni_Sensibile", "")
         For i = 0 To 23
-            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(tInt(i), 0)))
+            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(carsens(i), 0)))
         Next
         xnS = xmlOut.NewChild("Infiltrazioni_Latente", "")
         For i = 0 To 23
@@ -1511,7 +1511,7 @@ fineCalcolo:
 
         For i = 0 To 23
             c(i).InfiltrazioniLat = carlat(i)
-            c(i).InfiltrazioniSens = tInt(i)
+            c(i).InfiltrazioniSens = carsens(i)
         Next
 
     End Sub
