@@ -2282,7 +2282,7 @@ fineElementi:
         Dim temp1(23) As Single
         Dim peso As Single
         Dim i, k As Integer, ora As String
-        Dim ris As String
+        Dim sch As String
 
         cFattAcc = False
 
@@ -2292,10 +2292,10 @@ fineElementi:
         ''******************************************************************************
         'ricerca il ricambio e lo schermo
         If Not flagSchermo Then
-            ris = "NO"
+            sch = "NO"
 
         Else
-            ris = "SI"
+            sch = "SI"
         End If
 
         peso = pesopav
@@ -2312,7 +2312,7 @@ fineElementi:
         If DFunz = 24 Then
             ora = "24"
             ' CERCA IL VALORE RELATIVO AI FENESTRAMENTI(RIC)
-            ReadTabFattAcc(esposizione, ris, ora, fasp)
+            ReadTabFattAcc(esposizione, sch, ora, fasp)
 
             If k <> 0 Then GoTo continueElem
 
@@ -2327,7 +2327,7 @@ fineElementi:
         If DFunz = 16 Then
             ora = "16"
             ' CERCA IL VALORE RELATIVO AI FENESTRAMENTI(RIC)
-            ReadTabFattAcc(esposizione, ris, ora, fasp)
+            ReadTabFattAcc(esposizione, sch, ora, fasp)
 
             ' With 16 hours only hours 6..21 are copied, and the other hours of fattpes stay 0.
             For k = 0 To 2
@@ -2341,7 +2341,7 @@ fineElementi:
         If DFunz = 12 Then
             ora = "12"
             'RICERCA IL VALORE RELATIVO AI FENESTRAMENTI(RIC)
-            ReadTabFattAcc(esposizione, ris, ora, fasp)
+            ReadTabFattAcc(esposizione, sch, ora, fasp)
             For k = 0 To 2
                 For ll = 5 To 16
                     fattpes(k, ll) = fasp(k, ll)
