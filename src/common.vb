@@ -1768,9 +1768,7 @@ Module common
 
 
     Public Sub CambiaArrayNumPiani(ByVal i As Integer)
-        Dim NumFase As Integer
-        NumFase = i
-        Select Case NumFase
+        Select Case i
             Case 1
                 ReDim gArrayNumPiani(2)
                 gArrayNumPiani(0) = "Fino a 3 piani"
@@ -1788,9 +1786,7 @@ Module common
 
 
     Public Sub CambiaArrayTipoTubazione(ByVal i As Integer)
-        Dim NumFase As Integer
-        NumFase = i
-        Select Case NumFase
+        Select Case i
             Case 8  'Tubazioni in condotto interrato
                 ReDim gArrayTipoTubazioni(1)
                 gArrayTipoTubazioni(0) = "Tubazioni singole interrate"
