@@ -61,21 +61,21 @@ Partial Public Class MainWindow
         If Not TypeOf uc Is ucArchiviComponenti Then
             uc = Nothing
             GC.Collect()
-            Dim ucGen As New ucArchiviComponenti
-            ucGen.tipoArchivi = 2        'Archivio Utente
+            Dim ucComponenti As New ucArchiviComponenti
+            ucComponenti.tipoArchivi = 2        'Archivio Utente
             gridProgetto.Children.Clear()
-            gridProgetto.Children.Add(ucGen)
-            uc = ucGen
+            gridProgetto.Children.Add(ucComponenti)
+            uc = ucComponenti
             labGridProgetto.Content = "Archivi Utente : Componenti"
         Else
             If uc.tipoArchivi <> 2 Then
                 uc = Nothing
                 GC.Collect()
-                Dim ucGen As New ucArchiviComponenti
-                ucGen.tipoArchivi = 2        'Archivio Utente
+                Dim ucComponenti As New ucArchiviComponenti
+                ucComponenti.tipoArchivi = 2        'Archivio Utente
                 gridProgetto.Children.Clear()
-                gridProgetto.Children.Add(ucGen)
-                uc = ucGen
+                gridProgetto.Children.Add(ucComponenti)
+                uc = ucComponenti
                 labGridProgetto.Content = "Archivi Utente : Componenti"
             End If
         End If
