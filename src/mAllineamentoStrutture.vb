@@ -283,7 +283,7 @@ Module mAllineamentoStrutture
         Dim arrBool() As Boolean
         Dim i As Integer
         Dim N As Integer
-        Dim maxcolVal As Single
+        Dim spessoreTot As Single
 
         If wc.Count = 0 Then Return 0
 
@@ -313,9 +313,9 @@ Module mAllineamentoStrutture
 
 
         'spessore totale
-        maxcolVal = 0
+        spessoreTot = 0
         For N = 0 To i - 1
-            maxcolVal = maxcolVal + arrSpess(N)
+            spessoreTot = spessoreTot + arrSpess(N)
         Next
 
         Dim sommatmp As Single
@@ -331,9 +331,9 @@ Module mAllineamentoStrutture
             End If
             ' Thicknesses 0.1 and 0.2 give a half of 0.15; with densities 1000 and 800 the result
             ' is 100 + 800×0.05 = 140.
-            If sommatmp + arrSpess(N) > maxcolVal / 2 Then
+            If sommatmp + arrSpess(N) > spessoreTot / 2 Then
                 'devo calcolare il valore di x 
-                massaTemp = massaTemp + (arrMass(N) * (maxcolVal / 2 - sommatmp))
+                massaTemp = massaTemp + (arrMass(N) * (spessoreTot / 2 - sommatmp))
                 Exit For
             End If
             massaTemp = massaTemp + (arrMass(N) * arrSpess(N))
