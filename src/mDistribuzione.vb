@@ -71,7 +71,7 @@ Module mDistribuzione
             Select Case tipo
                 Case Is = 0 'Tubazione singola
                     If interrate = True Then
-                        Ri = 3.14159265358979 / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot))
+                        Ri = pi / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot))
                     Else
                         ' Only aAir values 10 and 4 set Ri here, and both use the bare pipe
                         ' diameter. Any other aAir leaves Ri at 0.
@@ -95,23 +95,23 @@ Module mDistribuzione
                 Case Is = 1 'Coppia di tubazioni
                     If interrate = True Then
                         ' A Z of 0 leaves Ri at 0.
-                        If .Z <> 0 Then Ri = 3.14159265358979 / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot) + CalcolaTuboDoppioMuro(.Z, .interasseTubo, .lambdaG))
+                        If .Z <> 0 Then Ri = pi / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot) + CalcolaTuboDoppioMuro(.Z, .interasseTubo, .lambdaG))
                     Else
                         If diamTot <> 0 Then
-                            Ri = 3.14159265358979 / CalcolaTuboIsoAria(trasmStrati, .aAir, diamTot)
+                            Ri = pi / CalcolaTuboIsoAria(trasmStrati, .aAir, diamTot)
                         End If
                     End If
                 Case Is = 2
                     If diamTot <> 0 Then
                         ' A zero resistance here would divide by zero, so Ri stays 0 instead.
                         If CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot) <> 0 Then
-                            Ri = 3.14159265358979 / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot))
+                            Ri = pi / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot))
                         End If
                     End If
                 Case Is = 3
                     ' Any error on the next line is ignored, and Ri keeps its value of 0.
                     On Error Resume Next
-                    Ri = 3.14159265358979 / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot) + CalcolaTuboDoppioMuro(.Z, .interasseTubo, .lambdaG))
+                    Ri = pi / (CalcolaTuboSingMuro(trasmStrati, .lambdaG, .Z, diamTot) + CalcolaTuboDoppioMuro(.Z, .interasseTubo, .lambdaG))
                     On Error GoTo 0
 
             End Select
@@ -133,12 +133,12 @@ Module mDistribuzione
     Public Function CalcolaTuboIsoAria(ByVal strati As Single, ByVal aair As Integer, ByVal disoEst As Single) As Single
         'S_ = S + 1 / (forzata * disoEst)
         '1/(α_aria*D_iso)
-        Dim doppioMuro As Single
+        Dim resistenzaIsoAria As Single
         If aair * disoEst = 0 Then
         Else
-            doppioMuro = strati + 1 / (aair * disoEst)
+            resistenzaIsoAria = strati + 1 / (aair * disoEst)
         End If
-        Return doppioMuro
+        Return resistenzaIsoAria
     End Function
 
     ''' <summary>
