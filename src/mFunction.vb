@@ -619,7 +619,7 @@ Module mFunction
         Else
             ' The result is in degrees, rounded to 2 decimals. prof 1 with dist 1 gives 45; dist 0
             ' gives 0.
-            ris = Math.Round(Math.Atan(prof / dist) * 180 / 3.14159265358979, 2)
+            ris = Math.Round(Math.Atan(prof / dist) * 180 / pi, 2)
         End If
 
         Return ris
