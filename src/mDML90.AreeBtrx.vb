@@ -38,7 +38,7 @@ Partial Module mDML90
                     ' Option Compare Text makes this and the later string comparisons
                     ' case-insensitive, including the Select Case labels.
                     If XMLValueFromPath(XmlE, "Ambiente_confinante|Descrizione") <> "Non climatizzato" Then Continue For
-                    Dim Btr() As Single = Nothing, Area() As Single = Nothing, Trasm() As Single = Nothing, Chi() As Single = Nothing
+                    Dim Risc() As Single = Nothing, Raffr() As Single = Nothing, Trasm() As Single = Nothing, Maggiorazioni() As Single = Nothing
                     ' se primo elemento e anche non climatizzato calcola Hiu
                     If CInt(LoadNum(XmlE.FindChild("Livello").Content)) <> 0 Then
                         ' Level-1 records are skipped here because the level-0 record just before
@@ -46,14 +46,14 @@ Partial Module mDML90
                         Continue For
                     Else
                         k = 0
-                        ReDim Preserve Btr(k), Area(k), Trasm(k), Chi(k)
-                        ' Btr holds the heating areas and Area holds the cooling areas, so winter
+                        ReDim Preserve Risc(k), Raffr(k), Trasm(k), Maggiorazioni(k)
+                        ' Risc holds the heating areas and Raffr holds the cooling areas, so winter
                         ' Hiu uses heating values and summer Hiu uses cooling values, with the
                         ' same transmittances.
-                        Btr(k) = LoadNum(XmlE.FindChild("Valore|Riscaldamento").Content)
-                        Area(k) = LoadNum(XmlE.FindChild("Valore|Raffrescamento").Content)
+                        Risc(k) = LoadNum(XmlE.FindChild("Valore|Riscaldamento").Content)
+                        Raffr(k) = LoadNum(XmlE.FindChild("Valore|Raffrescamento").Content)
                         Trasm(k) = LoadNum(XmlE.FindChild("Trasmittanza_Termica").Content)
-                        Chi(k) = 0
+                        Maggiorazioni(k) = 0
 
                         ' This collects the consecutive level-1 siblings after the level-0 record.
                         ' It stops at the first sibling of another level or past the last child.
@@ -63,20 +63,20 @@ Partial Module mDML90
                             ' to end the group.
                             XmlE1 = XmlR.GetChild(i + k)
                             If Not XmlE1 Is Nothing AndAlso LoadNum(XmlE1.FindChild("Livello").Content) = 1 Then
-                                ReDim Preserve Btr(k), Area(k), Trasm(k), Chi(k)
-                                Btr(k) = LoadNum(XmlE1.FindChild("Valore|Riscaldamento").Content)
-                                Area(k) = LoadNum(XmlE1.FindChild("Valore|Raffrescamento").Content)
+                                ReDim Preserve Risc(k), Raffr(k), Trasm(k), Maggiorazioni(k)
+                                Risc(k) = LoadNum(XmlE1.FindChild("Valore|Riscaldamento").Content)
+                                Raffr(k) = LoadNum(XmlE1.FindChild("Valore|Raffrescamento").Content)
                                 Trasm(k) = LoadNum(XmlE1.FindChild("Trasmittanza_Termica").Content)
-                                Chi(k) = 0
+                                Maggiorazioni(k) = 0
 
                             Else
                                 Exit Do
                             End If
                         Loop
-                        HiuInvernale = calcola_Hiu_Ht(Btr, Trasm, Chi)
+                        HiuInvernale = calcola_Hiu_Ht(Risc, Trasm, Maggiorazioni)
                         XmlE.FindChild("Invernale").UpdateChildContent("Hiu", ReplaceComma(HiuInvernale))
 
-                        HiuEstivo = calcola_Hiu_Ht(Area, Trasm, Chi)
+                        HiuEstivo = calcola_Hiu_Ht(Raffr, Trasm, Maggiorazioni)
                         XmlE.FindChild("Estivo").UpdateChildContent("Hiu", ReplaceComma(HiuEstivo))
 
                         Select Case XmlE.FindChild("Fattore_Di_Correzione_Btrx|Origine_Dei_Dati|Descrizione").Content
@@ -89,14 +89,14 @@ Partial Module mDML90
                                 If Not XmlE1 Is Nothing AndAlso XmlE1.NumChildren > 0 Then
                                     ' The arrays are sized to the divider count and hold only
                                     ' divider data. With no divider node, HT stays 0.
-                                    ReDim Btr(XmlE1.NumChildren - 1), Trasm(XmlE1.NumChildren - 1), Chi(XmlE1.NumChildren - 1)
+                                    ReDim Risc(XmlE1.NumChildren - 1), Trasm(XmlE1.NumChildren - 1), Maggiorazioni(XmlE1.NumChildren - 1)
                                     For k = 0 To XmlE1.NumChildren - 1
                                         XmlDiv = XmlE1.GetChild(k)
-                                        Btr(k) = LoadNum(XmlDiv.FindChild("Superficie").Content)
+                                        Risc(k) = LoadNum(XmlDiv.FindChild("Superficie").Content)
                                         Trasm(k) = LoadNum(XmlDiv.FindChild("Trasmittanza_Termica").Content)
-                                        Chi(k) = 0.0!
+                                        Maggiorazioni(k) = 0.0!
                                     Next
-                                    HT = calcola_Hiu_Ht(Btr, Trasm, Chi)
+                                    HT = calcola_Hiu_Ht(Risc, Trasm, Maggiorazioni)
                                 End If
                                 ' volume di Ambiente non climatizzato calcolo RI  
                                 RI = LoadNum(XmlE.FindChild("Fattore_Di_Correzione_Btrx|Tasso_Ricambio_Aria").Content)
