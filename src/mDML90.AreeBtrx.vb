@@ -103,7 +103,7 @@ Partial Module mDML90
                                 Vol = LoadNum(XmlE.FindChild("Fattore_Di_Correzione_Btrx|Volume").Content)
                                 ' Hv is 1200 × RI × Vol / 3600. For example, RI 0.5 and Vol 300
                                 ' give 1200 × 0.5 × 300 / 3600 = 50.
-                                Hv = (1200 * RI * Vol) / 3600
+                                Hv = (PaCa * RI * Vol) / 3600
                                 XmlE.UpdateChildContent("Hv", ReplaceComma(Hv))
                                 Btrx = CalcolaBtrx(HT, Hv, HiuInvernale)
                                 Hu = calcolaHu(HiuInvernale, Btrx)
