@@ -39,9 +39,9 @@ Partial Module mDML90
         Dim QsolareDim As Boolean
         Dim AFineSup As Single, AFineInf As Single
         Dim xmlbis As Xml
-        ' IsFalse holds whether the current service is present. With Option Compare Text the match
+        ' presente holds whether the current service is present. With Option Compare Text the match
         ' against "True" ignores case.
-        Dim IsFalse As Boolean = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Riscaldamento|Presente").Content = "True", True, False)
+        Dim presente As Boolean = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Riscaldamento|Presente").Content = "True", True, False)
 
         QsolareDim = True 'valore predefinito x Qsup e Qinf
         ' ApeConvenzionale set to True turns QsolareDim off and overrides the default above.
@@ -86,7 +86,7 @@ Partial Module mDML90
             For i = 0 To 11
                 IEPnren_mese(i) = IEPnren_mese(i) + Item.Value.EPcalc.fRiscaldamento.Qmese(i)
                 QIdeale_tot += Item.Value.EPcalc.fRiscaldamento.Qmese(i)
-                If IsFalse Then
+                If presente Then
                     IEQh1_mese(i) = IEQh1_mese(i) + Item.Value.EPcalc.fRiscaldamento.Qh1(i)
                     IEQlu_mese(i) = IEQlu_mese(i) + Item.Value.EPcalc.fRiscaldamento.Qlu(i)
                     IEQvmc_mese(i) = IEQvmc_mese(i) + Item.Value.EPcalc.fRiscaldamento.Qve_vmc(i)
@@ -100,7 +100,7 @@ Partial Module mDML90
             Next
         Next
 
-        DatiC.IEPcalc.fRiscaldamento.presente = IsFalse
+        DatiC.IEPcalc.fRiscaldamento.presente = presente
         For i = 0 To 11
             DatiC.IEPcalc.fRiscaldamento.Qmese(i) = IEPnren_mese(i)
         Next
@@ -117,7 +117,7 @@ Partial Module mDML90
         DatiC.IEPcalc.fRiscaldamento.Epinvol = EpInvolTot
         DatiC.IEPcalc.fRiscaldamento.EpinvolConv = EpInvolConv
 
-        If IsFalse Then
+        If presente Then
             EtaG = EtaDRisc
             DatiC.IEPcalc.fRiscaldamento.EtaE = EtaG
             'per inserire un rendimento convenzionale a seconda dei dispersori: vedi da mChiamateJson
@@ -205,16 +205,16 @@ Partial Module mDML90
         EpApi = 0
         EpglRen2 = 0
 
-        IsFalse = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Presente").Content = "True", True, False)
-        DatiC.IEPcalc.fACS.presente = IsFalse
-        If IsFalse Then
+        presente = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Acqua_Calda_Sanitaria|Presente").Content = "True", True, False)
+        DatiC.IEPcalc.fACS.presente = presente
+        If presente Then
             'acqua calda sanitaria
             For Each Item In DatiC.ZoneT
                 For i = 0 To 11
                     'zona            
                     IEPnren_mese(i) = IEPnren_mese(i) + Item.Value.EPcalc.fACS.Qmese(i)
                     QIdeale_tot += Item.Value.EPcalc.fACS.Qmese(i)
-                    If IsFalse Then
+                    If presente Then
                         IEQlu_mese(i) = IEQlu_mese(i) + Item.Value.EPcalc.fACS.Qlu(i)
                         IEQgnOut_mese(i) = IEQgnOut_mese(i) + Item.Value.EPcalc.fACS.Qgnout(i)
                         IEQgnIn_mese(i) = IEQgnIn_mese(i) + Item.Value.EPcalc.fACS.Qgnin(i)
@@ -281,15 +281,15 @@ Partial Module mDML90
         QIdeale_tot = 0
         EpInvolTot = 0
 
-        IsFalse = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Raffrescamento|Presente").Content = "True", True, False)
-        DatiC.IEPcalc.fRaffrescamento.presente = IsFalse
+        presente = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Raffrescamento|Presente").Content = "True", True, False)
+        DatiC.IEPcalc.fRaffrescamento.presente = presente
 
         For Each Item In DatiC.ZoneT
             For i = 0 To 11
                 'zona
                 IEPnren_mese(i) = IEPnren_mese(i) + Item.Value.EPcalc.fRaffrescamento.Qmese(i)
                 QIdeale_tot += Item.Value.EPcalc.fRaffrescamento.Qmese(i)
-                If IsFalse Then
+                If presente Then
                     IEQh1_mese(i) = IEQh1_mese(i) + Item.Value.EPcalc.fRaffrescamento.Qh1(i)
                     IEQlu_mese(i) = IEQlu_mese(i) + Item.Value.EPcalc.fRaffrescamento.Qlu(i)
                     IEQvmc_mese(i) = IEQvmc_mese(i) + Item.Value.EPcalc.fRaffrescamento.Qve_vmc(i)
@@ -320,7 +320,7 @@ Partial Module mDML90
         DatiC.IEPcalc.fRaffrescamento.Epinvol = EpInvolTot
         DatiC.IEPcalc.fRaffrescamento.EpinvolConv = EpInvolConv
 
-        If IsFalse Then
+        If presente Then
             'raffrescamento
             EtaG = EtaDRaff
             DatiC.IEPcalc.fRaffrescamento.EtaE = EtaG
@@ -397,10 +397,10 @@ Partial Module mDML90
         ReDim IEQgnOut_mese(11)
         EpglNren = 0
 
-        IsFalse = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Ventilazione|Presente").Content = "True", True, False)
-        DatiC.IEPcalc.fVentilazione.presente = IsFalse
+        presente = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Ventilazione|Presente").Content = "True", True, False)
+        DatiC.IEPcalc.fVentilazione.presente = presente
         ' IEVi è calcolata già provvedendo all'autovenila
-        If IsFalse Then
+        If presente Then
             ' Ventilation reads the building-level EVi rather than the zones. Months below zero
             ' count as 0.
             For i = 0 To 11
@@ -460,9 +460,9 @@ Partial Module mDML90
         EpApi = 0
         EpglRen2 = 0
 
-        IsFalse = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Illuminazione|Presente").Content = "True", True, False)
-        DatiC.IEPcalc.fIlluminazione.presente = IsFalse
-        If IsFalse Then
+        presente = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Illuminazione|Presente").Content = "True", True, False)
+        DatiC.IEPcalc.fIlluminazione.presente = presente
+        If presente Then
             For i = 0 To 11
                 IEPnren_mese(i) = IEPnren_mese(i) + DatiC.IIll.Qill(i)
                 If IEPnren_mese(i) < 0 Then IEPnren_mese(i) = 0
@@ -501,10 +501,10 @@ Partial Module mDML90
         EpglRen2 = 0
         EpApi = 0
 
-        IsFalse = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Trasporto|Presente").Content = "True", True, False)
-        DatiC.IEPcalc.fTrasporto.presente = IsFalse
+        presente = IIf(xmlIn.FindChild("Dati_Generali|Servizi_Inclusi|Trasporto|Presente").Content = "True", True, False)
+        DatiC.IEPcalc.fTrasporto.presente = presente
 
-        If IsFalse Then
+        If presente Then
             For i = 0 To 11
                 IEPnren_mese(i) = IEPnren_mese(i) + DatiC.ITrasp.EA(i)
                 IEPnren_mese(i) = IEPnren_mese(i) + DatiC.ITrasp.EH(i)
