@@ -238,7 +238,7 @@ Partial Module mDML90
         Dim AzimutRadX As Double
         Dim Riflettanza() As Double
         Dim NomeVETTORE As String
-        Dim CanaleCollettori As Chilkat.Xml
+        Dim xn As Chilkat.Xml
         Dim Q1gneffH(11) As Double
         Dim Q1gneffW(11) As Double
         Dim Qgnin(11) As Double
@@ -336,25 +336,25 @@ Partial Module mDML90
         Supcesp = 0
         Inclinazione = 0
         AzimutRadX = 0
-        CanaleCollettori = xmlG.FindChild("Dati_Collettore")
+        xn = xmlG.FindChild("Dati_Collettore")
         ' Without Dati_Collettore the area stays 0, so every monthly yield is 0; only a message is
         ' raised.
-        If Not CanaleCollettori Is Nothing Then
-            Supcesp = LoadNum(CanaleCollettori.FindChild("Superficie").Content)
-            Inclinazione = LoadNum(CanaleCollettori.FindChild("Inclinazione").Content)
-            AzimutRadX = LoadNum(CanaleCollettori.FindChild("Azimut").Content)    '(pag 158 def.az.radx-senso antiorario)
+        If Not xn Is Nothing Then
+            Supcesp = LoadNum(xn.FindChild("Superficie").Content)
+            Inclinazione = LoadNum(xn.FindChild("Inclinazione").Content)
+            AzimutRadX = LoadNum(xn.FindChild("Azimut").Content)    '(pag 158 def.az.radx-senso antiorario)
         Else
             cNuovoMessaggio(0, "Generatore solare termico: " & Descrizione & " non correttamente definito!")
         End If
         ' Reflectance stays 0 unless Y|Riflettanza|Valore exists; its monthly values are read from
         ' attributes named by gMonthDesc.
         Riflettanza = Nothing : Riflettanza = New Double(11) {}
-        CanaleCollettori = xmlG.FindChild("Y")
-        If Not CanaleCollettori Is Nothing Then
-            CanaleCollettori = xmlG.FindChild("Y|Riflettanza|Valore")
-            If Not CanaleCollettori Is Nothing Then
+        xn = xmlG.FindChild("Y")
+        If Not xn Is Nothing Then
+            xn = xmlG.FindChild("Y|Riflettanza|Valore")
+            If Not xn Is Nothing Then
                 For k = 0 To 11
-                    Riflettanza(k) = LoadNum(CanaleCollettori.GetAttrValue(gMonthDesc(k)))
+                    Riflettanza(k) = LoadNum(xn.GetAttrValue(gMonthDesc(k)))
                 Next
             End If
         End If
