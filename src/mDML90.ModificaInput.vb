@@ -110,18 +110,18 @@ Partial Module mDML90
                         ElseIf d = "Non climatizzato" Then
                             Tipo = xnel.FindChild("Tipo_Di_Componente|Descrizione").Content
                             ' Only level-0 elements read btrx. Every limit below is divided by it:
-                            ' T_VE 0.26 with btrx 0.8 gives 0.325. While DaC is 0 the division is
-                            ' skipped and the transmittance stays 0. DaC is not reset, so the
+                            ' T_VE 0.26 with btrx 0.8 gives 0.325. While btrx is 0 the division is
+                            ' skipped and the transmittance stays 0. btrx is not reset, so the
                             ' level-1 elements that follow keep their level-0 parent's btrx.
                             Dim DatoLivello As Integer = CInt(LoadNum(xnel.FindChild("Livello").Content))
-                            Dim DaC As Single
+                            Dim btrx As Single
                             trasmittanza = 0
                             If DatoLivello = 0 Then
-                                DaC = LoadNum(XMLValueFromPath(xnel, "Fattore_Di_Correzione_Btrx|btrx"))
+                                btrx = LoadNum(XMLValueFromPath(xnel, "Fattore_Di_Correzione_Btrx|btrx"))
                             End If
                             If Tipo = "Opaco" Then
                                 If VerificaSePorta(xnel) Then
-                                    If DaC <> 0 Then trasmittanza = Tl.T_FIN / DaC
+                                    If btrx <> 0 Then trasmittanza = Tl.T_FIN / btrx
                                 ElseIf LoadNum(xnel.FindChild("Origine_Dei_Dati|Codice").Content) = 1 Then ''Disperdente verso esterno
                                     Dim Cod As Integer
                                     ' getCodiceGiacitura takes Tipo ByRef and hands it back
@@ -130,11 +130,11 @@ Partial Module mDML90
                                     ' not reach later elements.
                                     Cod = getCodiceGiacitura(xnel.FindChild("Codice_Struttura").Content, Tipo)
                                     If Cod = 5 Then
-                                        If DaC <> 0 Then trasmittanza = Tl.T_SE / DaC
+                                        If btrx <> 0 Then trasmittanza = Tl.T_SE / btrx
                                     ElseIf Cod = 6 Then
-                                        If DaC <> 0 Then trasmittanza = Tl.T_PAV / DaC
+                                        If btrx <> 0 Then trasmittanza = Tl.T_PAV / btrx
                                     Else
-                                        If DaC <> 0 Then trasmittanza = Tl.T_VE / DaC
+                                        If btrx <> 0 Then trasmittanza = Tl.T_VE / btrx
                                     End If
                                 Else
                                     ' Without origin code 1 the element's own Giacitura code is
@@ -144,15 +144,15 @@ Partial Module mDML90
                                     Dim Giacitura As Integer
                                     Giacitura = CInt(LoadNum(xnel.FindChild("Giacitura|Codice").Content))
                                     If Giacitura = 1 Then
-                                        If DaC <> 0 Then trasmittanza = Tl.T_VE / DaC
+                                        If btrx <> 0 Then trasmittanza = Tl.T_VE / btrx
                                     ElseIf Giacitura = 2 Then
-                                        If DaC <> 0 Then trasmittanza = Tl.T_SE / DaC
+                                        If btrx <> 0 Then trasmittanza = Tl.T_SE / btrx
                                     Else
-                                        If DaC <> 0 Then trasmittanza = Tl.T_PAV / DaC
+                                        If btrx <> 0 Then trasmittanza = Tl.T_PAV / btrx
                                     End If
                                 End If
                             ElseIf Tipo = "Trasparente" Then
-                                If DaC <> 0 Then trasmittanza = Tl.T_FIN / DaC
+                                If btrx <> 0 Then trasmittanza = Tl.T_FIN / btrx
                             ElseIf Tipo = "Ponte termico" Then
                                 trasmittanza = 0
                             End If
