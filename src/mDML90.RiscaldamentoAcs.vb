@@ -28,7 +28,6 @@ Partial Module mDML90
         Dim zvWt As Double
         Dim recDocce As Single
         Dim ImpAutonomoV As Boolean
-        Dim remScaletta As Double
 
         Dim guidZ As String
         Dim totTV As Integer
@@ -61,8 +60,6 @@ Partial Module mDML90
                 DatiC.IACS.QhW1 = New Double(11) {}
 
                 ImpAutonomoV = False
-
-                remScaletta = 1000.0
 
                 If wVolumeACS(iiz, zvW) = False Then GoTo fineCalcolocarichiTermiciACSdm90
 
