@@ -70,8 +70,8 @@ Partial Module mEnergiaPrimaria
         Dim EVA As Double
         Dim EVr As Single
         Dim xmlNodo As Chilkat.Xml
-        Dim xmlpiano As Chilkat.Xml
-        Dim eSxx As Integer
+        Dim xnZona As Chilkat.Xml
+        Dim suddivisione As Integer
         Dim sguidZ As String
         Dim nZone As Integer
 
@@ -203,12 +203,12 @@ Partial Module mEnergiaPrimaria
 
                 'ricavo consumo per ventilazione dall'xml in ingresso
                 xmlNodo = xmlIn.FindChild("Zone")
-                ' If no Zona element carries this guid, xmlpiano is Nothing and the next line
+                ' If no Zona element carries this guid, xnZona is Nothing and the next line
                 ' throws.
-                xmlpiano = xmlNodo.SearchForAttribute(xmlNodo, "Zona", "guid", sguid)
-                If xmlpiano.FindChild("Impianto") IsNot Nothing Then
-                    If xmlpiano.FindChild("Impianto|Ventilazione") IsNot Nothing Then
-                        xmlNodo = xmlpiano.FindChild("Impianto|Ventilazione|Distribuzione_Aria|Immissione|Sottosistema")
+                xnZona = xmlNodo.SearchForAttribute(xmlNodo, "Zona", "guid", sguid)
+                If xnZona.FindChild("Impianto") IsNot Nothing Then
+                    If xnZona.FindChild("Impianto|Ventilazione") IsNot Nothing Then
+                        xmlNodo = xnZona.FindChild("Impianto|Ventilazione|Distribuzione_Aria|Immissione|Sottosistema")
                         countA = 0
                         While xmlNodo IsNot Nothing
                             EVr = CSng(LoadNum(xmlNodo.FindChild("Fabbisogni_Elettrici|Potenza").Content))
@@ -219,7 +219,7 @@ Partial Module mEnergiaPrimaria
                             End If
                             xmlNodo = xmlNodo.NextSibling
                         End While
-                        xmlNodo = xmlpiano.FindChild("Impianto|Ventilazione|Distribuzione_Aria|Estrazione|Sottosistema")
+                        xmlNodo = xnZona.FindChild("Impianto|Ventilazione|Distribuzione_Aria|Estrazione|Sottosistema")
                         countE = 0
                         While xmlNodo IsNot Nothing
                             EVr = CSng(LoadNum(xmlNodo.FindChild("Fabbisogni_Elettrici|Potenza").Content))
@@ -535,7 +535,7 @@ Partial Module mEnergiaPrimaria
 
         '2 andamento su base mese
         '3 andamento su base ora ponderata
-        eSxx = DatiC.IEnel.suddivisionePer
+        suddivisione = DatiC.IEnel.suddivisionePer
 
         For cIstz = 0 To 11
             QelPv(cIstz) = DatiC.IEnel.QelPv(cIstz)
@@ -568,7 +568,7 @@ Partial Module mEnergiaPrimaria
             For cIstz = 0 To 11
                 QWElAux(cIstz) += zona.Value.FabbACS.Qauxd(cIstz)     'Qaux,i,j+e
                 QWElAux(cIstz) += zona.Value.FabbACS.Qauxdpp(cIstz)   'Qaux,i,j+e+pp
-                ' Hot water distribution enters the "Ut" sums for every zone, with no eSxx filter.
+                ' Hot water distribution enters the "Ut" sums for every zone, with no suddivisione filter.
                 QWElAuxUt(cIstz) += zona.Value.FabbACS.Qauxd(cIstz)     'Qaux,i,j+e
                 QWElAuxUt(cIstz) += zona.Value.FabbACS.Qauxdpp(cIstz)   'Qaux,i,j+e+pp
             Next
@@ -592,10 +592,10 @@ Partial Module mEnergiaPrimaria
                 QHElAux(cIstz) += zona.Value.FabbRisc.Qauxdpp(cIstz)   'Qaux,i,j+e+pp
             Next
 
-            ' With eSxx = 3, zones whose QMXEL is zero are left out of the "Ut" sums. QMXEL is
+            ' With suddivisione = 3, zones whose QMXEL is zero are left out of the "Ut" sums. QMXEL is
             ' read before 998 recomputes it, so this check sees the value already stored on the
             ' zone.
-            If eSxx = 3 Then
+            If suddivisione = 3 Then
                 If zona.Value.QMXEL <> 0 Then
                     For cIstz = 0 To 11
                         QHElAuxUt(cIstz) += zona.Value.FabbRisc.QauxE(cIstz)     'Qaux,i,j+e
@@ -640,7 +640,7 @@ Partial Module mEnergiaPrimaria
                 QCElAux(cIstz) += zona.Value.FabbRaff.Qauxgn(cIstz)
             Next
 
-            If eSxx = 3 Then
+            If suddivisione = 3 Then
                 If zona.Value.QMXEL <> 0 Then
                     For cIstz = 0 To 11
                         QCElAuxUt(cIstz) += zona.Value.FabbRaff.Qauxe(cIstz)
@@ -709,7 +709,7 @@ Partial Module mEnergiaPrimaria
         For Each zona As KeyValuePair(Of String, Fzone) In DatiC.ZoneT
             For Each Isot As KeyValuePair(Of String, Sottosistema) In zona.Value.FabbACS.gt.Gen
 
-                If eSxx = 3 Then
+                If suddivisione = 3 Then
                     If zona.Value.QMXEL <> 0 Then
                         For cIstz = 0 To 11
                             QWElAuxUt(cIstz) += Isot.Value.Qaux(cIstz)            'Qaux,i,j
@@ -770,7 +770,7 @@ Partial Module mEnergiaPrimaria
         For Each zona As KeyValuePair(Of String, Fzone) In DatiC.ZoneT
             For Each Isot As KeyValuePair(Of String, Sottosistema) In zona.Value.FabbRisc.gt.Gen
 
-                If eSxx = 3 Then
+                If suddivisione = 3 Then
                     If zona.Value.QMXEL <> 0 Then
                         For cIstz = 0 To 11
                             QHElAuxUt(cIstz) += Isot.Value.Qaux(cIstz)            'Qaux,i,j
@@ -829,7 +829,7 @@ Partial Module mEnergiaPrimaria
 
         For Each zona As KeyValuePair(Of String, Fzone) In DatiC.ZoneT
 
-            If eSxx = 3 Then
+            If suddivisione = 3 Then
                 If zona.Value.QMXEL <> 0 Then
                     If zona.Value.FabbRaff.Combustibile_id192 = "0" Then
                         For cIstz = 0 To 11
@@ -1080,8 +1080,8 @@ Partial Module mEnergiaPrimaria
                     QTElAuxZ(cIstz) = zona.Value.Enel.QTElAux(cIstz)
                 Next
 
-                ' The weight is stored on the zone. The eSxx = 3 filters above read this field.
-                QMEl = CSng(CalcoloQMElettrico(sguidZ, eSxx))
+                ' The weight is stored on the zone. The suddivisione = 3 filters above read this field.
+                QMEl = CSng(CalcoloQMElettrico(sguidZ, suddivisione))
                 zona.Value.QMXEL = QMEl
 
                 Dim QFabbElZona(11) As Double
@@ -1089,11 +1089,11 @@ Partial Module mEnergiaPrimaria
                     ' QelTotEd starts from the building totals before any photovoltaic or
                     ' cogeneration deduction. It is reused below for the zone residual.
                     QelTotEd(cIstz) = QCElGen(cIstz) + QHElGen(cIstz) + QWElGen(cIstz) + QHElAux(cIstz) + QWElAux(cIstz) + QCElAux(cIstz) + QVElAux(cIstz) + QLElAux(cIstz) + QTElAux(cIstz)
-                    ' For eSxx above 1 every building quantity is scaled by the zone weight QMEl.
+                    ' For suddivisione above 1 every building quantity is scaled by the zone weight QMEl.
                     ' Otherwise it is split equally. Example: 4 zones and 1000 of photovoltaic
                     ' give 250 per zone. A weight of 0.3 on a total of 2000 gives 600. nZone is at
                     ' least 1 inside this loop.
-                    If eSxx > 1 Then
+                    If suddivisione > 1 Then
                         QFabbElZona(cIstz) = Math.Round(QelTotEd(cIstz) * QMEl, 4)
                         QelPvZ(cIstz) = Math.Round(QelPv(cIstz) * QMEl, 4)
                         ' The zone's cogeneration share combines renewable and non-renewable
