@@ -305,7 +305,7 @@ Partial Module mControllo
     Function AllineaPTCened(xnIn As Chilkat.Xml, codPT As String) As Boolean
 
         Dim xnAbaco, xnCompRif, xnCompDisc As Chilkat.Xml
-        Dim resPT, tamUMed, lung, linf, lambdaDisc, angi, Ucpl, larp, psi As Single
+        Dim lambdaEq, tamUMed, lung, linf, lambdaDisc, angi, Ucpl, larp, psi As Single
         Dim i As Integer
         Dim TipoCompMed, strCodPt, strCodCompRif, strCodCompDisc As String
         Dim CodArchetipoUNI10211 As String
@@ -335,9 +335,9 @@ Partial Module mControllo
         If xmlStrutturePRJ.SearchForAttribute(Nothing, "Struttura", "id", strCodCompRif) Is Nothing Then
             Return False
         Else
-            ' Fills resPT (equivalent conductivity), linf (transmittance) and larp (thickness) by
+            ' Fills lambdaEq (equivalent conductivity), linf (transmittance) and larp (thickness) by
             ' reference.
-            CaricaComponente1(strCodCompRif, resPT, linf, larp, codPT)
+            CaricaComponente1(strCodCompRif, lambdaEq, linf, larp, codPT)
         End If
 
 
@@ -373,21 +373,21 @@ Partial Module mControllo
                 psi = CalcoloCompluviDispluvi(xmlCalcoloPT.FindChild("Eccezione").Content, linf, angi, larp, i)
             ElseIf Eccezione = "DaTelaio" OrElse Eccezione = "DaParete" OrElse Eccezione = "DaTelaioConDomanda" OrElse Eccezione = "DaTelaioConParametro" Then
                 spmag = IIf(xnAbaco.FindChild("Componente_Discontinuità|Isolante_Maggiore").Content = "True", True, False)
-                psi = CalcoloPTSerramenti(xmlCalcoloPT, linf, resPT, Ucpl, spmag)
+                psi = CalcoloPTSerramenti(xmlCalcoloPT, linf, lambdaEq, Ucpl, spmag)
             ElseIf Eccezione = "sommaparam2int" Then
                 ' The stored code is 1-based. Subtracting 1 gives 0 for internal and 1 for
                 ' external dimensions, as CalcolaAltroPt expects.
                 i = LoadNum(xnAbaco.FindChild("Dimensioni_Ponte_Termico|Codice").Content) - 1
                 ' Only here lung is passed as SommaParam, and it is added to Param_2 of the
                 ' internal dimensions. tamUMed is filled by reference.
-                psi = CalcolaAltroPt(xmlCalcoloPT, linf, Ucpl, lap, resPT, i, larp, tamUMed, lung)
+                psi = CalcolaAltroPt(xmlCalcoloPT, linf, Ucpl, lap, lambdaEq, i, larp, tamUMed, lung)
             Else
                 i = LoadNum(xnAbaco.FindChild("Dimensioni_Ponte_Termico|Codice").Content) - 1
-                psi = CalcolaAltroPt(xmlCalcoloPT, linf, Ucpl, lap, resPT, i, larp, tamUMed)
+                psi = CalcolaAltroPt(xmlCalcoloPT, linf, Ucpl, lap, lambdaEq, i, larp, tamUMed)
             End If
 
             'controllo sulla campo di validità
-            If CampoDiValidita(xmlCalcoloPT, tamUMed, lap, resPT, linf, larp, Ucpl, angi, codPT) Then
+            If CampoDiValidita(xmlCalcoloPT, tamUMed, lap, lambdaEq, linf, larp, Ucpl, angi, codPT) Then
                 Return False
             End If
         End If
@@ -400,7 +400,7 @@ Partial Module mControllo
         xnCompRif = xnAbaco.FindChild("Componente_Riferimento")
         ' Thickness is stored with 5 decimals. Conductivity and transmittance are stored with 3.
         xnCompRif.UpdateChildContent("Spessore", ReplaceComma(Math.Round(larp, 5)))
-        xnCompRif.UpdateChildContent("Conduttivita_equivalente", ReplaceComma(Math.Round(resPT, 3)))
+        xnCompRif.UpdateChildContent("Conduttivita_equivalente", ReplaceComma(Math.Round(lambdaEq, 3)))
         xnCompRif.UpdateChildContent("Trasmittanza_Termica", ReplaceComma(Math.Round(linf, 3)))
 
         'aggiorno il comp. di disc.
