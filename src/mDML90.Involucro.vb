@@ -552,7 +552,7 @@ Partial Module mDML90
         Dim Maggiorazioni() As Single
         Dim i As Integer
         Dim j As Long
-        Dim GG As Integer
+        Dim k As Integer
         Dim Ef As Single
         Dim index As Integer
         Dim XmlW As Xml
@@ -561,8 +561,8 @@ Partial Module mDML90
         For i = 0 To Zone.NumChildren - 1
             Ambiente = Zone.GetChild(i).FindChild("Ambienti")
             If Ambiente Is Nothing Then Continue For
-            For GG = 0 To Ambiente.NumChildren - 1
-                Elemento = Ambiente.GetChild(GG).FindChild("Elementi|Climatizzato")
+            For k = 0 To Ambiente.NumChildren - 1
+                Elemento = Ambiente.GetChild(k).FindChild("Elementi|Climatizzato")
                 If Elemento Is Nothing Then Continue For
                 For j = 0 To Elemento.NumChildren - 1
 
