@@ -134,9 +134,9 @@ Module mIlluminazione
         Dim tedificio As Chilkat.Xml = pImpianto.GetParent
         ' The service building is the Edificio with guid "1000" under the parent of pImpianto. If
         ' none exists, IIllZNC is left untouched.
-        Dim tdmbniente As Chilkat.Xml = tedificio.SearchForAttribute(tedificio, "Edificio", "guid", "1000")
-        If Not tdmbniente Is Nothing Then
-            xZona = tdmbniente.FindChild("Zone|Zona")
+        Dim xEdificioServizi As Chilkat.Xml = tedificio.SearchForAttribute(tedificio, "Edificio", "guid", "1000")
+        If Not xEdificioServizi Is Nothing Then
+            xZona = xEdificioServizi.FindChild("Zone|Zona")
             ' canone_ill_zona is reset once before this loop, so IIllZNC.Qill accumulates all
             ' service zones. The rounding at 280 reapplies to the running sum.
             While Not xZona Is Nothing
@@ -236,81 +236,81 @@ Module mIlluminazione
     ''' leave Fm, table or niu at 0, giving Fd = 1. fdn is an array, so its elements are written
     ''' back to the caller.
     ''' </summary>
-    Private Sub CalcoloFDMEse(ByVal tipoill As Integer, ByVal tipocontrollo As Integer, ByVal lux As Integer, ByVal fdn() As Double)
+    Private Sub CalcoloFDMEse(ByVal penetrazione As Integer, ByVal tipocontrollo As Integer, ByVal lux As Integer, ByVal fdn() As Double)
         Dim Fm As Double
         Dim p0, p1 As Single
-        Dim Fdmese(), FcnJo(), ArrayNiu(), ArrayFcn(,) As Single
-        Dim nium, i As Single
+        Dim Fdmese(), ArrayMesi(), ArrayNiu(), ArrayFcn(,) As Single
+        Dim latitudine, i As Single
         Dim niu As Double
-        ReDim Fdmese(11), FcnJo(11), ArrayNiu(1), ArrayFcn(1, 11)
+        ReDim Fdmese(11), ArrayMesi(11), ArrayNiu(1), ArrayFcn(1, 11)
         Select Case tipocontrollo
             Case 1  'presenza
-                Select Case tipoill
+                Select Case penetrazione
                     Case 1 : Fm = 0.2
                     Case 2 : Fm = 0.3
                     Case 3 : Fm = 0.4
                 End Select
             Case 2  'crepuscolare
-                Select Case tipoill
+                Select Case penetrazione
                     Case 1 : Fm = 0.75
                     Case 2 : Fm = 0.77
                     Case 3 : Fm = 0.85
                 End Select
         End Select
-        FcnJo(0) = 0
-        FcnJo(1) = 1
-        FcnJo(2) = 2
-        FcnJo(3) = 3
-        FcnJo(4) = 4
-        FcnJo(5) = 5
-        FcnJo(6) = 6
-        FcnJo(7) = 7
-        FcnJo(8) = 8
-        FcnJo(9) = 9
-        FcnJo(10) = 10
-        FcnJo(11) = 11
-        ' Latitude breakpoints; rows 0 and 1 of ArrayFcn go with 38 and 46. FcnJo holds the month
+        ArrayMesi(0) = 0
+        ArrayMesi(1) = 1
+        ArrayMesi(2) = 2
+        ArrayMesi(3) = 3
+        ArrayMesi(4) = 4
+        ArrayMesi(5) = 5
+        ArrayMesi(6) = 6
+        ArrayMesi(7) = 7
+        ArrayMesi(8) = 8
+        ArrayMesi(9) = 9
+        ArrayMesi(10) = 10
+        ArrayMesi(11) = 11
+        ' Latitude breakpoints; rows 0 and 1 of ArrayFcn go with 38 and 46. ArrayMesi holds the month
         ' indices.
         ArrayNiu(0) = 38
         ArrayNiu(1) = 46
 
-        nium = DClimatici.platitudine
-        Select Case tipoill
+        latitudine = DClimatici.platitudine
+        Select Case penetrazione
             Case 1
                 ArrayFcn(0, 0) = 0.65 : ArrayFcn(0, 1) = 0.87 : ArrayFcn(0, 2) = 1.08 : ArrayFcn(0, 3) = 1.22 : ArrayFcn(0, 4) = 1.25 : ArrayFcn(0, 5) = 1.17 : ArrayFcn(0, 6) = 1.24 : ArrayFcn(0, 7) = 1.2 : ArrayFcn(0, 8) = 1.04 : ArrayFcn(0, 9) = 0.93 : ArrayFcn(0, 10) = 0.75 : ArrayFcn(0, 11) = 0.6
                 ArrayFcn(1, 0) = 0.49 : ArrayFcn(1, 1) = 0.74 : ArrayFcn(1, 2) = 1.09 : ArrayFcn(1, 3) = 1.26 : ArrayFcn(1, 4) = 1.35 : ArrayFcn(1, 5) = 1.41 : ArrayFcn(1, 6) = 1.38 : ArrayFcn(1, 7) = 1.31 : ArrayFcn(1, 8) = 1.09 : ArrayFcn(1, 9) = 0.87 : ArrayFcn(1, 10) = 0.56 : ArrayFcn(1, 11) = 0.42
                 For i = 0 To 11
-                    Fdmese(i) = IntTabellare(nium, i, 2, 12, ArrayNiu, FcnJo, ArrayFcn)
+                    Fdmese(i) = IntTabellare(latitudine, i, 2, 12, ArrayNiu, ArrayMesi, ArrayFcn)
                 Next
             Case 2
                 ArrayFcn(0, 0) = 0.74 : ArrayFcn(0, 1) = 0.91 : ArrayFcn(0, 2) = 1.05 : ArrayFcn(0, 3) = 1.13 : ArrayFcn(0, 4) = 1.17 : ArrayFcn(0, 5) = 1.15 : ArrayFcn(0, 6) = 1.19 : ArrayFcn(0, 7) = 1.14 : ArrayFcn(0, 8) = 1.05 : ArrayFcn(0, 9) = 0.95 : ArrayFcn(0, 10) = 0.81 : ArrayFcn(0, 11) = 0.69
                 ArrayFcn(1, 0) = 0.59 : ArrayFcn(1, 1) = 0.84 : ArrayFcn(1, 2) = 1.11 : ArrayFcn(1, 3) = 1.21 : ArrayFcn(1, 4) = 1.25 : ArrayFcn(1, 5) = 1.27 : ArrayFcn(1, 6) = 1.26 : ArrayFcn(1, 7) = 1.25 : ArrayFcn(1, 8) = 1.11 : ArrayFcn(1, 9) = 0.94 : ArrayFcn(1, 10) = 0.66 : ArrayFcn(1, 11) = 0.51
                 For i = 0 To 11
-                    Fdmese(i) = IntTabellare(nium, i, 2, 12, ArrayNiu, FcnJo, ArrayFcn)
+                    Fdmese(i) = IntTabellare(latitudine, i, 2, 12, ArrayNiu, ArrayMesi, ArrayFcn)
                 Next
             Case 3
                 ArrayFcn(0, 0) = 0.83 : ArrayFcn(0, 1) = 0.97 : ArrayFcn(0, 2) = 1.05 : ArrayFcn(0, 3) = 1.09 : ArrayFcn(0, 4) = 1.1 : ArrayFcn(0, 5) = 1.1 : ArrayFcn(0, 6) = 1.1 : ArrayFcn(0, 7) = 1.08 : ArrayFcn(0, 8) = 1.05 : ArrayFcn(0, 9) = 0.97 : ArrayFcn(0, 10) = 0.87 : ArrayFcn(0, 11) = 0.78
                 ArrayFcn(1, 0) = 0.7 : ArrayFcn(1, 1) = 0.92 : ArrayFcn(1, 2) = 1.1 : ArrayFcn(1, 3) = 1.14 : ArrayFcn(1, 4) = 1.17 : ArrayFcn(1, 5) = 1.16 : ArrayFcn(1, 6) = 1.17 : ArrayFcn(1, 7) = 1.17 : ArrayFcn(1, 8) = 1.1 : ArrayFcn(1, 9) = 0.98 : ArrayFcn(1, 10) = 0.76 : ArrayFcn(1, 11) = 0.63
                 For i = 0 To 11
-                    Fdmese(i) = IntTabellare(nium, i, 2, 12, ArrayNiu, FcnJo, ArrayFcn)
+                    Fdmese(i) = IntTabellare(latitudine, i, 2, 12, ArrayNiu, ArrayMesi, ArrayFcn)
                 Next
         End Select
 
         Select Case lux
             Case 1
-                Select Case tipoill
+                Select Case penetrazione
                     Case 1 : p0 = 1.2425 : p1 = -0.0117
                     Case 2 : p0 = 1.3097 : p1 = -0.0106
                     Case 3 : p0 = 1.2904 : p1 = -0.0088
                 End Select
             Case 2
-                Select Case tipoill
+                Select Case penetrazione
                     Case 1 : p0 = 0.9432 : p1 = -0.0094
                     Case 2 : p0 = 1.2425 : p1 = -0.0117
                     Case 3 : p0 = 1.322 : p1 = -0.011
                 End Select
             Case 3
-                Select Case tipoill
+                Select Case penetrazione
                     Case 1 : p0 = 0.6692 : p1 = -0.0067
                     Case 2 : p0 = 1.0054 : p1 = -0.0098
                     Case 3 : p0 = 1.2812 : p1 = -0.0121
@@ -318,7 +318,7 @@ Module mIlluminazione
         End Select
         ' E.g. lux 1, type 1, latitude 42: 1.2425 - 0.0117 * 42 = 0.7511. With Fm 0.2 and a
         ' monthly factor 1, Fd = 0.8498.
-        niu = p0 + p1 * nium
+        niu = p0 + p1 * latitudine
         For i = 0 To 11
             fdn(i) = 1 - niu * Fm * Fdmese(i)
         Next
