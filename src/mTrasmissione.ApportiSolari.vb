@@ -34,7 +34,7 @@ Partial Module mTrasmissione
         Dim asolTR(11) As Single
         Dim mDCli(11) As Single
         Dim phi(11) As Single
-        Dim sTipo_Di_Componente As String
+        Dim sEsposizione As String
         Dim esp As Integer
         Dim angoli(4) As Single
         Dim angoliMD(3) As Single
@@ -76,12 +76,12 @@ Partial Module mTrasmissione
 
         ' Option Compare Text is on, so every string test in this function ignores case: the
         ' exposure and acronym cases, and the "True" and "Terreno" checks.
-        sTipo_Di_Componente = XMLValueFromPath(pElemento, "Esposizione|Descrizione")
+        sEsposizione = XMLValueFromPath(pElemento, "Esposizione|Descrizione")
         If elementoSerraSolare Then
             ' A sunspace element with no exposure that borders "Terreno" is given exposure 1. That
             ' means no shading factors, and it uses the radiation table picked for exposure 1.
-            If sTipo_Di_Componente = Nothing Then
-                If XMLValueFromPath(pElemento, "Ambiente_confinante|Descrizione") = "Terreno" Then sTipo_Di_Componente = garrayEsposizioneElemento(1)
+            If sEsposizione = Nothing Then
+                If XMLValueFromPath(pElemento, "Ambiente_confinante|Descrizione") = "Terreno" Then sEsposizione = garrayEsposizioneElemento(1)
             End If
         End If
 
@@ -90,7 +90,7 @@ Partial Module mTrasmissione
         esp = -1
         Dim pOmbre As Chilkat.Xml
         Dim asolEst As Single
-        Select Case LCase(sTipo_Di_Componente)
+        Select Case LCase(sEsposizione)
             Case LCase(garrayEsposizioneElemento(0)), LCase(garrayEsposizioneElemento(1))
                 esp = -1
             Case LCase(garrayEsposizioneElemento(2))
@@ -106,10 +106,6 @@ Partial Module mTrasmissione
             Case LCase(garrayEsposizioneElemento(6))
                 esp = 0
         End Select
-
-        Dim H As String
-        Dim S As String
-        Dim AUC As String
 
         '---------------------------------------------
         ' INIZIALIZZAZIONE array interni alla funzione
@@ -238,8 +234,7 @@ Partial Module mTrasmissione
         ' Heating radiation comes from DClimaticiH. Cooling uses DClimatici. The shading factors
         ' above always come from DClimatici.
         If pElemento.GetChildContent("Riscaldamento") = "True" Then
-            H = LCase(sTipo_Di_Componente)
-            Select Case H
+            Select Case LCase(sEsposizione)
                 Case LCase(garrayEsposizioneElemento(0))
                     ' For a sunspace, the Hor and HdH tables are swapped between exposures 0 and
                     ' 1.
@@ -272,8 +267,7 @@ Partial Module mTrasmissione
                 Next
             End If
 
-            S = sAcronimo
-            Select Case S
+            Select Case sAcronimo
                 Case "OP"
                     If Not elementoSerraSolare Then
                         ' ------------------------------------
@@ -376,15 +370,14 @@ Partial Module mTrasmissione
                     End If
                     ' fine CASO PV
             End Select
-            ' fine according to Case S
+            ' fine according to Case sAcronimo
         End If
         ' raffrescamento
         ' ----------------------------------------
 
         If pElemento.GetChildContent("Raffrescamento") = "True" Then
 
-            AUC = LCase(sTipo_Di_Componente)
-            Select Case AUC
+            Select Case LCase(sEsposizione)
                 Case LCase(garrayEsposizioneElemento(0))
                     If Not elementoSerraSolare Then
                         fCopyArray(DClimatici.Hor, mDCli)
@@ -415,8 +408,7 @@ Partial Module mTrasmissione
                 Next
             End If
 
-            AUC = sAcronimo
-            Select Case AUC
+            Select Case sAcronimo
                 Case "OP"
                     ' -------------------------------------------
                     ' caso di elemento opaco qulsiasi
@@ -510,7 +502,7 @@ Partial Module mTrasmissione
             End Select
 
 
-            ' fine according to CASE AUC
+            ' fine according to Case sAcronimo
         End If
 
         ' --------------------------------------------
