@@ -330,12 +330,12 @@ Partial Module mTrasmissione
         Temp_Types(3) = "Climatizzato"
         Temp_Types(4) = "Serra_Solare"
 
-        Dim dbg_XML_Sol_Descrizione_DA_TOGLIERE_GUID As String
+        Dim guidZ As String
         Dim idtype_ As Integer
 
 
         ' xmlIn must have a grandparent node. Its guid is passed to every element's calculation.
-        dbg_XML_Sol_Descrizione_DA_TOGLIERE_GUID = xmlIn.GetParent().GetParent().GetAttrValue("guid")
+        guidZ = xmlIn.GetParent().GetParent().GetAttrValue("guid")
 
 
         ' Unlike the transmission functions, this walks all five bordering categories. Only the
@@ -373,7 +373,7 @@ Partial Module mTrasmissione
 
                                 ' The per-element arrays are cleared just before this call, so
                                 ' each element's months are added only once.
-                                If Not wApportiSolariElemento(wkXml1, sup_in_OP_H, sup_in_OP_C, sup_in_TR_H, sup_in_TR_C, infodebug, False, False, dbg_XML_Sol_Descrizione_DA_TOGLIERE_GUID, Qsol_sXS_OP_H, Qsol_sXS_OP_C) Then
+                                If Not wApportiSolariElemento(wkXml1, sup_in_OP_H, sup_in_OP_C, sup_in_TR_H, sup_in_TR_C, infodebug, False, False, guidZ, Qsol_sXS_OP_H, Qsol_sXS_OP_C) Then
                                     ' Returns False, but sums from earlier elements already added
                                     ' to the ByRef arrays stay in place.
                                     Exit Function
