@@ -95,7 +95,7 @@ Partial Module mTrasmissione
                             mheatingZ.Ucopertura.Stot = mheatingZ.Ucopertura.Stot + Area
                         End If
                     ElseIf C_type = "TR" Then
-                        Dim zFsOlare As Double = 0.6
+                        Dim fshut As Double = 0.6
                         ' Trasmittanza Trasparente
                         TrasmittanzaTermica = 0
                         TrasmittanzaTermica = LoadNum(XMLValueFromPath(wkXml1, "Trasmittanza_Termica"))
@@ -109,7 +109,7 @@ Partial Module mTrasmissione
                             ' + 2.0*0.4 = 1.4. A U of 0 gives 0 here rather than an exception,
                             ' because Double division by zero yields Infinity.
                             Valore = 1 / (1 / TrasmittanzaTermica + Denominatore)
-                            TrasmittanzaTermica_Nuova = Valore * zFsOlare + TrasmittanzaTermica * (1 - zFsOlare)
+                            TrasmittanzaTermica_Nuova = Valore * fshut + TrasmittanzaTermica * (1 - fshut)
                         Else
                             TrasmittanzaTermica_Nuova = TrasmittanzaTermica
                         End If
