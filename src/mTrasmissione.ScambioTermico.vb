@@ -30,7 +30,7 @@ Partial Module mTrasmissione
         Dim QxsOP(11) As Double, QxsOP_v(11) As Double, QxsTR(11) As Double, QxsTR_v(11) As Double
         Dim Cm, Cm_v As Double
         Dim ggmH, ggmC As Double
-        Dim ApeconRiscFA11, ApeconRaffrFA11 As Single
+        Dim Sdh, Awh As Single
         Dim somqnd, somqnd_v As Double
         Dim xmlCopia_AmbientiNC As Chilkat.Xml
 
@@ -309,7 +309,7 @@ Partial Module mTrasmissione
 
             isImpianoAutonomo = IIf(XMLValueFromPath(xmlOut, "Dati_Generali|Impianto_Autonomo") = "True", True, False)
 
-            ApeconRiscFA11 = 0.0 : ApeconRaffrFA11 = 0.0
+            Sdh = 0.0 : Awh = 0.0
             Dim xTemp As Chilkat.Xml = XMLPointerToPath(xmlOut, "Dati_Generali|Temperatura_Interna")
             Dim Ti, Te As Single
             Ti = LoadNum(XMLValueFromPath(xTemp, "Riscaldamento|Temperatura"))
@@ -323,7 +323,7 @@ Partial Module mTrasmissione
 
             Htr = 0.0 : Htr_v = 0.0
             mCalcolo.mHeating.Aw = 0 : mCalcolo.mCooling.Aw = 0
-            ApeconRiscFA11 = 0.0 : ApeconRaffrFA11 = 0.0
+            Sdh = 0.0 : Awh = 0.0
 
             ' INIZIALIZZAZIONE ARRAY
             Hg = 0.0 : Hg_v = 0.0 : Hu = 0.0 : Hu_v = 0.0
@@ -359,9 +359,9 @@ Partial Module mTrasmissione
 
                 GTResult = udtTotale
 
-                Call wTrasmissione(xmlCopia_AmbientiNC, Htr, Htr_v, mCalcolo.mHeating.Aw, mCalcolo.mCooling.Aw, ApeconRiscFA11, ApeconRaffrFA11, Ht_v, Su_v, mCalcolo.mHeating)
-                Call wTerreno(xmlCopia_AmbientiNC, Hg, Hg_v, ApeconRiscFA11, Ht_v, Su_v, mCalcolo.mHeating)
-                Call wHu(xmlCopia_AmbientiNC, Hu, Hu_v, ApeconRiscFA11, Ht_v, Su_v)
+                Call wTrasmissione(xmlCopia_AmbientiNC, Htr, Htr_v, mCalcolo.mHeating.Aw, mCalcolo.mCooling.Aw, Sdh, Awh, Ht_v, Su_v, mCalcolo.mHeating)
+                Call wTerreno(xmlCopia_AmbientiNC, Hg, Hg_v, Sdh, Ht_v, Su_v, mCalcolo.mHeating)
+                Call wHu(xmlCopia_AmbientiNC, Hu, Hu_v, Sdh, Ht_v, Su_v)
                 Call wHa(xmlCopia_AmbientiNC, Ti, Te, Ha, Ha_v, True)
 
                 ' These are reset per room, so each room's hidden ventilation is added to qvesup
@@ -406,20 +406,20 @@ Partial Module mTrasmissione
 
             ' someAp sums every zone, while someApH sums only zones flagged ApeConvenzionale. The
             ' totals written after the zone loop come from these.
-            someAp += ApeconRiscFA11
+            someAp += Sdh
 
             If ApeConvenzionale Then
-                someApH += ApeconRiscFA11
+                someApH += Sdh
             End If
 
-            someApC += ApeconRaffrFA11
+            someApC += Awh
 
-            ' Sdh and ApeconvSdh both receive the heating area, and Awh receives the cooling area,
+            ' Sdh and ApeconvSdh both receive the dispersing area, and Awh receives the glazed area,
             ' each rounded to 4 places.
-            mCalcolo.DatiC.ZoneT(ZonaGuid).DDim.Sdh = Math.Round(ApeconRiscFA11, 4)
-            mCalcolo.DatiC.ZoneT(ZonaGuid).DDim.Awh = Math.Round(ApeconRaffrFA11, 4)
+            mCalcolo.DatiC.ZoneT(ZonaGuid).DDim.Sdh = Math.Round(Sdh, 4)
+            mCalcolo.DatiC.ZoneT(ZonaGuid).DDim.Awh = Math.Round(Awh, 4)
 
-            mCalcolo.DatiC.ZoneT(ZonaGuid).DDim.ApeconvSdh = Math.Round(ApeconRiscFA11, 4)
+            mCalcolo.DatiC.ZoneT(ZonaGuid).DDim.ApeconvSdh = Math.Round(Sdh, 4)
 
             If fApportiInterni Then
                 ' In caso di calcolo semplificato, gli apporti interni vanno ripartiti in base alla superficie affollata 
@@ -640,7 +640,7 @@ Partial Module mTrasmissione
             Htr = 0.0 : Htr_v = 0.0
             mCalcolo.mHeating.Aw = 0
             mCalcolo.mCooling.Aw = 0
-            ApeconRiscFA11 = 0.0 : ApeconRaffrFA11 = 0.0
+            Sdh = 0.0 : Awh = 0.0
 
 
             ' INIZIALIZZAZIONE ARRAY
@@ -678,13 +678,13 @@ Partial Module mTrasmissione
                 GTResult = udtTotale
 
                 ' RE-INIZIALIZZAZIONE PER CALCOLO ESTIVO
-                If Not wTrasmissione(xmlCopia_AmbientiNC, Htr, Htr_v, mCalcolo.mHeating.Aw, mCalcolo.mCooling.Aw, ApeconRiscFA11, ApeconRaffrFA11, Ht_v, Su_v, mCalcolo.mHeating) Then
+                If Not wTrasmissione(xmlCopia_AmbientiNC, Htr, Htr_v, mCalcolo.mHeating.Aw, mCalcolo.mCooling.Aw, Sdh, Awh, Ht_v, Su_v, mCalcolo.mHeating) Then
                     Err.Raise(ERRRORE_DEFINITO_DALLUTENTE)
                 End If
-                If Not wTerreno(xmlCopia_AmbientiNC, Hg, Hg_v, ApeconRiscFA11, Ht_v, Su_v, mCalcolo.mHeating) Then
+                If Not wTerreno(xmlCopia_AmbientiNC, Hg, Hg_v, Sdh, Ht_v, Su_v, mCalcolo.mHeating) Then
                     Err.Raise(ERRRORE_DEFINITO_DALLUTENTE)
                 End If
-                If Not wHu(xmlCopia_AmbientiNC, Hu, Hu_v, ApeconRiscFA11, Ht_v, Su_v) Then
+                If Not wHu(xmlCopia_AmbientiNC, Hu, Hu_v, Sdh, Ht_v, Su_v) Then
                     Err.Raise(ERRRORE_DEFINITO_DALLUTENTE)
                 End If
                 If Not wHa(xmlCopia_AmbientiNC, Ti, Te, Ha, Ha_v, False) Then
