@@ -525,8 +525,8 @@ Partial Module mTrasmissione
                     Dim x_mese As Integer
                     Dim HiuUC As Double
                     Dim xmlQint_sd As Chilkat.Xml
-                    Dim xmlQsolop_sd As Chilkat.Xml
                     Dim xmlQsol_sd As Chilkat.Xml
+                    Dim xmlQsolOP_sd As Chilkat.Xml
                     Dim xmlQxs As Chilkat.Xml
 
                     xmlH = mFunctionXml.XMLPointerToPath(xmlZone1, "Riscaldamento")
@@ -541,8 +541,8 @@ Partial Module mTrasmissione
                     If HiuUC <> 0 And Btrx_U <> 0 Then
 
                         xmlQint_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qint")
-                        xmlQsolop_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol")
-                        xmlQsol_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol_OP")
+                        xmlQsol_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol")
+                        xmlQsolOP_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol_OP")
                         xmlQxs = mFunctionXml.XMLPointerToPath(xmlH_C, "Qxs")
 
                         ' Share of the unheated zone's Hiu that faces this zone. Example: 10 of 40
@@ -560,8 +560,8 @@ Partial Module mTrasmissione
                             ' QsolUH or QsolUC.
                             If mFunctionXml.XMLValueFromPath(xmlU, "Serra_Solare") <> "True" Then
                                 'qsolTR viene moltiplicata per hiu/hiu,zc * (btrx,u - 1)
-                                sngQ = mGlobalFunctions.LoadNum(xmlQsol_sd.GetAttrValue(common.gMonthDesc(x_mese))) +
-                                mGlobalFunctions.LoadNum(xmlQsolop_sd.GetAttrValue(common.gMonthDesc(x_mese)))
+                                sngQ = mGlobalFunctions.LoadNum(xmlQsolOP_sd.GetAttrValue(common.gMonthDesc(x_mese))) +
+                                mGlobalFunctions.LoadNum(xmlQsol_sd.GetAttrValue(common.gMonthDesc(x_mese)))
                                 sngQ = Afrazione * ((1 - Btrx_U) * sngQ)
                                 QsolUH(x_mese) = QsolUH(x_mese) + sngQ
                             End If
@@ -587,8 +587,8 @@ Partial Module mTrasmissione
                     If HiuUC <> 0 And Btrx_U <> 0 Then
 
                         xmlQint_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qint")
-                        xmlQsolop_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol")
-                        xmlQsol_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol_OP")
+                        xmlQsol_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol")
+                        xmlQsolOP_sd = mFunctionXml.XMLPointerToPath(xmlH_C, "Qsol_OP")
                         xmlQxs = mFunctionXml.XMLPointerToPath(xmlH_C, "Qxs")
 
                         Afrazione = Afrazione_H / HiuUC
@@ -601,8 +601,8 @@ Partial Module mTrasmissione
 
                             If mFunctionXml.XMLValueFromPath(xmlU, "Serra_Solare") <> "True" Then
                                 'qsolTR viene moltiplicata per hiu/hiu,zc * (btrx,u - 1)
-                                sngQ = mGlobalFunctions.LoadNum(xmlQsol_sd.GetAttrValue(common.gMonthDesc(x_mese))) +
-                                mGlobalFunctions.LoadNum(xmlQsolop_sd.GetAttrValue(common.gMonthDesc(x_mese)))
+                                sngQ = mGlobalFunctions.LoadNum(xmlQsolOP_sd.GetAttrValue(common.gMonthDesc(x_mese))) +
+                                mGlobalFunctions.LoadNum(xmlQsol_sd.GetAttrValue(common.gMonthDesc(x_mese)))
                                 sngQ = Afrazione * ((1 - Btrx_U) * sngQ)
                                 QsolUC(x_mese) = QsolUC(x_mese) + sngQ
                             End If
@@ -774,8 +774,8 @@ Partial Module mTrasmissione
         Dim Tm(11) As Double
         Dim dTaCi(11) As Double
         Dim dTaCu(11) As Double
-        Dim dTaCui(364) As Double
-        Dim dTaCiI(364) As Double
+        Dim dTaCiGiorni(364) As Double
+        Dim dTaCuGiorni(364) As Double
 
         Dim dsStagione As mCalcoloUDT.DurataStagione
         Dim iMese As Integer
@@ -812,8 +812,8 @@ Partial Module mTrasmissione
             dTaCu(j) = (dTaCu(j)) / 3.6
         Next
 
-        Call cInterpolazione_GiorniAnno(dTaCui, dTaCi)
-        Call cInterpolazione_GiorniAnno(dTaCiI, dTaCu)
+        Call cInterpolazione_GiorniAnno(dTaCiGiorni, dTaCi)
+        Call cInterpolazione_GiorniAnno(dTaCuGiorni, dTaCu)
 
         ' Non-leap base year, so indexes 0 to 364 cover one full calendar year; j = 31 falls on
         ' the first of February.
@@ -832,12 +832,12 @@ Partial Module mTrasmissione
             iMese = Month(myDate.AddDays(j))
 
             'TEMPERATURA MEDIA AMBIENTE INTERNO
-            If dTaCiI(j) > 0 Then
+            If dTaCuGiorni(j) > 0 Then
                 ' Tae = 26 - gain / (loss * 0.0864). Example: gain 100 and loss 50 give 26 - 100 /
                 ' 4.32 = 2.85. When the loss is not positive, this division is not done.
-                Tae = TaOn - (dTaCui(j) / (dTaCiI(j) * 0.0864))
+                Tae = TaOn - (dTaCiGiorni(j) / (dTaCuGiorni(j) * 0.0864))
             Else
-                Tae = TaOn - (dTaCui(j) + (dTaCiI(j) * 0.0864))
+                Tae = TaOn - (dTaCiGiorni(j) + (dTaCuGiorni(j) * 0.0864))
             End If
             ' The season opens on the first day the daily outdoor temperature reaches Tae. It
             ' closes on the first later day it falls below Tae, and the loop stops there.
