@@ -11,11 +11,11 @@ Partial Module mTrasmissione
         Dim asolest As Double
         Dim RadSolare(11) As Single
         Dim IradEstrif As Single
-        Dim ggl As Single
+        Dim Area As Single
         Dim ggl_sh As Single
         Dim Ff As Single
         Dim ind_rad As String
-        Dim XmlFrame As Chilkat.Xml
+        Dim xmlGglsh As Chilkat.Xml
 
         ind_rad = XMLValueFromPath(xmlElem, "Esposizione|Acronimo")
 
@@ -65,21 +65,21 @@ Partial Module mTrasmissione
 
         'Ff
 
-        ggl = LoadNum(XMLValueFromPath(xmlElem, "Valore|Raffrescamento"))
+        Area = LoadNum(XMLValueFromPath(xmlElem, "Valore|Raffrescamento"))
 
         ' The comparison with "True" is case-insensitive under Option Compare Text.
         If XMLValueFromPath(xmlElem, "Schermatura_Mobile|Stato") = "True" Then
 
-            XmlFrame = XMLPointerToPath(xmlElem, "Schermatura_Mobile|Gglsh")
+            xmlGglsh = XMLPointerToPath(xmlElem, "Schermatura_Mobile|Gglsh")
 
-            If XmlFrame Is Nothing Then
+            If xmlGglsh Is Nothing Then
 
                 ggl_sh = LoadNum(XMLValueFromPath(xmlElem, "Trasmittanza_Energia_Solare|Ggl"))
 
             Else
 
                 ' The shaded value is taken for the same month index 6 as the irradiance.
-                ggl_sh = LoadNum(XmlFrame.GetAttrValue(gMonthDesc(6)))
+                ggl_sh = LoadNum(xmlGglsh.GetAttrValue(gMonthDesc(6)))
 
             End If
 
@@ -91,8 +91,8 @@ Partial Module mTrasmissione
 
         Ff = LoadNum(XMLValueFromPath(xmlElem, "Ff"))
 
-        ' With Fsob 1, ggl_sh 0.6, Ff 0.2, ggl 0.5 and IradEstrif 10, the result is 2.4.
-        asolest = Math.Round((Fsob * ggl_sh * (1 - Ff) * ggl * IradEstrif), 4)
+        ' With Fsob 1, ggl_sh 0.6, Ff 0.2, Area 0.5 and IradEstrif 10, the result is 2.4.
+        asolest = Math.Round((Fsob * ggl_sh * (1 - Ff) * Area * IradEstrif), 4)
 
 
         CalcoloAsolEst = asolest
@@ -122,29 +122,29 @@ Partial Module mTrasmissione
         '-------------------------------------------------------------------------------------------------
         Dim Ok As Boolean, tipocomp As String
 
-        Dim bolass As Integer, i As Integer
+        Dim iSezione As Integer, i As Integer
 
 
         Dim xmlElemento As Chilkat.Xml
         Dim w(11) As Double
-        Dim phiilluminazioneH(11) As Double
-        Dim phiilluminazioneC(11) As Double
-        Dim phiXtraH(11) As Double
-        Dim phiXtraC(11) As Double
-        Dim bolas() As String
+        Dim phisol_OP_H(11) As Double
+        Dim phisol_OP_C(11) As Double
+        Dim phisol_TR_H(11) As Double
+        Dim phisol_TR_C(11) As Double
+        Dim sezioniElementi() As String
 
         Ok = False
-        ReDim bolas(4)
-        bolas(0) = "Esterno"
-        bolas(1) = "Terreno"
+        ReDim sezioniElementi(4)
+        sezioniElementi(0) = "Esterno"
+        sezioniElementi(1) = "Terreno"
 
         'Cicla sugli ambienti 
 
         'ELEMENTI
-        For bolass = 0 To 1
+        For iSezione = 0 To 1
 
             ' Imposta il puntatore al primo Elemento del tipo assegnato
-            xmlElemento = XMLPointerToPath(xmlIn, "Elementi|" & bolas(bolass) & "|Elemento")
+            xmlElemento = XMLPointerToPath(xmlIn, "Elementi|" & sezioniElementi(iSezione) & "|Elemento")
 
             Do While Not xmlElemento Is Nothing
 
@@ -166,10 +166,10 @@ Partial Module mTrasmissione
                                 'calcolo dell'apporto dei componenti opachi
                                 '*************************
                                 If Not wApportiSolariElemento(xmlElemento, _
-                                                             phiilluminazioneH, _
-                                                             phiilluminazioneC, _
-                                                             phiXtraH, _
-                                                             phiXtraC, _
+                                                             phisol_OP_H, _
+                                                             phisol_OP_C, _
+                                                             phisol_TR_H, _
+                                                             phisol_TR_C, _
                                                              infodebug, _
                                                              False, _
                                                              False, _
@@ -190,9 +190,9 @@ Partial Module mTrasmissione
                                 ' caller must zero them and size them for at least 12 months. The
                                 ' phi arrays are not cleared here between elements.
                                 Do While i <= 11
-                                    FIsolH(i) = FIsolH(i) + phiilluminazioneH(i) + phiXtraH(i)
+                                    FIsolH(i) = FIsolH(i) + phisol_OP_H(i) + phisol_TR_H(i)
 
-                                    FIsolC(i) = FIsolC(i) + phiilluminazioneC(i) + phiXtraC(i)
+                                    FIsolC(i) = FIsolC(i) + phisol_OP_C(i) + phisol_TR_C(i)
 
                                     i = i + 1
 
@@ -242,15 +242,15 @@ Partial Module mTrasmissione
         Dim ObstrAngle As Single
         Dim Ostr As Chilkat.Xml
         Dim dx, dy As Single
-        Dim Riqui_caric As Double
-        Dim Riqui_scar As Double
+        Dim AreaH As Double
+        Dim AreaC As Double
         Dim KObs As Double
         Dim KAgg As Double
 
-        Dim A_sud As Double
+        Dim emissivita As Double
         Dim U As Double
-        Dim A_N As Double
-        Dim Sup As Double
+        Dim Rse As Double
+        Dim KOmbre As Double
 
         Dim AggAngle As Single
         Dim Agg As Chilkat.Xml
@@ -264,20 +264,20 @@ Partial Module mTrasmissione
         KObs = 1.0
         Accort = 1.0
         KAgg = 1.0
-        Riqui_caric = 0
-        Riqui_scar = 0
+        AreaH = 0
+        AreaC = 0
 
 
         If xmlElemento.GetChildContent("Riscaldamento") = "True" Then
-            Riqui_caric = LoadNum(XMLValueFromPath(xmlElemento, "Valore|Riscaldamento"))
+            AreaH = LoadNum(XMLValueFromPath(xmlElemento, "Valore|Riscaldamento"))
         End If
 
         If xmlElemento.GetChildContent("Raffrescamento") = "True" Then
-            Riqui_scar = LoadNum(XMLValueFromPath(xmlElemento, "Valore|Raffrescamento"))
+            AreaC = LoadNum(XMLValueFromPath(xmlElemento, "Valore|Raffrescamento"))
         End If
 
 
-        A_N = LoadNum(xmlElemento.GetChildContent("Rse"))
+        Rse = LoadNum(xmlElemento.GetChildContent("Rse"))
         U = LoadNum(XMLValueFromPath(xmlElemento, "Trasmittanza_Termica"))
 
         'ostruzione
@@ -372,19 +372,19 @@ Partial Module mTrasmissione
         End If
 
         ' The smaller of the two overhang factors is used, not their product. With KObs 0.83,
-        ' Accort 0.8 and KAgg 0.89, Sup becomes 0.664 before the Fr factor.
-        Sup = KObs * fMin(Accort, KAgg)
+        ' Accort 0.8 and KAgg 0.89, KOmbre becomes 0.664 before the Fr factor.
+        KOmbre = KObs * fMin(Accort, KAgg)
         'fattore efficacia frangisole
-        Sup = Sup * LoadNum(xmlElemento.GetChildContent("Fr"))
+        KOmbre = KOmbre * LoadNum(xmlElemento.GetChildContent("Fr"))
 
         ' TR elements use their own external emissivity. All other elements use 0.9.
         If XMLValueFromPath(xmlElemento, "Tipo_Di_Componente|Acronimo") = "TR" Then
             'vetro
-            A_sud = LoadNum(XMLValueFromPath(xmlElemento, "Emissivita_Superficie_Esterna"))
+            emissivita = LoadNum(XMLValueFromPath(xmlElemento, "Emissivita_Superficie_Esterna"))
 
         Else
             'nn vetro
-            A_sud = 0.9
+            emissivita = 0.9
         End If
 
         For npt = 0 To 11
@@ -393,20 +393,20 @@ Partial Module mTrasmissione
             ' -0.98.
             a = 18 - 51.6 * Math.Exp(1) ^ (-1 * DClimatici.Pve(npt) / 1000)
             ca = DClimaticiH.Tmae(npt) - a
-            ' Since ca is Tmae - a, the product cr * ca cancels the divisor and equals A_sud *
-            ' 5.67e-8 * ((Tmae+273)^4 - (a+273)^4). With Tmae 10, a -1 and A_sud 0.9 that is about
+            ' Since ca is Tmae - a, the product cr * ca cancels the divisor and equals emissivita *
+            ' 5.67e-8 * ((Tmae+273)^4 - (a+273)^4). With Tmae 10, a -1 and emissivita 0.9 that is about
             ' 48. When Tmae equals a, the division is 0/0 and gives NaN.
-            cr = (A_sud * 0.0000000567) * ((((DClimaticiH.Tmae(npt) + 273) ^ 4) - _
+            cr = (emissivita * 0.0000000567) * ((((DClimaticiH.Tmae(npt) + 273) ^ 4) - _
                                                           ((a + 273) ^ 4)) / (DClimaticiH.Tmae(npt) - a))
 
-            ' A month's entry is written only when its fraction is positive. Otherwise the
+            ' A month's entry is written only when its area is positive. Otherwise the
             ' caller's value in phiXtraH or phiXtraC is left as it was.
-            If Riqui_caric > 0 Then
-                phiXtraH(npt) = Math.Round(Sup * A_N * U * Riqui_caric * cr * ca, 5)
+            If AreaH > 0 Then
+                phiXtraH(npt) = Math.Round(KOmbre * Rse * U * AreaH * cr * ca, 5)
             End If
 
-            If Riqui_scar > 0 Then
-                phiXtraC(npt) = Math.Round(Sup * A_N * U * Riqui_scar * cr * ca, 5)
+            If AreaC > 0 Then
+                phiXtraC(npt) = Math.Round(KOmbre * Rse * U * AreaC * cr * ca, 5)
             End If
 
 
