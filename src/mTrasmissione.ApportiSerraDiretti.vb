@@ -27,8 +27,8 @@ Partial Module mTrasmissione
         Dim lNomeZona As String
         Dim lHptot As Double
         Dim lHpe As Double
-        Dim lNomeZonaNR As String
-        Dim lSerraSolare As String
+        Dim lEsposizione As String
+        Dim lTipoComponente As String
 
         Dim lEsposizioneElemento() As Single = New Single(11) {}
         Dim lDouble As Double
@@ -65,11 +65,11 @@ Partial Module mTrasmissione
             ' active in at least one season and of type OP or TR, are computed.
             If lPointX.NumChildren > 0 Then
                 If CInt(XMLValueFromPath(lPointX, "Ambiente_confinante|Codice")) = INDEX_AC_SERRA_SOLARE AndAlso (XMLValueFromPath(lPointX, "Riscaldamento") = "True" Or XMLValueFromPath(lPointX, "Raffrescamento") = "True") Then
-                    lSerraSolare = XMLValueFromPath(lPointX, "Tipo_Di_Componente|Acronimo")
+                    lTipoComponente = XMLValueFromPath(lPointX, "Tipo_Di_Componente|Acronimo")
 
                     ' Under Option Compare Text these comparisons ignore case. So do the "True"
                     ' checks and the Select Case on the acronym.
-                    If lSerraSolare = "OP" Or lSerraSolare = "TR" Then
+                    If lTipoComponente = "OP" Or lTipoComponente = "TR" Then
                         bOK = True
                     End If
                 End If
@@ -91,7 +91,7 @@ Partial Module mTrasmissione
                     lPointX0.AddAttribute("id", lPointX.GetChildContent("Descrizione"))
                 End If
 
-                lNomeZonaNR = XMLValueFromPath(lPointX, "Esposizione|Descrizione")
+                lEsposizione = XMLValueFromPath(lPointX, "Esposizione|Descrizione")
                 'clcolo a Riscaldamento == true / raffrescamento == true
                 'o entrambi
                 For j As Integer = 1 To 2
@@ -129,7 +129,7 @@ Partial Module mTrasmissione
 
                             'trovo il tipo di esposizione so che xml=8 tipi e eso Class=9 tipi
                             If j = 1 Then
-                                Select Case LCase(lNomeZonaNR)
+                                Select Case LCase(lEsposizione)
                                     Case LCase(garrayEsposizioneElemento(0))
                                         fCopyArray(DClimaticiH.Hor, lEsposizioneElemento)
                                     Case LCase(garrayEsposizioneElemento(1))
@@ -146,7 +146,7 @@ Partial Module mTrasmissione
                                         fCopyArray(DClimaticiH.Hs, lEsposizioneElemento)
                                 End Select
                             Else
-                                Select Case LCase(lNomeZonaNR)
+                                Select Case LCase(lEsposizione)
                                     Case LCase(garrayEsposizioneElemento(0))
                                         fCopyArray(DClimatici.Hor, lEsposizioneElemento)
                                     Case LCase(garrayEsposizioneElemento(1))
