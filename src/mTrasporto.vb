@@ -337,7 +337,7 @@ Module mTrasporto
         Dim Ktr As Single
         Dim K As Single
         Dim I As Integer
-        Dim Ea2() As Double = New Double(11) {}
+        Dim numE() As Double = New Double(11) {}
         '
         CalcoloMontacarichi = True
         ' Same contract as CalcoloScaleMobili: EA is written in place, and False is returned with
@@ -440,14 +440,14 @@ Module mTrasporto
         ' Shutdown cuts lighting to a tenth.
         If XMLValueFromPath(xn, "spegnimento") = "True" Then P3s = P3s * 0.1
         For I = 0 To 11
-            Ea2(I) = LoadNum(XMLPointerToPath(xn, "Numero_Giorni").GetAttributeValue(I))
+            numE(I) = LoadNum(XMLPointerToPath(xn, "Numero_Giorni").GetAttributeValue(I))
         Next
         Pas = LoadNum(XMLValueFromPath(xn, "Altri_Sistemi"))
         ' Example for TImp 2: Portata 1000, Corsa 10, code 1 and K 0 give Qs 0.95 and Pi = 1e7 ×
         ' 0.95 × 9.81 / 1620 ≈ 57528. Then 100 trips add 1e-6 × 57528 / 2 × 100 ≈ 2.88.
         Pt = (Math.Pow(10.0, -6.0) * (Pi / 2) * nCorse) + Psm + P3s + Pas
         For I = 0 To 11
-            EA(I) = Math.Round(Pt * Ea2(I) * 1000 * Ktr, 2)
+            EA(I) = Math.Round(Pt * numE(I) * 1000 * Ktr, 2)
         Next
         Exit Function
     End Function
@@ -480,7 +480,7 @@ Module mTrasporto
         Dim Ktr As Single
         Dim K As Single
         Dim I As Integer
-        Dim Ea2() As Double = New Double(11) {}
+        Dim numE() As Double = New Double(11) {}
         Dim nAsc As Integer
         '
         CalcoloAscensori = True
@@ -598,7 +598,7 @@ Module mTrasporto
         End Select
         If XMLValueFromPath(xn, "spegnimento") = "True" Then P3s = P3s * 0.1
         For I = 0 To 11
-            Ea2(I) = LoadNum(XMLPointerToPath(xn, "Numero_Giorni").GetAttributeValue(I))
+            numE(I) = LoadNum(XMLPointerToPath(xn, "Numero_Giorni").GetAttributeValue(I))
         Next
         Pas = LoadNum(XMLValueFromPath(xn, "Altri_Sistemi"))
         Pt = (Math.Pow(10.0, -6.0) * (Pi / 2) * F) + Psm + P3s + Pas
@@ -614,7 +614,7 @@ Module mTrasporto
             End If
         End If
         For I = 0 To 11
-            EA(I) = Math.Round(Pt * Ea2(I) * 1000 * Ktr, 2)
+            EA(I) = Math.Round(Pt * numE(I) * 1000 * Ktr, 2)
         Next
         Exit Function
     End Function
@@ -645,7 +645,7 @@ Module mTrasporto
         Dim Ktr As Single
         Dim K As Single
         Dim I As Integer
-        Dim Ea2() As Double = New Double(11) {}
+        Dim numE() As Double = New Double(11) {}
         '
         CalcoloMontascale = True
         ' Same contract as CalcoloMontacarichi. Here the weight term takes Portata directly and
@@ -731,14 +731,14 @@ Module mTrasporto
         ' Shutdown removes lighting entirely, rather than cutting it to a tenth as for lifts.
         If XMLValueFromPath(xn, "spegnimento") = "True" Then P3s = 0
         For I = 0 To 11
-            Ea2(I) = LoadNum(XMLPointerToPath(xn, "Numero_Giorni").GetAttributeValue(I))
+            numE(I) = LoadNum(XMLPointerToPath(xn, "Numero_Giorni").GetAttributeValue(I))
         Next
         Pas = LoadNum(XMLValueFromPath(xn, "Altri_Sistemi"))
         ' Example for TImp 2: Portata 200, K 0.05 and category 2 give Qs 220 and Pi = 220 × 9810 /
         ' 1620 ≈ 1332, so the travel term is 1e-6 × 1332 / 2 × 8 ≈ 0.0053.
         Pt = (Math.Pow(10.0, -6.0) * (Pi / 2) * F) + Psm + P3s + Pas
         For I = 0 To 11
-            EA(I) = Math.Round(Pt * Ea2(I) * 1000 * Ktr, 2)
+            EA(I) = Math.Round(Pt * numE(I) * 1000 * Ktr, 2)
         Next
         Exit Function
     End Function
