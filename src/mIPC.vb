@@ -298,11 +298,11 @@ Module mIPC
         'qui parto dal temp a modificare la griglia (spero solo)
         Dim xmlEdifici2 As Chilkat.Xml = XMLPointerToPath(xmlTemp, "Progetto|Edifici")
         Dim xmlEdificio2 As Chilkat.Xml
-        Dim xmlZone As New Chilkat.Xml
+        Dim xmlZonaSrc As New Chilkat.Xml
         xmlStruttureDst = XMLPointerToPath(xmlt, "Progetto")
         Dim xmlEdificio As Chilkat.Xml = XMLPointerToPath(xmlStruttureDst, "Edifici|Edificio")
         Dim xmlZona As Chilkat.Xml
-        Dim xmlAmbienti As Chilkat.Xml
+        Dim xmlAmbienteSrc As Chilkat.Xml
         Dim xmlElementi As Chilkat.Xml
         Dim xmlAmbiente As Chilkat.Xml
         Dim xmlZoneSrc As Chilkat.Xml
@@ -317,12 +317,12 @@ Module mIPC
             xmlZona = XMLPointerToPath(xmlEdificio, "Zone|Zona")
 
             Do Until xmlZona Is Nothing
-                xmlZone = xmlZoneSrc.SearchForAttribute(xmlZoneSrc, "Zona", "guid", xmlZona.GetAttrValue("guid"))
-                xmlAmbientiSrc = XMLPointerToPath(xmlZone, "Ambienti")
+                xmlZonaSrc = xmlZoneSrc.SearchForAttribute(xmlZoneSrc, "Zona", "guid", xmlZona.GetAttrValue("guid"))
+                xmlAmbientiSrc = XMLPointerToPath(xmlZonaSrc, "Ambienti")
 
                 xmlAmbiente = XMLPointerToPath(xmlZona, "Ambienti|Ambiente")
                 Do Until xmlAmbiente Is Nothing
-                    xmlAmbienti = xmlAmbientiSrc.SearchForAttribute(xmlAmbientiSrc, "Ambiente", "guid", xmlAmbiente.GetAttrValue("guid"))
+                    xmlAmbienteSrc = xmlAmbientiSrc.SearchForAttribute(xmlAmbientiSrc, "Ambiente", "guid", xmlAmbiente.GetAttrValue("guid"))
 
                     'riempio gli Elementi con gli Elementi del progetto originale
 
@@ -331,7 +331,7 @@ Module mIPC
                     ' Terreno, Serra_Solare.
                     xmlElementi.RemoveAllChildren()
 
-                    xmlElementiSrc = XMLPointerToPath(xmlAmbienti, "Elementi|Esterno|Elemento")
+                    xmlElementiSrc = XMLPointerToPath(xmlAmbienteSrc, "Elementi|Esterno|Elemento")
                     Do Until xmlElementiSrc Is Nothing
                         Dim xmlDaInserire As New Chilkat.Xml
                         xmlDaInserire.LoadXml(xmlElementiSrc.GetXml)
@@ -339,7 +339,7 @@ Module mIPC
                         xmlElementiSrc = xmlElementiSrc.NextSibling
                     Loop
 
-                    xmlElementiSrc = XMLPointerToPath(xmlAmbienti, "Elementi|Non climatizzato|Elemento")
+                    xmlElementiSrc = XMLPointerToPath(xmlAmbienteSrc, "Elementi|Non climatizzato|Elemento")
                     Do Until xmlElementiSrc Is Nothing
                         Dim xmlDaInserire As New Chilkat.Xml
                         xmlDaInserire.LoadXml(xmlElementiSrc.GetXml)
@@ -347,7 +347,7 @@ Module mIPC
                         xmlElementiSrc = xmlElementiSrc.NextSibling
                     Loop
 
-                    xmlElementiSrc = XMLPointerToPath(xmlAmbienti, "Elementi|Climatizzato|Elemento")
+                    xmlElementiSrc = XMLPointerToPath(xmlAmbienteSrc, "Elementi|Climatizzato|Elemento")
                     Do Until xmlElementiSrc Is Nothing
                         Dim xmlDaInserire As New Chilkat.Xml
                         xmlDaInserire.LoadXml(xmlElementiSrc.GetXml)
@@ -355,7 +355,7 @@ Module mIPC
                         xmlElementiSrc = xmlElementiSrc.NextSibling
                     Loop
 
-                    xmlElementiSrc = XMLPointerToPath(xmlAmbienti, "Elementi|Terreno|Elemento")
+                    xmlElementiSrc = XMLPointerToPath(xmlAmbienteSrc, "Elementi|Terreno|Elemento")
                     Do Until xmlElementiSrc Is Nothing
                         Dim xmlDaInserire As New Chilkat.Xml
                         xmlDaInserire.LoadXml(xmlElementiSrc.GetXml)
@@ -363,7 +363,7 @@ Module mIPC
                         xmlElementiSrc = xmlElementiSrc.NextSibling
                     Loop
 
-                    xmlElementiSrc = XMLPointerToPath(xmlAmbienti, "Elementi|Serra_Solare|Elemento")
+                    xmlElementiSrc = XMLPointerToPath(xmlAmbienteSrc, "Elementi|Serra_Solare|Elemento")
                     Do Until xmlElementiSrc Is Nothing
                         Dim xmlDaInserire As New Chilkat.Xml
                         xmlDaInserire.LoadXml(xmlElementiSrc.GetXml)
