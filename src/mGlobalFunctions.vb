@@ -138,8 +138,7 @@ Module mGlobalFunctions
         ' Trasforma la stringa nel booleano.
 
         ' Se la stringa è vuota restituisce il valore di default.
-        Dim Default_Renamed As Boolean = False
-        If s Is Nothing Then Return Default_Renamed
+        If s Is Nothing Then Return False
 
         ' Only "true" in any case or "1" give True. Every other text, including "-1", gives False.
         If s.ToUpper = "True".ToUpper Then Return True
