@@ -109,13 +109,11 @@ Module mFunctionXml
         If pXML Is Nothing Then Exit Sub
 
         Dim i As Integer
-        Dim itmp As Double
         For i = 0 To 12 - 1
             ' Attributes are read by position, not by name. They must be in the order
             ' XMLSaveArray12N writes them, gMonthDesc(0) to gMonthDesc(11). pArray needs at least
             ' 12 elements, and values are added to what it already holds.
-            itmp = LoadNum(pXML.GetAttributeValue(i))
-            pArray(i) = pArray(i) + itmp
+            pArray(i) = pArray(i) + LoadNum(pXML.GetAttributeValue(i))
         Next
 
     End Sub
@@ -391,10 +389,8 @@ Module mFunctionXml
         If pXML Is Nothing Then Exit Sub
 
         Dim i As Integer
-        Dim itmp As Double
         For i = 0 To 12 - 1
-            itmp = LoadNum(pXML.GetAttributeValue(i))
-            pArray(i) = itmp
+            pArray(i) = LoadNum(pXML.GetAttributeValue(i))
         Next
 
     End Sub
@@ -406,7 +402,6 @@ Module mFunctionXml
     ''' needs all four tags; otherwise FindChild returns Nothing and the member access throws.
     ''' </summary>
     Public Function creaVettoriEnergeticiBaseInProgetto() As Boolean
-        Dim n As Integer
         Dim i As Integer
 
         creaVettoriEnergeticiBaseInProgetto = False
@@ -414,11 +409,10 @@ Module mFunctionXml
 
         If xmlVettoriEnergeticiProgetto.NumChildren <= 0 Then
             For i = 0 To xmlVettoriEnergeticiArchivio.NumChildren - 1
-                n = i
-                If xmlVettoriEnergeticiArchivio.GetChild(n).FindChild("id").Content = "0" _
+                If xmlVettoriEnergeticiArchivio.GetChild(i).FindChild("id").Content = "0" _
                 Or
-                xmlVettoriEnergeticiArchivio.GetChild(n).FindChild("id").Content = "1" Then
-                    XMLCopyTree(xmlVettoriEnergeticiArchivio.GetChild(n), xmlVettoriEnergeticiProgetto)
+                xmlVettoriEnergeticiArchivio.GetChild(i).FindChild("id").Content = "1" Then
+                    XMLCopyTree(xmlVettoriEnergeticiArchivio.GetChild(i), xmlVettoriEnergeticiProgetto)
                 End If
             Next
             'Fase 2 :Rimuovo i tag non più utilizzati
