@@ -33,8 +33,8 @@ Partial Module mGeneratori
         Dim QelPV() As Double = New Double(11) {}
         Dim QElCg() As Double = New Double(11) {}
         Dim QElCgRen() As Double = New Double(11) {}
-        Dim QAuxRen() As Double = New Double(11) {}
         Dim QAuxNRen() As Double = New Double(11) {}
+        Dim QAuxRen() As Double = New Double(11) {}
         Dim QAuxH_Tot() As Double = New Double(11) {}
         Dim QAuxW_Tot() As Double = New Double(11) {}
 
@@ -212,25 +212,25 @@ Partial Module mGeneratori
             End If
         Loop
         For i As Integer = 0 To 11
-            QAuxRen(i) = Math.Round(QAuxH(i) * tEL.fpel, 2)
-            QAuxNRen(i) = Math.Round(QAuxH(i) * tEL.fpelren, 2)
+            QAuxNRen(i) = Math.Round(QAuxH(i) * tEL.fpel, 2)
+            QAuxRen(i) = Math.Round(QAuxH(i) * tEL.fpelren, 2)
             If pOggetto = "Zona" Then
-                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxRen(i) = QAuxRen(i)
             Else
-                DatiC.IRisc.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.IRisc.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.IRisc.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.IRisc.gt.QPauxRen(i) = QAuxRen(i)
             End If
         Next
         For i As Integer = 0 To 11
-            QAuxNRen(i) = Math.Round(QAuxW(i) * tEL.fpelren, 2)
-            QAuxRen(i) = Math.Round(QAuxW(i) * tEL.fpel, 2)
+            QAuxRen(i) = Math.Round(QAuxW(i) * tEL.fpelren, 2)
+            QAuxNRen(i) = Math.Round(QAuxW(i) * tEL.fpel, 2)
             If pOggetto = "Zona" Then
-                DatiC.ZoneT(sguid).FabbACS.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.ZoneT(sguid).FabbACS.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbACS.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbACS.gt.QPauxRen(i) = QAuxRen(i)
             Else
-                DatiC.IACS.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.IACS.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.IACS.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.IACS.gt.QPauxRen(i) = QAuxRen(i)
             End If
         Next
 
