@@ -288,10 +288,9 @@ exit_:
         Dim tonfabb() As Single = New Single(11) {}
         Dim mese As Integer
         Dim deltaT, t1 As Double
-        Dim pPotenzainW As Boolean
+        Dim bLocaleRiscaldato As Boolean
         Dim tauxamb As Double
         Dim aux As Double
-        Dim fc As Single
         Dim pest As Double
         Dim fpNren As Single 'FONTI PREVALENTI PER EDIFICIO
         Dim fpUsato As Single
@@ -303,13 +302,13 @@ exit_:
         Dim QPtotW() As Double = New Double(11) {}
         Dim QelPDCRen() As Double = New Double(11) {}
         Dim QelPDCen() As Double = New Double(11) {}
-        Dim Qelfils() As Double = New Double(11) {}
+        Dim Qel() As Double = New Double(11) {}
         Dim QPel() As Double = New Double(11) {}
         Dim QPren() As Double = New Double(11) {}
         Dim QPtot() As Double = New Double(11) {}
         Dim QPel_Ren() As Double = New Double(11) {}
         Dim QPelA() As Double = New Double(11) {}
-        Dim QelQCgn() As Double = New Double(11) {}
+        Dim QelW() As Double = New Double(11) {}
         Dim QgnAusEl() As Double = New Double(11) {}
         Dim QgnAuxEl_PH() As Double = New Double(11) {}
 
@@ -391,7 +390,6 @@ exit_:
         fpNren = sottoInv.Vett.fpnren
         fpren = sottoInv.Vett.fpren
         Co2em = sottoInv.Vett.fCo2
-        fc = sottoInv.Vett.PCI
         idesccomb = sottoInv.Vett.TipoCombId192
 
         ' fpUsato is the total primary-energy factor, non-renewable plus renewable.
@@ -445,7 +443,7 @@ exit_:
         End If
         t1 = LoadNum(XMLValueFromPath(xmlG, "Temperatura_Locale_Installazione"))
         ' Installation in a heated room sets heating losses to 0.
-        pPotenzainW = XMLValueFromPath(xmlG, "Installazione_In_locale_Riscaldato") = "True"
+        bLocaleRiscaldato = XMLValueFromPath(xmlG, "Installazione_In_locale_Riscaldato") = "True"
         QenIn = Nothing
         QenInW = Nothing
         etagn = Nothing
@@ -482,7 +480,7 @@ exit_:
                 ' Equals the month's demand unless the hour cap was hit.
                 Qgn(mese) = pest * tonfabb(mese)
 
-                If pPotenzainW = False Then
+                If bLocaleRiscaldato = False Then
                     ' Loss = pest * pdp / 100 * (tauxamb - t1) / deltaT * hours. It is negative
                     ' when t1 exceeds tauxamb. QenIn takes the unrounded loss; only Qgnlt is
                     ' rounded.
@@ -507,7 +505,7 @@ exit_:
                 ' idesccomb "0" sends delivered energy to the electric fields (Qel, QPdel_EL,
                 ' QPren_EL); any other carrier fills QPren instead.
                 If idesccomb = "0" Then
-                    Qelfils(mese) = QenIn(mese)
+                    Qel(mese) = QenIn(mese)
                     QelPDCen(mese) = Math.Round(QenIn(mese) * fpNren, 0)
                     QelPDCRen(mese) = Math.Round(QenIn(mese) * fpren, 0)
                 Else
@@ -556,7 +554,7 @@ exit_:
             sottoInv.QPdel = QPel
             sottoInv.QPren = QPren
             sottoInv.QPtot = QPtot
-            sottoInv.Qel = Qelfils
+            sottoInv.Qel = Qel
             sottoInv.QPdel_EL = QelPDCen
             sottoInv.QPren_EL = QelPDCRen
             sottoInv.CO2emdel = CO2emDel
@@ -634,7 +632,7 @@ exit_:
                 QPelW(mese) = Math.Round(QenInW(mese) * fpNren, 0)
                 If idesccomb = "0" Then
 
-                    QelQCgn(mese) = QenInW(mese)
+                    QelW(mese) = QenInW(mese)
                     QPelA(mese) = Math.Round(QenInW(mese) * fpNren, 0)
                     QPel_Ren(mese) = Math.Round(QenInW(mese) * fpren, 0)
 
@@ -682,7 +680,7 @@ exit_:
             sottoeInv.QPdel = QPelW
             sottoeInv.QPren = QPrenW
             sottoeInv.QPtot = QPtotW
-            sottoeInv.Qel = QelQCgn
+            sottoeInv.Qel = QelW
             sottoeInv.QPdel_EL = QPelA
             sottoeInv.QPren_EL = QPel_Ren
             sottoeInv.CO2emdel = Co2EmVett
