@@ -23,9 +23,9 @@ Partial Module mGeneratori
         Dim xNodeP As Chilkat.Xml, xNodeT As Chilkat.Xml, xNodeC As Chilkat.Xml
         Dim iFunz As Integer
         Dim span As Integer
-        Dim wCop As Single
+        Dim Fibinmax As Single
         Dim nPrCR As Integer
-        Dim xArrayTemp, xArrayCop, xArrayCoNH, xArrayR6CR, xArrayR6CurveCR, xArrayPaux As Single()
+        Dim xArrayTemp, xArrayCop, xArrayCoNH, xArrayPRH, xArrayPH, xArrayPaux As Single()
         Dim Flag As Boolean
         Dim xNodePc As Chilkat.Xml, xNodeEl As Chilkat.Xml
         Dim k2 As Single, wk1 As Single
@@ -72,8 +72,8 @@ Partial Module mGeneratori
             End If
 
             Dim myCRSplit As Object
-            Dim myCoNHSplit As Object
-            Dim myR6CURVESplit As Object
+            Dim myGUESplit As Object
+            Dim myRHSplit As Object
             Dim xArrayPercPLR() As Object
             Dim xArrayGUECR() As Object
             Dim xArrayRHCR() As Object
@@ -98,21 +98,21 @@ Partial Module mGeneratori
                     Next
                 End If
 
-                myCoNHSplit = Split(xNodePDC.FindChild("Riscaldamento|Prestazioni_Carico_Ridotto|GUE").Content, ";")
-                nPrCR = UBound(myCoNHSplit)
+                myGUESplit = Split(xNodePDC.FindChild("Riscaldamento|Prestazioni_Carico_Ridotto|GUE").Content, ";")
+                nPrCR = UBound(myGUESplit)
                 If nPrCR >= 0 Then
                     ReDim xArrayGUECR(nPrCR)
                     For span = 0 To nPrCR
-                        xArrayGUECR(span) = Val(myCoNHSplit(span))
+                        xArrayGUECR(span) = Val(myGUESplit(span))
                     Next
                 End If
 
-                myR6CURVESplit = Split(xNodePDC.FindChild("Riscaldamento|Prestazioni_Carico_Ridotto|RH").Content, ";")
-                nPrCR = UBound(myR6CURVESplit)
+                myRHSplit = Split(xNodePDC.FindChild("Riscaldamento|Prestazioni_Carico_Ridotto|RH").Content, ";")
+                nPrCR = UBound(myRHSplit)
                 If nPrCR >= 0 Then
                     ReDim xArrayRHCR(nPrCR)
                     For span = 0 To nPrCR
-                        xArrayRHCR(span) = Val(myR6CURVESplit(span))
+                        xArrayRHCR(span) = Val(myRHSplit(span))
                     Next
                 End If
 
@@ -126,9 +126,9 @@ Partial Module mGeneratori
 
                     ReDim xArrayTemp(xNodeP.NumChildren - 1)
                     ReDim xArrayCop(xNodeP.NumChildren - 1)
-                    ReDim xArrayR6CurveCR(xNodeP.NumChildren - 1)
+                    ReDim xArrayPH(xNodeP.NumChildren - 1)
                     ReDim xArrayCoNH(xNodeP.NumChildren - 1)
-                    ReDim xArrayR6CR(xNodeP.NumChildren - 1)
+                    ReDim xArrayPRH(xNodeP.NumChildren - 1)
                     ReDim xArrayPaux(xNodeP.NumChildren - 1)
 
                     For j = 0 To xNodeP.NumChildren - 1
@@ -170,9 +170,9 @@ Partial Module mGeneratori
                         ' iFunz - 1 equals UBound(xArrayTemp1), the same upper-index argument the
                         ' bin loop passes with UBound.
                         xArrayCop(j) = Round(InterpLineare(xArrayTemp1, xArrayCoNH2, iFunz - 1, TetaC), 4)
-                        xArrayR6CURVECR(j) = Round((InterpLineare(xArrayTemp1, xArrayPH2, iFunz - 1, TetaC)) * 1000, 0)
+                        xArrayPH(j) = Round((InterpLineare(xArrayTemp1, xArrayPH2, iFunz - 1, TetaC)) * 1000, 0)
                         If tpc = TipoCircuitoPDC.Water_HP Then
-                            xArrayR6CR(j) = Round((InterpLineare(xArrayTemp1, xArrayPrh2, iFunz - 1, TetaC)) * 1000, 0)
+                            xArrayPRH(j) = Round((InterpLineare(xArrayTemp1, xArrayPrh2, iFunz - 1, TetaC)) * 1000, 0)
                             xArrayPaux(j) = Round(InterpLineare(xArrayTemp1, xArrayPAux2, iFunz - 1, TetaC), 3)
                         End If
 
@@ -214,9 +214,9 @@ Partial Module mGeneratori
                         End If
 
 
-                        ' wCop holds the heating capacity interpolated from the PH column at this
-                        ' bin, not a COP.
-                        wCop = Round(InterpLineare(xArrayTemp, xArrayR6CURVECR, UBound(xArrayR6CURVECR), TetaF), 0)
+                        ' Fibinmax holds the heating capacity interpolated from the PH column at this
+                        ' bin.
+                        Fibinmax = Round(InterpLineare(xArrayTemp, xArrayPH, UBound(xArrayPH), TetaF), 0)
 
                         ' ccr is load over capacity, and the delivered heat is capped at that
                         ' capacity. Example: load 6000 against capacity 8000 gives ccr 0.75 and
@@ -224,11 +224,11 @@ Partial Module mGeneratori
                         ' capacity ccr stays 1, and delivered heat, recovered heat and auxiliary
                         ' energy for that bin are 0.
                         ccr = 1
-                        If wCop > 0 Then
-                            ccr = FiHhpoutbin.Item(TetaF) / wCop
-                            Fi1Hhpoutbin.Add(TetaF, IIf(ccr > 1, wCop, FiHhpoutbin.Item(TetaF)))
+                        If Fibinmax > 0 Then
+                            ccr = FiHhpoutbin.Item(TetaF) / Fibinmax
+                            Fi1Hhpoutbin.Add(TetaF, IIf(ccr > 1, Fibinmax, FiHhpoutbin.Item(TetaF)))
                             If tpc = TipoCircuitoPDC.Water_HP Then
-                                GUEBin = Round(InterpLineare(xArrayTemp, xArrayR6CR, UBound(xArrayR6CR), TetaF), 0)
+                                GUEBin = Round(InterpLineare(xArrayTemp, xArrayPRH, UBound(xArrayPRH), TetaF), 0)
 
                                 Fi1rhbin.Add(TetaF, GUEBin)
                                 ' Paux is set only for Water_HP bins with capacity above zero,
@@ -375,7 +375,7 @@ Partial Module mGeneratori
 
                         If tpc = TipoCircuitoPDC.Water_HP Then
 
-                            If wCop > 0 Then
+                            If Fibinmax > 0 Then
                                 ' Scales the recovered heat by the RH part-load factor in place;
                                 ' bins with no capacity already hold 0.
                                 Fi1rhbin(TetaF) = Fi1rhbin(TetaF) * wk1
@@ -428,7 +428,7 @@ Partial Module mGeneratori
         Dim TeAmbAUX As Single
         Dim xNodeP As Chilkat.Xml, xNodeT As Chilkat.Xml, xNodeC As Chilkat.Xml
         Dim iFunz As Integer
-        Dim xArrayPH, xArrayPRH, xArrayPaux As Single()
+        Dim xArrayCoNH, xArrayPRH, xArrayPaux As Single()
 
         Dim ModFunzionamentoCR As Integer
         Dim TetaF As Single
@@ -467,12 +467,12 @@ Partial Module mGeneratori
                 If xNodeP.NumChildren > 0 Then
 
 
-                    ReDim xArrayPH(xNodeP.NumChildren - 1)
+                    ReDim xArrayCoNH(xNodeP.NumChildren - 1)
                     ReDim xArrayPRH(xNodeP.NumChildren - 1)
                     ReDim xArrayPaux(xNodeP.NumChildren - 1)
                     Dim xArrayTemp = New Single(xNodeP.NumChildren - 1) {}
-                    Dim xArrayCoNH = New Single(xNodeP.NumChildren - 1) {}
-                    Dim xArrayR6CurveCR = New Single(xNodeP.NumChildren - 1) {}
+                    Dim xArrayCop = New Single(xNodeP.NumChildren - 1) {}
+                    Dim xArrayPH = New Single(xNodeP.NumChildren - 1) {}
 
 
                     For j = 0 To xNodeP.NumChildren - 1
@@ -505,21 +505,20 @@ Partial Module mGeneratori
                         If TetaC - 5 > xArrayTemp1(UBound(xArrayTemp1)) Then
                             Flag = True
                         End If
-                        ' Here xArrayCoNH holds the COP interpolated at TetaC, and xArrayPH holds
-                        ' the factor-normalised value; the names swap roles relative to
-                        ' wCOPeffettivo.
-                        xArrayCoNH(j) = Round(InterpLineare(xArrayTemp1, xArrayCoNH2, iFunz - 1, TetaC), 4)
+                        ' As in wCOPeffettivo, xArrayCop holds the COP interpolated at TetaC and
+                        ' xArrayCoNH the factor-normalised value.
+                        xArrayCop(j) = Round(InterpLineare(xArrayTemp1, xArrayCoNH2, iFunz - 1, TetaC), 4)
 
-                        xArrayR6CURVECR(j) = Round((InterpLineare(xArrayTemp1, xArrayPH2, iFunz - 1, TetaC)) * 1000, 0)
+                        xArrayPH(j) = Round((InterpLineare(xArrayTemp1, xArrayPH2, iFunz - 1, TetaC)) * 1000, 0)
                         If tpc = TipoCircuitoPDC.Water_HP Then
                             xArrayPRH(j) = Round((InterpLineare(xArrayTemp1, xArrayPrh2, iFunz - 1, TetaC)) * 1000, 0)
                             xArrayPaux(j) = Round(InterpLineare(xArrayTemp1, xArrayPAux2, iFunz - 1, TetaC), 3)
                         End If
                         TeAmbAUX = xArrayTemp(j)
                         If tpc = TipoCircuitoPDC.Air_HP Then
-                            xArrayPH(j) = xArrayCoNH(j) / ((TetaC + 273.15) / (TGen + 273.15) * (TGen - TeAmbAUX) / (TetaC - TeAmbAUX))
+                            xArrayCoNH(j) = xArrayCop(j) / ((TetaC + 273.15) / (TGen + 273.15) * (TGen - TeAmbAUX) / (TetaC - TeAmbAUX))
                         Else
-                            xArrayPH(j) = (xArrayCoNH(j) * (TetaC - TeAmbAUX)) / (TetaC + 273.15)
+                            xArrayCoNH(j) = (xArrayCop(j) * (TetaC - TeAmbAUX)) / (TetaC + 273.15)
                         End If
 
                     Next
@@ -535,7 +534,7 @@ Partial Module mGeneratori
                         End If
 
                         'Fibinmax  in base a TBU ---> Fi1max=interp(TU;Tbs;Fi1maxs;Tu)
-                        Fibinmax.Add(TetaF, Round(InterpLineare(xArrayTemp, xArrayR6CURVECR, UBound(xArrayR6CURVECR), TetaF), 0))
+                        Fibinmax.Add(TetaF, Round(InterpLineare(xArrayTemp, xArrayPH, UBound(xArrayPH), TetaF), 0))
 
                         If tpc = TipoCircuitoPDC.Water_HP Then
                             Prh1 = Round(InterpLineare(xArrayTemp, xArrayPRH, UBound(xArrayPRH), TetaF), 0)
@@ -560,13 +559,13 @@ Partial Module mGeneratori
                             If TetaC - TetaF <> 0 Then
                                 COP = (TetaC + 273.15) / (TGen + 273.15) * (TGen - TetaF) / (TetaC - TetaF)
                             End If
-                            COPEffettivo.Add(TetaF, Math.Round(COP * InterpLineare(xArrayTemp, xArrayPH, UBound(xArrayTemp), TetaF), 4))
+                            COPEffettivo.Add(TetaF, Math.Round(COP * InterpLineare(xArrayTemp, xArrayCoNH, UBound(xArrayTemp), TetaF), 4))
                         Else
                             COP = 0
                             If TetaC - TetaF <> 0 Then
                                 COP = (TetaC + 273.15) / (TetaC - TetaF)
                             End If
-                            COPEffettivo.Add(TetaF, Math.Round(COP * InterpLineare(xArrayTemp, xArrayPH, UBound(xArrayTemp), TetaF), 4))
+                            COPEffettivo.Add(TetaF, Math.Round(COP * InterpLineare(xArrayTemp, xArrayCoNH, UBound(xArrayTemp), TetaF), 4))
 
                         End If
 
