@@ -6,7 +6,7 @@ Partial Friend Module mGeneratori
     ''' zeros left by the ReDim below, or whatever FcuPx, QgnAux, QgnAuxRl and Qgnin already held.
     ''' </summary>
     Private Sub CalcoloDirettivaB2(ByRef Datigen As mDatiCalcolo.DatiGeneratore, ByRef tTemperaturaAcqua As mDatiCalcolo.TpTemperatureAcqua, ByRef RGen As mDatiCalcolo.RisultatiGeneratori)
-        Dim TgnwAcqua, CPgn, TciTestAvg, tempGn, FcuPxInt, FcuPxOut As Double
+        Dim fiGnLPn, fiGnLPint, fiGnLPoCorr, tempGn, FcuPxInt, FcuPxOut As Double
         Dim FiPIntX(11), QgnAux(11), WgnAux(11), MaxQgnRl(11) As Double
 
         ' These arrays are reallocated so skipped months read zero. FcuPx, QgnAux, QgnAuxRl and
@@ -28,25 +28,25 @@ Partial Friend Module mGeneratori
                 tempGn = Datigen.EtaGnPn + Datigen.fCorPn * (Datigen.TgnTestPn - RGen.TgnwPint(mRiga))
                 ' Loss at nominal load is (100 - efficiency) / efficiency times power. E.g.
                 ' efficiency 90 and FignPn 24 give 10 / 90 * 24 ≈ 2.67.
-                TgnwAcqua = (100 - tempGn) / tempGn * Datigen.FignPn
+                fiGnLPn = (100 - tempGn) / tempGn * Datigen.FignPn
                 tempGn = Datigen.EtaGnPint + Datigen.fCorPint * (Datigen.TgnTestPint - RGen.TgnwPint(mRiga))
-                CPgn = (100 - tempGn) / tempGn * Datigen.FipInt
-                TciTestAvg = 0
+                fiGnLPint = (100 - tempGn) / tempGn * Datigen.FipInt
+                fiGnLPoCorr = 0
                 ' Standby loss scales with the ratio of temperature differences to the power 1.25.
                 ' It is zero unless the generator is warmer than its surroundings.
-                If RGen.Tgnavg(mRiga) - Datigen.TaGn(mRiga) > 0 Then TciTestAvg = Datigen.fiGnLPo * ((RGen.Tgnavg(mRiga) - Datigen.TaGn(mRiga)) / (Datigen.TtestAvg - Datigen.TaTest)) ^ 1.25
+                If RGen.Tgnavg(mRiga) - Datigen.TaGn(mRiga) > 0 Then fiGnLPoCorr = Datigen.fiGnLPo * ((RGen.Tgnavg(mRiga) - Datigen.TaGn(mRiga)) / (Datigen.TtestAvg - Datigen.TaTest)) ^ 1.25
 
-                ' Piecewise linear loss: standby loss at zero load, CPgn at intermediate load,
-                ' TgnwAcqua at nominal load. A mean power above FignPn leaves FiPIntX at 0.
+                ' Piecewise linear loss: standby loss at zero load, fiGnLPint at intermediate load,
+                ' fiGnLPn at nominal load. A mean power above FignPn leaves FiPIntX at 0.
                 If RGen.fiGnPx(mRiga) >= 0 And RGen.fiGnPx(mRiga) < Datigen.FipInt Then
-                    FiPIntX(mRiga) = RGen.fiGnPx(mRiga) / Datigen.FipInt * (CPgn - TciTestAvg) + TciTestAvg
+                    FiPIntX(mRiga) = RGen.fiGnPx(mRiga) / Datigen.FipInt * (fiGnLPint - fiGnLPoCorr) + fiGnLPoCorr
                 ElseIf RGen.fiGnPx(mRiga) >= Datigen.FipInt And RGen.fiGnPx(mRiga) <= Datigen.FignPn Then
                     ' Equal intermediate and nominal power would divide by zero, so the
                     ' intermediate loss is used.
                     If (Datigen.FignPn - Datigen.FipInt) = 0 Then
-                        FiPIntX(mRiga) = CPgn
+                        FiPIntX(mRiga) = fiGnLPint
                     Else
-                        FiPIntX(mRiga) = (RGen.fiGnPx(mRiga) - Datigen.FipInt) / (Datigen.FignPn - Datigen.FipInt) * (TgnwAcqua - CPgn) + CPgn
+                        FiPIntX(mRiga) = (RGen.fiGnPx(mRiga) - Datigen.FipInt) / (Datigen.FignPn - Datigen.FipInt) * (fiGnLPn - fiGnLPint) + fiGnLPint
                     End If
                 End If
 
@@ -78,7 +78,7 @@ Partial Friend Module mGeneratori
                 RGen.QgnAuxRl(mRiga) = RGen.QgnAux(mRiga) * 0.25 * (1 - Datigen.Bgn)
 
                 ' carichi persi ambiente invernale
-                RGen.QgnEnvRl(mRiga) = TciTestAvg * (1 - Datigen.Bgn) * Datigen.PgnEnv * Datigen.Tgn(mRiga)
+                RGen.QgnEnvRl(mRiga) = fiGnLPoCorr * (1 - Datigen.Bgn) * Datigen.PgnEnv * Datigen.Tgn(mRiga)
                 MaxQgnRl(mRiga) = RGen.QgnEnvRl(mRiga) + RGen.QgnAuxRl(mRiga)
 
                 ' Input is output plus losses minus recovered heat, so recovered heat must be
