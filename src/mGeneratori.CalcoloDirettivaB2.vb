@@ -104,7 +104,7 @@ Partial Friend Module mGeneratori
         Dim i1, i As Integer
         Dim xDatiCircuito, xCircuitoPrim As Chilkat.Xml
         Dim tGenCircuito As String
-        Dim Pel_kW, Pte, eta As Double
+        Dim Pel_kW, Pte, fc As Double
         pQgnel = Nothing
         ReDim pQgnel(11)
         tGenCircuito = xGeneratore.FindChild("Circuito_Generazione").Content
@@ -121,10 +121,10 @@ Partial Friend Module mGeneratori
                     If Pte > 0 Then
                         For i = 0 To 11
                             If pTa(i) > 0 Then
-                                ' eta is the mean load fraction. E.g. 3600000 / 300 / 24000 = 0.5,
+                                ' fc is the mean load fraction. E.g. 3600000 / 300 / 24000 = 0.5,
                                 ' then 0.1 * 300 * 0.5 = 15.
-                                eta = pQgnout(i) / pTa(i) / Pte
-                                pQgnel(i) = Math.Round(Pel_kW * pTa(i) * eta, 0)
+                                fc = pQgnout(i) / pTa(i) / Pte
+                                pQgnel(i) = Math.Round(Pel_kW * pTa(i) * fc, 0)
                             End If
                         Next
                     End If
