@@ -35,8 +35,8 @@ Partial Module mGeneratori
         Dim hxs As Double
         Dim ks5 As Double
 
-        Dim mese1 As Integer
-        Dim mese2 As Integer
+        Dim periodoInizio As Integer
+        Dim periodoFine As Integer
 
         ' Dati climatici
         Dim TEXED(11) As Double
@@ -347,11 +347,11 @@ Partial Module mGeneratori
                         ' Code 1 runs only period 2, which writes the W outputs through Pw. Code 2
                         ' runs only period 1 (the H outputs). Code 3 runs both. Any other code
                         ' leaves the function returning False.
-                        mese1 = 2 : mese2 = 2
+                        periodoInizio = 2 : periodoFine = 2
                     ElseIf TipoUtilizzoGenerazione = 2 Then '  Raffrescamento
-                        mese1 = 1 : mese2 = 1
+                        periodoInizio = 1 : periodoFine = 1
                     ElseIf TipoUtilizzoGenerazione = 3 Then ' Riscladamento + Raffrescamento
-                        mese1 = 1 : mese2 = 2
+                        periodoInizio = 1 : periodoFine = 2
                     Else
                         ' errore
                         GoTo myExit
@@ -389,7 +389,7 @@ Partial Module mGeneratori
 
                     For i = 0 To 11
 
-                        For periodo = mese1 To mese2
+                        For periodo = periodoInizio To periodoFine
 
                             ' A month whose share for this period is zero gets zero output and
                             ' zero auxiliary energy.
