@@ -13,7 +13,7 @@ Partial Module mGeneratori
         Dim RendTermnom As Double
         Dim RendElnom As Double, PotAusliari As Double
         Dim QgnRendH(11) As Double, QgnRendW(11) As Double
-        Dim QH_EL(11) As Double, QW_EL(11) As Double, QC_EL(11) As Double
+        Dim QH_EL(11) As Double, QW_EL(11) As Double, Alfa(11) As Double
         Dim TQH_Td(11) As Double, TQW_Td(11) As Double, TQH_El(11) As Double, TQW_El(11) As Double
         Dim TQH_Tot(11) As Double, TQW_Tot(11) As Double
         Dim TQcgel_H(11) As Double, TQcgel_W(11) As Double
@@ -30,7 +30,7 @@ Partial Module mGeneratori
         Dim TEta_W(11) As Single
         Dim QpIn(11) As Double, Qpot As Double, QpotP(11) As Double
         Dim profilopp(23) As Double, TprofiloW(23) As Double, kk As Integer, indh As Integer
-        Dim TQcgin_mesi(11) As Double, TQcgout_mesi(11) As Double
+        Dim BetaHW(11) As Double, XCG(11) As Double
 
         'Variabili interpolazione lineare
         Dim inv_interplin As New cInterpolazioneLineare
@@ -149,19 +149,19 @@ Partial Module mGeneratori
 
         QW_EL = Nothing
         QH_EL = Nothing
-        QC_EL = Nothing
+        Alfa = Nothing
         datiCog.QCGin = Nothing
         datiCog.QCGterout = Nothing
         datiCog.QCGelout = Nothing
-        TQcgout_mesi = Nothing
+        XCG = Nothing
         QpotP = Nothing
 
         QW_EL = New Double(11) {}
         QH_EL = New Double(11) {}
-        QC_EL = New Double(11) {}
+        Alfa = New Double(11) {}
         datiCog.QCGin = New Double(11) {}
         datiCog.QCGterout = New Double(11) {}
-        TQcgout_mesi = New Double(11) {}
+        XCG = New Double(11) {}
         QpotP = New Double(11) {}
         datiCog.QCGelout = New Double(11) {}
         ' With storage, QW_EL is a daily reference demand. Example: heating 3000 over 30 operating
@@ -185,10 +185,10 @@ Partial Module mGeneratori
             Dim Qp_stoe As Double = (MASSA_VOLUMICA_ACQUA * Volume_acqua * CALORE_SPECIFICO_ACQUA * (Tacq_usc - Tacq_ing)) / 1000
             For indh = 0 To 11
                 QH_EL(indh) = Qp_stoe
-                ' QC_EL is the alfa index, storage energy over daily demand. It stays 0 without
+                ' Alfa is the index of storage energy over daily demand. It stays 0 without
                 ' storage or when QW_EL is 0, which selects the no-storage calculation.
                 If QW_EL(indh) > 0 Then
-                    QC_EL(indh) = Qp_stoe / QW_EL(indh)
+                    Alfa(indh) = Qp_stoe / QW_EL(indh)
                 End If
             Next
         End If
@@ -220,13 +220,13 @@ Partial Module mGeneratori
                 If TQ_lt(indh) > 0 Then
                     ' Ratio of nominal power to average load power over the month's 24 * days
                     ' hours. Example: 50000 / (18000000 / 720) = 2. Months with no load keep 0.
-                    TQcgin_mesi(indh) = datiCog.FiCGteroutnom / (TQ_lt(indh) / (24 * GGMese(indh)))
+                    BetaHW(indh) = datiCog.FiCGteroutnom / (TQ_lt(indh) / (24 * GGMese(indh)))
                 End If
             Next
 
-            Call wCalcoloXCGAppendiceH(TQcgin_mesi, QC_EL, nmoduli, TQcgout_mesi)
+            Call wCalcoloXCGAppendiceH(BetaHW, Alfa, nmoduli, XCG)
             For indh = 0 To 11
-                datiCog.QCGterout(indh) = Math.Round((TQ_lt(indh) * TQcgout_mesi(indh)), 0)
+                datiCog.QCGterout(indh) = Math.Round((TQ_lt(indh) * XCG(indh)), 0)
                 ' Equivalent full-load hours: thermal output over nominal power. Example: 7200000
                 ' / 50000 = 144. It drives the auxiliary energy and circuit consumption.
                 QpIn(indh) = Math.Round(datiCog.QCGterout(indh) / datiCog.FiCGteroutnom, 2)
@@ -338,7 +338,7 @@ Partial Module mGeneratori
                 End If
                 ' alfa 0 is the hourly calculation without storage. alfa >= 1 means storage covers
                 ' the daily demand. Values in between blend both.
-                Dim alfaba As Double = QC_EL(indh)
+                Dim alfaba As Double = Alfa(indh)
                 If alfaba = 0 Then 'CALCOLO ORARIO GENERATORI
                     PrestazioniAlfa0(indh, datiCog, inv_interplin, pt_interplin, pp_interplin, kpc)
                 ElseIf alfaba >= 1 Then
@@ -351,9 +351,9 @@ Partial Module mGeneratori
                     PrestazioniAlfa1(datiCog, indh, inv_interplin, pt_interplin, pp_interplin, kpc, TQ_lt, UtilizzoEdificio)
                     Dim QCGterout_a1 As Double = datiCog.QCGterout(indh), QCGelout_a1 As Double = datiCog.QCGelout(indh), QCGin_1 As Double = datiCog.QCGin(indh)
                     PrestazioniAlfa0(indh, datiCog, inv_interplin, pt_interplin, pp_interplin, kpc)
-                    datiCog.QCGterout(indh) = (1 - QC_EL(indh)) * datiCog.QCGterout(indh) + QC_EL(indh) * QCGterout_a1
-                    datiCog.QCGelout(indh) = (1 - QC_EL(indh)) * datiCog.QCGelout(indh) + QC_EL(indh) * QCGelout_a1
-                    datiCog.QCGin(indh) = (1 - QC_EL(indh)) * datiCog.QCGin(indh) + QC_EL(indh) * QCGin_1
+                    datiCog.QCGterout(indh) = (1 - Alfa(indh)) * datiCog.QCGterout(indh) + Alfa(indh) * QCGterout_a1
+                    datiCog.QCGelout(indh) = (1 - Alfa(indh)) * datiCog.QCGelout(indh) + Alfa(indh) * QCGelout_a1
+                    datiCog.QCGin(indh) = (1 - Alfa(indh)) * datiCog.QCGin(indh) + Alfa(indh) * QCGin_1
                 End If
 
                 QpIn(indh) = Math.Round(datiCog.QCGterout(indh) / datiCog.FiCGteroutnom, 2)
@@ -392,10 +392,10 @@ Partial Module mGeneratori
         For indh = 0 To 11
             ' Rounded only after the blending above has used the full value. This copy feeds the
             ' reported alfa index.
-            QC_EL(indh) = Math.Round(QC_EL(indh), 3)
+            Alfa(indh) = Math.Round(Alfa(indh), 3)
         Next indh
         Dim TotEpAcuH(11) As Double, TotEpAcuW(11) As Double
-        Dim Tacs_del(11) As Double, TacsW_del(11) As Double, ETAgn_acs(11) As Single
+        Dim Tacs_del(11) As Double, TacsW_del(11) As Double, TEta_H(11) As Single
         Dim TconsFonte_AElH(11) As Double, TconsFonte_AElW(11) As Double
 
         ' Recreated as zeros. If heating is not served, TQH_Tot stays zero and the subtraction at
@@ -407,7 +407,7 @@ Partial Module mGeneratori
         TotEpAcuH = Nothing
         TQpin_H = Nothing
         Tacs_del = Nothing
-        ETAgn_acs = Nothing
+        TEta_H = Nothing
         TQcgel_H = Nothing
         TQH_Tot = New Double(11) {}
         TQH_Td = New Double(11) {}
@@ -416,7 +416,7 @@ Partial Module mGeneratori
         TotEpAcuH = New Double(11) {}
         TQpin_H = New Double(11) {}
         Tacs_del = New Double(11) {}
-        ETAgn_acs = New Single(11) {}
+        TEta_H = New Single(11) {}
         TQcgel_H = New Double(11) {}
 
         If (UtilizzoEdificio And 2) > 0 Then
@@ -431,7 +431,7 @@ Partial Module mGeneratori
                 ' positive and stays 0 otherwise.
                 Tacs_del(indh) = TQH_El(indh) - TQH_Td(indh)
                 If TQH_El(indh) > 0 Then
-                    ETAgn_acs(indh) = Math.Round(TQH_Td(indh) / TQH_El(indh), 4)
+                    TEta_H(indh) = Math.Round(TQH_Td(indh) / TQH_El(indh), 4)
                 End If
                 TQPdel_H(indh) = Math.Round(ToaH(indh) * (fpnren) * etaelRISC, 0)
                 ' Carrier id "0" fills the electric fields; any other carrier fills FabbH_AEl.
@@ -472,11 +472,11 @@ Partial Module mGeneratori
 
             gn.Q1gnout = TQH_Td
             gn.Ton = TconsFonteH
-            ' QC_EL and QpIn are shared by reference with gnauxel below.
-            gn.GenCogn.IndiceAlfa = QC_EL
+            ' Alfa and QpIn are shared by reference with gnauxel below.
+            gn.GenCogn.IndiceAlfa = Alfa
             gn.GenCogn.Tgn = QpIn
             gn.GenCogn.Qgnlt = Tacs_del
-            gn.GenCogn.Etagn = ETAgn_acs
+            gn.GenCogn.Etagn = TEta_H
             gn.Qgnin = TQH_El
             gn.Qdel = TQH_El
             gn.GenCogn.QCGelout = TQcgel_H
@@ -571,7 +571,7 @@ Partial Module mGeneratori
 
             gnauxel.Q1gnout = TQW_Td
             gnauxel.Ton = TconsFonteW
-            gnauxel.GenCogn.IndiceAlfa = QC_EL
+            gnauxel.GenCogn.IndiceAlfa = Alfa
             gnauxel.GenCogn.Tgn = QpIn
             gnauxel.GenCogn.Qgnlt = TacsW_del
             gnauxel.GenCogn.Etagn = TEta_W
