@@ -60,50 +60,50 @@ Partial Module mGeneratori
                 For i = 0 To UBound(arr0)                       '0 Element
                     PterCGout(i, 1) = Val(arr0(i)) * 1000
                 Next
-                Dim DayFunc As Double = 0
+                Dim Maggiorazione As Double = 0
                 Dim lDTFumiAcqua As Double
-                ' DayFunc is a percentage uplift: an outdoor unit starts at -1. Each band of
+                ' Maggiorazione is a percentage uplift: an outdoor unit starts at -1. Each band of
                 ' flue-water ΔT and return temperature adds points. For example ΔT 10 and return
                 ' 40 give +3, so the factor is 1.03 indoors and 1.02 outdoors. An outdoor unit
                 ' outside every band stays at -1 and gets no uplift.
                 If xProfiloDiCarico.FindChild("Resa_Termica_BT|Gen_Installato_Esterno").Content = "True" Then
-                    DayFunc = -1
+                    Maggiorazione = -1
                 End If
                 TemperaturaRitorno = Val(xProfiloDiCarico.FindChild("Curve_Di_Resa|Fi_Term_HT").GetAttrValue("Temperatura"))
                 lDTFumiAcqua = Val(xProfiloDiCarico.FindChild("Resa_Termica_BT|DT_Fumi_Acqua").Content)
                 If lDTFumiAcqua < 12 Then
                     Select Case TemperaturaRitorno
                         Case Is <= 35
-                            DayFunc = DayFunc + 7
+                            Maggiorazione = Maggiorazione + 7
                         Case Is <= 45
-                            DayFunc = DayFunc + 3
+                            Maggiorazione = Maggiorazione + 3
                         Case Is <= 55
-                            DayFunc = DayFunc + 1
+                            Maggiorazione = Maggiorazione + 1
                     End Select
                 ElseIf lDTFumiAcqua < 24 Then
                     Select Case TemperaturaRitorno
                         Case Is <= 35
-                            DayFunc = DayFunc + 4
+                            Maggiorazione = Maggiorazione + 4
                         Case Is <= 45
-                            DayFunc = DayFunc + 2
+                            Maggiorazione = Maggiorazione + 2
                         Case Is <= 55
-                            DayFunc = DayFunc + 1
+                            Maggiorazione = Maggiorazione + 1
                     End Select
                 ElseIf lDTFumiAcqua < 36 Then
                     Select Case TemperaturaRitorno
                         Case Is <= 35
-                            DayFunc = DayFunc + 2
+                            Maggiorazione = Maggiorazione + 2
                         Case Is <= 45
-                            DayFunc = DayFunc + 1
+                            Maggiorazione = Maggiorazione + 1
                     End Select
                 End If
-                If DayFunc > 0 Then
-                    DayFunc = 1 + DayFunc / 100
+                If Maggiorazione > 0 Then
+                    Maggiorazione = 1 + Maggiorazione / 100
                     ' UBound on the two-dimensional array gives the last row index. Zero rows,
                     ' which are undefined points, are left at zero.
                     For i = 0 To UBound(PterCGout)      '0 Element
                         If PterCGout(i, 1) > 0 Then
-                            PterCGout(i, 1) = Math.Round(PterCGout(i, 1) * DayFunc, 0)
+                            PterCGout(i, 1) = Math.Round(PterCGout(i, 1) * Maggiorazione, 0)
                         End If
                     Next
                 End If
@@ -164,7 +164,7 @@ Partial Module mGeneratori
                                         ByVal Qgnout() As Double, _
                                         iUtilizzo As Integer)
         Dim ry As Double
-        Dim ngior As Integer
+        Dim nOre As Integer
 
         DatiCog.QCGterout(mese) = 0
         DatiCog.QCGelout(mese) = 0
@@ -176,10 +176,10 @@ Partial Module mGeneratori
         ' Above full load the unit runs at nominal for every hour of the month, taking power from
         ' curve row 0.
         If DatiCog.FCtermese > 1 Then
-            ngior = mFunctionCalc1.GGMese(mese) * 24
-            DatiCog.QCGterout(mese) = Math.Round(ngior * DatiCog.FiCGteroutnom, 0)
-            DatiCog.QCGelout(mese) = Math.Round(ngior * DatiCog.cPelCGout(0, 1), 0)
-            DatiCog.QCGin(mese) = Math.Round(ngior * DatiCog.cPpCGin(0, 1), 0)
+            nOre = mFunctionCalc1.GGMese(mese) * 24
+            DatiCog.QCGterout(mese) = Math.Round(nOre * DatiCog.FiCGteroutnom, 0)
+            DatiCog.QCGelout(mese) = Math.Round(nOre * DatiCog.cPelCGout(0, 1), 0)
+            DatiCog.QCGin(mese) = Math.Round(nOre * DatiCog.cPpCGin(0, 1), 0)
         ElseIf DatiCog.FCtermese < DatiCog.FCtermin Then
             'Potenza sempre pari al minimo modulante
             DatiCog.QCGterout(mese) = Qgnout(mese)
@@ -213,14 +213,14 @@ Partial Module mGeneratori
             ' For use 2 only the heating-operation days count; otherwise every day of the month
             ' counts.
             If iUtilizzo = 2 Then
-                ngior = mCalcolo.fGiorniFunzionamentoMeseRiscaldamento(mese) * 24
+                nOre = mCalcolo.fGiorniFunzionamentoMeseRiscaldamento(mese) * 24
             Else
-                ngior = mFunctionCalc1.GGMese(mese) * 24
+                nOre = mFunctionCalc1.GGMese(mese) * 24
             End If
             ' Monthly energies here are hours times the minimum-point powers.
-            DatiCog.QCGterout(mese) = ngior * DatiCog.FiCGteroutmin
-            DatiCog.QCGelout(mese) = ngior * DatiCog.FiCGeloutmin
-            DatiCog.QCGin(mese) = ngior * DatiCog.FiCGpinmin
+            DatiCog.QCGterout(mese) = nOre * DatiCog.FiCGteroutmin
+            DatiCog.QCGelout(mese) = nOre * DatiCog.FiCGeloutmin
+            DatiCog.QCGin(mese) = nOre * DatiCog.FiCGpinmin
         End If
 
     End Sub
