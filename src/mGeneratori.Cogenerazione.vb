@@ -142,8 +142,8 @@ Partial Module mGeneratori
         datiCog.FCtermin = LoadNum(XMLValueFromPath(xmlG, "Minimo_Tecnico")) / 100
         RendTermnom = LoadNum(XMLValueFromPath(xmlG, "Rendimento_Termico_Nominale"))
         RendElnom = LoadNum(XMLValueFromPath(xmlG, "Rendimento_Elettrico_Nominale"))
-        Dim etatermRISC As Single, etaelRISC As Single
-        calcoloAwAq(RendTermnom, RendElnom, etatermRISC, etaelRISC)
+        Dim Aw As Single, Aq As Single
+        calcoloAwAq(RendTermnom, RendElnom, Aw, Aq)
 
         PotAusliari = LoadNum(XMLValueFromPath(xmlG, "Potenza_Ausiliari_Indipendenti")) * 1000
 
@@ -433,7 +433,7 @@ Partial Module mGeneratori
                 If TQH_El(indh) > 0 Then
                     TEta_H(indh) = Math.Round(TQH_Td(indh) / TQH_El(indh), 4)
                 End If
-                TQPdel_H(indh) = Math.Round(ToaH(indh) * (fpnren) * etaelRISC, 0)
+                TQPdel_H(indh) = Math.Round(ToaH(indh) * (fpnren) * Aq, 0)
                 ' Carrier id "0" fills the electric fields; any other carrier fills FabbH_AEl.
                 ' Only one branch ever writes, so the sum below adds one renewable term and a
                 ' zero.
@@ -542,7 +542,7 @@ Partial Module mGeneratori
                 If TQW_El(indh) > 0 Then
                     TEta_W(indh) = Math.Round(TQW_Td(indh) / TQW_El(indh), 4)
                 End If
-                TQPdel_W(indh) = Math.Round(ToaW(indh) * (fpnren) * etaelRISC, 0)
+                TQPdel_W(indh) = Math.Round(ToaW(indh) * (fpnren) * Aq, 0)
                 If tipocomb_fb = "0" Then
                     TQel_W(indh) = TQW_El(indh)
                     TQPdelEl_W(indh) = Math.Round(ToaW(indh) * (fpnren), 0)
