@@ -34,10 +34,10 @@ Partial Module mGeneratori
         Dim Qgnrl(11) As Double
         Dim QgnEnvRlW(11) As Double
         Dim QgnrlW(11) As Double
-        Dim QgnOutWtemp(11) As Single
-        Dim QgnOutHtemp(11) As Single
-        Dim QPDELWtemp(11) As Single
-        Dim QPDELH(11) As Single
+        Dim Pw(11) As Single
+        Dim Ph(11) As Single
+        Dim TonW(11) As Single
+        Dim TonH(11) As Single
         Dim QgnInJ(11) As Double
         Dim QgnInJ1(11) As Double
         Dim QgnAuxJ(11) As Double
@@ -148,7 +148,7 @@ Partial Module mGeneratori
         'carichi generatori
         Uso = xmlG.FindChild("Utilizzo|Codice").ContentInt
         'definsce rapporto fabbisogno annuale per riscaldamento ed acs
-        Call wRapportoFabbisogno(QgnOutH, QgnOutW, QgnOutHtemp, QgnOutWtemp, Uso)
+        Call wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, Uso)
 
         '-----lettura dati annuali------------------------
         xmlGT = xmlG
@@ -363,7 +363,7 @@ Partial Module mGeneratori
                     QAUxRlWtot(JM) = RW.QgnAuxRl(JM)
                     QgnEnvRlW(JM) = RW.QgnEnvRl(JM)
                     QgnrlW(JM) = RW.Qgnrl(JM)
-                    QPDELWtemp(JM) = RW.TempoAttivazione(JM)
+                    TonW(JM) = RW.TempoAttivazione(JM)
                     AuxElW(JM) = RW.QgnAuxEl(JM)
                 Next
 
@@ -420,7 +420,7 @@ Partial Module mGeneratori
                 QAUxRl(JM) = RH.QgnAuxRl(JM)
                 QgnEnvRl(JM) = RH.QgnEnvRl(JM)
                 Qgnrl(JM) = RH.Qgnrl(JM)
-                QPDELH(JM) = RH.TempoAttivazione(JM)
+                TonH(JM) = RH.TempoAttivazione(JM)
                 AuxElH(JM) = RH.QgnAuxEl(JM)
             Next
 
@@ -449,8 +449,8 @@ Partial Module mGeneratori
 
                     ' The capped combined output is split using the heating and DHW fractions from
                     ' wRapportoFabbisogno.
-                    RH.Q1gnOut(JM) = d0.Qgnout(JM) * QgnOutHtemp(JM)
-                    RW.Q1gnOut(JM) = d0.Qgnout(JM) * QgnOutWtemp(JM)
+                    RH.Q1gnOut(JM) = d0.Qgnout(JM) * Ph(JM)
+                    RW.Q1gnOut(JM) = d0.Qgnout(JM) * Pw(JM)
 
                 Next
 
@@ -490,28 +490,28 @@ Partial Module mGeneratori
                     ' monthly result is now divided between heating and DHW with the same
                     ' fractions. Example: Qgnin 10000 with fractions 0.7 and 0.3 gives 7000 and
                     ' 3000.
-                    QgnInJ(JM) = RH.Qgnin(JM) * QgnOutHtemp(JM)
-                    QgnInJ1(JM) = RH.Qgnin(JM) * QgnOutWtemp(JM)
-                    QgnAuxJ(JM) = RH.QgnAux(JM) * QgnOutHtemp(JM)
-                    QgnAuxJ1(JM) = RH.QgnAux(JM) * QgnOutWtemp(JM)
+                    QgnInJ(JM) = RH.Qgnin(JM) * Ph(JM)
+                    QgnInJ1(JM) = RH.Qgnin(JM) * Pw(JM)
+                    QgnAuxJ(JM) = RH.QgnAux(JM) * Ph(JM)
+                    QgnAuxJ1(JM) = RH.QgnAux(JM) * Pw(JM)
                     TaGnJ(JM) = d0.TaGn(JM)
                     TaGnTemp(JM) = d0.TaGn(JM)
                     TgnJpint(JM) = RH.TgnwPint(JM)
                     TgnJpintTemp(JM) = TgnJpint(JM)
                     TgnJavgpint(JM) = Tacs.TempRitornoPint(JM)
                     TgnJavgpintTemp(JM) = TgnJavgpint(JM)
-                    QgnOutLTH(JM) = RH.Qgnlt(JM) * QgnOutHtemp(JM)
-                    QgnOutLTW(JM) = RH.Qgnlt(JM) * QgnOutWtemp(JM)
-                    QAUxRl(JM) = RH.QgnAuxRl(JM) * QgnOutHtemp(JM)
-                    QAUxRlWtot(JM) = RH.QgnAuxRl(JM) * QgnOutWtemp(JM)
-                    QgnEnvRl(JM) = RH.QgnEnvRl(JM) * QgnOutHtemp(JM)
-                    QgnEnvRlW(JM) = RH.QgnEnvRl(JM) * QgnOutWtemp(JM)
-                    Qgnrl(JM) = RH.Qgnrl(JM) * QgnOutHtemp(JM)
-                    QgnrlW(JM) = RH.Qgnrl(JM) * QgnOutWtemp(JM)
-                    QPDELH(JM) = RH.TempoAttivazione(JM) * QgnOutHtemp(JM)
-                    QPDELWtemp(JM) = RH.TempoAttivazione(JM) * QgnOutWtemp(JM)
-                    AuxElH(JM) = RH.QgnAuxEl(JM) * QgnOutHtemp(JM)
-                    AuxElW(JM) = RH.QgnAuxEl(JM) * QgnOutWtemp(JM)
+                    QgnOutLTH(JM) = RH.Qgnlt(JM) * Ph(JM)
+                    QgnOutLTW(JM) = RH.Qgnlt(JM) * Pw(JM)
+                    QAUxRl(JM) = RH.QgnAuxRl(JM) * Ph(JM)
+                    QAUxRlWtot(JM) = RH.QgnAuxRl(JM) * Pw(JM)
+                    QgnEnvRl(JM) = RH.QgnEnvRl(JM) * Ph(JM)
+                    QgnEnvRlW(JM) = RH.QgnEnvRl(JM) * Pw(JM)
+                    Qgnrl(JM) = RH.Qgnrl(JM) * Ph(JM)
+                    QgnrlW(JM) = RH.Qgnrl(JM) * Pw(JM)
+                    TonH(JM) = RH.TempoAttivazione(JM) * Ph(JM)
+                    TonW(JM) = RH.TempoAttivazione(JM) * Pw(JM)
+                    AuxElH(JM) = RH.QgnAuxEl(JM) * Ph(JM)
+                    AuxElW(JM) = RH.QgnAuxEl(JM) * Pw(JM)
 
                 Next
             End If
@@ -593,7 +593,7 @@ Partial Module mGeneratori
                     QAUxRlWtot(JM) = RW.QgnAuxRl(JM)
                     QgnEnvRlW(JM) = RW.QgnEnvRl(JM)
                     QgnrlW(JM) = RW.Qgnrl(JM)
-                    QPDELWtemp(JM) = RW.TempoAttivazione(JM)
+                    TonW(JM) = RW.TempoAttivazione(JM)
                     AuxElW(JM) = RW.QgnAuxEl(JM)
                 Next
             End If
@@ -710,7 +710,7 @@ Partial Module mGeneratori
                     QAUxRl(JM) = RH.QgnAuxRl(JM)
                     QgnEnvRl(JM) = RH.QgnEnvRl(JM)
                     Qgnrl(JM) = RH.Qgnrl(JM)
-                    QPDELH(JM) = RH.TempoAttivazione(JM)
+                    TonH(JM) = RH.TempoAttivazione(JM)
                     AuxElH(JM) = RH.QgnAuxEl(JM)
                 Next
 
@@ -754,8 +754,8 @@ Partial Module mGeneratori
                 wAuxElCircuitoGeneratore(xmlG, RW.TempoAttivazione, RW.QgnAuxEl, xmlG.FindChild("Circuito_Generazione").Content, 2)
                 'disgregazione risultati per impianti di sola acs e per gli impianti di acs combinata
                 For JM As Integer = 0 To 11
-                    AuxElH(JM) = RW.QgnAuxEl(JM) * QgnOutHtemp(JM)
-                    AuxElW(JM) = RW.QgnAuxEl(JM) * QgnOutWtemp(JM)
+                    AuxElH(JM) = RW.QgnAuxEl(JM) * Ph(JM)
+                    AuxElW(JM) = RW.QgnAuxEl(JM) * Pw(JM)
                 Next
             Case 2
                 For ggm As Integer = 0 To 11
@@ -766,8 +766,8 @@ Partial Module mGeneratori
                 wAuxElCircuitoGeneratore(xmlG, RH.TempoAttivazione, RH.QgnAuxEl, xmlG.FindChild("Circuito_Generazione").Content, 2)
                 'disgregazione risultati per impianti di sola acs e per gli impianti di acs combinata
                 For JM As Integer = 0 To 11
-                    AuxElH(JM) = RH.QgnAuxEl(JM) * QgnOutHtemp(JM)
-                    AuxElW(JM) = RH.QgnAuxEl(JM) * QgnOutWtemp(JM)
+                    AuxElH(JM) = RH.QgnAuxEl(JM) * Ph(JM)
+                    AuxElW(JM) = RH.QgnAuxEl(JM) * Pw(JM)
                 Next
             Case Else
                 For ggm As Integer = 0 To 11
@@ -778,8 +778,8 @@ Partial Module mGeneratori
                 wAuxElCircuitoGeneratore(xmlG, RH.TempoAttivazione, RH.QgnAuxEl, xmlG.FindChild("Circuito_Generazione").Content, 2)
                 'disgregazione risultati per impianti di sola acs e per gli impianti di acs combinata
                 For JM As Integer = 0 To 11
-                    AuxElH(JM) = RH.QgnAuxEl(JM) * QgnOutHtemp(JM)
-                    AuxElW(JM) = RH.QgnAuxEl(JM) * QgnOutWtemp(JM)
+                    AuxElH(JM) = RH.QgnAuxEl(JM) * Ph(JM)
+                    AuxElW(JM) = RH.QgnAuxEl(JM) * Pw(JM)
                 Next
             End Select
         End If
@@ -877,8 +877,8 @@ Partial Module mGeneratori
             QgnEnvRlW(ggm) = Math.Round(QgnEnvRlW(ggm), 0)
             Qgnrl(ggm) = Math.Round(Qgnrl(ggm), 0)
             QgnrlW(ggm) = Math.Round(QgnrlW(ggm), 0)
-            QPDELH(ggm) = Math.Round(QPDELH(ggm), 2)
-            QPDELWtemp(ggm) = Math.Round(QPDELWtemp(ggm), 2)
+            TonH(ggm) = Math.Round(TonH(ggm), 2)
+            TonW(ggm) = Math.Round(TonW(ggm), 2)
             AuxElH(ggm) = Math.Round(AuxElH(ggm), 0)
             AuxElW(ggm) = Math.Round(AuxElW(ggm), 0)
         Next
@@ -917,7 +917,7 @@ Partial Module mGeneratori
             ' These assign array references, not copies. The subsystem shares the local arrays:
             ' Qgnin and Qdel share QgnInJ, and Qaux, GenDir.QgnAux and Energia_da_rete share
             ' QgnAuxJ.
-            Sottosistemah.Ton = QPDELH
+            Sottosistemah.Ton = TonH
             Sottosistemah.GenDir.TaGn = TaGnJ
             Sottosistemah.GenDir.TempMediaPint = TgnJpint
             Sottosistemah.GenDir.TempRitornoPint = TgnJavgpint
@@ -983,7 +983,7 @@ Partial Module mGeneratori
                 Sottosistemaw.Qgnout(JM) = RW.QgnOut(JM)
             Next
 
-            Sottosistemaw.Ton = QPDELWtemp
+            Sottosistemaw.Ton = TonW
             Sottosistemaw.GenDir.TaGn = TaGnTemp
             Sottosistemaw.GenDir.TempMediaPint = TgnJpintTemp
             Sottosistemaw.GenDir.TempRitornoPint = TgnJavgpintTemp
