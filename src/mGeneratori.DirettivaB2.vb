@@ -64,7 +64,7 @@ Partial Module mGeneratori
         Dim flagPresenzaCircuitoGenerazione As Boolean
         Dim AuxElH(11) As Double
         Dim AuxElW(11) As Double
-        Dim GiorniFunz(11) As Double
+        Dim OreFunz(11) As Double
 
         Dim sguidgen As String
         Dim Tacs As TpTemperatureAcqua
@@ -727,16 +727,16 @@ Partial Module mGeneratori
             'aggiunta quota elettrica circuito generazione riscaldamento e acs
             If CodiceGenerazione <> 2 Then
                 For JM As Integer = 0 To 11
-                    GiorniFunz(JM) = GGMese(JM) * 24
+                    OreFunz(JM) = GGMese(JM) * 24
                 Next
-                Call wAuxElCircuitoGeneratoreScambiatore(xmlG, RW.Q1gnOut, GiorniFunz, AuxElW)
+                Call wAuxElCircuitoGeneratoreScambiatore(xmlG, RW.Q1gnOut, OreFunz, AuxElW)
             End If
 
             If CodiceGenerazione <> 1 Then
                 For JM As Integer = 0 To 11
-                    GiorniFunz(JM) = fGiorniFunzionamentoMeseRiscaldamento(JM) * 24
+                    OreFunz(JM) = fGiorniFunzionamentoMeseRiscaldamento(JM) * 24
                 Next
-                Call wAuxElCircuitoGeneratoreScambiatore(xmlG, RH.Q1gnOut, GiorniFunz, AuxElH)
+                Call wAuxElCircuitoGeneratoreScambiatore(xmlG, RH.Q1gnOut, OreFunz, AuxElH)
             End If
 
         Else
