@@ -34,8 +34,8 @@ Partial Module mGeneratori
         Dim QgnOutH_NEC() As Double = New Double(11) {}
         Dim QgnOutW_NEC() As Double = New Double(11) {}
 
-        Dim QA100() As Single = New Single(11) {}
-        Dim QA100W() As Single = New Single(11) {}
+        Dim Ph() As Single = New Single(11) {}
+        Dim Pw() As Single = New Single(11) {}
 
         Dim CO2emH_DE() As Double = New Double(11) {}
         Dim CO2emW_DE() As Double = New Double(11) {}
@@ -43,8 +43,8 @@ Partial Module mGeneratori
         Dim Comb_Quantita_H() As Double = New Double(11) {}
         Dim Comb_Quantita_W() As Double = New Double(11) {}
 
-        Dim QPdel_INT() As Double = New Double(11) {}
-        Dim QPdel() As Double = New Double(11) {}
+        Dim OreMese() As Double = New Double(11) {}
+        Dim QgnOutTot() As Double = New Double(11) {}
 
         Dim PCI_Fossile, fp_El, fpnren, fpren As Single
 
@@ -148,27 +148,27 @@ Partial Module mGeneratori
         ' as fptot.
         fp_El = fpnren + fpren
 
-        QPdel = Nothing
+        QgnOutTot = Nothing
         Comb_Quantita_H = Nothing
         Comb_Quantita_W = Nothing
-        QA100 = Nothing
-        QA100W = Nothing
+        Ph = Nothing
+        Pw = Nothing
 
-        QPdel = New Double(11) {}
+        QgnOutTot = New Double(11) {}
         Comb_Quantita_H = New Double(11) {}
         Comb_Quantita_W = New Double(11) {}
-        QA100 = New Single(11) {}
-        QA100W = New Single(11) {}
+        Ph = New Single(11) {}
+        Pw = New Single(11) {}
 
         For i As Integer = 0 To 11
             ' Combined required output of both services. Losses and auxiliaries are computed on
             ' this total and split afterwards.
-            QPdel(i) = QgnOutH(i) + QgnOutW(i)
+            QgnOutTot(i) = QgnOutH(i) + QgnOutW(i)
         Next
 
-        ' This fills QA100 and QA100W, which are used below as the per-month heating and hot-water
+        ' This fills Ph and Pw, which are used below as the per-month heating and hot-water
         ' multipliers.
-        Call wRapportoFabbisogno(QgnOutH, QgnOutW, QA100, QA100W, 3)
+        Call wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, 3)
 
         fonte = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlG, "Utilizzo|Codice"))
 
@@ -176,7 +176,7 @@ Partial Module mGeneratori
         ' calcolo delle ore del mese
         For i As Integer = 0 To 11
             ' Hours in the month, for example 31 days gives 744.
-            QPdel_INT(i) = GGMese(i) * 24
+            OreMese(i) = GGMese(i) * 24
         Next
 
 
@@ -195,7 +195,7 @@ Partial Module mGeneratori
 
             Dim xmlTmp_T As Chilkat.Xml
 
-            Dim Comuni As Chilkat.Xml
+            Dim xmlFattoriCorrezione As Chilkat.Xml
 
             xmlTmp_T = .SearchForTag(Nothing, "Dati_Generali")
             ' Pn is scaled by 1000, for example 24 becomes 24000.
@@ -212,17 +212,17 @@ Partial Module mGeneratori
                 Pausi_nom = Pausi
             End If
 
-            Comuni = .SearchForTag(Nothing, "Fattori_Di_Correzione")
-            Dim fc_potenze As Integer = CDbl(Comuni.SearchForTag(Nothing, "Rapporto_Potenze").GetChildContent("Codice")) - 1
-            Dim fc_DT As Integer = CDbl(Comuni.SearchForTag(Nothing, "DT_Fumi_Acqua").GetChildContent("Codice")) - 1
-            Dim fc_Tacqua As Integer = CDbl(Comuni.SearchForTag(Nothing, "Temperatura_Ritorno_In_Caldaia").GetChildContent("Codice")) - 1
-            Dim fc_Techn As Boolean = LoadBool(Comuni.GetChildContent("Gen_Antecedente_Al_1996"))
-            Dim fc_exstall As Boolean = LoadBool(Comuni.GetChildContent("Gen_Installato_Esterno"))
-            Dim fc_Econd_est As Boolean = LoadBool(Comuni.GetChildContent("Gen_Condensazione_accumulo_Esterno"))
-            Dim fc_Camino10m As Boolean = LoadBool(Comuni.GetChildContent("Camino_Maggiore_10m"))
-            Dim fc_Tmedcald As Boolean = LoadBool(Comuni.GetChildContent("Temperatura_Media_caldaia"))
-            Dim fc_gen_mono As Boolean = LoadBool(Comuni.GetChildContent("Generatore_Monostadio"))
-            Dim fc_chiu_aria As Boolean = LoadBool(Comuni.GetChildContent("Assenza_Chiusura_Aria_Comburente"))
+            xmlFattoriCorrezione = .SearchForTag(Nothing, "Fattori_Di_Correzione")
+            Dim fc_potenze As Integer = CDbl(xmlFattoriCorrezione.SearchForTag(Nothing, "Rapporto_Potenze").GetChildContent("Codice")) - 1
+            Dim fc_DT As Integer = CDbl(xmlFattoriCorrezione.SearchForTag(Nothing, "DT_Fumi_Acqua").GetChildContent("Codice")) - 1
+            Dim fc_Tacqua As Integer = CDbl(xmlFattoriCorrezione.SearchForTag(Nothing, "Temperatura_Ritorno_In_Caldaia").GetChildContent("Codice")) - 1
+            Dim fc_Techn As Boolean = LoadBool(xmlFattoriCorrezione.GetChildContent("Gen_Antecedente_Al_1996"))
+            Dim fc_exstall As Boolean = LoadBool(xmlFattoriCorrezione.GetChildContent("Gen_Installato_Esterno"))
+            Dim fc_Econd_est As Boolean = LoadBool(xmlFattoriCorrezione.GetChildContent("Gen_Condensazione_accumulo_Esterno"))
+            Dim fc_Camino10m As Boolean = LoadBool(xmlFattoriCorrezione.GetChildContent("Camino_Maggiore_10m"))
+            Dim fc_Tmedcald As Boolean = LoadBool(xmlFattoriCorrezione.GetChildContent("Temperatura_Media_caldaia"))
+            Dim fc_gen_mono As Boolean = LoadBool(xmlFattoriCorrezione.GetChildContent("Generatore_Monostadio"))
+            Dim fc_chiu_aria As Boolean = LoadBool(xmlFattoriCorrezione.GetChildContent("Assenza_Chiusura_Aria_Comburente"))
 
             ' Determinazione temperatura ingresso generatore
             If fc_exstall Then
@@ -477,7 +477,7 @@ Partial Module mGeneratori
                 ' Losses are output scaled by (1 - rend) / rend. Example: 1000 at rend 0.8 gives
                 ' 250. With a base of 101 to 104, rend can exceed 1, and the loss term then turns
                 ' negative.
-                Qmese_ass(i) = QPdel(i) * ((1 - rend) / rend)
+                Qmese_ass(i) = QgnOutTot(i) * ((1 - rend) / rend)
             Next
 
             ' ================================================================================================================================================================
@@ -493,12 +493,12 @@ Partial Module mGeneratori
             Dim qaux100 As Double
 
             For i As Integer = 0 To 11
-                If QPdel_INT(i) > 0 Then
-                    ' qaux100 is the monthly load factor. Qaux simplifies to QPdel * Pausi_nom /
-                    ' Pn. Example: QPdel 2,000,000, Pn 24000 and Pausi_nom 148 give 12333.3.
+                If OreMese(i) > 0 Then
+                    ' qaux100 is the monthly load factor. Qaux simplifies to QgnOutTot * Pausi_nom /
+                    ' Pn. Example: QgnOutTot 2,000,000, Pn 24000 and Pausi_nom 148 give 12333.3.
                     ' Months with zero hours keep Qaux = 0.
-                    qaux100 = QPdel(i) / (Pn * QPdel_INT(i))
-                    Qaux(i) = qaux100 * Pausi_nom * QPdel_INT(i)
+                    qaux100 = QgnOutTot(i) / (Pn * OreMese(i))
+                    Qaux(i) = qaux100 * Pausi_nom * OreMese(i)
                     QgnOutMensili(i) = 0
                 End If
             Next
@@ -507,21 +507,21 @@ Partial Module mGeneratori
             ' --- calcolo fabbisogno impianto
             For i As Integer = 0 To 11
                 ' QgnOutMensili is always 0 here, so this is output plus losses.
-                QPdel_tot(i) = QPdel(i) + Qmese_ass(i) - QgnOutMensili(i)
+                QPdel_tot(i) = QgnOutTot(i) + Qmese_ass(i) - QgnOutMensili(i)
             Next
 
             For i As Integer = 0 To 11
 
-                ' QA100/QA100W split the combined totals back into heating and hot-water shares.
+                ' Ph/Pw split the combined totals back into heating and hot-water shares.
                 ' The values are rounded to whole units below.
-                QPdelH_GEN(i) = QPdel_tot(i) * QA100(i)
-                QPdelW_GEN(i) = QPdel_tot(i) * QA100W(i)
+                QPdelH_GEN(i) = QPdel_tot(i) * Ph(i)
+                QPdelW_GEN(i) = QPdel_tot(i) * Pw(i)
 
-                QAuxH_GEN(i) = Qaux(i) * QA100(i)
-                QAuxW_GEN(i) = Qaux(i) * QA100W(i)
+                QAuxH_GEN(i) = Qaux(i) * Ph(i)
+                QAuxW_GEN(i) = Qaux(i) * Pw(i)
 
-                QPdel_H(i) = Qmese_ass(i) * QA100(i)
-                QPdel_W(i) = Qmese_ass(i) * QA100W(i)
+                QPdel_H(i) = Qmese_ass(i) * Ph(i)
+                QPdel_W(i) = Qmese_ass(i) * Pw(i)
 
 
                 QgnOutH_NEC(i) = 0
