@@ -17,7 +17,7 @@ Partial Module mGeneratori
         ' ===               GENERATORI PRECALCOLATI secondo UNI TS 11300-2
         ' ====================================================================================================================================
 
-        Dim fonte As Integer
+        Dim codUtilizzo As Integer
 
         Dim CO2emH() As Double = New Double(11) {}
         Dim CO2emW() As Double = New Double(11) {}
@@ -28,8 +28,8 @@ Partial Module mGeneratori
         Dim QAuxH_GEN() As Double = New Double(11) {}
         Dim QAuxW_GEN() As Double = New Double(11) {}
 
-        Dim QPdel_H() As Double = New Double(11) {}
-        Dim QPdel_W() As Double = New Double(11) {}
+        Dim Qgnlt_H() As Double = New Double(11) {}
+        Dim Qgnlt_W() As Double = New Double(11) {}
 
         Dim QgnOutH_NEC() As Double = New Double(11) {}
         Dim QgnOutW_NEC() As Double = New Double(11) {}
@@ -170,7 +170,7 @@ Partial Module mGeneratori
         ' multipliers.
         Call wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, 3)
 
-        fonte = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlG, "Utilizzo|Codice"))
+        codUtilizzo = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(xmlG, "Utilizzo|Codice"))
 
 
         ' calcolo delle ore del mese
@@ -520,8 +520,8 @@ Partial Module mGeneratori
                 QAuxH_GEN(i) = Qaux(i) * Ph(i)
                 QAuxW_GEN(i) = Qaux(i) * Pw(i)
 
-                QPdel_H(i) = Qmese_ass(i) * Ph(i)
-                QPdel_W(i) = Qmese_ass(i) * Pw(i)
+                Qgnlt_H(i) = Qmese_ass(i) * Ph(i)
+                Qgnlt_W(i) = Qmese_ass(i) * Pw(i)
 
 
                 QgnOutH_NEC(i) = 0
@@ -533,8 +533,8 @@ Partial Module mGeneratori
                 QPdelW_GEN(i) = Math.Round(QPdelW_GEN(i), 0)
                 QAuxH_GEN(i) = Math.Round(QAuxH_GEN(i), 0)
                 QAuxW_GEN(i) = Math.Round(QAuxW_GEN(i), 0)
-                QPdel_H(i) = Math.Round(QPdel_H(i), 0)
-                QPdel_W(i) = Math.Round(QPdel_W(i), 0)
+                Qgnlt_H(i) = Math.Round(Qgnlt_H(i), 0)
+                Qgnlt_W(i) = Math.Round(Qgnlt_W(i), 0)
 
                 QgnOutH_NEC(i) = 0
                 QgnOutW_NEC(i) = 0
@@ -611,9 +611,9 @@ Partial Module mGeneratori
             Next
 
 
-            ' fonte 2 is heating, 1 is hot water and 3 is both. This matches the bit tests at the
+            ' codUtilizzo 2 is heating, 1 is hot water and 3 is both. This matches the bit tests at the
             ' end: bit 2 for heating, bit 1 for hot water.
-            If fonte = 2 Or fonte = 3 Then
+            If codUtilizzo = 2 Or codUtilizzo = 3 Then
 
                 ' Riscaldamento
 
@@ -643,7 +643,7 @@ Partial Module mGeneratori
 
                 ' Imposta valori del generatore fossile per Riscaldamento
 
-                xttg.GenPrecalc.Qgnlt = QPdel_H
+                xttg.GenPrecalc.Qgnlt = Qgnlt_H
 
                 ' xttg and xttg2 are given the same rend_PC array instance.
                 xttg.GenPrecalc.aEtaGn = rend_PC 'rendimento del generatore
@@ -692,7 +692,7 @@ Partial Module mGeneratori
             End If
 
 
-            If fonte = 1 Or fonte = 3 Then
+            If codUtilizzo = 1 Or codUtilizzo = 3 Then
 
                 For i As Integer = 0 To 11
                     ' determinazione emissioni di CO2 eq per acs
@@ -712,7 +712,7 @@ Partial Module mGeneratori
 
                 ' Imposta valori del generatore fossile per ACS
 
-                xttg2.GenPrecalc.Qgnlt = QPdel_W
+                xttg2.GenPrecalc.Qgnlt = Qgnlt_W
 
                 xttg2.GenPrecalc.aEtaGn = rend_PC 'rendimento del generatore
 
@@ -762,9 +762,9 @@ Partial Module mGeneratori
 
         End With
 
-        ' fonte 1 registers only xttg2 and 2 only xttg. Any other code, including 3, registers
+        ' codUtilizzo 1 registers only xttg2 and 2 only xttg. Any other code, including 3, registers
         ' both under the same guid.
-        Select Case fonte
+        Select Case codUtilizzo
             Case 1
 
                 ' "Zona" stores into the zone keyed by sguid. Anything else stores at plant level.
@@ -793,15 +793,15 @@ Partial Module mGeneratori
                 End If
 
         End Select
-        ' The caller's demand is cleared for each service this generator covered. With fonte 3
+        ' The caller's demand is cleared for each service this generator covered. With codUtilizzo 3
         ' both arrays are cleared.
-        If (fonte And 2) > 0 Then
+        If (codUtilizzo And 2) > 0 Then
             For i As Integer = 0 To 11
                 QgnOutH(i) = 0
             Next
         End If
 
-        If (fonte And 1) > 0 Then
+        If (codUtilizzo And 1) > 0 Then
             For i As Integer = 0 To 11
                 QgnOutW(i) = 0
             Next
