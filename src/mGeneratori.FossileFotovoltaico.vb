@@ -821,7 +821,7 @@ Partial Module mGeneratori
         Dim tilt As Double
         Dim azim As Double
         Dim efficienza As Double
-        Dim ripP As Double
+        Dim riflettanza As Double
         Dim potpicco As Double
 
         Dim It, pi(11), s As Double
@@ -844,9 +844,9 @@ Partial Module mGeneratori
                     xmlSys = xmlPV.FindChild("Irradianza|Riflettanza|Valore")
                     If Not (xmlSys Is Nothing) Then
                         For im As Integer = 0 To 11
-                            ripP = mGlobalFunctions.LoadNum(xmlSys.GetAttrValue(gMonthDesc(im)))
+                            riflettanza = mGlobalFunctions.LoadNum(xmlSys.GetAttrValue(gMonthDesc(im)))
                             ' Example: a factor of 15 over 31 days gives 15 * 31 / 3.6 = 129.17.
-                            It = wIrradianza(xmlPV.FindChild("Irradianza"), im, DClimatici.HdH(im), DClimatici.Hbh(im), azim, DClimatici.platitudine, ripP, tilt) * GGMese(im) / 3.6
+                            It = wIrradianza(xmlPV.FindChild("Irradianza"), im, DClimatici.HdH(im), DClimatici.Hbh(im), azim, DClimatici.platitudine, riflettanza, tilt) * GGMese(im) / 3.6
 
                             ' Monthly production is the irradiation times peak power times
                             ' efficiency.
