@@ -6,13 +6,13 @@ Partial Module mGeneratori
     ''' the default tilt being vertical. Shaded hour-angle ranges from horizon obstructions are
     ''' removed from the beam part.
     ''' </summary>
-    Public Function wIrradianza(xNode1 As Chilkat.Xml, mese As Integer, Hdiretto As Double, _
-                                Hdiffuso As Double, Azimut As Double, lat As Double, _
+    Public Function wIrradianza(xNode1 As Chilkat.Xml, mese As Integer, Hdiffuso As Double, _
+                                Hdiretto As Double, Azimut As Double, lat As Double, _
                                 riflettanza As Double, Optional Inclinazione As Double = 90) As Single
         'Algoritmo di Hay- http://dx.doi.org/10.1016/j.solener.2012.05.015
         'Xml Ostruzioni di tutte le finestre 
-        'Radiazione diretta Hdiretto
         'Radiazione diffusa Hdiffuso
+        'Radiazione diretta Hdiretto
         'Azimut della parete
         'Latitudine
         'Riflettanza
@@ -20,8 +20,8 @@ Partial Module mGeneratori
         'Verificato anche http://pveducation.org/pvcdrom/properties-of-sunlight/calculation-of-solar-insolation
         ' AngoloOrario- http://pveducation.org/pvc+drom/properties-of-sunlight/calculation-of-solar-insolation (affidabile)
         Dim Inclinaz As Double = Inclinazione
-        Dim Hd1 As Double = Hdiretto
-        Dim Hd2 As Double = Hdiffuso
+        Dim Hd1 As Double = Hdiffuso
+        Dim Hd2 As Double = Hdiretto
         Dim riflet As Single = riflettanza
         Dim Azim As Double = Azimut
         Dim Phi As Double
@@ -352,10 +352,10 @@ Partial Module mGeneratori
             ' from -wn to wn. The division turns the tilted-surface integral into a ratio against
             ' a horizontal surface.
             Mp = Mp / (D * wn + E * Math.Sin(wn)) / 2
-            ' The second argument (Hdiffuso) is scaled by the beam ratio Mp. The first (Hdiretto)
+            ' The second argument (Hdiretto) is scaled by the beam ratio Mp. The first (Hdiffuso)
             ' is scaled by the sky view factor (1 + cos β)/2, and ground reflection adds riflet·(1
             ' - cos β)/2. At β = 90° both factors are 0.5, so a reflectance of 0.2 adds 0.1. The
-            ' sum Hdiretto + Hdiffuso must not be zero.
+            ' sum Hdiffuso + Hdiretto must not be zero.
             Iad = Hd2 * Mp / (Hd2 + Hd1) + Hd1 / (Hd2 + Hd1) / 2 * (1 + Math.Cos(Beta)) + riflet / 2 * (1 - Math.Cos(Beta))
             x = (Hd2 + Hd1) * Iad
             wIrradianza = x + 0.0051

@@ -749,7 +749,7 @@ Module mParametriClimatici
 
     End Function
 
-    Public Function HVEsp(ByVal mese As Integer, ByVal Hdiretto As Single, ByVal Hdiffuso As Single, ByVal Esp As String, ByVal lat As Double, ByVal riflettanza As Single, Optional ByVal Inclinazione As Single = 90) As Single
+    Public Function HVEsp(ByVal mese As Integer, ByVal Hdiffuso As Single, ByVal Hdiretto As Single, ByVal Esp As String, ByVal lat As Double, ByVal riflettanza As Single, Optional ByVal Inclinazione As Single = 90) As Single
 
         Dim delta As Double, Beta As Double, Gamma As Double
         Dim wo As Double, wsr As Double, wss As Double, wsx As Double, WSY As Double
@@ -767,14 +767,14 @@ Module mParametriClimatici
         Dim Ap As Double, AS1 As Double, AP1 As Double
 
 
-        Dim pHdiretto As Double, pHdiffuso As Double
+        Dim pHdiffuso As Double, pHdiretto As Double
         Dim pRiflettanza As Single
 
         ' Per ora  Valutata allo zenith per il giorno centrale del mese in esame.
 
 
-        pHdiretto = Hdiretto
         pHdiffuso = Hdiffuso
+        pHdiretto = Hdiretto
         pRiflettanza = riflettanza
         ' Azimuth is measured from south, and east and west get the same angle. Any other text,
         ' "S" included, gives 0.
@@ -898,8 +898,8 @@ Module mParametriClimatici
                 i9 = (Math.Sin(WSY) - Math.Sin(-wo)) + (Math.Sin(wo) - Math.Sin(wsx))
                 i10 = (Math.Cos(WSY)) - (Math.Cos(-wo)) + (Math.Cos(wo) - Math.Cos(wsx))
                 AP1 = ((a * i8) + (ag * i9) - (b * i10)) / (m * wo + n * Math.Sin(wo)) / 2
-                AS1 = pHdiffuso * AP1 / (pHdiffuso + pHdiretto) + pHdiretto / (pHdiffuso + pHdiretto) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
-                Beta = (pHdiffuso + pHdiretto) * AS1
+                AS1 = pHdiretto * AP1 / (pHdiretto + pHdiffuso) + pHdiffuso / (pHdiretto + pHdiffuso) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
+                Beta = (pHdiretto + pHdiffuso) * AS1
                 HVEsp = Beta + 0.0051
                 Exit Function
             Else
@@ -923,9 +923,9 @@ Module mParametriClimatici
         ' The second amount (callers pass Hbh) is scaled by Ap. The first (callers pass HdH) is
         ' scaled by the sky-view factor (1+cos β)/2. Ground reflection adds riflettanza·(1−cos
         ' β)/2 of the total. At β = 90° that is HdH/2 plus 0.1 of the total with ALBEDO 0.2.
-        AS1 = pHdiffuso * Ap / (pHdiffuso + pHdiretto) + pHdiretto / (pHdiffuso + pHdiretto) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
+        AS1 = pHdiretto * Ap / (pHdiretto + pHdiffuso) + pHdiffuso / (pHdiretto + pHdiffuso) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
         ' Beta is reused to hold the result.
-        Beta = (pHdiffuso + pHdiretto) * AS1
+        Beta = (pHdiretto + pHdiffuso) * AS1
         HVEsp = Beta + 0.0051
     End Function
 
