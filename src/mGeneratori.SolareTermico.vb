@@ -19,11 +19,7 @@ Partial Module mGeneratori
         'Inclinazione
         'Verificato anche http://pveducation.org/pvcdrom/properties-of-sunlight/calculation-of-solar-insolation
         ' AngoloOrario- http://pveducation.org/pvc+drom/properties-of-sunlight/calculation-of-solar-insolation (affidabile)
-        Dim Inclinaz As Double = Inclinazione
-        Dim Hd1 As Double = Hdiffuso
-        Dim Hd2 As Double = Hdiretto
         Dim riflet As Single = riflettanza
-        Dim Azim As Double = Azimut
         Dim Phi As Double
         Dim n As Double
         Dim x As Double
@@ -80,8 +76,8 @@ Partial Module mGeneratori
                 Case 11 : n = 344
             End Select
             Phi = lat * Math.PI / 180
-            Beta = Inclinaz * Math.PI / 180
-            Gamma = Azim * Math.PI / 180
+            Beta = Inclinazione * Math.PI / 180
+            Gamma = Azimut * Math.PI / 180
             ' Declination in radians; the amplitude 0.40927971 rad is 23.45°. For n = 17:
             ' sin(2π·301/365) ≈ -0.892, so Decl ≈ -0.365 rad, about -20.9°.
             Decl = 0.40927971 * Math.Sin(2 * Math.PI * (284 + n) / 365)
@@ -347,7 +343,7 @@ Partial Module mGeneratori
             End If
             ' The view factors below need the real surface tilt, not the 90° used for the
             ' obstruction edges.
-            Beta = Inclinaz * Math.PI / 180
+            Beta = Inclinazione * Math.PI / 180
             ' 2(D·wn + E·sin wn) is the integral of D + E cos w, the cosine of the zenith angle,
             ' from -wn to wn. The division turns the tilted-surface integral into a ratio against
             ' a horizontal surface.
@@ -356,8 +352,8 @@ Partial Module mGeneratori
             ' is scaled by the sky view factor (1 + cos β)/2, and ground reflection adds riflet·(1
             ' - cos β)/2. At β = 90° both factors are 0.5, so a reflectance of 0.2 adds 0.1. The
             ' sum Hdiffuso + Hdiretto must not be zero.
-            Iad = Hd2 * Mp / (Hd2 + Hd1) + Hd1 / (Hd2 + Hd1) / 2 * (1 + Math.Cos(Beta)) + riflet / 2 * (1 - Math.Cos(Beta))
-            x = (Hd2 + Hd1) * Iad
+            Iad = Hdiretto * Mp / (Hdiretto + Hdiffuso) + Hdiffuso / (Hdiretto + Hdiffuso) / 2 * (1 + Math.Cos(Beta)) + riflet / 2 * (1 - Math.Cos(Beta))
+            x = (Hdiretto + Hdiffuso) * Iad
             wIrradianza = x + 0.0051
         End If
 uscita:
