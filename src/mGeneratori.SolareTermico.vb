@@ -630,37 +630,37 @@ uscita:
         Dim xmlC As Chilkat.Xml
         Dim x1 As Chilkat.Xml
         Dim Util As Integer
-        Dim Accumulato As Boolean
+        Dim bRiscaldatoreAusiliario As Boolean
         Dim ACSt As Single
         Dim i As Integer
-        Dim GAccoppiato As Single
+        Dim KBoll As Single
         Dim TAcc, TAmb As Single
-        Dim appoUnits As String
+        Dim sAccumulatore As String
         Dim sotsisAccumulo As Object = xNodeST.GetParent().GetParent().FindChild("Accumulo")
         Dim TipoTubaz As Integer
-        Dim GG As Single
+        Dim QgnRichiesto As Single
 
         Util = CInt(LoadNum(xNodeST.FindChild("Utilizzo|Codice").Content))
 
-        Accumulato = False
+        bRiscaldatoreAusiliario = False
         TAcc = 0.0
         TAmb = 0.0
         If xNodeST.FindChild("Accumulo_SiNo").Content = "True" Then
-            ' Accumulato is true only when the auxiliary-heater flag is also set. It alone
-            ' controls the back-up storage and distribution losses.
-            Accumulato = (xNodeST.FindChild("Accumulo_Solare|Riscaldatore_Ausiliario_SiNo").Content = "True")
-            appoUnits = xNodeST.FindChild("Accumulo_Solare|Accumulatore").Content
+            ' bRiscaldatoreAusiliario is true only with storage and the auxiliary-heater flag set. It
+            ' alone controls the back-up storage and distribution losses.
+            bRiscaldatoreAusiliario = (xNodeST.FindChild("Accumulo_Solare|Riscaldatore_Ausiliario_SiNo").Content = "True")
+            sAccumulatore = xNodeST.FindChild("Accumulo_Solare|Accumulatore").Content
             xmlC = Nothing
             If sotsisAccumulo IsNot Nothing Then
                 x1 = sotsisAccumulo.firstChild()
                 Do While x1 IsNot Nothing
                     ' There is no early exit, so if several storage units share the description,
                     ' the last one wins.
-                    If x1.FindChild("Descrizione").Content = appoUnits Then xmlC = x1
+                    If x1.FindChild("Descrizione").Content = sAccumulatore Then xmlC = x1
                     If Not x1.NextSibling2() Then x1 = Nothing
                 Loop
                 If xmlC IsNot Nothing Then
-                    GAccoppiato = LoadNum(XMLValueFromPath(xmlC, "Calcolo_KBoll|KBoll"))
+                    KBoll = LoadNum(XMLValueFromPath(xmlC, "Calcolo_KBoll|KBoll"))
 
                     TAcc = LoadNum(XMLValueFromPath(xmlC, "TMedia_Accumulo"))
                     TAmb = LoadNum(XMLValueFromPath(xmlC, "T_Ambiente"))
@@ -668,36 +668,36 @@ uscita:
                     ' Storage loss rate is KBoll times the temperature difference. It is negative
                     ' when the room is warmer than the tank, and the results are then floored at
                     ' 0.
-                    ACSt = GAccoppiato * (TAcc - TAmb)
+                    ACSt = KBoll * (TAcc - TAmb)
 
                     For i = 0 To 11
                         If Util = 1 Then
-                            GG = QgnOutW(i)
+                            QgnRichiesto = QgnOutW(i)
                         ElseIf Util = 2 Then
-                            GG = QgnOutH(i)
+                            QgnRichiesto = QgnOutH(i)
                         Else
-                            GG = QgnOutW(i) + QgnOutH(i)
+                            QgnRichiesto = QgnOutW(i) + QgnOutH(i)
                         End If
                         ' Months with no demand get no storage loss, which also avoids dividing by
                         ' zero.
-                        If GG > 0 Then
+                        If QgnRichiesto > 0 Then
                             If Util = 1 Or Util = 3 Then
                                 ' The loss is split by the solar share of demand and multiplied by
                                 ' days × 24. For example, with ACSt 70, a share of 300/1000 and 31
                                 ' days: 70·0.3·31·24 = 15624. Hot water uses GGMese days and
                                 ' heating uses heating operating days.
-                                QWsolst(i) = ACSt * (QsolOutW(i) / GG) * GGMese(i) * 24
+                                QWsolst(i) = ACSt * (QsolOutW(i) / QgnRichiesto) * GGMese(i) * 24
                                 If QWsolst(i) < 0 Then QWsolst(i) = 0
-                                If Accumulato Then
-                                    QWbust(i) = ACSt * ((QgnOutW(i) - QsolOutW(i)) / GG) * GGMese(i) * 24
+                                If bRiscaldatoreAusiliario Then
+                                    QWbust(i) = ACSt * ((QgnOutW(i) - QsolOutW(i)) / QgnRichiesto) * GGMese(i) * 24
                                     If QWbust(i) < 0 Then QWbust(i) = 0
                                 End If
                             End If
                             If Util = 2 Or Util = 3 Then
-                                QHsolst(i) = ACSt * (QsolOutH(i) / GG) * fGiorniFunzionamentoMeseRiscaldamento(i) * 24
+                                QHsolst(i) = ACSt * (QsolOutH(i) / QgnRichiesto) * fGiorniFunzionamentoMeseRiscaldamento(i) * 24
                                 If QHsolst(i) < 0 Then QHsolst(i) = 0
-                                If Accumulato Then
-                                    QHbust(i) = ACSt * ((QgnOutH(i) - QsolOutH(i)) / GG) * fGiorniFunzionamentoMeseRiscaldamento(i) * 24
+                                If bRiscaldatoreAusiliario Then
+                                    QHbust(i) = ACSt * ((QgnOutH(i) - QsolOutH(i)) / QgnRichiesto) * fGiorniFunzionamentoMeseRiscaldamento(i) * 24
                                     If QHbust(i) < 0 Then QHbust(i) = 0
                                 End If
                             End If
@@ -706,7 +706,7 @@ uscita:
                 End If
             End If
         End If
-        If Accumulato Then
+        If bRiscaldatoreAusiliario Then
             x1 = xNodeST.FindChild("Accumulo_Solare")
             If x1 IsNot Nothing Then
                 If x1.FindChild("Riscaldatore_Ausiliario_SiNo").Content = "True" Then
