@@ -20,13 +20,13 @@ Partial Module mGeneratori
         Dim OrigineDato As Integer
         Dim CategoriaSs As Integer
         Dim Ppc As Double
-        Dim DT As Double
+        Dim Tfluido As Double
         Dim Kss0 As Double
         Dim Kss As Double
 
         Dim fbH(11) As Single
         Dim fbW(11) As Single
-        Dim Qls(11) As Double
+        Dim Tamb(11) As Double
         Dim Qlsr(11) As Double
         Dim Ql(11) As Double
         Dim QlssenvH(11) As Double
@@ -51,7 +51,7 @@ Partial Module mGeneratori
         Dim QPtW_power(11) As Double
         Dim QPtW_termo(11) As Double
         Dim ComBus(11) As Double
-        Dim kIstanteApertura As Integer
+        Dim codUtilizzo As Integer
         Dim fpnren As Single
         Dim fpren As Single
         Dim fpT As Single
@@ -129,39 +129,37 @@ Partial Module mGeneratori
         ' The total primary energy factor is the non-renewable factor plus the renewable one.
         fpT = fpnren + fpren
 
-        fpT = fpnren + fpren
-
 
         ' The usage code works as bit flags: 1 is hot water only, 2 is heating only, 3 is both.
-        kIstanteApertura = LoadNum(XMLValueFromPath(xmlG, "Utilizzo|Codice"))
+        codUtilizzo = LoadNum(XMLValueFromPath(xmlG, "Utilizzo|Codice"))
 
-        wRapportoFabbisogno(QgnOutH, QgnOutW, fbH, fbW, kIstanteApertura)
+        wRapportoFabbisogno(QgnOutH, QgnOutW, fbH, fbW, codUtilizzo)
 
         xmlSsTele = xmlG.FindChild("Dati_Sottostazione")
         ' The XML codes start at 1 and are shifted here to start at 0.
         OrigineDato = LoadNum(XMLValueFromPath(xmlSsTele, "Origine_Dei_Dati|Codice")) - 1
         CategoriaSs = LoadNum(XMLValueFromPath(xmlSsTele, "Ubicazione|Codice")) - 1
         Ppc = LoadNum(XMLValueFromPath(xmlSsTele, "Potenza_Nominale"))
-        DT = LoadNum(XMLValueFromPath(xmlSsTele, "Temperatura_Media_Fluido"))
+        Tfluido = LoadNum(XMLValueFromPath(xmlSsTele, "Temperatura_Media_Fluido"))
 
-        ' Qls is the temperature around the substation, which is subtracted from the mean fluid
-        ' temperature DT. iIMp is the share of loss that is not kept as recoverable. Any other
+        ' Tamb is the temperature around the substation, which is subtracted from the mean fluid
+        ' temperature Tfluido. iIMp is the share of loss that is not kept as recoverable. Any other
         ' category leaves both at zero.
         Select Case CategoriaSs
             Case 0
                 iIMp = 0.3
                 For i = 0 To 11
-                    Qls(i) = 15
+                    Tamb(i) = 15
                 Next
             Case 1
                 iIMp = 0
                 For i = 0 To 11
-                    Qls(i) = 20
+                    Tamb(i) = 20
                 Next
             Case 2
                 iIMp = 1
                 For i = 0 To 11
-                    Qls(i) = DClimatici.Tmae(i)
+                    Tamb(i) = DClimatici.Tmae(i)
                 Next
         End Select
 
@@ -169,7 +167,7 @@ Partial Module mGeneratori
             Kss = LoadNum(xmlSsTele.FindChild("Kss").Content)
 
             For i = 0 To 11
-                QlssRLH(i) = Kss * (DT - Qls(i))
+                QlssRLH(i) = Kss * (Tfluido - Tamb(i))
                 QlssenvH(i) = (1 - iIMp) * QlssRLH(i)
             Next
         Else
@@ -184,9 +182,9 @@ Partial Module mGeneratori
 
             For i = 0 To 11
                 ' Qlsr is a loss percentage scaled to a 65 degree difference. For example, Kss0 =
-                ' 1.10, DT = 70 and Qls = 20 give Qlsr = 0.846. With Ppc = 100 that gives QlssRLH
+                ' 1.10, Tfluido = 70 and Tamb = 20 give Qlsr = 0.846. With Ppc = 100 that gives QlssRLH
                 ' = 0.00846 * 100000 = 846.
-                Qlsr(i) = (Kss0 * (DT - Qls(i))) / 65
+                Qlsr(i) = (Kss0 * (Tfluido - Tamb(i))) / 65
                 QlssRLH(i) = (Qlsr(i) / 100) * (Ppc * 1000)
                 QlssenvH(i) = (1 - iIMp) * QlssRLH(i)
             Next
@@ -209,7 +207,7 @@ Partial Module mGeneratori
         QssrhlH = New Double(11) {}
         QlssRLW = New Double(11) {}
         For i = 0 To 11
-            Select Case kIstanteApertura
+            Select Case codUtilizzo
                 Case 1
                     If QgnOutW(i) > 0 Then
                         ' With hot water only, losses run over every day of the month, and no
@@ -283,7 +281,7 @@ Partial Module mGeneratori
 
 
         ' Bit 2 marks that heating is served.
-        If (kIstanteApertura And 2) > 0 Then 'calcolo su R H
+        If (codUtilizzo And 2) > 0 Then 'calcolo su R H
             For i = 0 To 11
                 If QPm(i) > 0 Then
                     ' Emissions are computed only for months with positive input, as factor times
@@ -336,7 +334,7 @@ Partial Module mGeneratori
         End If
 
         ' Bit 1 marks that hot water is served.
-        If (kIstanteApertura And 1) > 0 Then 'calcolo su R W
+        If (codUtilizzo And 1) > 0 Then 'calcolo su R W
             For i = 0 To 11
                 If QPn(i) > 0 Then
                     co2emW(i) = Math.Round(CO2 * (QPn(i) / 1000), 5)
@@ -387,7 +385,7 @@ Partial Module mGeneratori
 
         ' Any code other than 1 or 2, including 3, registers both subsystems. Because of Option
         ' Compare Text, the "Zona" test ignores case.
-        Select Case kIstanteApertura
+        Select Case codUtilizzo
             Case 1
                 If poggetto = "Zona" Then
                     DatiC.ZoneT.Item(sguid).FabbACS.gt.Gen.Add(sGuidGen, SsAcs)
@@ -412,14 +410,14 @@ Partial Module mGeneratori
 
         ' Arrays are passed by reference, so the caller sees the served demand cleared. This must
         ' come after the results above have been read from it.
-        If (kIstanteApertura And 2) > 0 Then 'calcolo su R H
+        If (codUtilizzo And 2) > 0 Then 'calcolo su R H
 
             For i = 0 To 11
                 QgnOutH(i) = 0
             Next
         End If
 
-        If (kIstanteApertura And 1) > 0 Then 'calcolo su R W
+        If (codUtilizzo And 1) > 0 Then 'calcolo su R W
 
             For i = 0 To 11
                 QgnOutW(i) = 0
