@@ -12,7 +12,7 @@ Partial Module mGeneratori
     Private Sub gPompaDiCalore(ByRef xmlG As Chilkat.Xml, QgnOutH() As Double, QgnOutW() As Double, QAUxH() As Double, QAUxW() As Double, _
                                    poggetto As String, Sguid As String)
 
-        Dim numGen As Integer
+        Dim iSorgenteFredda As Integer
 
         ' Energia di primo intervento Elettrica, e potenza elettrica di targa della macchina    
         Dim QprenEL(11), PotEL(11) As Double
@@ -30,11 +30,11 @@ Partial Module mGeneratori
 
 
         ' Estrazione da file XML
-        Dim ste(11) As Single
-        Dim ggPeriodo(11) As Double
+        Dim Pw(11) As Single
+        Dim ore(11) As Double
         Dim tausa(11) As Double
 
-        Dim rendsa(11) As Single
+        Dim Ph(11) As Single
 
         ' Tipo di utilizzo e numero periodo
         Dim useNum, sc As Integer
@@ -47,8 +47,8 @@ Partial Module mGeneratori
 
         Dim CdP(11) As Double
 
-        Dim kem As Single
-        Dim fpcorr As Single
+        Dim fptot As Single
+        Dim fpnren As Single
         Dim CO2 As Single
         Dim Pci As Single
         Dim id192 As String ' Tipo combustibile
@@ -57,7 +57,7 @@ Partial Module mGeneratori
         Dim SPF As Double
         Dim TlimSorF As Double
         Dim TempBiv As Double
-        Dim str As Double
+        Dim QauxTot As Double
         Dim bivalente As Integer
         Dim TempPozC As Double
         Dim errTemp As Boolean
@@ -145,7 +145,7 @@ Partial Module mGeneratori
         End If
 
 
-        fpcorr = SottoSys.Vett.fpnren
+        fpnren = SottoSys.Vett.fpnren
         fp = SottoSys.Vett.fpren
 
         CO2 = SottoSys.Vett.fCo2
@@ -154,7 +154,7 @@ Partial Module mGeneratori
 
         ' Total primary energy factor, stored later as fptot. Non-renewable 1.95 plus renewable
         ' 0.47 gives 2.42.
-        kem = fpcorr + fp
+        fptot = fpnren + fp
         ' 1.15 applies unless id192 is "0" (electric). In that case the project-wide SPF replaces
         ' it.
         SPF = 1.15
@@ -176,14 +176,14 @@ Partial Module mGeneratori
         TempPozC = LoadNum(mFunctionXml.XMLValueFromPath(xmlG, "Dati_Generali|Temperatura_Limite_Pozzo_Caldo"))
 
         RisH.fpaux = fpaux
-        RisH.fpnren = fpcorr
+        RisH.fpnren = fpnren
         RisH.fpren = fp
         RisH.SPF = SPF
         RisH.id192 = id192
         RisH.kemdel = CO2
 
         RisW.fpaux = fpaux
-        RisW.fpnren = fpcorr
+        RisW.fpnren = fpnren
         RisW.fpren = fp
         RisW.SPF = SPF
         RisW.id192 = id192
@@ -194,20 +194,20 @@ Partial Module mGeneratori
 
         useNum = LoadNum(mFunctionXml.XMLValueFromPath(xmlG, "Utilizzo|Codice"))
 
-        ' Fills rendsa and ste from the heating and hot water demand. It must run before
+        ' Fills Ph and Pw from the heating and hot water demand. It must run before
         ' CalcoloAcs and CalcoloRiscaldamento, which receive them.
-        mRiscaldamentoAcs.wRapportoFabbisogno(QgnOutH, QgnOutW, rendsa, ste, useNum)
+        mRiscaldamentoAcs.wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, useNum)
 
         ' ----------------------------
 
-        numGen = LoadNum(mFunctionXml.XMLValueFromPath(xmlG, "Dati_Generali|Sorgente_Fredda|Codice"))
+        iSorgenteFredda = LoadNum(mFunctionXml.XMLValueFromPath(xmlG, "Dati_Generali|Sorgente_Fredda|Codice"))
 
 
         sc = 0
 
         Do While sc <= 11
             ' Hours in the period: GGMese(sc) * 24. For example 31 gives 744.
-            ggPeriodo(sc) = mFunctionCalc1.GGMese(sc) * 24
+            ore(sc) = mFunctionCalc1.GGMese(sc) * 24
             sc = sc + 1
         Loop
 
@@ -235,7 +235,7 @@ Partial Module mGeneratori
 
         Else
 
-            mRiscaldamentoAcs.wTemperatureAcquaRiscaldamento(iTemp, mFunctionXml.XMLPointerToPath(xmlG, "Riscaldamento|Temperature_Acqua"), QgnOutH, ggPeriodo)
+            mRiscaldamentoAcs.wTemperatureAcquaRiscaldamento(iTemp, mFunctionXml.XMLPointerToPath(xmlG, "Riscaldamento|Temperature_Acqua"), QgnOutH, ore)
         End If
 
 
@@ -349,21 +349,21 @@ Partial Module mGeneratori
 
                 pdc = True
 
-                CalcoloAcs(xmlG, QgnOutW, numGen, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, rendsa, ste, RisW, pdc, SottoSys2.GenPdc)
+                CalcoloAcs(xmlG, QgnOutW, iSorgenteFredda, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, Ph, Pw, RisW, pdc, SottoSys2.GenPdc)
 
             Case 2
 
-                CalcoloRiscaldamento(xmlG, QgnOutH, numGen, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, rendsa, ste, RisH, pdc, _
+                CalcoloRiscaldamento(xmlG, QgnOutH, iSorgenteFredda, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, Ph, Pw, RisH, pdc, _
                                      SottoSys.GenPdc, SottoSys2.GenPdc)
 
             Case 3
 
                 pdc = True
 
-                CalcoloAcs(xmlG, QgnOutW, numGen, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, rendsa, ste, RisW, pdc, SottoSys2.GenPdc)
+                CalcoloAcs(xmlG, QgnOutW, iSorgenteFredda, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, Ph, Pw, RisW, pdc, SottoSys2.GenPdc)
 
 
-                CalcoloRiscaldamento(xmlG, QgnOutH, numGen, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, rendsa, ste, RisH, pdc, _
+                CalcoloRiscaldamento(xmlG, QgnOutH, iSorgenteFredda, iTemp, TlimSorF, TempBiv, bivalente, TempPozC, SPF, Ph, Pw, RisH, pdc, _
                                      SottoSys.GenPdc, SottoSys2.GenPdc)
 
 
@@ -384,19 +384,19 @@ Partial Module mGeneratori
             ' CO2Aux = kemaux * (auxiliary energy / 1000), rounded to 5 decimals. For example
             ' kemaux 0.46 with 2500 gives 1.15. When the total is zero or negative the month stays
             ' 0.
-            str = RisH.QgnAux(sc) + RisH.QgnAuxEl(sc)
+            QauxTot = RisH.QgnAux(sc) + RisH.QgnAuxEl(sc)
 
-            If str > 0 Then
+            If QauxTot > 0 Then
 
-                RisH.CO2Aux(sc) = System.Math.Round(mGeneratori.kemaux * (str / 1000), 5)
+                RisH.CO2Aux(sc) = System.Math.Round(mGeneratori.kemaux * (QauxTot / 1000), 5)
 
             End If
 
-            str = RisW.QgnAux(sc) + RisW.QgnAuxEl(sc)
+            QauxTot = RisW.QgnAux(sc) + RisW.QgnAuxEl(sc)
 
-            If str > 0 Then
+            If QauxTot > 0 Then
 
-                RisW.CO2Aux(sc) = System.Math.Round(mGeneratori.kemaux * (str / 1000), 5)
+                RisW.CO2Aux(sc) = System.Math.Round(mGeneratori.kemaux * (QauxTot / 1000), 5)
 
             End If
 
@@ -426,9 +426,9 @@ Partial Module mGeneratori
 
             SottoSys.GenPdc.COP = RisH.COP
 
-            SottoSys.fpnren = fpcorr
+            SottoSys.fpnren = fpnren
             SottoSys.fpren = fp
-            SottoSys.fptot = kem
+            SottoSys.fptot = fptot
 
             SottoSys.QPdel = RisH.Qpdel
             SottoSys.QPren = RisH.Qpren
@@ -529,9 +529,9 @@ Partial Module mGeneratori
 
             SottoSys2.GenPdc.SPF = RisW.SPF
 
-            SottoSys2.fpnren = fpcorr
+            SottoSys2.fpnren = fpnren
             SottoSys2.fpren = fp
-            SottoSys2.fptot = kem
+            SottoSys2.fptot = fptot
 
             Energiasa = Nothing
             Energiasa = New Double(11) {}
