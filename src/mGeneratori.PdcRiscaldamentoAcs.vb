@@ -350,10 +350,9 @@ LINIZIOH:
             GENH.Qptot(ICH) = GENH.Qpdel(ICH) + GENH.Qpren(ICH)
         Next
 
-        Dim CricondizionaleAUX As String = mFunctionXml.XMLValueFromPath(xmlG, "Riscaldamento|Circuito_Generazione")
         ' Auxiliary energy is driven by the activation hours, so it has to run after
         ' TempoAttivazione is set. The last argument is 2 here and 1 for hot water.
-        wAuxElCircuitoGeneratore(xmlG, GENH.TempoAttivazione, GENH.QgnAuxEl, CricondizionaleAUX, 2)
+        wAuxElCircuitoGeneratore(xmlG, GENH.TempoAttivazione, GENH.QgnAuxEl, mFunctionXml.XMLValueFromPath(xmlG, "Riscaldamento|Circuito_Generazione"), 2)
 
     End Sub
 
@@ -369,7 +368,7 @@ LINIZIOH:
 
         Dim XMLREPLY As New Xml 'lascia cosi
         Dim FasceW As New Dictionary(Of Integer, Double)
-        Dim lapse As Double
+        Dim oreBin As Double
         Dim ptarrayWin As Double
         Dim ICH As Integer
         Dim mese As Integer
@@ -403,7 +402,7 @@ LINIZIOH:
         Dim COPCalc(11) As Double
         Dim COPCalcY(11) As Double
         Dim iMese As Integer
-        Dim bandCop As Integer
+        Dim ISiNo As Integer
 
         For ICH = 0 To 11
             Qrichm2(ICH) = QgnoutW(ICH)
@@ -510,7 +509,7 @@ LINIZIOACS:
                 ' its H is set to zero running hours.
                 If lowerTemp > -999 And higherTemp < 999 Then
                     If Not lowerTemp = -999 And Not higherTemp = 999 Then
-                        bandCop = wCOPeffettivoACS(RecordTemperature.TempMandataPint(iMese), lowerTemp, higherTemp, xmlG, PotBin, QrhBin, QauxBin, COPBin)
+                        ISiNo = wCOPeffettivoACS(RecordTemperature.TempMandataPint(iMese), lowerTemp, higherTemp, xmlG, PotBin, QrhBin, QauxBin, COPBin)
                     End If
 
                     binString = Nothing
@@ -518,21 +517,21 @@ LINIZIOACS:
                         If j >= lowerTemp And j <= higherTemp Then
                             ' Hours needed at the bin power, e.g. 600 / 4 = 150. A bin with only
                             ' 120 h is capped at 120, giving 480 instead of 600.
-                            If PotBin(j) <> 0 Then lapse = QrichBin(j) / PotBin(j) Else lapse = 0
+                            If PotBin(j) <> 0 Then oreBin = QrichBin(j) / PotBin(j) Else oreBin = 0
                             idx = TmaxBin - TminBin - (TmaxBin - j)
-                            If lapse > QpWch(idx) Then lapse = QpWch(idx)
-                            Tempo(iMese) = Tempo(iMese) + lapse
-                            QhBin.Add(j, Math.Round(PotBin(j) * lapse, 0))
+                            If oreBin > QpWch(idx) Then oreBin = QpWch(idx)
+                            Tempo(iMese) = Tempo(iMese) + oreBin
+                            QhBin.Add(j, Math.Round(PotBin(j) * oreBin, 0))
                             dcoph(iMese) = dcoph(iMese) + QhBin(j)
                             If COPBin(j) > 0 Then
                                 dqcomph(iMese) = dqcomph(iMese) + Math.Round(QhBin(j) / COPBin(j), 0)
                             End If
-                            binString &= mFunctionXml.ReplaceComma(CStr(Math.Round(lapse, 2)))
+                            binString &= mFunctionXml.ReplaceComma(CStr(Math.Round(oreBin, 2)))
                             ' QrhBin and QauxBin are turned from per-hour values into energies in
                             ' place. The string loop below reads the energies.
-                            QrhBin(j) = Math.Round(QrhBin(j) * lapse, 0)
+                            QrhBin(j) = Math.Round(QrhBin(j) * oreBin, 0)
                             Qgninh_a(iMese) = Qgninh_a(iMese) + QrhBin(j)
-                            QauxBin(j) = Math.Round(QauxBin(j) * lapse, 0)
+                            QauxBin(j) = Math.Round(QauxBin(j) * oreBin, 0)
                             Qgn_Auh(iMese) = Qgn_Auh(iMese) + QauxBin(j)
                         Else
                             QhBin.Add(j, 0)
