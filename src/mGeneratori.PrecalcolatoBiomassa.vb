@@ -21,7 +21,7 @@ Partial Module mGeneratori
         Dim qderif As Double
         Dim wm As Double
 
-        Dim dQgnoutH(11) As Double  ' [kWh]  Energia complessiva richiesta al generatore
+        Dim dQgnout(11) As Double  ' [kWh]  Energia complessiva richiesta al generatore
         Dim dQ1gnout(11) As Double  ' [kWh]  Energia termica lorda utilizzata per il riscaldamento
         Dim dQ2gnout(11) As Double  ' [kWh]  Energia termica lorda utilizzata per l'acs
 
@@ -34,8 +34,8 @@ Partial Module mGeneratori
         Dim Combustibile_ConsumoW(11) As Double     'Consumo di combustibile [kg]
 
         ' Quote dell'utile effettivamente utilizzato nei vari mesi per il riscaldamento e l'acs
-        Dim WQ1gnoutH(11) As Single
-        Dim WQ1gnoutW(11) As Single
+        Dim Ph(11) As Single
+        Dim Pw(11) As Single
         Dim Descrizione As String
         Dim PCI, fpnren, fpren, fptottot As Single
         Dim kemdel As Single   'Fattore emissione CO2
@@ -148,27 +148,27 @@ Partial Module mGeneratori
         ' Total conversion factor stored with the results.
         fptottot = fpnren + fpren
 
-        Erase dQgnoutH
+        Erase dQgnout
         Erase Combustibile_ConsumoH
         Erase Combustibile_ConsumoW
-        Erase WQ1gnoutH
-        Erase WQ1gnoutW
-        ReDim dQgnoutH(11)
+        Erase Ph
+        Erase Pw
+        ReDim dQgnout(11)
         ReDim Combustibile_ConsumoH(11)
         ReDim Combustibile_ConsumoW(11)
-        ReDim WQ1gnoutH(11)
-        ReDim WQ1gnoutW(11)
+        ReDim Ph(11)
+        ReDim Pw(11)
         ' Monthly hours and efficiencies are filled later, so both arrays must exist before
         ' any case runs.
         ReDim DatiGenCG.Tgn(11)
         ReDim DatiGenCG.aEtaGn(11)
 
         For i = 0 To 11
-            dQgnoutH(i) = QgnOutH(i) + QgnOutW(i)
+            dQgnout(i) = QgnOutH(i) + QgnOutW(i)
         Next
 
         'Il rapporto di fabbisogno è lo stesso sia per acs che per rsc
-        Call wRapportoFabbisogno(QgnOutH, QgnOutW, WQ1gnoutH, WQ1gnoutW, 3)
+        Call wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, 3)
 
         codUtilizzo = xmlG.FindChild("Utilizzo|Codice").ContentInt
 
@@ -336,15 +336,15 @@ Partial Module mGeneratori
                     'Verificare massimo di energia che puo' produrre il generatore
                     wm = DatiGenCG.FignPn * DatiGenCG.Tgn(i)
                     If wm < qderif Then
-                        dQgnoutH(i) = wm
+                        dQgnout(i) = wm
                     Else
-                        dQgnoutH(i) = qderif
+                        dQgnout(i) = qderif
                     End If
                     ' Only the hot water share is set, so the heating share stays 0.
-                    dQ2gnout(i) = dQgnoutH(i)
+                    dQ2gnout(i) = dQgnout(i)
                 Next i
                 'Dati complessivi
-                CalcoloPrecalcolatoBiomassa(DatiGenCG, RisultatoCG, dQgnoutH, erif)
+                CalcoloPrecalcolatoBiomassa(DatiGenCG, RisultatoCG, dQgnout, erif)
                 wAuxElCircuitoGeneratore(xmlG, RisultatoCG.TempoAttivazione, QgnAuxEL, xmlG.FindChild("Circuito_Generazione").Content, 1)
                 For i = 0 To 11
                     QgninW(i) = RisultatoCG.Qgnin(i)
@@ -376,14 +376,14 @@ Partial Module mGeneratori
                     'Verificare massimo di energia che puo' produrre il generatore
                     wm = DatiGenCG.FignPn * DatiGenCG.Tgn(i)
                     If wm < qderif Then
-                        dQgnoutH(i) = wm
+                        dQgnout(i) = wm
                     Else
-                        dQgnoutH(i) = qderif
+                        dQgnout(i) = qderif
                     End If
-                    dQ1gnout(i) = dQgnoutH(i)
+                    dQ1gnout(i) = dQgnout(i)
                 Next i
                 'Dati complessivi
-                CalcoloPrecalcolatoBiomassa(DatiGenCG, RisultatoCG, dQgnoutH, erif)
+                CalcoloPrecalcolatoBiomassa(DatiGenCG, RisultatoCG, dQgnout, erif)
                 wAuxElCircuitoGeneratore(xmlG, RisultatoCG.TempoAttivazione, QgnAuxEL, xmlG.FindChild("Circuito_Generazione").Content, 2)
                 For i = 0 To 11
                     QgninH(i) = RisultatoCG.Qgnin(i)
@@ -407,31 +407,31 @@ Partial Module mGeneratori
                     'Verificare massimo di energia che puo' produrre il generatore
                     wm = DatiGenCG.FignPn * DatiGenCG.Tgn(i)
                     If wm < qderif Then
-                        dQgnoutH(i) = wm
+                        dQgnout(i) = wm
                     Else
-                        dQgnoutH(i) = qderif
+                        dQgnout(i) = qderif
                     End If
                     ' The combined output is split with the same monthly shares used for every
                     ' result below.
-                    dQ1gnout(i) = dQgnoutH(i) * WQ1gnoutH(i)
-                    dQ2gnout(i) = dQgnoutH(i) * WQ1gnoutW(i)
+                    dQ1gnout(i) = dQgnout(i) * Ph(i)
+                    dQ2gnout(i) = dQgnout(i) * Pw(i)
                 Next i
                 'Dati complessivi
-                CalcoloPrecalcolatoBiomassa(DatiGenCG, RisultatoCG, dQgnoutH, erif)
+                CalcoloPrecalcolatoBiomassa(DatiGenCG, RisultatoCG, dQgnout, erif)
                 wAuxElCircuitoGeneratore(xmlG, RisultatoCG.TempoAttivazione, QgnAuxEL, xmlG.FindChild("Circuito_Generazione").Content, 3)
                 For i = 0 To 11
                     ' Every output is split with the heating and hot water shares for the
                     ' month.
-                    QgninH(i) = RisultatoCG.Qgnin(i) * WQ1gnoutH(i)
-                    QgninW(i) = RisultatoCG.Qgnin(i) * WQ1gnoutW(i)
-                    QgnAuxH(i) = RisultatoCG.QgnAux(i) * WQ1gnoutH(i)
-                    QgnAuxW(i) = RisultatoCG.QgnAux(i) * WQ1gnoutW(i)
-                    QltH(i) = RisultatoCG.Qgnlt(i) * WQ1gnoutH(i)
-                    QltW(i) = RisultatoCG.Qgnlt(i) * WQ1gnoutW(i)
-                    TempoAttivazioneH(i) = RisultatoCG.TempoAttivazione(i) * WQ1gnoutH(i)
-                    TempoAttivazioneW(i) = RisultatoCG.TempoAttivazione(i) * WQ1gnoutW(i)
-                    QgnAuxELH(i) = QgnAuxEL(i) * WQ1gnoutH(i)
-                    QgnAuxELW(i) = QgnAuxEL(i) * WQ1gnoutW(i)
+                    QgninH(i) = RisultatoCG.Qgnin(i) * Ph(i)
+                    QgninW(i) = RisultatoCG.Qgnin(i) * Pw(i)
+                    QgnAuxH(i) = RisultatoCG.QgnAux(i) * Ph(i)
+                    QgnAuxW(i) = RisultatoCG.QgnAux(i) * Pw(i)
+                    QltH(i) = RisultatoCG.Qgnlt(i) * Ph(i)
+                    QltW(i) = RisultatoCG.Qgnlt(i) * Pw(i)
+                    TempoAttivazioneH(i) = RisultatoCG.TempoAttivazione(i) * Ph(i)
+                    TempoAttivazioneW(i) = RisultatoCG.TempoAttivazione(i) * Pw(i)
+                    QgnAuxELH(i) = QgnAuxEL(i) * Ph(i)
+                    QgnAuxELW(i) = QgnAuxEL(i) * Pw(i)
                 Next
         End Select
         ' Results are rounded to whole units here, before primary energy, CO2 and the
