@@ -8,9 +8,9 @@ Partial Module mGeneratori
     ''' </summary>
     Private Sub gRecuperoMotore(xmlG As Chilkat.Xml, QgnOutH() As Double, QgnOutW() As Double, QAUxH() As Double, QAUxW() As Double, poggetto As String, sguid As String)
         Dim Qgnout(11) As Double
-        Dim FcombPC(11) As Single
-        Dim EtaGn(11) As Single
-        Dim QgnLtH As Double
+        Dim Ph(11) As Single
+        Dim Pw(11) As Single
+        Dim Qgninrh As Double
         Dim Ut As Integer
         Dim gt1 As Sottosistema
         Dim gt2 As Sottosistema
@@ -57,9 +57,9 @@ Partial Module mGeneratori
                     ' added on top.
                     If UtCalc.Value.Descrizione = SSist_Recupero Then
                         For m As Integer = 0 To 11
-                            QgnLtH = UtCalc.Value.Qgninrh(m)
-                            If QgnLtH <> 0 Then
-                                Qgnout(m) = QgnLtH
+                            Qgninrh = UtCalc.Value.Qgninrh(m)
+                            If Qgninrh <> 0 Then
+                                Qgnout(m) = Qgninrh
                             End If
                         Next
                     End If
@@ -67,9 +67,9 @@ Partial Module mGeneratori
                 For Each UtCalc As KeyValuePair(Of String, Sottosistema) In DatiC.ZoneT(sguid).FabbACS.gt.Gen
                     If UtCalc.Value.Descrizione = SSist_Recupero Then
                         For m As Integer = 0 To 11
-                            QgnLtH = UtCalc.Value.Qgninrh(m)
-                            If QgnLtH <> 0 Then
-                                Qgnout(m) += QgnLtH
+                            Qgninrh = UtCalc.Value.Qgninrh(m)
+                            If Qgninrh <> 0 Then
+                                Qgnout(m) += Qgninrh
                             End If
                         Next
                     End If
@@ -79,9 +79,9 @@ Partial Module mGeneratori
                 For Each UtCalc As KeyValuePair(Of String, Sottosistema) In DatiC.IRisc.gt.Gen
                     If UtCalc.Value.Descrizione = SSist_Recupero Then
                         For m As Integer = 0 To 11
-                            QgnLtH = UtCalc.Value.Qgninrh(m)
-                            If QgnLtH <> 0 Then
-                                Qgnout(m) = QgnLtH
+                            Qgninrh = UtCalc.Value.Qgninrh(m)
+                            If Qgninrh <> 0 Then
+                                Qgnout(m) = Qgninrh
                             End If
                         Next
                     End If
@@ -89,9 +89,9 @@ Partial Module mGeneratori
                 For Each UtCalc As KeyValuePair(Of String, Sottosistema) In DatiC.IACS.gt.Gen
                     If UtCalc.Value.Descrizione = SSist_Recupero Then
                         For m As Integer = 0 To 11
-                            QgnLtH = UtCalc.Value.Qgninrh(m)
-                            If QgnLtH <> 0 Then
-                                Qgnout(m) += QgnLtH
+                            Qgninrh = UtCalc.Value.Qgninrh(m)
+                            If Qgninrh <> 0 Then
+                                Qgnout(m) += Qgninrh
                             End If
                         Next
                     End If
@@ -100,7 +100,7 @@ Partial Module mGeneratori
 
 
             Ut = xmlG.FindChild("Utilizzo|Codice").ContentInt
-            wRapportoFabbisogno(QgnOutH, QgnOutW, FcombPC, EtaGn, Ut)
+            wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, Ut)
             Qgnout1 = Nothing
             Qgnout2 = Nothing
             ReDim Qgnout1(11)
@@ -110,11 +110,11 @@ Partial Module mGeneratori
             For m As Integer = 0 To 11
                 'Riscaldamento
                 'E_Q_out,mmr= E_Q_out,H,rif × FC,p
-                If FcombPC(m) > 0 Then Qgnout1(m) = Qgnout(m) * FcombPC(m)
+                If Ph(m) > 0 Then Qgnout1(m) = Qgnout(m) * Ph(m)
                 'Acs
                 ' α_w = Q_out,W Q_out,H =⁄  ⌀
                 '  E_Q_out,W,rif=  α_w * E_Q_out,H,tot,rif
-                If EtaGn(m) > 0 Then Qgnout2(m) = Qgnout(m) * EtaGn(m)
+                If Pw(m) > 0 Then Qgnout2(m) = Qgnout(m) * Pw(m)
             Next
 
 
