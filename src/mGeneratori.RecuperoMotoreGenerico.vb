@@ -223,10 +223,10 @@ Partial Module mGeneratori
         Dim S_Rend_Stag As Double
         Dim Rat_Perd_Dim As Double
 
-        Dim Rating(11) As Single
-        Dim RatingW(11) As Single
+        Dim TonH(11) As Single
+        Dim TonW(11) As Single
         Dim Qgnoutt(11) As Double
-        Dim Qgnltw(11) As Double
+        Dim Q1gnoutW(11) As Double
         Dim QgnAuxEl(11) As Double
         Dim QgnAuxElw(11) As Double
 
@@ -258,8 +258,8 @@ Partial Module mGeneratori
         Dim attG As Chilkat.Xml
 
         Dim ss As String
-        Dim Comb12Rit(11) As Double
-        Dim Comb22Rit(11) As Double
+        Dim CombConsumoH(11) As Double
+        Dim CombConsumoW(11) As Double
 
 
         Dim Comb12PCI As Single
@@ -272,8 +272,8 @@ Partial Module mGeneratori
         Dim Etagn(11) As Single
         Dim Combustibile_id192 As String
 
-        Dim Qgnoutm As Double
-        Dim SSist_Recupero_Guid As String
+        Dim Pn As Double
+        Dim sguidgen As String
         Dim fpnrenS As Single
         Dim fprenS As Single
         Dim fpTotS As Single
@@ -284,10 +284,10 @@ Partial Module mGeneratori
         ' A missing guid is generated and written back onto the element, so later runs over the
         ' same XML reuse it as the key in the Gen collections.
         If xmlG.GetAttrValue("guid") Is Nothing Then
-            SSist_Recupero_Guid = common.getGUID()
-            xmlG.AddAttribute("guid", SSist_Recupero_Guid)
+            sguidgen = common.getGUID()
+            xmlG.AddAttribute("guid", sguidgen)
         Else
-            SSist_Recupero_Guid = xmlG.GetAttrValue("guid")
+            sguidgen = xmlG.GetAttrValue("guid")
         End If
         gt1 = New Sottosistema
         gt2 = New Sottosistema
@@ -363,13 +363,13 @@ Partial Module mGeneratori
         Qgninhw = Nothing
         Etagn = Nothing
         Qgnoutt = Nothing
-        Qgnltw = Nothing
+        Q1gnoutW = Nothing
 
         ReDim QgninhR(11)
         ReDim Qgninhw(11)
         ReDim Etagn(11)
         ReDim Qgnoutt(11)
-        ReDim Qgnltw(11)
+        ReDim Q1gnoutW(11)
 
         '''''''''Calcolo separato
         If (CLng(XMLValueFromPath(xmlG, "Utilizzo|Codice")) And 2) > 0 Then '''''''''Riscaldamento
@@ -387,7 +387,7 @@ Partial Module mGeneratori
             ReDim QPtotH(11)
 
             ' Converts kW to W.
-            Qgnoutm = LoadNum(xmlG.FindChild("Potenza_Termica_Nominale").Content) * 1000
+            Pn = LoadNum(xmlG.FindChild("Potenza_Termica_Nominale").Content) * 1000
 
             ' This is the loss per unit of output. With an efficiency of 0.9 it is 0.1111, so
             ' 900000 Wh out gives 100000 Wh of losses and 1000000 Wh in. An efficiency of 0 gives
@@ -396,23 +396,23 @@ Partial Module mGeneratori
 
             For m As Integer = 0 To 11
 
-                If Qgnoutm > 0 Then
+                If Pn > 0 Then
 
                     ' Full-load hours are the demand in Wh over the nominal power in W: 1200000 Wh
                     ' at 24000 W is 50 h. The cap limits this generator to nominal power over the
                     ' operating hours. 31 days allow 744 h, or 17856000 Wh at 24 kW, and the rest
-                    ' stays in QgnOutH for the caller. Rating is Single, so Qgnoutt can differ
+                    ' stays in QgnOutH for the caller. TonH is Single, so Qgnoutt can differ
                     ' slightly from QgnOutH even without the cap.
-                    Rating(m) = CSng(QgnOutH(m) / Qgnoutm)
-                    If Rating(m) > fGiorniFunzionamentoMeseRiscaldamento(m) * 24 Then Rating(m) = fGiorniFunzionamentoMeseRiscaldamento(m) * 24
-                    Qgnoutt(m) = Qgnoutm * Rating(m)
+                    TonH(m) = CSng(QgnOutH(m) / Pn)
+                    If TonH(m) > fGiorniFunzionamentoMeseRiscaldamento(m) * 24 Then TonH(m) = fGiorniFunzionamentoMeseRiscaldamento(m) * 24
+                    Qgnoutt(m) = Pn * TonH(m)
                 Else
                     ' Without a nominal power the generator takes the whole demand and reports all
                     ' operating hours of the month.
                     If fGiorniFunzionamentoMeseRiscaldamento(m) > 0 Then
-                        Rating(m) = fGiorniFunzionamentoMeseRiscaldamento(m) * 24
+                        TonH(m) = fGiorniFunzionamentoMeseRiscaldamento(m) * 24
                     Else
-                        Rating(m) = 0
+                        TonH(m) = 0
                     End If
                     Qgnoutt(m) = QgnOutH(m)
                 End If
@@ -439,7 +439,7 @@ Partial Module mGeneratori
 
                 ' Rounded only after Qgnoutt is set, so it changes the reported hours and the
                 ' auxiliary calculation but not the energy.
-                Rating(m) = Math.Round(Rating(m), 2)
+                TonH(m) = Math.Round(TonH(m), 2)
 
                 If QgninhR(m) > 0 Then
                     ' The factor applies per kWh: 1000000 Wh with a factor of 0.2 gives 200.
@@ -450,7 +450,7 @@ Partial Module mGeneratori
             ' The last argument is the usage bit, 2 for heating, matching the test above. Heating
             ' reads Circuito_Generazione and Potenza_Termica_Nominale without a Nothing check, so
             ' both elements must exist. The DHW branch tolerates their absence.
-            Call wAuxElCircuitoGeneratore(xmlG, Rating, QgnAuxEl, xmlG.FindChild("Circuito_Generazione").Content, 2)
+            Call wAuxElCircuitoGeneratore(xmlG, TonH, QgnAuxEl, xmlG.FindChild("Circuito_Generazione").Content, 2)
 
             CO2emAux = Nothing
             ReDim CO2emAux(11)
@@ -473,7 +473,7 @@ Partial Module mGeneratori
 
                 gt1.Qgnout(m) = QgnOutH(m)
                 gt1.Q1gnout(m) = Qgnoutt(m)
-                gt1.Ton(m) = Rating(m)
+                gt1.Ton(m) = TonH(m)
                 gt1.GenGen.Etagn(m) = Etagn(m)
                 gt1.GenGen.Qgnlt(m) = Qlttmes(m)
                 gt1.Qgnin(m) = QgninhR(m)
@@ -496,22 +496,22 @@ Partial Module mGeneratori
 
             'uM=MI,MC,LT,mc
             Comb12PCI = fcombPcS
-            Comb12Rit = Nothing
-            ReDim Comb12Rit(11)
+            CombConsumoH = Nothing
+            ReDim CombConsumoH(11)
             For m As Integer = 0 To 11
                 If Comb12PCI > 0 Then
                     'metto la divisione solo affinche nn mi esca negativo
-                    Comb12Rit(m) = Math.Round(QgninhR(m) / Comb12PCI, 3)
+                    CombConsumoH(m) = Math.Round(QgninhR(m) / Comb12PCI, 3)
                 Else
                     ' Without a PCI the input is reported in kWh.
-                    Comb12Rit(m) = Math.Round(QgninhR(m) / 1000, 3)
+                    CombConsumoH(m) = Math.Round(QgninhR(m) / 1000, 3)
                 End If
 
             Next
             gt1.Combustibile_id192 = Combustibile_id192
             gt1.Combustibile_Descrizione = gt1.Vett.TipoCombDescr
             gt1.Combustibile_Unita_Misura = gt1.Vett.Umisura
-            gt1.Combustibile_Consumo = Comb12Rit
+            gt1.Combustibile_Consumo = CombConsumoH
 
             For m As Integer = 0 To 11
                 gt1.Energia_da_rete(m) = 0
@@ -531,9 +531,9 @@ Partial Module mGeneratori
             ReDim QPdelW(11)
             ReDim QPrenW(11)
             ReDim QPtotW(11)
-            Qgnoutm = 0
+            Pn = 0
             If Not xmlG.FindChild("Potenza_Termica_Nominale") Is Nothing Then
-                Qgnoutm = LoadNum(xmlG.FindChild("Potenza_Termica_Nominale").Content) * 1000
+                Pn = LoadNum(xmlG.FindChild("Potenza_Termica_Nominale").Content) * 1000
             End If
 
 
@@ -542,25 +542,25 @@ Partial Module mGeneratori
             For m As Integer = 0 To 11
 
                 'EN 15316-5 3.2.4.3.3
-                'Rating(m) = Qgn,out,cons/Q_gn,nom * t * 1000  [kwh]
+                'TonH(m) = Qgn,out,cons/Q_gn,nom * t * 1000  [kwh]
 
-                If Qgnoutm > 0 Then
+                If Pn > 0 Then
 
-                    RatingW(m) = CSng(QgnOutW(m) / Qgnoutm)
+                    TonW(m) = CSng(QgnOutW(m) / Pn)
                     ' DHW caps with GGMese(m) * 24, not with the heating operating days.
-                    If RatingW(m) > GGMese(m) * 24 Then RatingW(m) = GGMese(m) * 24
-                    Qgnltw(m) = Qgnoutm * RatingW(m)
+                    If TonW(m) > GGMese(m) * 24 Then TonW(m) = GGMese(m) * 24
+                    Q1gnoutW(m) = Pn * TonW(m)
 
                 Else
 
-                    RatingW(m) = GGMese(m) * 24
-                    Qgnltw(m) = QgnOutW(m)
+                    TonW(m) = GGMese(m) * 24
+                    Q1gnoutW(m) = QgnOutW(m)
 
                 End If
 
                 Etagn(m) = S_Rend_Stag
-                If Qgnltw(m) > 0 Then Qlttw(m) = Math.Round(Qgnltw(m) * Rat_Perd_Dim, 0)
-                Qgninhw(m) = Qgnltw(m) + Qlttw(m)
+                If Q1gnoutW(m) > 0 Then Qlttw(m) = Math.Round(Q1gnoutW(m) * Rat_Perd_Dim, 0)
+                Qgninhw(m) = Q1gnoutW(m) + Qlttw(m)
                 QPdelW(m) = Math.Round(Qgninhw(m) * fpnrenS, 0)
                 If Combustibile_id192 = "0" Then 'elettrica
                     Qelhw(m) = Qgninhw(m)
@@ -571,7 +571,7 @@ Partial Module mGeneratori
                 End If
                 QPtotW(m) = QPdelW(m) + QPrenW(m) + QPren_el_hw(m)
 
-                RatingW(m) = Math.Round(RatingW(m), 2)
+                TonW(m) = Math.Round(TonW(m), 2)
 
                 If Qgninhw(m) > 0 Then
                     CO2emdelW(m) = Math.Round(KemDelS * (Qgninhw(m) / 1000), 5)
@@ -582,7 +582,7 @@ Partial Module mGeneratori
             If Not xmlG.FindChild("Circuito_Generazione") Is Nothing Then
                 ss = xmlG.FindChild("Circuito_Generazione").Content
             End If
-            Call wAuxElCircuitoGeneratore(xmlG, RatingW, QgnAuxElw, ss, 1)
+            Call wAuxElCircuitoGeneratore(xmlG, TonW, QgnAuxElw, ss, 1)
 
             CO2emAuxW = Nothing
             ReDim CO2emAuxW(11)
@@ -598,8 +598,8 @@ Partial Module mGeneratori
 
                 End If
                 gt2.Qgnout(m) = QgnOutW(m)
-                gt2.Q1gnout(m) = Qgnltw(m)
-                gt2.Ton(m) = RatingW(m)
+                gt2.Q1gnout(m) = Q1gnoutW(m)
+                gt2.Ton(m) = TonW(m)
                 gt2.GenGen.Etagn(m) = Etagn(m)
                 gt2.GenGen.Qgnlt(m) = Qlttw(m)
                 gt2.Qgnin(m) = Qgninhw(m)
@@ -631,24 +631,24 @@ Partial Module mGeneratori
             gt2.kemaux = kemaux
             'energia elettrica
             Comb22PCI = 1000
-            Comb22Rit = Nothing
-            ReDim Comb22Rit(11)
+            CombConsumoW = Nothing
+            ReDim CombConsumoW(11)
             For m As Integer = 0 To 11
-                Comb22Rit(m) = Math.Round(Qgninhw(m) / Comb22PCI, 3)
+                CombConsumoW(m) = Math.Round(Qgninhw(m) / Comb22PCI, 3)
             Next
 
             For m As Integer = 0 To 11
                 If fcombPcS > 0 Then
-                    Comb22Rit(m) = Math.Round(Qgninhw(m) / fcombPcS, 3)
+                    CombConsumoW(m) = Math.Round(Qgninhw(m) / fcombPcS, 3)
                 Else
-                    Comb22Rit(m) = Math.Round(Qgninhw(m) / 1000, 3)
+                    CombConsumoW(m) = Math.Round(Qgninhw(m) / 1000, 3)
                 End If
 
             Next
             gt2.Combustibile_id192 = Combustibile_id192
             gt2.Combustibile_Descrizione = gt2.Vett.TipoCombDescr
             gt2.Combustibile_Unita_Misura = gt2.Vett.Umisura
-            gt2.Combustibile_Consumo = Comb22Rit
+            gt2.Combustibile_Consumo = CombConsumoW
 
             For m As Integer = 0 To 11
                 gt2.Energia_da_rete(m) = 0
@@ -658,26 +658,26 @@ Partial Module mGeneratori
         Select Case Utilizzo
             Case 1 'ACS
                 If poggetto = "Zona" Then
-                    DatiC.ZoneT(sguid).FabbACS.gt.Gen.Add(SSist_Recupero_Guid, gt2)
+                    DatiC.ZoneT(sguid).FabbACS.gt.Gen.Add(sguidgen, gt2)
                 Else
-                    DatiC.IACS.gt.Gen.Add(SSist_Recupero_Guid, gt2)
+                    DatiC.IACS.gt.Gen.Add(sguidgen, gt2)
                 End If
 
             Case 2 'Riscaldamento
                 If poggetto = "Zona" Then
-                    DatiC.ZoneT(sguid).FabbRisc.gt.Gen.Add(SSist_Recupero_Guid, gt1)
+                    DatiC.ZoneT(sguid).FabbRisc.gt.Gen.Add(sguidgen, gt1)
                 Else
-                    DatiC.IRisc.gt.Gen.Add(SSist_Recupero_Guid, gt1)
+                    DatiC.IRisc.gt.Gen.Add(sguidgen, gt1)
                 End If
 
             ' Any other code, including 3 and 0, registers both subsystems under the same guid.
             Case Else
                 If poggetto = "Zona" Then
-                    DatiC.ZoneT(sguid).FabbRisc.gt.Gen.Add(SSist_Recupero_Guid, gt1)
-                    DatiC.ZoneT(sguid).FabbACS.gt.Gen.Add(SSist_Recupero_Guid, gt2)
+                    DatiC.ZoneT(sguid).FabbRisc.gt.Gen.Add(sguidgen, gt1)
+                    DatiC.ZoneT(sguid).FabbACS.gt.Gen.Add(sguidgen, gt2)
                 Else
-                    DatiC.IRisc.gt.Gen.Add(SSist_Recupero_Guid, gt1)
-                    DatiC.IACS.gt.Gen.Add(SSist_Recupero_Guid, gt2)
+                    DatiC.IRisc.gt.Gen.Add(sguidgen, gt1)
+                    DatiC.IACS.gt.Gen.Add(sguidgen, gt2)
                 End If
 
         End Select
@@ -685,10 +685,10 @@ Partial Module mGeneratori
         'Decremento carichi
         For mect As Integer = 0 To 11
 
-            ' The caller's demand arrays are reduced by what this generator delivered. Qgnltw and
+            ' The caller's demand arrays are reduced by what this generator delivered. Q1gnoutW and
             ' Qgnoutt are re-created zeroed above, so a usage whose bit is not set leaves its
             ' demand unchanged.
-            QgnOutW(mect) = QgnOutW(mect) - Qgnltw(mect)
+            QgnOutW(mect) = QgnOutW(mect) - Q1gnoutW(mect)
             QgnOutH(mect) = QgnOutH(mect) - Qgnoutt(mect)
 
         Next
