@@ -15,7 +15,7 @@ Module mParametriClimatici
 
     Public Function calcoloGradiGiorno(ByVal xNodeDatiClimatici As Xml) As Double
 
-        Dim mesiGG(11) As Double, tMESI(11) As Double, GGGCS As Double
+        Dim HorMese(11) As Double, tMESI(11) As Double, GGGCS As Double
         Dim ccGG As Integer, cmGG As Integer, iPrimoGG As Integer, caGG As Integer
         Dim arrGGPerc As String, arrGGOre As String
         Dim Ghh As Double, HorGennaio As Double
@@ -25,20 +25,20 @@ Module mParametriClimatici
         xChild = xNodeDatiClimatici.NewChild("Gradi_Giorno", vbNullString)
         With xChild
             For iMese = 0 To 11 'Tmed
-                ' mesiGG holds horizontal irradiation Hor, and Hor, Tmae and the winter design
+                ' HorMese holds horizontal irradiation Hor, and Hor, Tmae and the winter design
                 ' temperature must already be set.
-                mesiGG(iMese) = DClimatici.Hor(iMese)
+                HorMese(iMese) = DClimatici.Hor(iMese)
                 tMESI(iMese) = DClimatici.Tmae(iMese)
             Next
 
             Dim U As Double, dGradiGiorno As Double, dSomma As Double
             Dim TempProgetto As Double, TempGennaio As Double, TempEstern As Double
-            Dim TempRiscalda As Double, JolleyTrapezio As Double, DevStd As Double
+            Dim TempRiscalda As Double, densita As Double, DevStd As Double
             Dim OreMese As Double, SogliaOre As Double
 
             TempProgetto = mCalcolo.DClimatici.temperaturaEsternaProgettoInvernale
             TempGennaio = tMESI(0)
-            HorGennaio = mesiGG(0)
+            HorGennaio = HorMese(0)
             ' January spread correction from the gap between January mean and winter design
             ' temperature and from January irradiation. Example: 5 °C, −5 °C and Hor 6 gives
             ' −0.502 − 1.5825 + 6.375 − 0.96 = 3.3305.
@@ -62,8 +62,8 @@ Module mParametriClimatici
                             giorniFrazione = 22
                             deltaMese = tMESI(3) - tMESI(2)
                             TempEstern = tMESI(2) + giorniFrazione * deltaMese / giorniMese
-                            deltaMese = mesiGG(3) - mesiGG(2)
-                            Ghh = mesiGG(2) + giorniFrazione * deltaMese / giorniMese
+                            deltaMese = HorMese(3) - HorMese(2)
+                            Ghh = HorMese(2) + giorniFrazione * deltaMese / giorniMese
                         ' October counts 384 h (16 days), interpolated from October back toward
                         ' September.
                         Case 10
@@ -72,10 +72,10 @@ Module mParametriClimatici
                             giorniFrazione = 22
                             deltaMese = tMESI(9) - tMESI(10)
                             TempEstern = tMESI(10) + giorniFrazione * deltaMese / giorniMese
-                            deltaMese = mesiGG(9) - mesiGG(10)
-                            Ghh = mesiGG(10) + giorniFrazione * deltaMese / giorniMese
+                            deltaMese = HorMese(9) - HorMese(10)
+                            Ghh = HorMese(10) + giorniFrazione * deltaMese / giorniMese
                         Case Else
-                            Ghh = mesiGG(iMese - 1)
+                            Ghh = HorMese(iMese - 1)
                             TempEstern = tMESI(iMese - 1)
                             OreMese = GGMeseP(iMese) * 24
                     End Select
@@ -116,8 +116,8 @@ Module mParametriClimatici
                             ArrGGX.Add(iSTZ, CSng(iSTZ))
                             ' Normal density (2π under the root) times month hours gives the hours
                             ' spent at each integer temperature.
-                            JolleyTrapezio = 1 / (DevStd * Math.Sqrt(6.28318530711796)) * Math.Exp(-0.5 * ((ArrGGX(iSTZ) - TempEstern) / DevStd) ^ 2)
-                            ArrGGY.Add(iSTZ, CSng(JolleyTrapezio * OreMese))
+                            densita = 1 / (DevStd * Math.Sqrt(6.28318530711796)) * Math.Exp(-0.5 * ((ArrGGX(iSTZ) - TempEstern) / DevStd) ^ 2)
+                            ArrGGY.Add(iSTZ, CSng(densita * OreMese))
 
                             If ArrGGY(iSTZ) < SogliaOre Then
                                 ' 9999 marks a dropped bin, and every later loop tests for it.
@@ -326,7 +326,7 @@ Module mParametriClimatici
         Dim strHdH As String, strHbh As String, latitudine As Single, pArray() As String
         Dim iMese As Integer
         Dim xChild As Xml
-        Dim JolleyTrapezio As Single
+        Dim pesoLatitudine As Single
 
         latitudineEffettiva = latitudineLocEffettiva
 
@@ -422,11 +422,11 @@ Module mParametriClimatici
             Else
 
                 ' Linear weight by latitude. Example: references at 44 and 46 with 45 gives 0.5.
-                JolleyTrapezio = (latitudineEffettiva - latitudine_lRif1) / (latitudine_lRif2 - latitudine_lRif1)
+                pesoLatitudine = (latitudineEffettiva - latitudine_lRif1) / (latitudine_lRif2 - latitudine_lRif1)
                 latitudine = latitudineEffettiva
                 For iMese = 0 To 11
-                    HdH(iMese) = Math.Round(HdH_lRif1(iMese) + (HdH_lRif2(iMese) - HdH_lRif1(iMese)) * JolleyTrapezio, 3)
-                    Hbh(iMese) = Math.Round(Hbh_lRif1(iMese) + (Hbh_lRif2(iMese) - Hbh_lRif1(iMese)) * JolleyTrapezio, 3)
+                    HdH(iMese) = Math.Round(HdH_lRif1(iMese) + (HdH_lRif2(iMese) - HdH_lRif1(iMese)) * pesoLatitudine, 3)
+                    Hbh(iMese) = Math.Round(Hbh_lRif1(iMese) + (Hbh_lRif2(iMese) - Hbh_lRif1(iMese)) * pesoLatitudine, 3)
                 Next
 
                 ' The warning covers a latitude outside both references, where the weight falls
