@@ -16,7 +16,7 @@ Module mProceduraAnalitica
     Private Const Kbr As Double = 0.8
     Private Const Kaf As Double = 0.8
     ''' <summary>
-    ''' Monthly analytic calculation for the one generator described by xmlG. The Utilizzo code tc
+    ''' Monthly analytic calculation for the one generator described by xmlG. The Utilizzo code
     ''' picks the service: 1 is hot water, 2 is heating, 3 is one run shared between both, and 4 is
     ''' hot water first with heating on the capacity left over. QgnOutH and QgnOutW come in as the
     ''' demand still uncovered and leave reduced by what this generator delivers, so several
@@ -48,8 +48,8 @@ Module mProceduraAnalitica
 
         Dim QdelIbH(11) As Double
         Dim QdelIbW(11) As Double
-        Dim FileElH(11) As Double
-        Dim FileElW(11) As Double
+        Dim QelH(11) As Double
+        Dim QelW(11) As Double
         Dim QRinnovH(11) As Double
         Dim QRinnovW(11) As Double
         Dim fpRinnovH(11) As Double
@@ -90,8 +90,8 @@ Module mProceduraAnalitica
         Dim QElAuxH(11) As Double
         Dim QElAuxW(11) As Double
 
-        Dim Lh_aux_el(11) As Single
-        Dim Lw_aux_el(11) As Single
+        Dim Ph(11) As Single
+        Dim Pw(11) As Single
 
         Dim QinVeroH(11) As Double
         Dim QinVeroW(11) As Double
@@ -99,9 +99,9 @@ Module mProceduraAnalitica
         Dim etagnH(11) As Single
 
         Dim c, f, e As Single
-        Dim Qg As String
-        Dim tc As Integer
-        Dim sRating As Single
+        Dim guidGen As String
+        Dim codUtilizzo As Integer
+        Dim PCI As Single
 
         Dim RisorsaVettore As String
         Dim sCO2 As Single
@@ -118,10 +118,10 @@ Module mProceduraAnalitica
         '-------------------------------------------------------------------------------------------------------
 
         If xmlG.GetAttrValue("guid") Is Nothing Then
-            Qg = common.getGUID()
-            xmlG.AddAttribute("guid", Qg)
+            guidGen = common.getGUID()
+            xmlG.AddAttribute("guid", guidGen)
         Else
-            Qg = xmlG.GetAttrValue("guid")
+            guidGen = xmlG.GetAttrValue("guid")
         End If
 
         generatore_modulare_H = New Sottosistema
@@ -165,7 +165,7 @@ Module mProceduraAnalitica
             generatore_modulare_H.Vett.fCo2 = LoadNum(xmlTmp.FindChild("Fattore_Emissione_CO2_Eq").Content)
             generatore_modulare_H.Vett.Umisura = xmlTmp.FindChild("Unita_Misura").Content
             ' Scaled by 1000 like the powers read below, so that dividing a monthly input energy
-            ' by sRating gives the fuel quantity.
+            ' by PCI gives the fuel quantity.
             generatore_modulare_H.Vett.PCI = LoadNum(xmlTmp.FindChild("Potere_Calorifico_Inferiore").Content) * 1000
             generatore_modulare_W.Vett.TipoCombCod = xmlTmp.FindChild("Tipo_Combustibile").FindChild("Codice").Content
             generatore_modulare_W.Vett.TipoCombDescr = xmlTmp.FindChild("Tipo_Combustibile").FindChild("Descrizione").Content
@@ -180,7 +180,7 @@ Module mProceduraAnalitica
         e = generatore_modulare_H.Vett.fpnren
         f = generatore_modulare_H.Vett.fpren
         sCO2 = generatore_modulare_H.Vett.fCo2
-        sRating = generatore_modulare_H.Vett.PCI
+        PCI = generatore_modulare_H.Vett.PCI
         ' The numeric id192 is held as a string. Only the comparison with "0" in the
         ' primary-energy loop depends on it.
         RisorsaVettore = generatore_modulare_H.Vett.TipoCombId192
@@ -189,11 +189,11 @@ Module mProceduraAnalitica
         c = e + f
 
         ' Utilizzo|Codice must exist, because the FindChild result is used without a check.
-        tc = xmlG.FindChild("Utilizzo|Codice").ContentInt
+        codUtilizzo = xmlG.FindChild("Utilizzo|Codice").ContentInt
 
-        ' Only tc = 3 uses Lh_aux_el and Lw_aux_el below. They are the heating and hot-water
+        ' Only codUtilizzo = 3 uses Ph and Pw below. They are the heating and hot-water
         ' shares that split the single combined run.
-        wRapportoFabbisogno(QgnOutH, QgnOutW, Lh_aux_el, Lw_aux_el, 3)
+        wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, 3)
 
         With xmlG
             ' Powers are scaled by 1000 on reading. The monthly demands compared with FiCn times
@@ -465,7 +465,7 @@ Module mProceduraAnalitica
 
             ' Each branch runs only if its Temperature_Acqua node exists. Otherwise all results
             ' for that service stay zero and nothing is subtracted from its demand.
-            Select Case tc
+            Select Case codUtilizzo
                 Case 1 ' Produzione di acqua calda per usi igienico-sanitari
                     ' Raccolgo le temperature dell'acqua 
                     xmlTmp = xmlG.FindChild("Temperature_Acqua|Acqua_Calda_Sanitaria")
@@ -583,7 +583,7 @@ Module mProceduraAnalitica
 
                         ' In the combined service there is one capacity cap against the sum of
                         ' both demands and one calculation, then every energy is split by
-                        ' Lh_aux_el and Lw_aux_el. For example, 10,000,000 Wh with shares 0.7 and
+                        ' Ph and Pw. For example, 10,000,000 Wh with shares 0.7 and
                         ' 0.3 gives 7,000,000 and 3,000,000.
                         For mese = 0 To 11
                             val = (datiAna.FiCn * fhFLH(mese))
@@ -592,8 +592,8 @@ Module mProceduraAnalitica
                             Else
                                 QcorrCalcolo(mese) = QgnOutH(mese) + QgnOutW(mese)
                             End If
-                            LgnoutHVero(mese) = QcorrCalcolo(mese) * Lh_aux_el(mese)
-                            LgnoutWVero(mese) = QcorrCalcolo(mese) * Lw_aux_el(mese)
+                            LgnoutHVero(mese) = QcorrCalcolo(mese) * Ph(mese)
+                            LgnoutWVero(mese) = QcorrCalcolo(mese) * Pw(mese)
                         Next
 
                         For mese = 0 To 11
@@ -609,11 +609,11 @@ Module mProceduraAnalitica
                         End If
 
                         For mese = 0 To 11
-                            QinVeroH(mese) = resG.Qgnin(mese) * Lh_aux_el(mese)
-                            QinVeroW(mese) = resG.Qgnin(mese) * Lw_aux_el(mese)
+                            QinVeroH(mese) = resG.Qgnin(mese) * Ph(mese)
+                            QinVeroW(mese) = resG.Qgnin(mese) * Pw(mese)
 
-                            QauxElH(mese) = resG.QgnAux(mese) * Lh_aux_el(mese)
-                            QauxElW(mese) = resG.QgnAux(mese) * Lw_aux_el(mese)
+                            QauxElH(mese) = resG.QgnAux(mese) * Ph(mese)
+                            QauxElW(mese) = resG.QgnAux(mese) * Pw(mese)
                             tGH(mese) = fhFLHcur(mese)
                             tGW(mese) = tGH(mese)
                             ' Temperatures are shared between the two services, not split.
@@ -622,21 +622,21 @@ Module mProceduraAnalitica
                             TempRitornoPintH(mese) = Tacs.TempRitornoPint(mese)
                             TempRitornoPintW(mese) = TempRitornoPintH(mese)
 
-                            lblTotDelH(mese) = resG.Qgnlt(mese) * Lh_aux_el(mese)
-                            lblTotDelW(mese) = resG.Qgnlt(mese) * Lw_aux_el(mese)
+                            lblTotDelH(mese) = resG.Qgnlt(mese) * Ph(mese)
+                            lblTotDelW(mese) = resG.Qgnlt(mese) * Pw(mese)
 
-                            QbrH(mese) = resG.Qbr(mese) * Lh_aux_el(mese)
-                            QbrW(mese) = resG.Qbr(mese) * Lw_aux_el(mese)
-                            QafH(mese) = resG.Qaf(mese) * Lh_aux_el(mese)
-                            QafW(mese) = resG.Qaf(mese) * Lw_aux_el(mese)
+                            QbrH(mese) = resG.Qbr(mese) * Ph(mese)
+                            QbrW(mese) = resG.Qbr(mese) * Pw(mese)
+                            QafH(mese) = resG.Qaf(mese) * Ph(mese)
+                            QafW(mese) = resG.Qaf(mese) * Pw(mese)
 
-                            QauxRinH(mese) = resG.QgnAuxRl(mese) * Lh_aux_el(mese)
-                            QauxRinW(mese) = resG.QgnAuxRl(mese) * Lw_aux_el(mese)
+                            QauxRinH(mese) = resG.QgnAuxRl(mese) * Ph(mese)
+                            QauxRinW(mese) = resG.QgnAuxRl(mese) * Pw(mese)
 
                             lblAuxelH(mese) = 0 ' L'energia ausiliaria elettrica è nulla
                             lblAuxelW(mese) = 0 ' L'energia ausiliaria elettrica è nulla
-                            lblAuxTotH(mese) = resG.QgnAuxRl(mese) * Lh_aux_el(mese)
-                            lblAuxTotW(mese) = resG.QgnAuxRl(mese) * Lw_aux_el(mese)
+                            lblAuxTotH(mese) = resG.QgnAuxRl(mese) * Ph(mese)
+                            lblAuxTotW(mese) = resG.QgnAuxRl(mese) * Pw(mese)
                         Next
                     End If
                 Case 4 ' Produzione di acqua calda per usi igienico-sanitari e per il riscaldamento
@@ -858,8 +858,8 @@ Module mProceduraAnalitica
                 ' fpRinnov is non-zero. fPTot is therefore input × e plus input × f, each rounded
                 ' separately.
                 If RisorsaVettore = "0" Then
-                    FileElW(mese) = QinVeroW(mese)
-                    FileElH(mese) = QinVeroH(mese)
+                    QelW(mese) = QinVeroW(mese)
+                    QelH(mese) = QinVeroH(mese)
                     QdelIbH(mese) = Math.Round(QinVeroH(mese) * e, 0)
                     fpRinnovH(mese) = Math.Round(QinVeroH(mese) * f, 0)
                     QdelIbW(mese) = Math.Round(QinVeroW(mese) * e, 0)
@@ -897,14 +897,14 @@ Module mProceduraAnalitica
             Dim QdelElW(11) As Double
 
 
-            If tc = 2 Or tc = 3 Or tc = 4 Then
+            If codUtilizzo = 2 Or codUtilizzo = 3 Or codUtilizzo = 4 Then
                 For mese = 0 To 11
                     If QinVeroH(mese) > 0 Then
                         QdelElH(mese) = Math.Round(sCO2 * (QinVeroH(mese) / 1000), 5) 'convertere watt in kilowatt
                         ' Without a positive PCI the fuel consumption stays 0 instead of dividing
-                        ' by zero. For example, 10,000,000 Wh with sRating 9,450 gives 1,058.201.
-                        If sRating > 0 Then
-                            lblConsumoH(mese) = Math.Round(QinVeroH(mese) / sRating, 3) 'quantità di combustibile utilizzato
+                        ' by zero. For example, 10,000,000 Wh with PCI 9,450 gives 1,058.201.
+                        If PCI > 0 Then
+                            lblConsumoH(mese) = Math.Round(QinVeroH(mese) / PCI, 3) 'quantità di combustibile utilizzato
                         End If
                     End If
                 Next
@@ -948,7 +948,7 @@ Module mProceduraAnalitica
                 generatore_modulare_H.QPren = QRinnovH
                 generatore_modulare_H.QPtot = fPTotH
 
-                generatore_modulare_H.Qel = FileElH
+                generatore_modulare_H.Qel = QelH
 
                 generatore_modulare_H.QPdel_EL = QdelIbH
                 generatore_modulare_H.QPren_EL = fpRinnovH
@@ -977,13 +977,13 @@ Module mProceduraAnalitica
 
             End If
 
-            If tc = 1 Or tc = 3 Or tc = 4 Then
+            If codUtilizzo = 1 Or codUtilizzo = 3 Or codUtilizzo = 4 Then
 
                 For mese = 0 To 11
                     If QinVeroW(mese) > 0 Then
                         QdelElW(mese) = Math.Round(sCO2 * (QinVeroW(mese) / 1000), 5)
-                        If sRating > 0 Then
-                            lblConsumoW(mese) = Math.Round(QinVeroW(mese) / sRating, 3)
+                        If PCI > 0 Then
+                            lblConsumoW(mese) = Math.Round(QinVeroW(mese) / PCI, 3)
                         End If
                     End If
                 Next
@@ -1048,7 +1048,7 @@ Module mProceduraAnalitica
             ' Sottraggo quanto fornito dal generatore
             For mese = 0 To 11
                 ' Fix drops the fraction toward zero, so 5,000,000.6 becomes 5,000,000. A service
-                ' this tc does not handle has zero delivered energy and only loses its fraction.
+                ' this codUtilizzo does not handle has zero delivered energy and only loses its fraction.
                 QgnOutW(mese) = Fix((QgnOutW(mese) - LgnoutWVero(mese)))
                 QgnOutH(mese) = Fix((QgnOutH(mese) - LgnoutHVero(mese)))
             Next
@@ -1057,29 +1057,29 @@ Module mProceduraAnalitica
         End With
 
         ' Assegnamento del generatore modulare creato nei valori di output
-        Select Case tc
+        Select Case codUtilizzo
             Case 1
                 ' Option Compare Text makes the "Zona" test case-insensitive. Each subsystem is
-                ' keyed by the generator guid, and with tc = 3 the same key goes into both the
+                ' keyed by the generator guid, and with codUtilizzo = 3 the same key goes into both the
                 ' heating and the hot-water collection.
                 If poggetto = "Zona" Then
-                    DatiC.ZoneT.Item(sguid).FabbACS.gt.Gen.Add(Qg, generatore_modulare_W)
+                    DatiC.ZoneT.Item(sguid).FabbACS.gt.Gen.Add(guidGen, generatore_modulare_W)
                 Else
-                    DatiC.IACS.gt.Gen.Add(Qg, generatore_modulare_W)
+                    DatiC.IACS.gt.Gen.Add(guidGen, generatore_modulare_W)
                 End If
             Case 2
                 If poggetto = "Zona" Then
-                    DatiC.ZoneT.Item(sguid).FabbRisc.gt.Gen.Add(Qg, generatore_modulare_H)
+                    DatiC.ZoneT.Item(sguid).FabbRisc.gt.Gen.Add(guidGen, generatore_modulare_H)
                 Else
-                    DatiC.IRisc.gt.Gen.Add(Qg, generatore_modulare_H)
+                    DatiC.IRisc.gt.Gen.Add(guidGen, generatore_modulare_H)
                 End If
             Case 3, 4
                 If poggetto = "Zona" Then
-                    DatiC.ZoneT.Item(sguid).FabbRisc.gt.Gen.Add(Qg, generatore_modulare_H)
-                    DatiC.ZoneT.Item(sguid).FabbACS.gt.Gen.Add(Qg, generatore_modulare_W)
+                    DatiC.ZoneT.Item(sguid).FabbRisc.gt.Gen.Add(guidGen, generatore_modulare_H)
+                    DatiC.ZoneT.Item(sguid).FabbACS.gt.Gen.Add(guidGen, generatore_modulare_W)
                 Else
-                    DatiC.IRisc.gt.Gen.Add(Qg, generatore_modulare_H)
-                    DatiC.IACS.gt.Gen.Add(Qg, generatore_modulare_W)
+                    DatiC.IRisc.gt.Gen.Add(guidGen, generatore_modulare_H)
+                    DatiC.IACS.gt.Gen.Add(guidGen, generatore_modulare_W)
                 End If
 
         End Select
