@@ -1099,8 +1099,8 @@ Module mProceduraAnalitica
         Dim TempRitornoAcquaPmin(11) As Double
         Dim TempMediaPintPmin(11) As Double
 
-        Dim MeanTemperatureDelivery(11) As Double
-        Dim MeanTemperatureDeliveryReque(11) As Double
+        Dim TempMandataAcquaPint(11) As Double
+        Dim TempRitornoAcquaPint(11) As Double
         Dim TempMediaPintPn(11) As Double
         'FINE PARAMETRI DA GESTIRE NELL'OGGETTO Temperature
         '''''''''''''''''''''''''''''''''''
@@ -1122,8 +1122,8 @@ Module mProceduraAnalitica
             TempRitornoAcquaPmin(mese) = TempRitornoAcquaPn(mese)
             TempMediaPintPmin(mese) = TempMediaPint(mese)
 
-            MeanTemperatureDelivery(mese) = TempMandataAcquaPn(mese)
-            MeanTemperatureDeliveryReque(mese) = TempRitornoAcquaPn(mese)
+            TempMandataAcquaPint(mese) = TempMandataAcquaPn(mese)
+            TempRitornoAcquaPint(mese) = TempRitornoAcquaPn(mese)
             TempMediaPintPn(mese) = TempMediaPint(mese)
         Next
 
@@ -1140,7 +1140,7 @@ Module mProceduraAnalitica
             'RECUPERO CONDENSAZIONE
             For mese As Integer = 0 To 11
                 ' Fills this month's recovery in recuperoPn, recuperoPmin and recuperoPint.
-                calcolaFattoreRecupero(mese, datigen.FiCn, datigen.fiCnMin, datigen.tipoGeneratorePerFunzionamento, TempRitornoAcquaPmin, TempRitornoAcquaPn, MeanTemperatureDeliveryReque, datigen.DtWfl, datigen.O2flDry, datigen.DtWflMin, datigen.O2flDryMin, datigen.VflStDry, datigen.MH2OSt, datigen.VairStDry, datigen.TaGn, datigen.Humair, datigen.Humfl, datigen.Hi, recuperoPn, recuperoPmin, recuperoPint)
+                calcolaFattoreRecupero(mese, datigen.FiCn, datigen.fiCnMin, datigen.tipoGeneratorePerFunzionamento, TempRitornoAcquaPmin, TempRitornoAcquaPn, TempRitornoAcquaPint, datigen.DtWfl, datigen.O2flDry, datigen.DtWflMin, datigen.O2flDryMin, datigen.VflStDry, datigen.MH2OSt, datigen.VairStDry, datigen.TaGn, datigen.Humair, datigen.Humfl, datigen.Hi, recuperoPn, recuperoPmin, recuperoPint)
 
                 Select Case datigen.tipoGeneratorePerFunzionamento
                     ' With condensation, a single-stage generator leaves TgnwPmin at 0. Only the
@@ -1163,7 +1163,7 @@ Module mProceduraAnalitica
 
                         'Con la condensazione
                         If recuperoPmin(mese) > 0 Then
-                            resG.TgnwPmin(mese) = MeanTemperatureDeliveryReque(mese)
+                            resG.TgnwPmin(mese) = TempRitornoAcquaPint(mese)
                         Else
                             resG.TgnwPmin(mese) = TempMediaPintPn(mese)
                         End If
@@ -1332,7 +1332,7 @@ Module mProceduraAnalitica
         Dim PgnEnv As Double
         Dim PchOnMin As Double
         Dim PchOnMax As Double
-        Dim WbrCai As Double
+        Dim WgnAux As Double
 
         ' 11300-2 6.4.3 figura 2 __ 1° parte
 
@@ -1354,7 +1354,7 @@ Module mProceduraAnalitica
                                                 P1gnEnv, KgnEnv, TaGn, TaTest, _
                                                 ParametroM, PgnEnv, P1chOff, ParametroP, PchOnMax, _
                                                 WbrMin, _
-                                                Kbr, Tgn, waf, Kaf, Qbr, Qaf, WbrCai, QgnAux, QgnOut, _
+                                                Kbr, Tgn, waf, Kaf, Qbr, Qaf, WgnAux, QgnAux, QgnOut, _
                                                 FiRef, fiCnMin, ErroreGeneratore)
 
                     ' Fcmese above 1 means minimum power cannot cover the month.
@@ -1382,7 +1382,7 @@ Module mProceduraAnalitica
                                         P1gnEnv, KgnEnv, TaGn, TaTest, _
                                         ParametroM, PgnEnv, P1chOff, ParametroP, PchOnMax, _
                                         WbrMin, _
-                                        Kbr, Tgn, waf, Kaf, Qbr, Qaf, WbrCai, QgnAux, QgnOut, _
+                                        Kbr, Tgn, waf, Kaf, Qbr, Qaf, WgnAux, QgnAux, QgnOut, _
                                         FiRef, fiCnMin, ErroreGeneratore)
 
             If Fcmese <= 1 Then
@@ -1556,7 +1556,7 @@ exitProcedure:
         Dim PchOn As Double
         Dim PgnEnv As Double
         Dim PchOff As Double
-        Dim WbrCai As Double
+        Dim WgnAux As Double
         Dim Fcmese(11) As Double
 
         ' iniziano i passaggi della procedura *****
@@ -1566,7 +1566,7 @@ exitProcedure:
                     Passi4_5(ArrayFattoreCarico(mese), mese, P1chOn, TgnwPn, TgnTest, ParametroN, recuperoPn, PchOn, P1gnEnv, _
                             KgnEnv, TaGn, TaTest, ParametroM, PgnEnv, _
                             P1chOff, ParametroP, PchOff, _
-                            Wbr, Kbr, Tgn, waf, Kaf, Qbr, Qaf, WbrCai, _
+                            Wbr, Kbr, Tgn, waf, Kaf, Qbr, Qaf, WgnAux, _
                             QgnAux, ErroreGeneratore)
                     monostadioParte2(mese, _
                             FiCn, Tgn, ArrayFattoreCarico(mese), QgnIn, QgnOut, Qbr, Qaf, Qgnlt)
@@ -1583,7 +1583,7 @@ exitProcedure:
                                                     P1gnEnv, KgnEnv, TaGn, TaTest, _
                                                     ParametroM, PgnEnv, P1chOff, _
                                                     ParametroP, PchOff, Wbr, _
-                                                    Kbr, Tgn, waf, Kaf, Qbr, Qaf, WbrCai, _
+                                                    Kbr, Tgn, waf, Kaf, Qbr, Qaf, WgnAux, _
                                                     QgnAux, QgnOut, FiRef, FiCn, ErroreGeneratore)
 
                     monostadioParte2(mese, _
@@ -1785,9 +1785,9 @@ exitProcedure:
         Dim PchOn As Double
         Dim PgnEnv As Double
         Dim PchOff As Double
-        Dim WbrCai As Double
+        Dim WgnAux As Double
         Dim Fcmodulante(11) As Double
-        Dim FiCnMaxKirth(11) As Integer
+        Dim nModuliAccesi(11) As Integer
 
         ' 11300-2 6.4.4 Figura 4
         Select Case SistemaModulare
@@ -1818,18 +1818,18 @@ exitProcedure:
                                             P1gnEnv, KgnEnv, TaGn, TaTest, _
                                         ParametroM, PgnEnv, P1chOff, ParametroP, PchOff, _
                                             WbrMax, _
-                                        Kbr, Tgn, waf, Kaf, Qbr, Qaf, WbrCai, QgnAux, QgnOut, _
+                                        Kbr, Tgn, waf, Kaf, Qbr, Qaf, WgnAux, QgnAux, QgnOut, _
                                             FiRef, FiCnMax, ErroreGeneratore)
 
                         ' Modules running is Int(Nt × fc + 1), capped at Nt. With Nt = 4, fc = 0.6
                         ' gives 3, fc = 0.5 also gives 3, and fc = 1 gives 5, which is cut to 4.
-                        FiCnMaxKirth(mese) = Int(Nt * Fcmodulante(mese) + 1)
-                        If FiCnMaxKirth(mese) > Nt Then
-                            FiCnMaxKirth(mese) = Nt
+                        nModuliAccesi(mese) = Int(Nt * Fcmodulante(mese) + 1)
+                        If nModuliAccesi(mese) > Nt Then
+                            nModuliAccesi(mese) = Nt
                         End If
                         ' Maximum power of only the running modules, for example 3 × 24,000 =
                         ' 72,000 W.
-                        FiCnMax = FiCnMaxKWSavedforCycle * FiCnMaxKirth(mese)
+                        FiCnMax = FiCnMaxKWSavedforCycle * nModuliAccesi(mese)
                         ProceduraMultistadio(WbrMax, FiCnMax, PchOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, _
                                               QgnIn, _
                                             Qgnlt, QgnAux, QgnAuxRl, ErroreGeneratore, _
@@ -1853,15 +1853,15 @@ exitProcedure:
                                             P1gnEnv, KgnEnv, TaGn, TaTest, _
                                         ParametroM, PgnEnv, P1chOff, ParametroP, PchOff, _
                                             WbrMax, _
-                                        Kbr, Tgn, waf, Kaf, Qbr, Qaf, WbrCai, QgnAux, QgnOut, _
+                                        Kbr, Tgn, waf, Kaf, Qbr, Qaf, WgnAux, QgnAux, QgnOut, _
                                             FiRef, FiCnMax, ErroreGeneratore)
 
 
-                        FiCnMaxKirth(mese) = Int(Nt * Fcmodulante(mese) + 1)
-                        If FiCnMaxKirth(mese) > Nt Then
-                            FiCnMaxKirth(mese) = Nt
+                        nModuliAccesi(mese) = Int(Nt * Fcmodulante(mese) + 1)
+                        If nModuliAccesi(mese) > Nt Then
+                            nModuliAccesi(mese) = Nt
                         End If
-                        FiCnMax = FiCnMaxKWSavedforCycle * FiCnMaxKirth(mese)
+                        FiCnMax = FiCnMaxKWSavedforCycle * nModuliAccesi(mese)
                         ProceduraMultistadio(WbrMax, FiCnMax, P1chOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, _
                                     QgnIn, _
                                     Qgnlt, QgnAux, QgnAuxRl, ErroreGeneratore, _
