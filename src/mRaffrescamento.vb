@@ -1044,7 +1044,7 @@ Module mRaffrescamento
       Dim tmp1(0 To 11) As Double
       Dim DiamTrasmTub As Single
       Dim AmbConfinante As Integer
-      Dim ClimAmb As Integer
+      Dim CalcoloPer As Integer
 
 
       ' -- per lo scambio tra circuito idraulico e trasmittanza lineare
@@ -1125,8 +1125,8 @@ Module mRaffrescamento
                ' code for the A.2-3 tables.
                AmbConfinante = CInt(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Ubicazione|Ambiente|Codice")))
 
-               ClimAmb = CInt(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Calcolo_Per|Codice")))
-               If ClimAmb = 1 Then
+               CalcoloPer = CInt(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Calcolo_Per|Codice")))
+               If CalcoloPer = 1 Then
                   ' -- Diametro equivalente
                   DiamTrasmTub = CSng(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Diametro_Equivalente")))
                Else
@@ -1141,7 +1141,7 @@ Module mRaffrescamento
                ' -- condizioni di calcolo della formula A.2-3
                For i = 0 To 11
                   ' -- determinazione della potenza frigorifera persa per unità di lunghezza (W/m) del canale
-                  Qvmk = calcoloPotenzaFrigoriferaPersa_A_2_3(AmbConfinante, ClimAmb, DiamTrasmTub, tai(i), HeightEnv, False)
+                  Qvmk = calcoloPotenzaFrigoriferaPersa_A_2_3(AmbConfinante, CalcoloPer, DiamTrasmTub, tai(i), HeightEnv, False)
                   ' -- calcolo del fabbisogno di raffrescamento
                   rpImp(i) = System.Math.Round(Qvmk * LunTubazPers * pHk(i), 0)
                Next i
