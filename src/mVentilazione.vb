@@ -879,12 +879,12 @@ Module mVentilazione
         'verrà denominata HVACElement (Impianto/Depumidificatore)
         'pOggetto può essere solo "Impianto" o "Zona"
 
-        Dim xSuperG, xn, xCanali As Chilkat.Xml
+        Dim xDistribuzione, xn, xCanali As Chilkat.Xml
 
         '#######################
         Dim xtmp, xT0, xn1 As Chilkat.Xml
         Dim xtmp1 As New Chilkat.Xml
-        Dim Tin_XVelIcRid(11) As Double
+        Dim TinMax(11) As Double
         Dim Tsurduct(11) As Double
 
         Dim pU1, pLrete, Pqv, pesoQv As Double
@@ -918,19 +918,19 @@ Module mVentilazione
 
         If pImpianto IsNot Nothing Then
 
-            xSuperG = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Estrazione")
-            Dim xtmpN, xn0, xnIdem As Chilkat.Xml
+            xDistribuzione = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Estrazione")
+            Dim xtmpN, xn0, xnUltimoNodo As Chilkat.Xml
             ' Cleared on every call, zone calls included; only the final plant call leaves its
             ' trees here.
             DatiC.IVent.xmlv.Clear()
 
-            If xSuperG IsNot Nothing Then
+            If xDistribuzione IsNot Nothing Then
 
                 xtmp1.Clear()
                 xtmp1.Tag = "Estrazione"
 
                 xtmp = New Chilkat.Xml
-                xtmp.LoadXml(xSuperG.GetXml())
+                xtmp.LoadXml(xDistribuzione.GetXml())
                 caricaAlberoDistribuzioneAria(xtmp, xtmp1)
 
                 If xtmp1.NumChildren > 0 Then
@@ -960,7 +960,7 @@ Module mVentilazione
                     ' all its earlier siblings. The loop ends when no unmarked Node is left.
                     Do
 
-                        xnIdem = Nothing
+                        xnUltimoNodo = Nothing
                         xn0 = xtmp1.GetSelf()
                         xn = xtmp1.SearchAllForContent(xn0, "*")
 
@@ -968,7 +968,7 @@ Module mVentilazione
 
                             If xn.Tag = "Node" Then
                                 If xn.FindChild("A") Is Nothing Then
-                                    xnIdem = xn
+                                    xnUltimoNodo = xn
                                 End If
                             End If
 
@@ -977,7 +977,7 @@ Module mVentilazione
 
                         Loop
 
-                        If xnIdem Is Nothing Then Exit Do
+                        If xnUltimoNodo Is Nothing Then Exit Do
 
                         For g = 0 To 11
 
@@ -987,7 +987,7 @@ Module mVentilazione
 
                         PqvTotalN = 0
                         TweightedN = 0
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         Do
 
@@ -996,7 +996,7 @@ Module mVentilazione
 
                         Loop While xtmpN.PreviousSibling2
 
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         Do
 
@@ -1122,15 +1122,15 @@ Module mVentilazione
             End If
 
 
-            xSuperG = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Immissione")
+            xDistribuzione = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Immissione")
 
-            If xSuperG IsNot Nothing Then
+            If xDistribuzione IsNot Nothing Then
 
                 xtmp1.Clear()
                 xtmp1.Tag = "Immissione"
 
                 xtmp = New Chilkat.Xml
-                xtmp.LoadXml(xSuperG.GetXml())
+                xtmp.LoadXml(xDistribuzione.GetXml())
                 caricaAlberoDistribuzioneAria(xtmp, xtmp1)
 
                 If xtmp1.NumChildren > 0 Then
@@ -1155,7 +1155,7 @@ Module mVentilazione
 
                     Do
 
-                        xnIdem = Nothing
+                        xnUltimoNodo = Nothing
                         xn0 = xtmp1.GetSelf()
                         xn = xtmp1.SearchAllForContent(xn0, "*")
 
@@ -1163,7 +1163,7 @@ Module mVentilazione
 
                             If xn.Tag = "Node" Then
                                 If xn.FindChild("A") Is Nothing Then
-                                    xnIdem = xn
+                                    xnUltimoNodo = xn
                                 End If
                             End If
 
@@ -1172,11 +1172,11 @@ Module mVentilazione
 
                         Loop
 
-                        If xnIdem Is Nothing Then Exit Do
+                        If xnUltimoNodo Is Nothing Then Exit Do
 
                         PqvTotalN = 0
                         TweightedN = 0
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         Do
 
@@ -1185,12 +1185,12 @@ Module mVentilazione
 
                         Loop While xtmpN.PreviousSibling2
 
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         ' The supply side works back from the rooms: leaves deliver 20 °C and each
                         ' parent needs the inlet computed for its branches.
-                        Tin_XVelIcRid = Nothing
-                        Tin_XVelIcRid = New Double(11) {}
+                        TinMax = Nothing
+                        TinMax = New Double(11) {}
 
                         Do
 
@@ -1244,7 +1244,7 @@ Module mVentilazione
                                     ' The parent takes the highest required inlet among its
                                     ' branches, month by month. The array starts at zeros, so
                                     ' months where every branch needs less than 0 °C keep 0.
-                                    Tin_XVelIcRid(g) = IIf(Tin_i(g) > Tin_XVelIcRid(g), Tin_i(g), Tin_XVelIcRid(g))
+                                    TinMax(g) = IIf(Tin_i(g) > TinMax(g), Tin_i(g), TinMax(g))
                                 Next g
 
                             End If
@@ -1256,7 +1256,7 @@ Module mVentilazione
                         If TweightedN <= 1 Then
                             XMLSaveArray12N(xn1, "Tout", Tin_i)
                         Else
-                            XMLSaveArray12N(xn1, "Tout", Tin_XVelIcRid)
+                            XMLSaveArray12N(xn1, "Tout", TinMax)
 
                         End If
 
