@@ -1758,13 +1758,13 @@ Module mVentilazione
         Dim xn As Chilkat.Xml
         Dim Evi(11) As Double
 
-        Dim guIndiceV As String
+        Dim sguid As String
 
         xn = XMLPointerToPath(xmlIn, "Zone|Zona")
         While xn IsNot Nothing
 
-            guIndiceV = xn.GetAttrValue("guid")
-            Call mainCalcoloFabbisognoVentilazione(xn, "Zona", guIndiceV, erif, Evi)
+            sguid = xn.GetAttrValue("guid")
+            Call mainCalcoloFabbisognoVentilazione(xn, "Zona", sguid, erif, Evi)
 
             xn = xn.NextSibling()
 
@@ -1772,9 +1772,9 @@ Module mVentilazione
 
         xn = XMLPointerToPath(xmlIn, "Impianto")
         If xn IsNot Nothing Then
-            guIndiceV = xn.GetAttrValue("guid")
+            sguid = xn.GetAttrValue("guid")
         End If
-        Call mainCalcoloFabbisognoVentilazione(xmlIn, "Impianto", guIndiceV, erif, Evi)
+        Call mainCalcoloFabbisognoVentilazione(xmlIn, "Impianto", sguid, erif, Evi)
 
     End Sub
 
@@ -1785,7 +1785,7 @@ Module mVentilazione
         Dim coeffUI As New clsMedia
 
         Dim i As Integer
-        Dim W_altrimenti As Double
+        Dim peso As Double
         Dim evis(11) As Double
         Dim Rv_EV As Single
         Dim pwist, pwisi, Ptmp As Double
@@ -1838,7 +1838,7 @@ Module mVentilazione
                     xN1 = xN1.NextSibling
                 Loop
 
-                W_altrimenti = pwisi + pwist
+                peso = pwisi + pwist
 
                 Dim WR As Double
 
@@ -1849,7 +1849,7 @@ Module mVentilazione
                 WR = 0
 
                 For i = 0 To 11
-                    evis(i) = W_altrimenti * Rv_EV * GGMese(i) * 24
+                    evis(i) = peso * Rv_EV * GGMese(i) * 24
                     WR = WR + evis(i)
                     evi(i) = evi(i) + evis(i)
                 Next i
@@ -1881,13 +1881,13 @@ Module mVentilazione
             evis = New Double(11) {}
 
             ' With weight 1, energy is power × GGMese × 24.
-            W_altrimenti = 1
+            peso = 1
 
-            If W_altrimenti > 0 And Ptmp > 0 Then
+            If peso > 0 And Ptmp > 0 Then
 
                 For i = 0 To 11
 
-                    evis(i) = System.Math.Round(Ptmp * W_altrimenti * GGMese(i) * 24, 0)
+                    evis(i) = System.Math.Round(Ptmp * peso * GGMese(i) * 24, 0)
                     evi(i) = evi(i) + evis(i)
 
                 Next i
