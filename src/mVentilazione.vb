@@ -267,7 +267,7 @@ Module mVentilazione
 
         Dim r As Double
         Dim ZeroValue, FixedRate As Boolean
-        Dim QopValue, QopArea, SupPav, Qopi As Double
+        Dim QopValue, QopArea, Ns, Qopi As Double
 
         r = 0
 
@@ -275,7 +275,7 @@ Module mVentilazione
         FixedRate = False
         QopValue = 0
         QopArea = 0
-        SupPav = 0
+        Ns = 0
         Qopi = 0
 
         ' Use index 11, and any index above 12, fall to Case Else and return 0.
@@ -284,20 +284,20 @@ Module mVentilazione
             Case 0, 1 ' Residenziale - Residenziale isolato
                 Select Case pTipoAmbiente
                     Case 0 ' Soggiorno/tinello/sala
-                        SupPav = 0.04
+                        Ns = 0.04
                         QopValue = 11
                     Case 1 ' Camera da letto
                         Qopi = 4
                         FixedRate = True
                     Case 2 ' Cucina
-                        SupPav = 0.6
-                        QopValue = calcoloQop_10339(9, SupPav, pVolume, pArea)
+                        Ns = 0.6
+                        QopValue = calcoloQop_10339(9, Ns, pVolume, pArea)
                     Case 3 ' Bagno/WC/ripostiglio
                         QopValue = 11
-                        SupPav = 0.1
+                        Ns = 0.1
                     Case 4 ' soffitta/corridoio/vano scale
                         QopValue = 11
-                        SupPav = 0.05
+                        Ns = 0.05
                     Case 5 ' autorimessa privata
                         QopArea = 16.5
                     Case 6 ' Studio
@@ -308,10 +308,10 @@ Module mVentilazione
                 Select Case pTipoAmbiente
                     Case 0 ' Sala da gioco/soggiorno/sala da pranzo/
                         QopValue = 11
-                        SupPav = 0.2
+                        Ns = 0.2
                     Case 1 ' Cucina/servizio
-                        SupPav = 0.6
-                        QopValue = calcoloQop_10339(5.5, SupPav, pVolume, pArea)
+                        Ns = 0.6
+                        QopValue = calcoloQop_10339(5.5, Ns, pVolume, pArea)
                     Case 2 ' Camera da letto con armadio a muro
                         ZeroValue = True
                     Case 3 ' Sala lettura 
@@ -319,7 +319,7 @@ Module mVentilazione
                         ZeroValue = True
                     Case 4 ' Soffitta/cantina
                         QopValue = 11
-                        SupPav = 0.05
+                        Ns = 0.05
                     Case 5 ' Autorimessa
                         ZeroValue = True
                 End Select
@@ -328,16 +328,16 @@ Module mVentilazione
                 Select Case pTipoAmbiente
                     Case 0 ' 'Locali di abitazione ed in generale accessibili al pubblico
                         QopValue = 11
-                        SupPav = 0.06
+                        Ns = 0.06
                     Case 1 ' uffici
                         QopValue = 11
-                        SupPav = 0.12
+                        Ns = 0.12
                     Case 2 ' sale conferenze
-                        SupPav = 0.6
-                        QopValue = calcoloQop_10339(10, SupPav, pVolume, pArea)
+                        Ns = 0.6
+                        QopValue = calcoloQop_10339(10, Ns, pVolume, pArea)
                     Case 3 ' sale lettura
                         QopValue = 7
-                        SupPav = 0.08
+                        Ns = 0.08
                     Case 4 ' corridoi e scale
                         Qopi = 8
                         FixedRate = True
@@ -347,21 +347,21 @@ Module mVentilazione
                 Select Case pTipoAmbiente
                     Case 0 ' uffici/aule/
                         QopValue = 11
-                        SupPav = 0.08
+                        Ns = 0.08
                     Case 1 ' soffitta
                         QopValue = 11
-                        SupPav = 0.12
+                        Ns = 0.12
                     Case 2 ' cantina
                         QopValue = 11
-                        SupPav = 0.08
+                        Ns = 0.08
                     Case 3 ' Locali di abitazione ed in generale accessibili al pubblico
                         ZeroValue = True
                     Case 4 ' Locali di abitazione ed in generale accessibili al pubblico
                         QopValue = 8.5
-                        SupPav = 0.2
+                        Ns = 0.2
                     Case 5 ' Locali di abitazione ed in generale accessibili al pubblico
                         QopValue = 11
-                        SupPav = 0.2
+                        Ns = 0.2
                     Case 6 ' Biblioteche
                         ZeroValue = True
                     Case 7 ' corridoi e sale di riunione
@@ -375,21 +375,21 @@ Module mVentilazione
                     Case 0 ' 'stalle/fienili
                         ZeroValue = True
                     Case 1 ' preparatori di attori
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(5.5, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(5.5, Ns, pVolume, pArea)
                     Case 2 ' preparatori di attori
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(12.5, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(12.5, Ns, pVolume, pArea)
                     Case 3 ' ristoranti
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(10, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(10, Ns, pVolume, pArea)
 
                     Case 4 ' corridoi e scale
                         Qopi = 8
                         FixedRate = True
                     Case 5 ' cucine
-                        SupPav = 0.5
-                        QopValue = calcoloQop_10339(10, SupPav, pVolume, pArea)
+                        Ns = 0.5
+                        QopValue = calcoloQop_10339(10, Ns, pVolume, pArea)
                     Case 6 ' Sale da spettacolo con concerti, inaugurazioni, consigli comunali
                         Qopi = 8
                         FixedRate = True
@@ -399,16 +399,16 @@ Module mVentilazione
             Case 6 ' Ospedali
                 Select Case pTipoAmbiente
                     Case 0 ' 'bagni
-                        SupPav = 0.3
-                        QopValue = calcoloQop_10339(6, SupPav, pVolume, pArea)
+                        Ns = 0.3
+                        QopValue = calcoloQop_10339(6, Ns, pVolume, pArea)
                     Case 1 ' ambulatori
-                        SupPav = 0.3
-                        QopValue = calcoloQop_10339(5.5, SupPav, pVolume, pArea)
+                        Ns = 0.3
+                        QopValue = calcoloQop_10339(5.5, Ns, pVolume, pArea)
                     Case 2 ' ripostiglio
                         QopArea = 1.5
                     Case 3 ' camere
-                        SupPav = 0.8
-                        QopValue = calcoloQop_10339(6, SupPav, pVolume, pArea)
+                        Ns = 0.8
+                        QopValue = calcoloQop_10339(6, Ns, pVolume, pArea)
                     Case 4 ' Sale da spettacolo con concerti, inaugurazioni, consigli comunali
                         Qopi = 8
                         FixedRate = True
@@ -418,17 +418,17 @@ Module mVentilazione
             Case 7 ' Alberghi
                 Select Case pTipoAmbiente
                     Case 0 ' 'stanze albergo
-                        SupPav = 0.8
+                        Ns = 0.8
                         QopValue = 11
                     Case 1 ' ristoranti
-                        SupPav = 0.8
+                        Ns = 0.8
                         QopValue = 6
                     Case 2 ' preparatori di attori
-                        SupPav = 0.6
+                        Ns = 0.6
                         QopValue = 10
                     Case 3 ' cucine
-                        SupPav = 1
-                        QopValue = calcoloQop_10339(16.5, SupPav, pVolume, pArea)
+                        Ns = 1
+                        QopValue = calcoloQop_10339(16.5, Ns, pVolume, pArea)
                     Case 4 ' autorimessa con ricambi appropriati
                         QopArea = 16.5
                     Case 5 ' corridoi e scale
@@ -442,22 +442,22 @@ Module mVentilazione
                     Case 0 ' 'stalle/fienili
                         ZeroValue = True
                     Case 1 ' aree gioco b
-                        SupPav = 0.25
+                        Ns = 0.25
                         QopValue = 6.5
                     Case 2 ' bagni
-                        SupPav = 0.2
+                        Ns = 0.2
                         QopValue = 14
                     Case 3 ' palestre indoor
-                        SupPav = 0.1
+                        Ns = 0.1
                         QopValue = 11.5
                     Case 4  ' settori scherma/ginnastica
-                        SupPav = 0.1
+                        Ns = 0.1
                         QopValue = 9
                     Case 5 ' autorimessa sprovvista di ricambi appropriati
-                        SupPav = 0.2
+                        Ns = 0.2
                         QopValue = 9
                     Case 6 ' autorimessa con ricambi appropriati
-                        SupPav = 0.2
+                        Ns = 0.2
                         QopValue = 10
                 End Select
 
@@ -477,14 +477,14 @@ Module mVentilazione
                     Case 0 ' 'stalle/fienili
                         ZeroValue = True
                     Case 1 ' grandi magazzini
-                        SupPav = 0.6
+                        Ns = 0.6
                         QopValue = 10
                     Case 2 ' negozio
-                        SupPav = 0.2
-                        QopValue = calcoloQop_10339(16.5, SupPav, pVolume, pArea)
+                        Ns = 0.2
+                        QopValue = calcoloQop_10339(16.5, Ns, pVolume, pArea)
                     Case 3 ' esposizione
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(6.5, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(6.5, Ns, pVolume, pArea)
                     Case 4, 5 ' corridoi e scale
                         Qopi = 8
                         FixedRate = True
@@ -493,19 +493,19 @@ Module mVentilazione
             Case 12
                 Select Case pTipoAmbiente
                     Case 0 ' studio
-                        SupPav = 0.4
+                        Ns = 0.4
                         QopValue = 4
                     Case 1 ' corridoio
-                        SupPav = 0.45
+                        Ns = 0.45
                         QopValue = 5
                     Case 2 ' soggiorno
-                        SupPav = 0.45
+                        Ns = 0.45
                         QopValue = 6
                     Case 3 ' cucina
-                        SupPav = 0.45
+                        Ns = 0.45
                         QopValue = 7
                     Case 4 ' bagno
-                        SupPav = 0.6
+                        Ns = 0.6
                         QopValue = 7
                     Case 5 ' Orinatoi e latrine utenti
                         ZeroValue = True
@@ -516,13 +516,13 @@ Module mVentilazione
                         QopValue = 6
                         ZeroValue = True
                     Case 8 ' lavanderia/stireria
-                        SupPav = 0.5
+                        Ns = 0.5
                         QopValue = 7
                     Case 9 ' cantina
-                        SupPav = 0.3
+                        Ns = 0.3
                         QopValue = 7
                     Case 10 ' soffitta
-                        SupPav = 0.3
+                        Ns = 0.3
                         QopValue = 6
                 End Select
             Case Else
@@ -538,9 +538,9 @@ Module mVentilazione
             r = Qopi * pVolume
         ElseIf QopValue > 0 Then
             ' The rate is rounded to 2 decimals before being multiplied back by volume. Example:
-            ' QopValue 11, SupPav 0.12, area 50, volume 150 gives 1.584, rounded to 1.58, so 237
+            ' QopValue 11, Ns 0.12, area 50, volume 150 gives 1.584, rounded to 1.58, so 237
             ' instead of 237.6 m3/h.
-            Qopi = System.Math.Round(QopValue * 3.6 * SupPav * (pArea / pVolume), 2)
+            Qopi = System.Math.Round(QopValue * 3.6 * Ns * (pArea / pVolume), 2)
             r = Qopi * pVolume
         ElseIf QopArea > 0 Then
             Qopi = System.Math.Round(QopArea * 3.6 * pArea / pVolume, 2)
