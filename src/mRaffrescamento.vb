@@ -781,7 +781,7 @@ Module mRaffrescamento
       ReDim pEER(0 To 11)
       Dim fktmp As Double
       If Val(XMLValueFromPath(recGeneratore, "Tipo_Circuito|Codice")) = 3 Then
-         Dim da As Double = LoadNum(XMLValueFromPath(recGeneratore, "GUE"))
+         Dim GUE As Double = LoadNum(XMLValueFromPath(recGeneratore, "GUE"))
          recTmp = XMLPointerToPath(recGeneratore, "Prestazioni_Carico_Ridotto|Fattore_Correzione_Dichiarato_Macchine_Assorbimento")
          ' Without this table the code-3 branch does nothing, and all twelve EER values stay 0,
          ' which leaves Qdel at zero.
@@ -799,7 +799,7 @@ Module mRaffrescamento
             For i = 0 To 11
                If pFk(i) > 0 Then
                   fktmp = pFk(i) * 100
-                  pEER(i) = Math.Round(da * iLinInt.ResValue(fktmp), 4)
+                  pEER(i) = Math.Round(GUE * iLinInt.ResValue(fktmp), 4)
                Else
                   pEER(i) = 0
                End If
