@@ -26,8 +26,8 @@ Partial Module mGeneratori
         Dim fabbProvv() As Double = New Double(11) {}
         Dim enelProv() As Double = New Double(11) {}
         Dim flagEnel As Boolean = False
-        Dim fhP1() As Single = New Single(11) {}
-        Dim fhP2() As Single = New Single(11) {}
+        Dim Ph() As Single = New Single(11) {}
+        Dim Pw() As Single = New Single(11) {}
         Dim codSpecTecnica, codTipoImpianto, codUtilizzo, suddivisione As Integer
 
         Dim QelPV() As Double = New Double(11) {}
@@ -41,16 +41,16 @@ Partial Module mGeneratori
         calcoloGruppoTermico = True
         Dim xmlGenerazione As Chilkat.Xml = xmlSistemaGenerazione
         ' CALCOLO DEI FABBISOGNI MENSILI
-        wRapportoFabbisogno(QgnOutH, QgnOutW, fhP1, fhP2, 3)
+        wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, 3)
         If pOggetto = "Zona" Then
             For i As Integer = 0 To 11
-                DatiC.ZoneT(sguid).FabbRisc.Ph(i) = fhP1(i)
-                DatiC.ZoneT(sguid).FabbACS.Pw(i) = fhP2(i)
+                DatiC.ZoneT(sguid).FabbRisc.Ph(i) = Ph(i)
+                DatiC.ZoneT(sguid).FabbACS.Pw(i) = Pw(i)
             Next
         Else
             For i As Integer = 0 To 11
-                DatiC.IRisc.Ph(i) = fhP1(i)
-                DatiC.IACS.Pw(i) = fhP2(i)
+                DatiC.IRisc.Ph(i) = Ph(i)
+                DatiC.IACS.Pw(i) = Pw(i)
             Next
         End If
         ' Must be set before the loop: generator routines read the module-level kemaux to compute
@@ -90,7 +90,7 @@ Partial Module mGeneratori
                         flagEnel = True
                     End If
                 Case 1 'SOLARE TERMICO
-                    If Not gSolareTermico(xGTermico, QgnOutH, QgnOutW, fhP1, fhP2, QAuxH, QAuxW, pOggetto, sguid) Then Return False
+                    If Not gSolareTermico(xGTermico, QgnOutH, QgnOutW, Ph, Pw, QAuxH, QAuxW, pOggetto, sguid) Then Return False
 
                 Case 3 'biomassa
                     Select Case codSpecTecnica
