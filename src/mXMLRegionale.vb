@@ -83,7 +83,6 @@ Module mXMLRegionale
         Dim xslCompiledTransform As New System.Xml.Xsl.XslCompiledTransform
         Dim pRes, pResPredest As Xml
 
-        Dim pSefBenessere As Xml
         Dim pCert As New Xml
         Dim pFonte As New Xml
         Dim extErES, extEST As Double
@@ -104,14 +103,13 @@ Module mXMLRegionale
                 pFonte = pCert.FindChild(TAG_ER_FontiEnergeticheUtilizzate)
                 If pFonte IsNot Nothing Then
                     Do While pFonte IsNot Nothing
-                        pSefBenessere = pFonte
-                        Select Case CInt(LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_IDTipoFonteEnergetica)))
+                        Select Case CInt(LoadNum(XMLValueFromPath(pFonte, TAG_ER_IDTipoFonteEnergetica)))
                             Case 10, 18, 31, 44, 57 ' impianto fotovoltaico
-                                extErES = extErES + LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_EnergiaTermicaUtile))
+                                extErES = extErES + LoadNum(XMLValueFromPath(pFonte, TAG_ER_EnergiaTermicaUtile))
                             Case 11, 19, 32, 45, 58, 72, 86 ' impianto solare termico
-                                extEST = extEST + LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_EnergiaTermicaUtile))
+                                extEST = extEST + LoadNum(XMLValueFromPath(pFonte, TAG_ER_EnergiaTermicaUtile))
                             Case 71, 85, 92, 96, 100 ' impianto fotovoltaico
-                                extErES = extErES + LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_EnergiaTermicaUtile))
+                                extErES = extErES + LoadNum(XMLValueFromPath(pFonte, TAG_ER_EnergiaTermicaUtile))
                         End Select
                         pFonte = pFonte.NextSibling
                     Loop
