@@ -1361,7 +1361,7 @@ kSuperfici:
         'aggiungo la quota millesimale solo se non è uguale a 0
         Dim dQuotaMillesimale2 As Double
         Dim EnergiaTermicaUtile As Double
-        Dim QuotaMillesimale As Double
+        Dim EnergiaFonte As Double
         Dim EnergiaElettricaRete As Double
         ' The caller passes a weight that is already a fraction: 1 for whole records, or the zone
         ' quota. It is divided by 1000 again here, so every sum below is scaled by weight/1000.
@@ -1406,17 +1406,17 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaTermicaUtile
+                        EnergiaFonte = EnergiaTermicaUtile
                     Case Else
                         'energia utile è Q1Out
                         EnergiaTermicaUtile = XMLSumArrayOfAttributes(pGeneratore.FindChild("Q1gnout")) * dQuotaMillesimale2
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qgnin")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
+                        EnergiaFonte = EnergiaElettricaRete
                         ' A generator whose network input sums to zero returns at once with zero
                         ' useful energy, so it adds nothing to the caller's totals.
-                        If QuotaMillesimale = 0 Then
+                        If EnergiaFonte = 0 Then
                             'se non ci sono consumi devo verificare se ci sono inserimenti più avanti da aggiungere
                             pEnergiaTermicaUtile = 0
                             Exit Sub
@@ -1452,7 +1452,7 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
+                        EnergiaFonte = EnergiaElettricaRete
                 End Select
             Case "3" 'produzione acqua calda
 
@@ -1478,15 +1478,15 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaTermicaUtile
+                        EnergiaFonte = EnergiaTermicaUtile
                     Case Else
                         'energia utile è Q1Out
                         EnergiaTermicaUtile = XMLSumArrayOfAttributes(pGeneratore.FindChild("Q1gnout")) * dQuotaMillesimale2
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qgnin")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
-                        If QuotaMillesimale = 0 Then
+                        EnergiaFonte = EnergiaElettricaRete
+                        If EnergiaFonte = 0 Then
                             'se non ci sono consumi devo verificare se ci sono inserimenti più avanti da aggiungere
                             pEnergiaTermicaUtile = 0
                             Exit Sub
@@ -1521,15 +1521,15 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaTermicaUtile
+                        EnergiaFonte = EnergiaTermicaUtile
                     Case Else
                         'energia utile è Q1Out
                         EnergiaTermicaUtile = XMLSumArrayOfAttributes(pGeneratore.FindChild("Q1gnout")) * dQuotaMillesimale2
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qgnin")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
-                        If QuotaMillesimale = 0 Then
+                        EnergiaFonte = EnergiaElettricaRete
+                        If EnergiaFonte = 0 Then
                             'se non ci sono consumi devo verificare se ci sono inserimenti più avanti da aggiungere
                             pEnergiaTermicaUtile = 0
                             Exit Sub
@@ -1538,7 +1538,7 @@ kSuperfici:
         End Select
 
         ' gestione elettrico di tutto impianto (avviamento e circolazione)
-        If (sTagCombPrim <> 11) AndAlso (sTagCombPrim <> 32) AndAlso (sTagCombPrim <> 45) AndAlso QuotaMillesimale = 0 Then
+        If (sTagCombPrim <> 11) AndAlso (sTagCombPrim <> 32) AndAlso (sTagCombPrim <> 45) AndAlso EnergiaFonte = 0 Then
             If pEnergiaElettricaDaRete = 0 Then
                 pEnergiaTermicaUtile = 0
                 Exit Sub
@@ -1551,7 +1551,7 @@ kSuperfici:
                 If xApp IsNot Nothing Then
                     pFonte = xApp.GetParent.FindChild(TAG_ER_EnergiaTermicaUtile)
                     If pFonte Is Nothing Then Exit Sub
-                    t = LoadNum(pFonte.Content) + QuotaMillesimale
+                    t = LoadNum(pFonte.Content) + EnergiaFonte
                     pFonte.Content = ReplaceComma(t)
                     Exit Sub
                 End If
@@ -1561,7 +1561,7 @@ kSuperfici:
             xApp.NewChild(TAG_ER_IDFontiEnergeticheUtilizzate, "-1")
             xApp.NewChild(TAG_ER_IDSistemaEdificioImpianto, idSistemaEdificioImpianto)
             xApp.NewChild(TAG_ER_IDTipoFonteEnergetica, sTagCombPrim)
-            xApp.NewChild(TAG_ER_EnergiaTermicaUtile, ReplaceComma(QuotaMillesimale))
+            xApp.NewChild(TAG_ER_EnergiaTermicaUtile, ReplaceComma(EnergiaFonte))
 
             pForPrim = saceTableLookupGetRecord(xTableSACE, TAG_ER_TipoFonteEnergetica, TAG_ER_IDTipoFonteEnergetica, sTagCombPrim)
             If pForPrim IsNot Nothing Then
