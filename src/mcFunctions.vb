@@ -213,12 +213,12 @@ Module mfunctionCalc
             rispv.Ubw = CalcoloUbW(lambda, .Z, rispv.DT, rispv.dW)
             rispv.Ubf = CalcoloUbF(rispv.DT, .Z, rispv.B1, lambda)
 
-            Dim AreaVerticaleVE = .Area * (.H + .Z)
+            Dim VolumeInterrato = .Area * (.H + .Z)
             If (.Area * rispv.Uf) <> 0 Then
                 ' Floor and basement act in series: U = 1/(1/Uf + Area/(sum of loss paths below)).
-                ' AreaVerticaleVE is Area times (H + Z) and is used as the volume in the 0.33·n
+                ' VolumeInterrato is Area times (H + Z) and is used as the volume in the 0.33·n
                 ' air-change term.
-                rispv.U = 1 / rispv.Uf + .Area / (.Area * rispv.Ubf + .Z * .perimetroVE * rispv.Ubw + .H * .perimetroVE * rispv.Uw + 0.33 * .n * AreaVerticaleVE)
+                rispv.U = 1 / rispv.Uf + .Area / (.Area * rispv.Ubf + .Z * .perimetroVE * rispv.Ubw + .H * .perimetroVE * rispv.Uw + 0.33 * .n * VolumeInterrato)
             End If
             If rispv.U <> 0 Then
                 rispv.U = 1 / rispv.U
