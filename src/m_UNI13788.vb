@@ -227,7 +227,7 @@ Module m_UNI13788
 
         DT = 1 - 1 / theta
 
-        If T >= 273.16 Then
+        If T >= TS Then
             a = 10.79586 * TrS - 2.2195983
             b = 5.02808 * Log10(theta)
             c = 0.00015047 * (1 - 10 ^ (8.29692 * DT))
