@@ -840,7 +840,7 @@ Partial Public Class ucAmbientiNC
             xmlElemento.NewChild("Estivo", "")
         End If
 
-        'BUG2368 - la giacitura del figlio deve essere quella del padre 
+        'la giacitura del figlio deve essere quella del padre
         If livello = 0 Then
             ' After the rebuild the parent's orientation is read back and pushed to its level-1
             ' children, keeping them in line with the parent.
