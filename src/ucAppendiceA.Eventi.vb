@@ -174,20 +174,20 @@ Partial Public Class ucAppendiceA
                 SceltaTubazione = 0
             Case 0
                 If cboPosTubazioni.SelectedIndex = 8 Then
-                    SceltaTubazione = 5
+                    SceltaTubazione = SING_TERRA
                 Else
-                    SceltaTubazione = 1
+                    SceltaTubazione = NON_ISO_ARIA
                 End If
             Case 1
                 If cboPosTubazioni.SelectedIndex = 8 Then
-                    SceltaTubazione = 6
+                    SceltaTubazione = COPPIA_TERRA
                 Else
-                    SceltaTubazione = 2
+                    SceltaTubazione = ISO_ARIA
                 End If
             Case 2
-                SceltaTubazione = 3
+                SceltaTubazione = SING_MURO
             Case 3
-                SceltaTubazione = 4
+                SceltaTubazione = COPPIA_MURO
             Case Else
                 SceltaTubazione = 0
         End Select
@@ -197,7 +197,7 @@ Partial Public Class ucAppendiceA
         grdTrasmittanza.Visibility = Visibility.Visible
         ' Codes 0 and 1 have no insulation layers, so the count is forced to 0 and the layer table
         ' is hidden.
-        If SceltaTubazione = 1 Or SceltaTubazione = 0 Then
+        If SceltaTubazione = NON_ISO_ARIA Or SceltaTubazione = 0 Then
             txtNumStrati.Value = 0
             txtNumStrati.IsEnabled = False
             btnFigure.IsEnabled = False
@@ -214,19 +214,19 @@ Partial Public Class ucAppendiceA
             grdStrati.Visibility = Visibility.Visible
             grdTabellaStrati.Visibility = Visibility.Visible
             Select Case SceltaTubazione
-                Case 2
+                Case ISO_ARIA
                     txtNumStrati.IsEnabled = True
                     btnFigure.IsEnabled = True
-                Case 3
+                Case SING_MURO
                     txtNumStrati.IsEnabled = True
                     btnFigure.IsEnabled = True
-                Case 4
+                Case COPPIA_MURO
                     txtNumStrati.IsEnabled = True
                     btnFigure.IsEnabled = True
-                Case 5
+                Case SING_TERRA
                     txtNumStrati.IsEnabled = True
                     btnFigure.IsEnabled = True
-                Case 6
+                Case COPPIA_TERRA
                     txtNumStrati.IsEnabled = True
                     btnFigure.IsEnabled = True
             End Select
