@@ -188,13 +188,13 @@ Public Class ucArchiviComponenti
     Private Sub txtBoxSearchOp_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtBoxSearchOp.TextChanged
         ' Both the search text and the field are lowered, so matching ignores case. Option Compare
         ' Text does not apply to String.Contains.
-        Dim puntatore As String = txtBoxSearchOp.Text.ToLower
-        CercaOp(puntatore)
+        Dim strCerca As String = txtBoxSearchOp.Text.ToLower
+        CercaOp(strCerca)
     End Sub
 
     Private Sub txtBoxSearchTr_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtBoxSearchTr.TextChanged
-        Dim puntatore As String = txtBoxSearchTr.Text.ToLower
-        CercaTr(puntatore)
+        Dim strCerca As String = txtBoxSearchTr.Text.ToLower
+        CercaTr(strCerca)
     End Sub
 
     Private Sub caricaDati()
