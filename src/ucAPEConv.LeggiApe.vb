@@ -84,9 +84,8 @@ Partial Public Class ucAPEConv
             ' returns False the photo stays empty.
             If xmlImm IsNot Nothing AndAlso xmlImm.Content <> "" AndAlso xmlImm.SaveBinaryContent(xAttributi, False, False, "") Then
                 Dim converter As New ImageSourceConverter
-                Dim Path As String = xAttributi
                 imgFoto.Source = Nothing
-                imgFoto.Source = converter.ConvertFrom(IO.File.ReadAllBytes(Path))
+                imgFoto.Source = converter.ConvertFrom(IO.File.ReadAllBytes(xAttributi))
             End If
             IO.File.Delete(xAttributi)
         End If
