@@ -26,7 +26,7 @@ Partial Public Class ucAPE
         Dim xnEP As Chilkat.Xml
         Dim xnFabEnvRif As Chilkat.Xml
         Dim xnFabEnv As Chilkat.Xml
-        Dim xnImpAperta As Chilkat.Xml
+        Dim xnEPElemento As Chilkat.Xml
         Dim xnEprinnokWhm2anno As Chilkat.Xml
         Dim xnEpren As Chilkat.Xml
         Dim xnEpGen As Chilkat.Xml
@@ -60,7 +60,7 @@ Partial Public Class ucAPE
             If sezione = "Edificio" Then
                 ' Building mode takes the single Edificio entry under each container, with no guid
                 ' lookup.
-                xnImpAperta = XMLPointerToPath(xnFabEnv, "EP|Edificio")
+                xnEPElemento = XMLPointerToPath(xnFabEnv, "EP|Edificio")
                 xnEP = XMLPointerToPath(xnFabEnvRif, "Edificio")
                 xnEprinnokWhm2annoRIF = XMLPointerToPath(xnEdificioRif, "Edifici|Edificio|EP|Edificio")
                 ' In building mode both exported-energy pointers are the same building-level
@@ -77,7 +77,7 @@ Partial Public Class ucAPE
                 ' SearchForAttribute is called on them directly and a Nothing receiver throws
                 ' NullReferenceException.
                 xnTemp = XMLPointerToPath(xnFabEnv, "EP")
-                xnImpAperta = xnTemp.SearchForAttribute(xnTemp, "Zona", "guid", SguidZ)
+                xnEPElemento = xnTemp.SearchForAttribute(xnTemp, "Zona", "guid", SguidZ)
                 xnEP = xnFabEnvRif.SearchForAttribute(xnFabEnvRif, "Zona", "guid", SguidZ)
                 xnTemp = XMLPointerToPath(xnEdificioRif, "Edifici|Edificio|EP")
                 xnEprinnokWhm2annoRIF = xnTemp.SearchForAttribute(xnTemp, "Zona", "guid", SguidZ)
@@ -968,17 +968,17 @@ Partial Public Class ucAPE
 
 
             ' *****AGGIORNAMENTO DESTINAZIONI D'USO
-            If mGlobalFunctions.LoadNum(XMLValueFromPath(xnImpAperta, "Destinazione_Uso|Codice")) <= 1 Then
-                If mGlobalFunctions.LoadNum(XMLValueFromPath(xnImpAperta, "Destinazione_Uso|Codice")) = 1 Then
+            If mGlobalFunctions.LoadNum(XMLValueFromPath(xnEPElemento, "Destinazione_Uso|Codice")) <= 1 Then
+                If mGlobalFunctions.LoadNum(XMLValueFromPath(xnEPElemento, "Destinazione_Uso|Codice")) = 1 Then
                     lblDestUso.Text = "E1 (1)bis - collegi, luoghi di ricovero, case di pena, caserme, conventi"
                 Else
                     lblDestUso.Text = "E1 (1) - abitazioni adibite a residenza con carattere continuativo"
                 End If
             Else
-                lblDestUso.Text = XMLValueFromPath(xnImpAperta, "Destinazione_Uso|Descrizione")
+                lblDestUso.Text = XMLValueFromPath(xnEPElemento, "Destinazione_Uso|Descrizione")
             End If
 
-            lblDestUsoIndex.Content = mGlobalFunctions.LoadNum(XMLValueFromPath(xnImpAperta, "Destinazione_Uso|Codice"))
+            lblDestUsoIndex.Content = mGlobalFunctions.LoadNum(XMLValueFromPath(xnEPElemento, "Destinazione_Uso|Codice"))
 
             '*** FOTO DA AGGIORNARE
             caricaFotoEdificioDaAggiorna()
@@ -1018,9 +1018,9 @@ Partial Public Class ucAPE
             ' The heated useful area is the service's own Superficie_Utile when above zero,
             ' otherwise Suh from the dimensional data of the building or zone. The label is
             ' written only when heating is present, and the area block near the end reads it back.
-            If XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Riscaldamento|Presente") = "True" Then
-                If mGlobalFunctions.LoadNum(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Riscaldamento|Superficie_Utile")) > 0 Then
-                    lblSURisc.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Riscaldamento|Superficie_Utile")), 2)
+            If XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Riscaldamento|Presente") = "True" Then
+                If mGlobalFunctions.LoadNum(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Riscaldamento|Superficie_Utile")) > 0 Then
+                    lblSURisc.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Riscaldamento|Superficie_Utile")), 2)
                 Else
                     lblSURisc.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnSuh, "Suh")), 2)
                 End If
@@ -1028,14 +1028,14 @@ Partial Public Class ucAPE
 
             ' This reads Volume_Lordo directly under the EP node, at two decimals. lblVolume
             ' further down reads Riscaldamento|Volume_Lordo rounded to whole units.
-            lblVRisc.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Volume_Lordo")), 2)
+            lblVRisc.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Volume_Lordo")), 2)
 
-            chk1Risc.IsChecked = LoadBool(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Riscaldamento|Presente"))
-            chk2Raff.IsChecked = LoadBool(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Raffrescamento|Presente"))
-            chk3Vent.IsChecked = LoadBool(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Ventilazione|Presente"))
-            chk4Acs.IsChecked = LoadBool(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Acqua_Calda_Sanitaria|Presente"))
-            chk5Ill.IsChecked = LoadBool(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Illuminazione|Presente"))
-            chk6Trasp.IsChecked = LoadBool(XMLValueFromPath(xnImpAperta, "Servizi_Energetici|Trasporto|Presente"))
+            chk1Risc.IsChecked = LoadBool(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Riscaldamento|Presente"))
+            chk2Raff.IsChecked = LoadBool(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Raffrescamento|Presente"))
+            chk3Vent.IsChecked = LoadBool(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Ventilazione|Presente"))
+            chk4Acs.IsChecked = LoadBool(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Acqua_Calda_Sanitaria|Presente"))
+            chk5Ill.IsChecked = LoadBool(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Illuminazione|Presente"))
+            chk6Trasp.IsChecked = LoadBool(XMLValueFromPath(xnEPElemento, "Servizi_Energetici|Trasporto|Presente"))
 
             ' Exactly one of the three blanking images is hidden, which reveals the level that
             ' applies. A value other than Alta, Media or Bassa, including an empty one, matches no
@@ -1142,7 +1142,7 @@ Partial Public Class ucAPE
             ' Starts at the first Vettore_Energetico and walks all following siblings until
             ' NextSibling returns Nothing. Siblings with another tag are visited too. When the
             ' node is missing, the loop does not run at all.
-            xn = XMLPointerToPath(xnImpAperta, "Globale|Consumo_Combustibile_Totale|Vettore_Energetico")
+            xn = XMLPointerToPath(xnEPElemento, "Globale|Consumo_Combustibile_Totale|Vettore_Energetico")
             Do Until xn Is Nothing
                 sIdCombustibile192 = (XMLValueFromPath(xn, "Combustibile_id192"))
                 ' Combustibile_id192 values 0 to 12 map to rows 1 to 13 (row = id + 1). Value 13
@@ -1502,32 +1502,32 @@ Partial Public Class ucAPE
                 lblVettoreEspo.Content = Nothing
             End If
 
-            lblVolume.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Riscaldamento|Volume_Lordo")), 0)
-            lblSd.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Riscaldamento|Superficie_Disperdente")), 0)
+            lblVolume.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Riscaldamento|Volume_Lordo")), 0)
+            lblSd.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Riscaldamento|Superficie_Disperdente")), 0)
             ' Three decimals for the S/V ratio, e.g. 0.45678 shows 0.457.
-            lblSV.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Riscaldamento|Rapporto_SV")), 3)
-            lblEpHnd.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Riscaldamento|Epiinvol")), 2)
+            lblSV.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Riscaldamento|Rapporto_SV")), 3)
+            lblEpHnd.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Riscaldamento|Epiinvol")), 2)
             ' ASol and YIE are shown unrounded, unlike the neighbouring values.
             lblASol.Content = LoadNum(XMLValueFromPath(xnEP, "Globale|Altre_Verifiche|Verifica_ASolEst|Valore"))
             lblYIE.Content = LoadNum(XMLValueFromPath(xnEP, "Globale|Altre_Verifiche|Verifica_YIE|Valore"))
 
-            lblEtaH.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Riscaldamento|Etagms")), 2)
-            lblEtaC.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Raffrescamento|Etagms")), 2)
-            lblEtaACS.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Acqua_Calda_Sanitaria|Etagacs")), 2)
+            lblEtaH.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Riscaldamento|Etagms")), 2)
+            lblEtaC.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Raffrescamento|Etagms")), 2)
+            lblEtaACS.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Acqua_Calda_Sanitaria|Etagacs")), 2)
 
-            lblEPnRenC.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Raffrescamento|EP")), 2)
-            lblEPnRenH.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Riscaldamento|EP")), 2)
-            lblEPnRenW.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Acqua_Calda_Sanitaria|EP")), 2)
-            lblEPnRenVent.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Ventilazione|EP")), 2)
-            lblEPnRenIll.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Illuminazione|EP")), 2)
-            lblEPnRenT.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Trasporto|EP")), 2)
+            lblEPnRenC.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Raffrescamento|EP")), 2)
+            lblEPnRenH.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Riscaldamento|EP")), 2)
+            lblEPnRenW.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Acqua_Calda_Sanitaria|EP")), 2)
+            lblEPnRenVent.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Ventilazione|EP")), 2)
+            lblEPnRenIll.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Illuminazione|EP")), 2)
+            lblEPnRenT.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Trasporto|EP")), 2)
 
-            lblEPRenH.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Riscaldamento|EPren")), 2)
-            lblEPRenC.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Raffrescamento|EPren")), 2)
-            lblEpRenW.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Acqua_Calda_Sanitaria|EPren")), 2)
-            lblEpRenVent.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Ventilazione|EPren")), 2)
-            lblEpRenIll.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Illuminazione|EPren")), 2)
-            lblEPRenT.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Trasporto|EPren")), 2)
+            lblEPRenH.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Riscaldamento|EPren")), 2)
+            lblEPRenC.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Raffrescamento|EPren")), 2)
+            lblEpRenW.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Acqua_Calda_Sanitaria|EPren")), 2)
+            lblEpRenVent.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Ventilazione|EPren")), 2)
+            lblEpRenIll.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Illuminazione|EPren")), 2)
+            lblEPRenT.Content = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Trasporto|EPren")), 2)
 
             ' Certifier category codes 1, 2 and 3 each tick exactly one of the three boxes. Any
             ' other code matches no case and leaves the boxes unchanged. ss is a Double, so 2.0
@@ -1561,11 +1561,11 @@ Partial Public Class ucAPE
             lblDichiarazione.Text = XMLValueFromPath(xmlProgetto, "Dati_Progettista|Soggetto_Certificatore|Dichiarazione_Indipendenza|Descrizione")
             lblDichiarazioneCodice.Content = LoadNum(XMLValueFromPath(xmlProgetto, "Dati_Progettista|Soggetto_Certificatore|Dichiarazione_Indipendenza|Codice"))
             lblInfoagg.Text = XMLValueFromPath(xmlProgetto, "Dati_Progettista|Soggetto_Certificatore|Informazioni_Aggiuntive")
-            txtEpglnren.Text = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Globale|EPgl")), 2)
-            txtEpglren.Text = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Globale|EPglren")), 2)
-            txtCO2.Text = System.Math.Round(LoadNum(XMLValueFromPath(xnImpAperta, "Globale|CO2eq")), 2)
+            txtEpglnren.Text = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Globale|EPgl")), 2)
+            txtEpglren.Text = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Globale|EPglren")), 2)
+            txtCO2.Text = System.Math.Round(LoadNum(XMLValueFromPath(xnEPElemento, "Globale|CO2eq")), 2)
             ee_esportata = 0
-            xn = XMLPointerToPath(xnImpAperta, "Servizi_Energetici")
+            xn = XMLPointerToPath(xnEPElemento, "Servizi_Energetici")
             If xn IsNot Nothing Then
                 ' Must stay after the heated-area label is filled. Each service area uses its own
                 ' Superficie_Utile when above zero and otherwise falls back to the rounded heated
@@ -1582,7 +1582,7 @@ Partial Public Class ucAPE
                 suOld = LoadNum(XMLValueFromPath(xn, "Trasporto|Superficie_Utile"))
                 suTrasporto = IIf(suOld > 0, suOld, suRisc)
             End If
-            etaIlluminazione = LoadNum(XMLValueFromPath(xnImpAperta, "Illuminazione|Etagill"))
+            etaIlluminazione = LoadNum(XMLValueFromPath(xnEPElemento, "Illuminazione|Etagill"))
             ' ee_esportata holds the unrounded sum in the source unit, e.g. 1 234 567, while
             ' lblEnEspo shows 1235 after the division by 1000. Code that compares the two must
             ' convert first.
@@ -1607,7 +1607,7 @@ Partial Public Class ucAPE
             xnEnEsportata = Nothing
             xnEprinnokWhm2annoRIF = Nothing
             xnEP = Nothing
-            xnImpAperta = Nothing
+            xnEPElemento = Nothing
             xnZeroEnergy = Nothing
             xn = Nothing
             xnFabEnv = Nothing
