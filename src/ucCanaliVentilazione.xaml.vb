@@ -339,7 +339,7 @@ Public Class ucCanaliVentilazione
         Dim vNum As Single
         ' Shared upper bound for the dimensional checks. Length and fan power accept 0, while
         ' flow, pressure and surface must be above 0.
-        Dim MinCondot As Double = 9999999
+        Dim nMaxValue As Double = 9999999
 
         ucMsg.CancellaMessaggi()
 
@@ -415,31 +415,31 @@ Public Class ucCanaliVentilazione
             ret = True
         End If
         vNum = LoadNum(txtLunghezza.Text)
-        If vNum < 0 Or vNum > MinCondot Then
+        If vNum < 0 Or vNum > nMaxValue Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la Lunghezza!")
             txtLunghezza.Background = Brushes.Salmon
             ret = True
         End If
         vNum = LoadNum(txtPortata.Text)
-        If vNum <= 0 Or vNum > MinCondot Then
+        If vNum <= 0 Or vNum > nMaxValue Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la Portata effettiva!")
             txtPortata.Background = Brushes.Salmon
             ret = True
         End If
         vNum = LoadNum(txtPressione.Text)
-        If vNum <= 0 Or vNum > MinCondot Then
+        If vNum <= 0 Or vNum > nMaxValue Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la Pressione!")
             txtPressione.Background = Brushes.Salmon
             ret = True
         End If
         vNum = LoadNum(txtSuperficie.Text)
-        If vNum <= 0 Or vNum > MinCondot Then
+        If vNum <= 0 Or vNum > nMaxValue Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la Superficie interna del condotto!")
             txtSuperficie.Background = Brushes.Salmon
             ret = True
         End If
         vNum = LoadNum(txtWvn.Text)
-        If vNum < 0 Or vNum > MinCondot Then
+        If vNum < 0 Or vNum > nMaxValue Then
             ucMsg.NuovoMessaggio(0, "Inserire un valore valido per la Potenza effettiva dei ventilatori!")
             txtWvn.Background = Brushes.Salmon
             ret = True
@@ -458,7 +458,7 @@ Public Class ucCanaliVentilazione
         End If
         If cboOrigineDatiTrasmittanza.SelectedIndex <> 1 Then
             vNum = LoadNum(txtDint.Text)
-            If vNum <= 0 Or vNum > MinCondot Then
+            If vNum <= 0 Or vNum > nMaxValue Then
                 ucMsg.NuovoMessaggio(0, "Inserire un valore valido per il Diametro interno!")
                 txtDint.Background = Brushes.Salmon
                 ret = True
