@@ -1723,16 +1723,16 @@ Public Class ucCapacitaTermica
     ''' </summary>
     Private Function getElementoSelezionato(ByVal sGuid As String) As Chilkat.Xml
         Dim xn0 As Chilkat.Xml = Nothing
-        Dim textileTmp As Chilkat.Xml
+        Dim xTmp As Chilkat.Xml
 
         If xmlCapacita IsNot Nothing Then
-            textileTmp = xmlCapacita.GetChildWithAttr("Elemento", "guid", sGuid)
+            xTmp = xmlCapacita.GetChildWithAttr("Elemento", "guid", sGuid)
 
-            If textileTmp IsNot Nothing Then
-                xn0 = textileTmp
+            If xTmp IsNot Nothing Then
+                xn0 = xTmp
             End If
         End If
-        textileTmp = Nothing
+        xTmp = Nothing
 
         Return xn0
     End Function
