@@ -480,7 +480,7 @@ Public Class ucClimatici
 
     Private Sub CercaStazione()
 
-        Dim pObj = 0
+        Dim dSecondi = 0
         Dim pClId = 0
         Dim pV As New Chilkat.Xml
         Dim xnode As Chilkat.Xml
@@ -491,8 +491,8 @@ Public Class ucClimatici
         Dim distance As Double
         Dim diff As Double
         Dim dDDTemp As Double
-        Dim dMITemp As Integer
-        Dim dSETemp As Integer
+        Dim dGradi As Integer
+        Dim dMinuti As Integer
 
         ' Both coordinates must be positive, latitude up to 90 and longitude up to 180. Zero,
         ' empty or negative values stop the search with a message.
@@ -519,16 +519,16 @@ Public Class ucClimatici
         Do While xnode IsNot Nothing
 
             ''latitudine
-            dMITemp = xnode.GetAttrValue("z6")
-            dSETemp = xnode.GetAttrValue("z7")
-            pObj = xnode.GetAttrValue("z8")
-            convDMStoDD(dMITemp, dSETemp, pObj, dDDTemp)
+            dGradi = xnode.GetAttrValue("z6")
+            dMinuti = xnode.GetAttrValue("z7")
+            dSecondi = xnode.GetAttrValue("z8")
+            convDMStoDD(dGradi, dMinuti, dSecondi, dDDTemp)
             Dim latitS = dDDTemp * Math.PI / 180
             ''longitudine
-            dMITemp = xnode.GetAttrValue("z3")
-            dSETemp = xnode.GetAttrValue("z4")
+            dGradi = xnode.GetAttrValue("z3")
+            dMinuti = xnode.GetAttrValue("z4")
             pClId = xnode.GetAttrValue("z5")
-            convDMStoDD(dMITemp, dSETemp, pClId, dDDTemp)
+            convDMStoDD(dGradi, dMinuti, pClId, dDDTemp)
             Dim longitS = dDDTemp * Math.PI / 180
 
             diff = longitS - longit
