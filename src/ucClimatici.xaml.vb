@@ -1000,18 +1000,18 @@ Public Class ucClimatici
             ''Dinamico
             If gCalcoloDinamico Then
                 ''' controlla file esistenza
-                Dim sinoppe As String = My.Application.Info.DirectoryPath & "\db\Profili Climatici Orari\" & txtProvincia.Text & ".xml"
+                Dim percorsoProfilo As String = My.Application.Info.DirectoryPath & "\db\Profili Climatici Orari\" & txtProvincia.Text & ".xml"
 
                 ' Without an hourly profile for the province the save stops here and nothing is
                 ' written to the project. The profile file is named after txtProvincia.Text.
-                If Not System.IO.File.Exists(sinoppe) Then
+                If Not System.IO.File.Exists(percorsoProfilo) Then
                     MsgBox("Provincia non trovata", vbOKOnly)
                     Me.grdDatiClimaticiMensili.ItemsSource = Nothing
                     Exit Sub
                 End If
                 ''XMLProfiloOrario - carica il file
                 Dim xmlP As New Chilkat.Xml
-                xmlP.LoadXmlFile(sinoppe)
+                xmlP.LoadXmlFile(percorsoProfilo)
                 ''carico i dati
                 If xmlP IsNot Nothing Then
 
