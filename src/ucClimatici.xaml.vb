@@ -864,8 +864,6 @@ Public Class ucClimatici
 
         iNode = xNode.NewChild("Dati_Calcolo_Dinamico", Nothing)
 
-        Dim CO As New CDatiClimaD
-
         For AI = 0 To DatiClimaMensili.Count - 1
             Dim X = iNode.NewChild(DatiClimaMensili.Item(AI).mese, "")
             X.AddAttribute("Temperatura_Media_Mensile", ReplaceComma(LoadNum(CStr(DatiClimaMensili.Item(AI).tempmediamensile))))
