@@ -1521,8 +1521,7 @@ Public Class ucClimatici
 
     Private Sub CreateXMLParametriClimatici()
 
-        Dim Lambda As Single
-        Dim CoeffDyn As Single
+        Dim quotaReale As Single
 
         Call InitXMLParametriClimatici()
 
@@ -1530,8 +1529,7 @@ Public Class ucClimatici
 
         calcoloTemperaturaProgettoInvernale()
 
-        Lambda = LoadNum(txtLatitudine.Text)
-        CoeffDyn = LoadNum(txtHslm.Text)
+        quotaReale = LoadNum(txtHslm.Text)
 
         ' The station code is the two characters after "[" in the text built by
         ' caricaElencoStazioniRilevazione. A longer code would be cut to two characters here, in
@@ -1564,7 +1562,7 @@ Public Class ucClimatici
                         Inter.AddItem(3000, 1.38)
                         Inter.LimitToInterpolation(True)
                         ''Calcolo
-                        Dim ValX As Double = Math.Round(Inter.ResValue(CoeffDyn), 3)
+                        Dim ValX As Double = Math.Round(Inter.ResValue(quotaReale), 3)
                         xmlParametriClimatici.NewChild("Coefficiente_correttivo_ventilazione", ReplaceComma(ValX))
                         DClimatici.CoeffCorrVent = ValX
                         ''
