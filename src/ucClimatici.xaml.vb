@@ -1675,7 +1675,6 @@ Public Class ucClimatici
     Public Function LeggiDatiClimatici(xnode0 As Chilkat.Xml, xnode1 As Chilkat.Xml, xnode2 As Chilkat.Xml) As Boolean
 
         Dim xmlTemp As New Chilkat.Xml
-        Dim zName As String, zContent As String
         Dim GGTemp As Chilkat.Xml = Nothing
 
         ' Loading a municipality detaches the form from any favourite. The next "Aggiungi ai
@@ -1686,11 +1685,9 @@ Public Class ucClimatici
         txtCodiceIstat.Text = xnode0.GetAttrValue("z4")
         txtRegione.Tag = xnode0.GetAttrValue("z0")
         txtRegione.Text = xnode0.GetAttrValue("z10")
-        zName = xnode0.GetAttrValue("z11")
-        txtProvincia.Text = zName
+        txtProvincia.Text = xnode0.GetAttrValue("z11")
         txtComune.Text = xnode0.GetAttrValue("z5")
-        zContent = xnode0.GetAttrValue("z13")
-        txtProvincia.Tag = zContent
+        txtProvincia.Tag = xnode0.GetAttrValue("z13")
 
         If xnode1 Is Nothing Then
             txtQuota.Text = "0"
