@@ -351,7 +351,7 @@ Public Class ucGenerale
         Dim ndGenerale As Chilkat.Xml
         Dim ndIntervento As Chilkat.Xml
         Dim deroga2IILIF As Boolean
-        Dim pE As Single
+        Dim spfMinPDC As Single
         Dim idSPF As Integer
         bCarica = True
         ndGenerale = xmlP.FindChild("Dati_Generali")
@@ -444,7 +444,7 @@ Public Class ucGenerale
                     chkEdificioZeroPannelli.IsChecked = False
                 End If
 
-                Dim notConvIncluso As Boolean
+                Dim apeConvIncluso As Boolean
 
                 ' ApeConvenzionale is read in two forms: plain content "True", or an Incluso child
                 ' as xml_write_edificio writes it with empty own content. Outside
@@ -452,15 +452,15 @@ Public Class ucGenerale
                 ' Azzera.
                 If regularPROVersion Then
                     If ndGenerale.HasChildWithTag("ApeConvenzionale") Then
-                        notConvIncluso = False
+                        apeConvIncluso = False
                         If ndGenerale.GetChildContent("ApeConvenzionale") <> Nothing Then
-                            notConvIncluso = IIf(ndGenerale.GetChildContent("ApeConvenzionale") = "True", True, False)
+                            apeConvIncluso = IIf(ndGenerale.GetChildContent("ApeConvenzionale") = "True", True, False)
                         ElseIf XMLValueFromPath(ndGenerale, "ApeConvenzionale|Incluso") <> Nothing Then
-                            notConvIncluso = IIf(XMLValueFromPath(ndGenerale, "ApeConvenzionale|Incluso") = "True", True, False)
+                            apeConvIncluso = IIf(XMLValueFromPath(ndGenerale, "ApeConvenzionale|Incluso") = "True", True, False)
                         End If
 
 
-                        If notConvIncluso Then
+                        If apeConvIncluso Then
                             ' Checking chkAPEConv raises its Checked handler, which copies the
                             ' sub-switches into the APEC globals while they still hold the Azzera
                             ' values. The copy made after the switches are loaded is what brings
@@ -490,21 +490,21 @@ Public Class ucGenerale
                 If chkVerificaQR.IsChecked Then
                     cboDataRichiestaTitoloEdilizio.SelectedIndex = LoadNum(XMLValueFromPath(ndGenerale, "Quota_Rinnovabile|Codice")) - 1
                 End If
-                pE = 0
+                spfMinPDC = 0
                 ' Origin code 1 gives 2.875, code 3 gives 2.527, and any other code takes the
                 ' stored SPF_MIN_PDC_DM28. xml_write_edificio does not write
                 ' Rendimento_Trasformazione_SPF, so the fixed values apply only to data that
                 ' contains that node.
                 Select Case LoadNum(XMLValueFromPath(ndGenerale, "Rendimento_Trasformazione_SPF|Origine_Dei_Dati|Codice"))
                     Case 1
-                        pE = 2.875
+                        spfMinPDC = 2.875
                     Case 3
-                        pE = 2.527
+                        spfMinPDC = 2.527
                     Case Else
-                        pE = LoadNum(XMLValueFromPath(ndGenerale, "SPF_MIN_PDC_DM28"))
+                        spfMinPDC = LoadNum(XMLValueFromPath(ndGenerale, "SPF_MIN_PDC_DM28"))
                 End Select
 
-                txtSPFmin.Text = Format(pE, "0.0000")
+                txtSPFmin.Text = Format(spfMinPDC, "0.0000")
                 If regularPROVersion Then
                     ndIntervento = ndGenerale.FindChild("Moduli_Attivi")
                     If ndIntervento IsNot Nothing Then
