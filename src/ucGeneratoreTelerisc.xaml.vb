@@ -227,7 +227,7 @@ Public Class ucGeneratoreTelerisc
     '  Validazione dei dati immessi
     Private Function ValidateForm() As Boolean
         Dim errore As Boolean = False
-        Dim Est As String, k As Single, Max As Integer = 99999
+        Dim strDescrizione As String, k As Single, Max As Integer = 99999
 
         ' Old messages are cleared so only the errors of this run are shown.
         mVariabili.ucMsg.CancellaMessaggi()
@@ -254,8 +254,8 @@ Public Class ucGeneratoreTelerisc
         ' -------------------------------
         '   controllo descrizione
         ' --------------------------------
-        Est = Trim(txtDescrizione.Text)
-        If Est = "" Then
+        strDescrizione = Trim(txtDescrizione.Text)
+        If strDescrizione = "" Then
             mVariabili.ucMsg.NuovoMessaggio(0, "Inserire la Descrizione!")
             txtDescrizione.Background = Brushes.Salmon
             errore = True
@@ -265,7 +265,7 @@ Public Class ucGeneratoreTelerisc
         If oldDesc <> txtDescrizione.Text Then
             ' xmlGenera must be set here, because its guid attribute is read whenever the
             ' description has changed.
-            If Not xml_check_descrizioneGenerazione(Est, xmlGenera.GetAttrValue("guid")) Then
+            If Not xml_check_descrizioneGenerazione(strDescrizione, xmlGenera.GetAttrValue("guid")) Then
                 mVariabili.ucMsg.NuovoMessaggio(0, "Inserire una Descrizione univoca!")
                 txtDescrizione.Background = Brushes.Salmon
                 errore = True
