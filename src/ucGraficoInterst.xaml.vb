@@ -256,8 +256,8 @@ Public Class ucGraficoInterst
     Private Sub disegnaGrafico(ByRef canvTmp As Canvas, tempTmp As String, pvTmp As String, psTmp As String, meseTmp As String)
 
         Dim spessori As String
-        Dim spemduz() As Single
-        Dim numaz As Single
+        Dim arrSpessori() As Single
+        Dim spessoreTotale As Single
         Dim arrPrev() As Single
 
         Dim arrDZ As New List(Of Integer)
@@ -286,20 +286,20 @@ Public Class ucGraficoInterst
         ' Sdt.
         If TipoSpessore = 0 Then
             spessori = m_d
-            numaz = m_dt
+            spessoreTotale = m_dt
         Else
             spessori = m_sd
-            numaz = m_sdt
+            spessoreTotale = m_sdt
         End If
-        spemduz = GetArrayFromString(spessori, "|")
+        arrSpessori = GetArrayFromString(spessori, "|")
 
         arrDZ.Add(y1)
-        If numaz <> 0 Then
-            For i = 0 To spemduz.Count - 1
+        If spessoreTotale <> 0 Then
+            For i = 0 To arrSpessori.Count - 1
                 ' This accumulates each layer's share of the 720 units between the faces. For
-                ' example, with numaz 0.3 and layers 0.1 and 0.2 it adds 240 and then 480, giving
-                ' boundaries 90, 330 and 810, and y2 is then appended again.
-                arrDZ.Add(CType(spemduz(i) * inter / numaz, Int32))
+                ' example, with spessoreTotale 0.3 and layers 0.1 and 0.2 it adds 240 and then 480,
+                ' giving boundaries 90, 330 and 810, and y2 is then appended again.
+                arrDZ.Add(CType(arrSpessori(i) * inter / spessoreTotale, Int32))
                 arrDZ(i + 1) += arrDZ(i)
                 canvTmp.Children.Add(disegnaLinea(arrDZ(i + 1), arrDZ(i + 1), miY, maY, 1, 0, Brushes.Black))
             Next
@@ -314,8 +314,8 @@ Public Class ucGraficoInterst
             arrPrev = GetArrayFromString(tempTmp, "|")
 
             ' Each value is placed at the boundary of the same index in arrDZ. A profile therefore
-            ' cannot hold more values than arrDZ has entries, and when numaz is zero arrDZ holds
-            ' only y1.
+            ' cannot hold more values than arrDZ has entries, and when spessoreTotale is zero arrDZ
+            ' holds only y1.
             For i = 0 To arrPrev.Length - 1
                 pointsTemp.Add(New Point(Fix(arrDZ(i)), Fix(YTemperatura(arrPrev(i), miY, maY))))
             Next
