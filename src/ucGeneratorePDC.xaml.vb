@@ -804,7 +804,7 @@ Partial Public Class ucGeneratorePDC
 
     Private Sub btnDelColCOPRisc_Click(sender As Object, e As RoutedEventArgs) Handles btnDelColCOPRisc.Click
         Dim i As Integer
-        Dim tplong As DataGridTextColumn
+        Dim ddPH As DataGridTextColumn
 
 
         If idxColCOPRiscSel <> -1 Then
@@ -846,15 +846,15 @@ Partial Public Class ucGeneratorePDC
                 bnPAU.ConverterCulture = New CultureInfo("it-IT")
                 bnPAU.Mode = BindingMode.TwoWay
                 bnPAU.UpdateSourceTrigger = UpdateSourceTrigger.PropertyChanged
-                tplong = DirectCast(grdCOPRiscaldamento.Columns.Item(i * 4 + 1), DataGridTextColumn)
+                ddPH = DirectCast(grdCOPRiscaldamento.Columns.Item(i * 4 + 1), DataGridTextColumn)
                 Dim ddCOP As DataGridTextColumn = DirectCast(grdCOPRiscaldamento.Columns.Item(i * 4 + 2), DataGridTextColumn)
                 Dim ddPRH As DataGridTextColumn = DirectCast(grdCOPRiscaldamento.Columns.Item(i * 4 + 3), DataGridTextColumn)
                 Dim ddPAUX As DataGridTextColumn = DirectCast(grdCOPRiscaldamento.Columns.Item(i * 4 + 4), DataGridTextColumn)
-                tplong.Binding = bnPH
+                ddPH.Binding = bnPH
                 ddCOP.Binding = bnCOPGUE
                 ddPRH.Binding = bnPRH
                 ddPAUX.Binding = bnPAU
-                grdCOPRiscaldamento.Columns.Item(i * 4 + 1) = tplong
+                grdCOPRiscaldamento.Columns.Item(i * 4 + 1) = ddPH
                 grdCOPRiscaldamento.Columns.Item(i * 4 + 2) = ddCOP
                 grdCOPRiscaldamento.Columns.Item(i * 4 + 3) = ddPRH
                 grdCOPRiscaldamento.Columns.Item(i * 4 + 4) = ddPAUX
