@@ -374,11 +374,10 @@ Partial Public Class ucMainDatiClimatici
         ' Clearing the items raises this event with an empty list. That case only empties
         ' TxtCoordinates.
         If cboSender.Items.Count > 0 Then
-            Dim isv As KeyValuePair(Of String, String) = CType(cboSender.SelectedItem, KeyValuePair(Of String, String))
+            Dim kvp As KeyValuePair(Of String, String) = CType(cboSender.SelectedItem, KeyValuePair(Of String, String))
             ' Key "0" is the placeholder entry added by ResetPage and QueryOSM. It has no place
             ' behind it.
-            If isv.Key <> "0" Then
-                Dim kvp As KeyValuePair(Of String, String) = CType(cboSender.SelectedItem, KeyValuePair(Of String, String))
+            If kvp.Key <> "0" Then
                 Dim placeID = kvp.Key
                 nodeCurrent = doc.SearchForAttribute(doc, "place", "place_id", placeID)
                 If nodeCurrent IsNot Nothing Then
