@@ -875,9 +875,7 @@ Partial Public Class ucMainDatiClimatici
     ''' nothing is loaded and the panel stays open.
     ''' </summary>
     Private Sub CaricaDatiDaISTAT(dcli As DClimaticiLista)
-        Dim codice As String = dcli.CodiceISTAT
         Dim ncl As New Chilkat.Xml
-        Dim istatn As String = Right("000000" & dcli.CodiceISTAT, 6)
         Dim el As Chilkat.Xml = mFunctionXml.xmlCodiciISTAT.SearchForAttribute(mFunctionXml.xmlCodiciISTAT, "row", "z4", dcli.CodiceISTAT)
         If el IsNot Nothing Then
             Dim provincia As String = el.GetAttrValue("z13")
