@@ -252,7 +252,6 @@ Public Class ucMainElaborati
         End If
 
         Dim imageConverter As New System.Windows.Media.ImageSourceConverter()
-        Dim File As String = sFileName
         ' Keeps the text after the last backslash, e.g. "C:\Foto\casa.jpg" gives "casa.jpg". With
         ' no backslash, LastIndexOf returns -1 and the whole string is kept.
         Dim sfname = sFileNameForXML.Substring(sFileNameForXML.LastIndexOf("\") + 1, sFileNameForXML.Length - (sFileNameForXML.LastIndexOf("\") + 1))
@@ -260,7 +259,7 @@ Public Class ucMainElaborati
         labFile.ToolTip = sFileNameForXML
 
         imgEdificio.Source = Nothing
-        imgEdificio.Source = imageConverter.ConvertFrom(IO.File.ReadAllBytes(File))
+        imgEdificio.Source = imageConverter.ConvertFrom(IO.File.ReadAllBytes(sFileName))
 
         ' Both callers pass True, so reloading the stored photo also rewrites the node from the
         ' temporary copy.
