@@ -2201,7 +2201,6 @@ Public Class ucOpachi
                     Dim matRevisionata As New Collection
                     If lstStrati.Count > 0 Then
                         Dim npassi As Integer = lstStrati.Count - 1
-                        Dim vetrCondta() As Single = New Single(npassi) {}
                         Dim i As Integer
                         ' Layers are passed last to first. Each one is a newline-joined Codice,
                         ' Descrizione, Spessore, ResistenzaVapore, Conduttanza and Conduttivita,
