@@ -297,17 +297,16 @@ Public Class ucArchiviGeneratori
     End Sub
 
     Private Sub CercaGen(ByVal strcerca As String)
-        Dim gu = strcerca
         ' A new view is built on each call, so the filter always uses the current list and the
         ' current combo choice.
         Dim cvs As New CollectionViewSource
-        If gu IsNot Nothing Then
+        If strcerca IsNot Nothing Then
             cvs.Source = listGeneratori
             With cvs.View
                 If cboTipoSearchGen.SelectedIndex = 0 Then
-                    .Filter = Function(item) CType(item, cGeneratore).Codice.ToLower.Contains(gu)
+                    .Filter = Function(item) CType(item, cGeneratore).Codice.ToLower.Contains(strcerca)
                 Else
-                    .Filter = Function(item) CType(item, cGeneratore).Descrizione.ToLower.Contains(gu)
+                    .Filter = Function(item) CType(item, cGeneratore).Descrizione.ToLower.Contains(strcerca)
                 End If
 
                 grdGeneratori.ItemsSource = cvs.View
@@ -320,15 +319,14 @@ Public Class ucArchiviGeneratori
     End Sub
 
     Private Sub CercaAltri(ByVal strcerca As String)
-        Dim gu = strcerca
         Dim cvs As New CollectionViewSource
-        If gu IsNot Nothing Then
+        If strcerca IsNot Nothing Then
             cvs.Source = listGeneratoriAltri
             With cvs.View
                 If cboTipoSearchAltri.SelectedIndex = 0 Then
-                    .Filter = Function(item) CType(item, cGeneratore).Codice.ToLower.Contains(gu)
+                    .Filter = Function(item) CType(item, cGeneratore).Codice.ToLower.Contains(strcerca)
                 Else
-                    .Filter = Function(item) CType(item, cGeneratore).Descrizione.ToLower.Contains(gu)
+                    .Filter = Function(item) CType(item, cGeneratore).Descrizione.ToLower.Contains(strcerca)
                 End If
 
                 grdGeneratoriAltri.ItemsSource = cvs.View
