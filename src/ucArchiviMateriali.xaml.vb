@@ -249,19 +249,18 @@ Public Class ucArchiviMateriali
 
     Private Sub Cerca(strcerca As String)
 
-        Dim fString As String = strcerca
         ' A new view is built on each call, so the filter always follows the current search type.
         Dim collView As New CollectionViewSource
-        If fString IsNot Nothing Then
+        If strcerca IsNot Nothing Then
             'popola il collection view
             collView.Source = listMateriali
             Dim cv As ICollectionView = collView.View
 
             If cboTipoSearch.SelectedIndex = 0 Then
                 ' Codice and Descrizione must not be Nothing, or ToLower throws inside the filter.
-                cv.Filter = Function(item) DirectCast(item, cMateriale).Codice.ToLower().Contains(fString)
+                cv.Filter = Function(item) DirectCast(item, cMateriale).Codice.ToLower().Contains(strcerca)
             Else
-                cv.Filter = Function(item) DirectCast(item, cMateriale).Descrizione.ToLower().Contains(fString)
+                cv.Filter = Function(item) DirectCast(item, cMateriale).Descrizione.ToLower().Contains(strcerca)
             End If
             grdMateriali.ItemsSource = cv
             ' Clears the selection so that a stale index can't point at a row the filter has
