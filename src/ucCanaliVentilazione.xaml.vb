@@ -475,7 +475,6 @@ Public Class ucCanaliVentilazione
     End Function
 
     Private Sub SalvaXMLCanale()
-        Dim TrattoC As Chilkat.Xml
         Dim TipoCondotta As Chilkat.Xml
         Dim Formato As Chilkat.Xml
         Dim Metodo As Chilkat.Xml
