@@ -150,7 +150,6 @@ Public Class ucCapacitaTermica
     ''' </summary>
     Private Sub btnAggiungi_Click(sender As Object, e As RoutedEventArgs) Handles btnAggiungi.Click
         Dim cCap = New cCapacita
-        Dim xNode As Chilkat.Xml = New Chilkat.Xml
         cCap.Guid = getGUID()
         cCap.Descrizione = "Nuovo elemento"
         cCap.Codice = ""
@@ -359,7 +358,6 @@ Public Class ucCapacitaTermica
     ''' folder is emptied first so files from an earlier run can't be picked up.
     ''' </summary>
     Private Sub CaricaCtaDaTrasmissionePerTutteLezone()
-        Dim xtmp As New Chilkat.Xml
         Dim extractPath As String = IO.Path.GetTempPath() & "MC\"
         'cancelliamo tutto prima di iniziare
         If System.IO.Directory.Exists(extractPath) Then
@@ -388,8 +386,6 @@ Public Class ucCapacitaTermica
     ''' repeated imports replace them rather than pile up. Manual elements are kept.
     ''' </summary>
     Private Sub caricaCapacitaTermicaDaTrasmissione()
-        Dim xtmp As New Chilkat.Xml
-        Dim extractPath As String = IO.Path.GetTempPath() & "MC\"
         Dim xnz As Chilkat.Xml = xmlElemento
         If xnz IsNot Nothing Then
 
@@ -1147,7 +1143,7 @@ Public Class ucCapacitaTermica
     ''' </summary>
     Private Sub RecuperaCTAdaStruttura(ByVal codiceS As String, ByVal tipo As String, ByRef descrizione As String, ByRef CapacitaTermica As Single, ByRef superficie As Single)
         Dim xnt As Chilkat.Xml
-        Dim xnc, xnz As Chilkat.Xml
+        Dim xnz As Chilkat.Xml
         Dim intc As Integer
         Dim inti As String
         Dim cod As String
@@ -1181,7 +1177,6 @@ Public Class ucCapacitaTermica
     ''' </summary>
     Private Sub CaricoCTAdaXLST(ByVal xnodezona As Chilkat.Xml, ByVal extractPath As String, ByVal xslt As System.Xml.Xsl.XslCompiledTransform)
         Dim xn0 As New Chilkat.Xml
-        Dim xntipo As New Chilkat.Xml
 
         xn0.Clear()
         'apre il file xml della zona e applica la trasformazione
