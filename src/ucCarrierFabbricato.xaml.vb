@@ -348,7 +348,6 @@ Public Class ucCarrierFabbricato
                         txtPeso.Text = LoadNum(XMLValueFromPath(xnPot, "Peso_Pareti")).ToString("N00")
                         cboAttivita.SelectedIndex = CInt(LoadNum(XMLValueFromPath(xnPot, "Tipo_Attivita|Codice")) - 1)
                         txtNumPers.Text = LoadNum(XMLValueFromPath(xnPot, "Carico_Termico|Numero_Persone|Valore")).ToString
-                        Dim numPers As Single = LoadNum(txtNumPers.Text)
                         txtNumPersInizio.Text = LoadNum(XMLValueFromPath(xnPot, "Carico_Termico|Numero_Persone|Ora_Inizio")).ToString
                         txtNumPersOre.Text = LoadNum(XMLValueFromPath(xnPot, "Carico_Termico|Numero_Persone|Numero_Ore")).ToString
                         txtNumPersSimul.Text = LoadNum(XMLValueFromPath(xnPot, "Carico_Termico|Numero_Persone|Simultaneita")).ToString
