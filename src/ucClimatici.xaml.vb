@@ -1674,7 +1674,6 @@ Public Class ucClimatici
     '' Legge dati generali dalla tabella xmlCodiciISTAT
     Public Function LeggiDatiClimatici(xnode0 As Chilkat.Xml, xnode1 As Chilkat.Xml, xnode2 As Chilkat.Xml) As Boolean
 
-        Dim xmlTemp As New Chilkat.Xml
         Dim GGTemp As Chilkat.Xml = Nothing
 
         ' Loading a municipality detaches the form from any favourite. The next "Aggiungi ai
