@@ -396,7 +396,6 @@ Public Class ucFabbisognoAcs
     ''' </summary>
     Function CalcoloVolume(CalcoloPer As Integer, SuNu As Single, numU As Integer, TipoAttivita As Integer) As Single
         Dim SuR As Single
-        Dim Vngd As Single
         Dim Vrg As Single
 
         Select Case CalcoloPer
