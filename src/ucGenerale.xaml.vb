@@ -43,7 +43,6 @@ Public Class ucGenerale
     Private Sub cboTipologiaIntervento_SelectionChanged(sender As Object, e As Controls.SelectionChangedEventArgs) Handles cboTipologiaIntervento.SelectionChanged
 
         Dim nodeProcedure As Chilkat.Xml
-        Dim nodeIntervento As Chilkat.Xml
         Dim nodeLivello As Chilkat.Xml
 
         nodeProcedure = xmlTabelle_DM_RequisitiMinimi.FindChild("Procedure")
@@ -89,7 +88,6 @@ Public Class ucGenerale
 
         nodeLivello = Nothing
         nodeProcedure = Nothing
-        nodeIntervento = Nothing
     End Sub
     Private Sub btnProspettoSPFmin_Click(sender As Object, e As RoutedEventArgs) Handles btnProspettoSPFmin.Click
 
