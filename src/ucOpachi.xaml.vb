@@ -794,8 +794,6 @@ Public Class ucOpachi
 
     Private Sub btnCalcTrasmittanza_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles btnCalcTrasmittanza.Click
 
-        Dim p As String = ""
-
         'controllo dei dati in input
         If ValidateFieldFast() = True Then
             ' ValidateFieldFast returns True when it finds an error.
@@ -917,7 +915,6 @@ Public Class ucOpachi
     End Sub
     Private Sub CheckLostFocus(ByVal sender As Object, ByVal e As System.Windows.Input.KeyboardFocusChangedEventArgs)
         If TypeOf e.OldFocus Is CheckBox Then
-            Dim cb = e.OldFocus
             focusChanged = True
         End If
     End Sub
@@ -937,7 +934,6 @@ Public Class ucOpachi
             If matCopiato Is Nothing Then
                 Exit Sub
             End If
-            Dim view = e.DragSource
             Dim g As C1FlexGrid = TryCast(e.DropTarget, C1FlexGrid)
             Dim varint = g.HitTest(e.GetPosition(g)).Row
 
