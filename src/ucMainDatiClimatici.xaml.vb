@@ -1444,7 +1444,6 @@ Partial Public Class ucMainDatiClimatici
                 i = currentx
                 j = i + 4
             End If
-            Dim taskList As New List(Of Action)
             ' Then:
             Dim listOfTasks = New List(Of Task)
 
