@@ -261,71 +261,71 @@ Public Class ucCanaliVentilazione
     End Sub
 
     Public Sub caricaDati()
-        Dim xmlIsolante As Chilkat.Xml
-        Dim xlmGeneratore As Chilkat.Xml
+        Dim FabbisogniElettrici As Chilkat.Xml
+        Dim TrattoDistrib As Chilkat.Xml
         resettaDati()
         If Not xmlDistrAria Is Nothing Then
-            xlmGeneratore = xmlDistrAria.GetChildWithAttr("Sottosistema", "guid", selectedGuid)
+            TrattoDistrib = xmlDistrAria.GetChildWithAttr("Sottosistema", "guid", selectedGuid)
             ' If no section has selectedGuid, the form stays as reset, ready for a new section.
-            If Not xlmGeneratore Is Nothing Then
-                oldDesc = XMLValueFromPath(xlmGeneratore, "Descrizione")
+            If Not TrattoDistrib Is Nothing Then
+                oldDesc = XMLValueFromPath(TrattoDistrib, "Descrizione")
                 txtDescrizione.Text = oldDesc
                 ' Combo codes are stored 1-based (SelectedIndex + 1 on save), hence the -1 below.
                 ' The duct type is set before the class because its change handler rebuilds the
                 ' class list and would wipe a class chosen first.
-                txtPortata.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Portata_Effettiva")).ToString("F00")
+                txtPortata.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Portata_Effettiva")).ToString("F00")
 
                 'Tipo di condotta
-                cboTipoCondotta.SelectedIndex = LoadNum(XMLValueFromPath(xlmGeneratore, "Tipo_Condotta|Codice")) - 1
+                cboTipoCondotta.SelectedIndex = LoadNum(XMLValueFromPath(TrattoDistrib, "Tipo_Condotta|Codice")) - 1
                 'Classe
-                cboClasse.SelectedIndex = LoadNum(XMLValueFromPath(xlmGeneratore, "Classe|Codice")) - 1
+                cboClasse.SelectedIndex = LoadNum(XMLValueFromPath(TrattoDistrib, "Classe|Codice")) - 1
                 'Pressione condotta
-                txtPressione.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Pressione"))
+                txtPressione.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Pressione"))
                 'Canali padre
-                cboCanaliPadre.SelectedValue = XMLValueFromPath(xlmGeneratore, "Riferimento")
+                cboCanaliPadre.SelectedValue = XMLValueFromPath(TrattoDistrib, "Riferimento")
                 'Metodo
 
                 cboMetodo.SelectedIndex = 0
                 ' Analytic is the only method offered, so this branch always runs.
                 If cboMetodo.SelectedIndex = 0 Then
                     'Ubiacazione
-                    cboAmbiente.SelectedIndex = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Ubicazione|Ambiente|Codice")) - 1
+                    cboAmbiente.SelectedIndex = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Ubicazione|Ambiente|Codice")) - 1
                     ' btrx is read only for an unheated space. For outside the box stays empty
                     ' after the reset.
                     If cboAmbiente.SelectedIndex = 1 Then
-                        txtBtrx.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N02")
+                        txtBtrx.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Ubicazione|btrx")).ToString("N02")
                     End If
                 End If
 
 
                 'Lunghezza
-                txtLunghezza.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Lunghezza")).ToString("N02")
+                txtLunghezza.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Lunghezza")).ToString("N02")
 
                 'Superficie
-                txtSuperficie.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Superficie")).ToString("N02")
+                txtSuperficie.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Superficie")).ToString("N02")
 
                 'Trasmittanza
-                cboOrigineDatiTrasmittanza.SelectedIndex = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Trasmittanza_Termica|Origine_Dei_Dati|Codice")) - 1
+                cboOrigineDatiTrasmittanza.SelectedIndex = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Trasmittanza_Termica|Origine_Dei_Dati|Codice")) - 1
 
                 ' Diameters and conductivity are loaded only for analytic origin, while the
                 ' transmittance value below is always loaded.
                 If cboOrigineDatiTrasmittanza.SelectedIndex = 0 Then
-                    txtDint.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Trasmittanza_Termica|Diametro_Interno"))
-                    txtDest.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Trasmittanza_Termica|Diametro_Esterno"))
+                    txtDint.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Trasmittanza_Termica|Diametro_Interno"))
+                    txtDest.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Trasmittanza_Termica|Diametro_Esterno"))
 
-                    txtConduttivita.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Trasmittanza_Termica|Conduttivita"))
+                    txtConduttivita.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Trasmittanza_Termica|Conduttivita"))
 
                 End If
 
-                txtTrasmittanza.Text = LoadNum(XMLValueFromPath(xlmGeneratore, "Calcolo_Analitico|Trasmittanza_Termica|Valore")).ToString("N03")
+                txtTrasmittanza.Text = LoadNum(XMLValueFromPath(TrattoDistrib, "Calcolo_Analitico|Trasmittanza_Termica|Valore")).ToString("N03")
 
-                xmlIsolante = XMLPointerToPath(xlmGeneratore, "Fabbisogni_Elettrici")
+                FabbisogniElettrici = XMLPointerToPath(TrattoDistrib, "Fabbisogni_Elettrici")
 
-                txtWvn.Text = LoadNum(XMLValueFromPath(xmlIsolante, "Potenza"))
+                txtWvn.Text = LoadNum(XMLValueFromPath(FabbisogniElettrici, "Potenza"))
 
             End If
-            xmlIsolante = Nothing
-            xlmGeneratore = Nothing
+            FabbisogniElettrici = Nothing
+            TrattoDistrib = Nothing
         End If
     End Sub
 
