@@ -475,7 +475,7 @@ Public Class ucPavimentiTerreno
     Private Sub CaricaDatiCodMuroVE()
 
         Dim xnP As Chilkat.Xml
-        Dim spessore As Single
+        Dim trasmittanza As Single
         Dim rse As Single
         Dim rsi As Single
 
@@ -500,17 +500,16 @@ Public Class ucPavimentiTerreno
                     ' transmittance as R = 1/U − Rsi − Rse. Example: U = 0.50 W/m²K, Rsi = 0.13
                     ' and Rse = 0.04 give 2.00 − 0.17 = 1.83 m²K/W.
                     If LoadNum(txtResParete.Text) = 0 Then
-                        ' spessore receives Trasmittanza_Termica, the U of the formula above.
-                        spessore = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
+                        trasmittanza = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
                         rsi = LoadNum(txtRsiVE.Text)
                         rse = LoadNum(txtRseVE.Text)
 
                         ' U = 0 would give 1/0 = Infinity for a Single. The derived value is then
                         ' skipped and the zero resistance stays.
-                        If spessore <> 0 Then
+                        If trasmittanza <> 0 Then
                             ' Math.Round returns a Double that becomes text in the current culture
                             ' without trailing zeros, so 1.8300 shows as "1.83".
-                            txtResParete.Text = Math.Round((1 / spessore - rsi - rse), 3)
+                            txtResParete.Text = Math.Round((1 / trasmittanza - rsi - rse), 3)
                         End If
                     End If
 
@@ -530,7 +529,7 @@ Public Class ucPavimentiTerreno
     Private Sub CaricaDatiCodPavimentoTerr()
 
         Dim xnP As Chilkat.Xml
-        Dim spessore As Single
+        Dim trasmittanza As Single
         Dim rse As Single
         Dim rsi As Single
 
@@ -551,14 +550,14 @@ Public Class ucPavimentiTerreno
                     txtResPavimentoTerr.Text = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Resistenza_Materiali"))
 
                     If LoadNum(txtResPavimentoTerr.Text) = 0 Then
-                        spessore = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
+                        trasmittanza = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
                         rsi = LoadNum(txtRsiTerr.Text)
                         rse = LoadNum(txtRseTerr.Text)
 
-                        If spessore <> 0 Then
+                        If trasmittanza <> 0 Then
                             ' Format with "0.000" keeps three decimals, so the same case shows
                             ' "1.830" here.
-                            txtResPavimentoTerr.Text = Format((1 / spessore - rsi - rse), "0.000")
+                            txtResPavimentoTerr.Text = Format((1 / trasmittanza - rsi - rse), "0.000")
                         End If
                     End If
 
@@ -598,12 +597,12 @@ Public Class ucPavimentiTerreno
                     txtResPavimento.Text = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Resistenza_Materiali")).ToString("N03")
 
                     If LoadNum(txtResPavimento.Text) = 0 Then
-                        Dim spessore As Single = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
+                        Dim trasmittanza As Single = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
                         Dim rsi As Single = LoadNum(txtRsiOR.Text)
                         Dim rse As Single = LoadNum(txtRseOR.Text)
 
-                        If spessore <> 0 Then
-                            txtResPavimento.Text = Math.Round((1 / spessore - rsi - rse), 3)
+                        If trasmittanza <> 0 Then
+                            txtResPavimento.Text = Math.Round((1 / trasmittanza - rsi - rse), 3)
                         End If
                     End If
 
@@ -1396,7 +1395,7 @@ Exit_Function:
                     GoTo Exit_Function
                 End If
 
-                Dim spessore As Single
+                Dim trasmittanza As Single
                 Dim rse As Single
                 Dim rsi As Single
 
@@ -1406,12 +1405,12 @@ Exit_Function:
 
                 Dim resp As Double = LoadNum(txtResPavimento.Text)
                 If resp = 0 Then
-                    spessore = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
+                    trasmittanza = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
                     rsi = LoadNum(txtRsiOR.Text)
                     rse = LoadNum(txtRseOR.Text)
 
-                    If spessore <> 0 Then
-                        txtResPavimento.Text = Math.Round((1 / spessore - rsi - rse), 3)
+                    If trasmittanza <> 0 Then
+                        txtResPavimento.Text = Math.Round((1 / trasmittanza - rsi - rse), 3)
                     End If
                 End If
 
@@ -1496,7 +1495,7 @@ Exit_Function:
                 End If
 
 
-                Dim spessore As Single
+                Dim trasmittanza As Single
                 Dim rse As Single
                 Dim rsi As Single
 
@@ -1505,12 +1504,12 @@ Exit_Function:
                 txtResPavimentoTerr.Text = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Resistenza_Materiali"))
 
                 If LoadNum(txtResPavimentoTerr.Text) = 0 Then
-                    spessore = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
+                    trasmittanza = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
                     rsi = LoadNum(txtRsiTerr.Text)
                     rse = LoadNum(txtRseTerr.Text)
 
-                    If spessore <> 0 Then
-                        txtResPavimentoTerr.Text = Math.Round((1 / spessore - rsi - rse), 3)
+                    If trasmittanza <> 0 Then
+                        txtResPavimentoTerr.Text = Math.Round((1 / trasmittanza - rsi - rse), 3)
                     End If
                 End If
 
@@ -1575,7 +1574,7 @@ Exit_Function:
                 End If
 
 
-                Dim spessore As Single
+                Dim trasmittanza As Single
                 Dim rse As Single
                 Dim rsi As Single
 
@@ -1584,12 +1583,12 @@ Exit_Function:
                 txtResParete.Text = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Resistenza_Materiali"))
 
                 If LoadNum(txtResParete.Text) = 0 Then
-                    spessore = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
+                    trasmittanza = LoadNum(XMLValueFromPath(xnP, "Dati_Componente|Output|Trasmittanza_Termica"))
                     rsi = LoadNum(txtRsiVE.Text)
                     rse = LoadNum(txtRseVE.Text)
 
-                    If spessore <> 0 Then
-                        txtResParete.Text = Math.Round((1 / spessore - rsi - rse), 3)
+                    If trasmittanza <> 0 Then
+                        txtResParete.Text = Math.Round((1 / trasmittanza - rsi - rse), 3)
                     End If
                 End If
 
