@@ -1198,7 +1198,6 @@ Public Class ucPontiTermici
         Dim spessoreLayer As Single
 #Enable Warning IDE0018 ' Dichiarazione dell'inline
         Dim lambdaLayer As Single = 0
-        Dim rTotale As Single = 0
 #Disable Warning IDE0018 ' Dichiarazione dell'inline
         Dim lambdaEQ As Single
 #Enable Warning IDE0018 ' Dichiarazione dell'inline
@@ -1206,8 +1205,8 @@ Public Class ucPontiTermici
         Dim valore As Single
 
         ' Only layers with conductivity above 0.06 count. valore sums their resistances d/λ, and
-        ' rTotale, despite its name, sums their thicknesses. Example: 0.25 m at 0.5 and 0.10 m at
-        ' 1.0 give valore 0.6 and rTotale 0.35.
+        ' sommaSpessori sums their thicknesses. Example: 0.25 m at 0.5 and 0.10 m at
+        ' 1.0 give valore 0.6 and sommaSpessori 0.35.
         Do Until xnoLayer Is Nothing
             lambdaLayer = LoadNum(mFunctionXml.XMLValueFromPath(xnoLayer, "ConduttivitaCalcolo"))
             spessoreLayer = LoadNum(mFunctionXml.XMLValueFromPath(xnoLayer, "Spessore"))
@@ -1218,7 +1217,7 @@ Public Class ucPontiTermici
             End If
             If lambdaLayer > 0.06 Then 'aria immobile
                 valore = valore + (spessoreLayer / lambdaLayer)
-                rTotale = rTotale + spessoreLayer
+                sommaSpessori = sommaSpessori + spessoreLayer
             End If
             xnoLayer = xnoLayer.NextSibling
         Loop
@@ -1230,11 +1229,11 @@ Public Class ucPontiTermici
         If valore > 0 Then
             lambdaEQ = 1 / valore
         End If
-        ' lambdaEQ times rTotale is total thickness over total resistance, which is the equivalent
+        ' lambdaEQ times sommaSpessori is total thickness over total resistance, which is the equivalent
         ' conductivity of the counted layers: 0.35 / 0.6 = 0.583 W/(m·K) in the example above.
         ' With no counted layer valore stays 0 and lambda is 0.
-        lambda = lambdaEQ * rTotale
-        spessoreLayer = rTotale
+        lambda = lambdaEQ * sommaSpessori
+        spessoreLayer = sommaSpessori
 
 
     End Sub
