@@ -429,16 +429,16 @@ Partial Public Class ucRaffDistribuzione
             ' 110. The plain ToString uses the current culture.
             txtDEstCanale1.Text = (DIntCanale1 + (SpesCanale1 * 2)).ToString
 
-            Dim HsoglTermico1 As Single
+            Dim rse As Single
             ' Indices 0 and 1 give 0.13, and 2 or more give 0.04. No selection (-1) falls in the
             ' first branch and gives 0.13.
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico1 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico1 = 0.04
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
 
             ' The external diameter is read back from the text just written, so the value passed
             ' matches the one shown. Arguments are conductivity, external diameter, internal
             ' diameter, then the coefficient above.
-            txtTrasmCanale1.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale1.Text), LoadNum(txtDEstCanale1.Text), LoadNum(txtDIntCanale1.Text), HsoglTermico1).ToString("N03")
+            txtTrasmCanale1.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale1.Text), LoadNum(txtDEstCanale1.Text), LoadNum(txtDIntCanale1.Text), rse).ToString("N03")
         End If
 
     End Sub
@@ -450,11 +450,11 @@ Partial Public Class ucRaffDistribuzione
             Dim SpesCanale1 As Single = LoadNum(txtSpesCanale1.Text)
             txtDEstCanale1.Text = (DIntCanale1 + (SpesCanale1 * 2)).ToString
 
-            Dim HsoglTermico1 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico1 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico1 = 0.04
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
 
-            txtTrasmCanale1.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale1.Text), LoadNum(txtDEstCanale1.Text), LoadNum(txtDIntCanale1.Text), HsoglTermico1).ToString("N03")
+            txtTrasmCanale1.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale1.Text), LoadNum(txtDEstCanale1.Text), LoadNum(txtDIntCanale1.Text), rse).ToString("N03")
         End If
 
     End Sub
@@ -466,11 +466,11 @@ Partial Public Class ucRaffDistribuzione
     Private Sub txtCondutCanale1_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtCondutCanale1.TextChanged
 
         If bCarica = False Then
-            Dim HsoglTermico1 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico1 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico1 = 0.04
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
 
-            txtTrasmCanale1.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale1.Text), LoadNum(txtDEstCanale1.Text), LoadNum(txtDIntCanale1.Text), HsoglTermico1).ToString("N03")
+            txtTrasmCanale1.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale1.Text), LoadNum(txtDEstCanale1.Text), LoadNum(txtDIntCanale1.Text), rse).ToString("N03")
         End If
 
     End Sub
@@ -483,10 +483,10 @@ Partial Public Class ucRaffDistribuzione
             ' External = internal + 2 × thickness, as for duct 1.
             txtDEstCanale2.Text = (DIntCanale2 + (SpesCanale2 * 2)).ToString
 
-            Dim HsoglTermico2 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico2 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico2 = 0.04
-            txtTrasmCanale2.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale2.Text), LoadNum(txtDEstCanale2.Text), LoadNum(txtDIntCanale2.Text), HsoglTermico2).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale2.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale2.Text), LoadNum(txtDEstCanale2.Text), LoadNum(txtDIntCanale2.Text), rse).ToString("N03")
 
 
         End If
@@ -500,10 +500,10 @@ Partial Public Class ucRaffDistribuzione
             Dim SpesCanale2 As Single = LoadNum(txtSpesCanale2.Text)
             txtDEstCanale2.Text = (DIntCanale2 + (SpesCanale2 * 2)).ToString
 
-            Dim HsoglTermico2 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico2 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico2 = 0.04
-            txtTrasmCanale2.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale2.Text), LoadNum(txtDEstCanale2.Text), LoadNum(txtDIntCanale2.Text), HsoglTermico2).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale2.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale2.Text), LoadNum(txtDEstCanale2.Text), LoadNum(txtDIntCanale2.Text), rse).ToString("N03")
 
         End If
 
@@ -511,11 +511,11 @@ Partial Public Class ucRaffDistribuzione
     Private Sub txtCondutCanale2_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtCondutCanale2.TextChanged
 
         If bCarica = False Then
-            Dim HsoglTermico2 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico2 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico2 = 0.04
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
             ' Uses the external diameter already in the box, as for duct 1.
-            txtTrasmCanale2.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale2.Text), LoadNum(txtDEstCanale2.Text), LoadNum(txtDIntCanale2.Text), HsoglTermico2).ToString("N03")
+            txtTrasmCanale2.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale2.Text), LoadNum(txtDEstCanale2.Text), LoadNum(txtDIntCanale2.Text), rse).ToString("N03")
         End If
 
     End Sub
@@ -528,10 +528,10 @@ Partial Public Class ucRaffDistribuzione
             ' External = internal + 2 × thickness, as for duct 1.
             txtDEstCanale3.Text = (DIntCanale3 + (SpesCanale3 * 2)).ToString
 
-            Dim HsoglTermico3 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico3 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico3 = 0.04
-            txtTrasmCanale3.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale3.Text), LoadNum(txtDEstCanale3.Text), LoadNum(txtDIntCanale3.Text), HsoglTermico3).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale3.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale3.Text), LoadNum(txtDEstCanale3.Text), LoadNum(txtDIntCanale3.Text), rse).ToString("N03")
 
 
         End If
@@ -545,10 +545,10 @@ Partial Public Class ucRaffDistribuzione
             Dim SpesCanale3 As Single = LoadNum(txtSpesCanale3.Text)
             txtDEstCanale3.Text = (DIntCanale3 + (SpesCanale3 * 2)).ToString
 
-            Dim HsoglTermico3 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico3 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico3 = 0.04
-            txtTrasmCanale3.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale3.Text), LoadNum(txtDEstCanale3.Text), LoadNum(txtDIntCanale3.Text), HsoglTermico3).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale3.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale3.Text), LoadNum(txtDEstCanale3.Text), LoadNum(txtDIntCanale3.Text), rse).ToString("N03")
 
 
         End If
@@ -557,10 +557,10 @@ Partial Public Class ucRaffDistribuzione
     Private Sub txtCondutCanale3_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtCondutCanale3.TextChanged
 
         If bCarica = False Then
-            Dim HsoglTermico3 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico3 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico3 = 0.04
-            txtTrasmCanale3.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale3.Text), LoadNum(txtDEstCanale3.Text), LoadNum(txtDIntCanale3.Text), HsoglTermico3).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale3.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale3.Text), LoadNum(txtDEstCanale3.Text), LoadNum(txtDIntCanale3.Text), rse).ToString("N03")
         End If
 
     End Sub
@@ -573,10 +573,10 @@ Partial Public Class ucRaffDistribuzione
             ' External = internal + 2 × thickness, as for duct 1.
             txtDEstCanale4.Text = (DIntCanale4 + (SpesCanale4 * 2)).ToString
 
-            Dim HsoglTermico4 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico4 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico4 = 0.04
-            txtTrasmCanale4.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale4.Text), LoadNum(txtDEstCanale4.Text), LoadNum(txtDIntCanale4.Text), HsoglTermico4).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale4.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale4.Text), LoadNum(txtDEstCanale4.Text), LoadNum(txtDIntCanale4.Text), rse).ToString("N03")
 
 
         End If
@@ -590,10 +590,10 @@ Partial Public Class ucRaffDistribuzione
             Dim SpesCanale4 As Single = LoadNum(txtSpesCanale4.Text)
             txtDEstCanale4.Text = (DIntCanale4 + (SpesCanale4 * 2)).ToString
 
-            Dim HsoglTermico4 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico4 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico4 = 0.04
-            txtTrasmCanale4.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale4.Text), LoadNum(txtDEstCanale4.Text), LoadNum(txtDIntCanale4.Text), HsoglTermico4).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale4.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale4.Text), LoadNum(txtDEstCanale4.Text), LoadNum(txtDIntCanale4.Text), rse).ToString("N03")
 
 
         End If
@@ -602,10 +602,10 @@ Partial Public Class ucRaffDistribuzione
     Private Sub txtCondutCanale4_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtCondutCanale4.TextChanged
 
         If bCarica = False Then
-            Dim HsoglTermico4 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico4 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico4 = 0.04
-            txtTrasmCanale4.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale4.Text), LoadNum(txtDEstCanale4.Text), LoadNum(txtDIntCanale4.Text), HsoglTermico4).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale4.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale4.Text), LoadNum(txtDEstCanale4.Text), LoadNum(txtDIntCanale4.Text), rse).ToString("N03")
         End If
 
     End Sub
@@ -618,10 +618,10 @@ Partial Public Class ucRaffDistribuzione
             ' External = internal + 2 × thickness, as for duct 1.
             txtDEstCanale5.Text = (DIntCanale5 + (SpesCanale5 * 2)).ToString
 
-            Dim HsoglTermico5 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico5 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico5 = 0.04
-            txtTrasmCanale5.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale5.Text), LoadNum(txtDEstCanale5.Text), LoadNum(txtDIntCanale5.Text), HsoglTermico5).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale5.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale5.Text), LoadNum(txtDEstCanale5.Text), LoadNum(txtDIntCanale5.Text), rse).ToString("N03")
 
 
         End If
@@ -635,10 +635,10 @@ Partial Public Class ucRaffDistribuzione
             Dim SpesCanale5 As Single = LoadNum(txtSpesCanale5.Text)
             txtDEstCanale5.Text = (DIntCanale5 + (SpesCanale5 * 2)).ToString
 
-            Dim HsoglTermico5 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico5 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico5 = 0.04
-            txtTrasmCanale5.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale5.Text), LoadNum(txtDEstCanale5.Text), LoadNum(txtDIntCanale5.Text), HsoglTermico5).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale5.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale5.Text), LoadNum(txtDEstCanale5.Text), LoadNum(txtDIntCanale5.Text), rse).ToString("N03")
 
 
         End If
@@ -647,10 +647,10 @@ Partial Public Class ucRaffDistribuzione
     Private Sub txtCondutCanale5_TextChanged(sender As Object, e As TextChangedEventArgs) Handles txtCondutCanale5.TextChanged
 
         If bCarica = False Then
-            Dim HsoglTermico5 As Single
-            If cboAmbiente.SelectedIndex < 2 Then HsoglTermico5 = 0.13
-            If cboAmbiente.SelectedIndex >= 2 Then HsoglTermico5 = 0.04
-            txtTrasmCanale5.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale5.Text), LoadNum(txtDEstCanale5.Text), LoadNum(txtDIntCanale5.Text), HsoglTermico5).ToString("N03")
+            Dim rse As Single
+            If cboAmbiente.SelectedIndex < 2 Then rse = 0.13
+            If cboAmbiente.SelectedIndex >= 2 Then rse = 0.04
+            txtTrasmCanale5.Text = CalcoloTrasmittanzaEstivo(LoadNum(txtCondutCanale5.Text), LoadNum(txtDEstCanale5.Text), LoadNum(txtDIntCanale5.Text), rse).ToString("N03")
         End If
 
     End Sub
