@@ -210,11 +210,11 @@ Partial Public Class ucRaffDistribuzione
                     End If
                     ' Electrical needs are read for every method, after the method-specific
                     ' fields.
-                    Dim xmlAcqua As Chilkat.Xml
-                    xmlAcqua = XMLPointerToPath(xmlDistr, "Fabbisogni_Elettrici")
+                    Dim xmlFabb As Chilkat.Xml
+                    xmlFabb = XMLPointerToPath(xmlDistr, "Fabbisogni_Elettrici")
                     ' Fan power is shown rounded to a whole number.
-                    txtWvn.Text = LoadNum(XMLValueFromPath(xmlAcqua, "Potenza")).ToString("N00")
-                    cboFunzionamentoVent.SelectedIndex = LoadNum(XMLValueFromPath(xmlAcqua, "Funzionamento_Ventilatore|Codice")) - 1
+                    txtWvn.Text = LoadNum(XMLValueFromPath(xmlFabb, "Potenza")).ToString("N00")
+                    cboFunzionamentoVent.SelectedIndex = LoadNum(XMLValueFromPath(xmlFabb, "Funzionamento_Ventilatore|Codice")) - 1
                 ElseIf cboTipoDistribuzione.SelectedIndex = 1 Then
                     Select Case cboMetodo.SelectedIndex
                         Case 0
