@@ -87,7 +87,7 @@ Public Class ucRiepilogo
 
     Private Sub popolaCombo()
 
-        Dim xmlDep, xmlEdificio, xmlZona As Chilkat.Xml
+        Dim xmlListaZone, xmlEdificio, xmlZona As Chilkat.Xml
         Dim fz As New cComboZona
 
         ' A fresh list each time keeps a repeated Loaded event from duplicating entries.
@@ -106,9 +106,9 @@ Public Class ucRiepilogo
             ' Zones are listed only when common.regularPROVersion is set. Otherwise the combo
             ' holds just the building.
             If common.regularPROVersion Then
-                xmlDep = xmlEdificio.FindChild("Zone")
-                If Not xmlDep Is Nothing Then
-                    xmlZona = xmlDep.FirstChild
+                xmlListaZone = xmlEdificio.FindChild("Zone")
+                If Not xmlListaZone Is Nothing Then
+                    xmlZona = xmlListaZone.FirstChild
 
                     Do Until xmlZona Is Nothing
                         ' Only zones whose Classificazione is "True", in any case, are offered.
