@@ -257,7 +257,7 @@ Public Class ucRinnTermico
         wnd.tipoGeneratore = 1
         If wnd.ShowDialog Then
             If Not wnd.generatoreSel Is Nothing Then
-                Dim oGMC As String = wnd.generatoreSel.Codice
+                Dim codice As String = wnd.generatoreSel.Codice
                 Dim elemTmp As New cTermico
                 ' A catalogue entry without a guid gets one. Each imported entry gets its own new
                 ' guid as the key of its list entry and XML node, so repeated imports stay separate.
@@ -271,10 +271,10 @@ Public Class ucRinnTermico
                 elemTmp.bAcs = False
 
 
-                Dim fileXML As String = urlArchivi() & "Generatori/Esporta.aspx?id=1&codice=" & oGMC
+                Dim fileXML As String = urlArchivi() & "Generatori/Esporta.aspx?id=1&codice=" & codice
                 ' The downloaded file is named after the catalogue code and lives in an MC folder
                 ' under the user temp path.
-                Dim fileXMLN As String = oGMC & ".xml"
+                Dim fileXMLN As String = codice & ".xml"
                 Dim _tempFolder As String = Path.GetTempPath & "MC\"
                 If Not Directory.Exists(_tempFolder) Then Directory.CreateDirectory(_tempFolder)
 
