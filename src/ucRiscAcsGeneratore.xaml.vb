@@ -142,7 +142,7 @@ Public Class ucRiscAcsGeneratore
     ''' </summary>
     Private Sub btnImporta_Click(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles btnImporta.Click
         'importa elementi già caricati
-        Dim wndGen As New wndGeneratori, sguid As String
+        Dim wndGen As New wndGeneratori
         xmlImport = Nothing
         wndGen.tipoGeneratore = 0
         If wndGen.ShowDialog Then
@@ -812,16 +812,15 @@ Public Class ucRiscAcsGeneratore
     ''' </summary>
     Public Sub Salva()
         If Applica() Then
-            ' sGuid here holds the list index.
-            Dim sGuid As Integer = lstGen.SelectedIndex
-            If sGuid <> -1 Then
+            Dim idx As Integer = lstGen.SelectedIndex
+            If idx <> -1 Then
                 'salva nell'xml le modifiche effettuate
                 SalvaXMLGeneratore(elementSel, True, -1)
                 listGeneratori = New List(Of IXDEZA.Generatore)
                 CaricaDati()
                 lstGen.ItemsSource = listGeneratori
                 lstGen.Items.Refresh()
-                lstGen.SelectedIndex = sGuid
+                lstGen.SelectedIndex = idx
                 ucMsg.NuovoMessaggio(2, "Dati salvati correttamente!")
             End If
         End If
