@@ -79,7 +79,6 @@ Public Class ucRiscEmissione
 
     Private Sub btnAggiungi_Click(sender As Object, e As RoutedEventArgs) Handles btnAggiungi.Click
         Dim xItem As Chilkat.Xml
-        Dim xVol As Chilkat.Xml
         Dim TmpGuid As String
 
         TmpGuid = common.getGUID
@@ -88,7 +87,7 @@ Public Class ucRiscEmissione
         If xmlEmisReg IsNot Nothing Then
             xItem = xmlEmisReg.NewChild("Sottosistema", "")
             xItem.AddAttribute("guid", TmpGuid)
-            xVol = xItem.NewChild("Descrizione", "Nuovo elemento emissione/regolazione")
+            xItem.NewChild("Descrizione", "Nuovo elemento emissione/regolazione")
         End If
 
         Dim EmisTmp As New cEmisReg
