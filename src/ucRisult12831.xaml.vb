@@ -1348,59 +1348,57 @@ Public Class ucRisult12831
     ''' </summary>
     Private Function xmlSelezioneElementi(ByRef dblTotQT As Double, Optional sIDImpianto As String = "", Optional sIDZona As String = "", Optional sIDLocale As String = "") As Chilkat.Xml
         Dim xmlOut As New Chilkat.Xml
-        Dim xmlTemp As Chilkat.Xml
         Dim xmlImpianto As Chilkat.Xml
         Dim xmlZona As Chilkat.Xml
         Dim xmlAmbiente As Chilkat.Xml
         Dim xmlElemento As Chilkat.Xml
+        Dim xmlQT As Chilkat.Xml
 
         dblTotQT = 0.0
 
         If Not xml12831 Is Nothing Then
 
-            xmlTemp = XMLPointerToPath(xml12831, "Carico_Termico_Di_Progetto|Impianto")
+            xmlImpianto = XMLPointerToPath(xml12831, "Carico_Termico_Di_Progetto|Impianto")
 
-            If Not xmlTemp Is Nothing Then
-                ' Going by the code, xmlImpianto walks Zona nodes, xmlZona walks Ambiente nodes
-                ' and xmlAmbiente walks Elemento nodes.
-                xmlImpianto = xmlTemp.FindChild("Zona")
-                While Not xmlImpianto Is Nothing
+            If Not xmlImpianto Is Nothing Then
+                xmlZona = xmlImpianto.FindChild("Zona")
+                While Not xmlZona Is Nothing
                     ' NextSibling also visits siblings with other tags, so each level checks Tag
                     ' before using the node.
-                    If xmlImpianto.Tag = "Zona" Then
-                        xmlZona = xmlImpianto.FindChild("Ambiente")
-                        While Not xmlZona Is Nothing
+                    If xmlZona.Tag = "Zona" Then
+                        xmlAmbiente = xmlZona.FindChild("Ambiente")
+                        While Not xmlAmbiente Is Nothing
 
-                            If xmlZona.Tag = "Ambiente" Then
-                                xmlAmbiente = xmlZona.FindChild("Elemento")
-                                While Not xmlAmbiente Is Nothing
+                            If xmlAmbiente.Tag = "Ambiente" Then
+                                xmlElemento = xmlAmbiente.FindChild("Elemento")
+                                While Not xmlElemento Is Nothing
 
-                                    If xmlAmbiente.Tag = "Elemento" Then
+                                    If xmlElemento.Tag = "Elemento" Then
                                         ' Every Elemento needs a QT child, because FindChild gives
                                         ' Nothing when it is absent.
-                                        xmlElemento = xmlAmbiente.FindChild("QT")
-                                        dblTotQT += LoadNum(xmlElemento.Content)
-                                        XMLCopyTree(xmlAmbiente, xmlOut)
+                                        xmlQT = xmlElemento.FindChild("QT")
+                                        dblTotQT += LoadNum(xmlQT.Content)
+                                        XMLCopyTree(xmlElemento, xmlOut)
                                     End If
 
-                                    xmlAmbiente = xmlAmbiente.NextSibling
+                                    xmlElemento = xmlElemento.NextSibling
                                 End While
                             End If
 
-                            xmlZona = xmlZona.NextSibling
+                            xmlAmbiente = xmlAmbiente.NextSibling
                         End While
                     End If
 
-                    xmlImpianto = xmlImpianto.NextSibling
+                    xmlZona = xmlZona.NextSibling
                 End While
             End If
         End If
 
+        xmlQT = Nothing
         xmlElemento = Nothing
         xmlAmbiente = Nothing
         xmlZona = Nothing
         xmlImpianto = Nothing
-        xmlTemp = Nothing
 
         Return xmlOut
     End Function
