@@ -579,30 +579,30 @@ Partial Public Class ucRisultVerifiche
             Gru(0) = "Verifica"
             Gru(1) = "-"
             Gru(2) = XMLValueFromPath(xmlTmp, "Globale|Altre_Verifiche|Verifica_ASolEst|Verifica")
-            Dim VerifMs As String
+            Dim richiesta As String
             ' An ambitoDiIntervento above 3 skips the mass check entirely and reports it as not
-            ' required. At 3 or below, VerificaMassa decides, using the fixed wall description and
-            ' area passed here.
+            ' required. At 3 or below, VerificaMassa decides, using the fixed wall giacitura passed
+            ' here.
             If ambitoDiIntervento > 3 Then
-                VerifMs = "No"
+                richiesta = "No"
             Else
-                Dim Periodo = "Verticale verso l'esterno, gli ambienti non climatizzati o contro terra"
-                Dim Trasm As Single
-                Dim Mm As String
-                Dim nPar As Single
-                Dim Descrizione As String
-                Dim nArea As Single = 290
-                VerificaMassa(Trasm, VerifMs, Periodo, nArea, Mm, nPar, Descrizione)
+                Dim giacitura = "Verticale verso l'esterno, gli ambienti non climatizzati o contro terra"
+                Dim irradianzaMax As Single
+                Dim verificaMs As String
+                Dim massa As Single
+                Dim zn As String
+                Dim limiteMS As Single = 290
+                VerificaMassa(irradianzaMax, richiesta, giacitura, limiteMS, verificaMs, massa, zn)
             End If
             Gru = New GroupRow
             grdVerif.Rows.Add(Gru)
             Gru.Level = 1
             Gru(0) = "Verifica massa superficiale Ms o trasmittanza termica periodica YIE richiesta:"
             Gru(1) = ""
-            ' Only a VerifMs equal to "Si" shows "Richiesta". Under Option Compare Text the match
+            ' Only a richiesta equal to "Si" shows "Richiesta". Under Option Compare Text the match
             ' ignores case. Any other value, including one VerificaMassa leaves unset, shows "Non
             ' richiesta".
-            Gru(2) = IIf(VerifMs = "Si", "Richiesta", "Non richiesta")
+            Gru(2) = IIf(richiesta = "Si", "Richiesta", "Non richiesta")
 
             xmlTmp = Nothing
 
