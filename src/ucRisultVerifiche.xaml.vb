@@ -1140,10 +1140,10 @@ Partial Public Class ucRisultVerifiche
                         xmlElem = XMLPointerToPath(xmlAmb, "Elementi|Esterno|Elemento")
                         Do While Not xmlElem Is Nothing
                             If XMLValueFromPath(xmlElem, "Tipo_Di_Componente|Acronimo") = "TR" Then
-                                Dim lGglsh As Integer = LoadNum(XMLValueFromPath(xmlElem, "Esposizione|Codice"))
+                                Dim codEsposizione As Integer = LoadNum(XMLValueFromPath(xmlElem, "Esposizione|Codice"))
                                 ' Only exposure codes 5 to 9 produce a row. Both bounds are
                                 ' exclusive, so 4 and 10 are left out.
-                                If lGglsh > 4 And lGglsh < 10 Then
+                                If codEsposizione > 4 And codEsposizione < 10 Then
                                     Dim g As New cGglsh
                                     g.Gglsh = LoadNum(XMLValueFromPath(xmlElem, "Schermatura_Mobile|Gglsh_Val"))
                                     ' The threshold is strict: 0.35 passes and 0.351 fails.
@@ -1177,8 +1177,8 @@ Partial Public Class ucRisultVerifiche
                     xmlElem = XMLPointerToPath(xmlAmb, "Elementi|Esterno|Elemento")
                     Do While Not xmlElem Is Nothing
                         If XMLValueFromPath(xmlElem, "Tipo_Di_Componente|Acronimo") = "TR" Then
-                            Dim lGglsh As Integer = LoadNum(XMLValueFromPath(xmlElem, "Esposizione|Codice"))
-                            If lGglsh > 4 And lGglsh < 10 Then
+                            Dim codEsposizione As Integer = LoadNum(XMLValueFromPath(xmlElem, "Esposizione|Codice"))
+                            If codEsposizione > 4 And codEsposizione < 10 Then
                                 Dim g As New cGglsh
                                 g.Gglsh = LoadNum(XMLValueFromPath(xmlElem, "Schermatura_Mobile|Gglsh_Val"))
                                 If g.Gglsh > 0.35 Then
