@@ -53,12 +53,11 @@ Partial Public Class ucRisultVMC
     Private Sub caricaDati()
 
         Dim xNode, zNode, nr0, zr0, tVNode, xr0 As Xml
-        Dim cWork As String = "[m³/h]"
+        Dim umPortata As String = "[m³/h]"
         Dim valN, sumEst As Double
         Dim row As GroupRow
         Dim nTipo As String
 
-        Dim xmlTemp As New Xml
         ' Only the first building under Edifici is read. The test skips this step when the pointer
         ' already sits lower in the tree.
         If xmlRisultati.Tag = "Edifici" Then
@@ -104,7 +103,7 @@ Partial Public Class ucRisultVMC
             grdVMC.Rows.Add(row)
             row.Level = 1
             row(0) = zNode.GetAttrValue("id")
-            row(1) = cWork
+            row(1) = umPortata
             ' The per-zone airflow comes from Riscaldamento|Qve_sup and is shown with three
             ' decimals.
             valN = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(zNode, "Riscaldamento|Qve_sup"))
@@ -134,7 +133,7 @@ Partial Public Class ucRisultVMC
             grdVMC.Rows.Add(row)
             row.Level = 1
             row(0) = "Totale"
-            row(1) = cWork
+            row(1) = umPortata
             valN = mGlobalFunctions.LoadNum(mFunctionXml.XMLValueFromPath(zNode, "Riscaldamento|Qve_sup"))
             row(2) = sumEst.ToString("N03")
             row(3) = ""
