@@ -534,7 +534,7 @@ Partial Public Class ucRaffDistribuzione
     ''' txtRendimentoProspetto. If either list has no selection, the text is left as it was.
     ''' </summary>
     Private Function rendimentodaProspetto() As Single
-        Dim riduzione As Single
+        Dim rendimento As Single
 
         If cboTipoRete.SelectedIndex = -1 Then Exit Function
         If cboNumPiani.SelectedIndex = -1 Then Exit Function
@@ -544,38 +544,38 @@ Partial Public Class ucRaffDistribuzione
             Case 0 'ad anello nel piano terreno e montanti verticali
                 Select Case cboNumPiani.SelectedIndex
                     Case 0 ' 1 piano
-                        riduzione = 0.975
+                        rendimento = 0.975
                     Case 1
-                        riduzione = 0.98
+                        rendimento = 0.98
                     Case 2
-                        riduzione = 0.985
+                        rendimento = 0.985
                     Case 3
-                        riduzione = 0.99
+                        rendimento = 0.99
                     Case 4
-                        riduzione = 0.99
+                        rendimento = 0.99
                     Case 5
-                        riduzione = 0.99
+                        rendimento = 0.99
                 End Select
 
 
             Case 1 'a distribuzione orizzontale di piano
                 Select Case cboNumPiani.SelectedIndex
                     Case 0 ' 1 piano
-                        riduzione = 0.98
+                        rendimento = 0.98
                     Case 1
-                        riduzione = 0.98
+                        rendimento = 0.98
                     Case 2
-                        riduzione = 0.98
+                        rendimento = 0.98
                     Case 3
-                        riduzione = 0.99
+                        rendimento = 0.99
                     Case 4
-                        riduzione = 0.99
+                        rendimento = 0.99
                     Case 5
-                        riduzione = 0.99
+                        rendimento = 0.99
                 End Select
 
         End Select
-        txtRendimentoProspetto.Text = riduzione.ToString("N03")
+        txtRendimentoProspetto.Text = rendimento.ToString("N03")
     End Function
 
     ''' <summary>
