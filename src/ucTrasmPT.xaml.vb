@@ -193,7 +193,7 @@ Partial Public Class ucTrasmPT
         If Not bCarica Then bSaved = False
     End Sub
     Private Function CaricaDatiStrutturaPT(ByVal idStruttura As String) As Boolean
-        Dim risScrittura As Boolean
+        Dim trovato As Boolean
         Dim xComponente As Chilkat.Xml = Nothing
         Dim trasmittanza As Single
         Dim descrizione As String
@@ -205,8 +205,8 @@ Partial Public Class ucTrasmPT
 
         ' If the code is not in the Ponti_Termici archive, the function returns False and leaves
         ' the fields untouched.
-        risScrittura = VerificaCodiceEsistente(UCase(idStruttura), xComponente, "Ponti_Termici")
-        If risScrittura = False Then
+        trovato = VerificaCodiceEsistente(UCase(idStruttura), xComponente, "Ponti_Termici")
+        If trovato = False Then
             CaricaDatiStrutturaPT = False
             Exit Function
         End If
