@@ -1637,7 +1637,7 @@ Public Class ucTrasmTrasparente
 
         Dim intRisc As Integer
         Dim intRaff As Integer
-        Dim Acrn As Integer
+        Dim CodEsposizione As Integer
 
         ' Read before anything is written. A flag that is missing or not "True" counts as 0 and
         ' zeroes that season's totals.
@@ -1650,7 +1650,7 @@ Public Class ucTrasmTrasparente
         ' CaricaDati turns 0 back into -1.
         xNode.NewChild("Codice", cboEsposizione.SelectedIndex + 1)
         xNode.NewChild("Descrizione", cboEsposizione.Text)
-        xNode.NewChild("Acronimo", ConvertiEsposizioneDaDescrizione(cboEsposizione.SelectedValue, Acrn))
+        xNode.NewChild("Acronimo", ConvertiEsposizioneDaDescrizione(cboEsposizione.SelectedValue, CodEsposizione))
 
 
         xNode = xmlElemento.NewChild("Origine_Dei_Dati", "")
