@@ -68,9 +68,8 @@ Public Class ucTrasmOpaco
         End If
 
         Dim espot_new As String = cboEsposizione.SelectedItem
-        Dim cd As String = codice
 
-        L = getCodiceGiacitura(cd, "Opachi")
+        L = getCodiceGiacitura(codice, "Opachi")
 
         If Not CongruenzaEspoGiacitura(espot_new, L, 1) Then
             If CDbl(livello) Then
