@@ -1891,8 +1891,8 @@ Partial Public Class ucTrasmissione
 
         ' Prende il livello.
         Dim livello As Integer = LoadNum(XMLValueFromPath(xmlE, "Livello"))
-        Dim bypassXShow As Integer = IIf(XMLValueFromPath(xmlE, "Riscaldamento") = "True", 1, 0)
-        Dim bypassXShow2 As Integer = IIf(XMLValueFromPath(xmlE, "Raffrescamento") = "True", 1, 0)
+        Dim intRisc As Integer = IIf(XMLValueFromPath(xmlE, "Riscaldamento") = "True", 1, 0)
+        Dim intRaff As Integer = IIf(XMLValueFromPath(xmlE, "Raffrescamento") = "True", 1, 0)
 
         Select Case livello
             Case 0
@@ -1912,8 +1912,8 @@ Partial Public Class ucTrasmissione
                     idx += elenco.Confinanti(Counter).Sottrazioni.Count
                 Next
 
-                superficieVR = LoadNum(XMLValueFromPath(xmlE, "Risultato")) * bypassXShow
-                superficieVE = LoadNum(XMLValueFromPath(xmlE, "Risultato")) * bypassXShow2
+                superficieVR = LoadNum(XMLValueFromPath(xmlE, "Risultato")) * intRisc
+                superficieVE = LoadNum(XMLValueFromPath(xmlE, "Risultato")) * intRaff
 
                 xnode = xmlE.GetParent.GetChild(idx + 1)
                 If Not xnode Is Nothing Then
@@ -1965,8 +1965,8 @@ Partial Public Class ucTrasmissione
 
             ' The flags are re-read from the owning element because the surfaces written below
             ' belong to it, not to xmlE.
-            bypassXShow = IIf(XMLValueFromPath(xnode, "Riscaldamento") = "True", 1, 0)
-            bypassXShow2 = IIf(XMLValueFromPath(xnode, "Raffrescamento") = "True", 1, 0)
+            intRisc = IIf(XMLValueFromPath(xnode, "Riscaldamento") = "True", 1, 0)
+            intRaff = IIf(XMLValueFromPath(xnode, "Raffrescamento") = "True", 1, 0)
 
             ' Only windows facing outside or a sunspace are multiplied by Numero_Serramenti; every
             ' other element uses Risultato alone. Option Compare Text makes these string tests
@@ -1977,11 +1977,11 @@ Partial Public Class ucTrasmissione
 
                 ' Trasparente. 
                 DSupVR = LoadNum(XMLValueFromPath(xnode, "Risultato")) * _
-                    LoadNum(XMLValueFromPath(xnode, "Numero_Serramenti")) * bypassXShow
-                DSupVE = LoadNum(XMLValueFromPath(xnode, "Risultato")) * LoadNum(XMLValueFromPath(xnode, "Numero_Serramenti")) * bypassXShow2
+                    LoadNum(XMLValueFromPath(xnode, "Numero_Serramenti")) * intRisc
+                DSupVE = LoadNum(XMLValueFromPath(xnode, "Risultato")) * LoadNum(XMLValueFromPath(xnode, "Numero_Serramenti")) * intRaff
             Else
-                DSupVR = LoadNum(XMLValueFromPath(xnode, "Risultato")) * bypassXShow
-                DSupVE = LoadNum(XMLValueFromPath(xnode, "Risultato")) * bypassXShow2
+                DSupVR = LoadNum(XMLValueFromPath(xnode, "Risultato")) * intRisc
+                DSupVE = LoadNum(XMLValueFromPath(xnode, "Risultato")) * intRaff
             End If
 
             ' Preleva Delta sostituzione. 
@@ -2018,8 +2018,8 @@ Partial Public Class ucTrasmissione
             ' with Risultato 1.5 and Numero_Serramenti 2 with heating on, gives 20 - 3 = 17.00. If
             ' the owner's heating is off the result is 0, because both the gross and the deducted
             ' terms are multiplied by its flag.
-            DSupVR = Math.Round(DSupVR - sTrav * bypassXShow, 2)
-            DSupVE = Math.Round(DSupVE - sTraf * bypassXShow2, 2)
+            DSupVR = Math.Round(DSupVR - sTrav * intRisc, 2)
+            DSupVE = Math.Round(DSupVE - sTraf * intRaff, 2)
 
             Dim xAmb As Xml = XMLPointerToPath(xnode, "Valore")
             ' CStr of a Single follows the current culture's decimal separator; the text passes
@@ -2083,17 +2083,17 @@ Partial Public Class ucTrasmissione
         elementSel.ValRisc = LoadNum(XMLValueFromPath(xNodeSel, "Valore|Riscaldamento"))
         elementSel.ValRaff = LoadNum(XMLValueFromPath(xNodeSel, "Valore|Raffrescamento"))
         ' Modifica superare totali ambiente.
-        Dim bypassXShow As Integer = 0
-        Dim bypassXShow2 As Integer = 0
+        Dim intRisc As Integer = 0
+        Dim intRaff As Integer = 0
         If elementSel.bRisc Then
-            bypassXShow = 1
+            intRisc = 1
         End If
         If elementSel.bRaff Then
-            bypassXShow2 = 1
+            intRaff = 1
         End If
         ' Zeroes the shown values when heating or cooling is off.
-        elementSel.ValRisc = elementSel.ValRisc * bypassXShow
-        elementSel.ValRaff = elementSel.ValRaff * bypassXShow2
+        elementSel.ValRisc = elementSel.ValRisc * intRisc
+        elementSel.ValRaff = elementSel.ValRaff * intRaff
         tvwAmbienti.Items.Refresh()
     End Sub
 
