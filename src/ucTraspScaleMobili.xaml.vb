@@ -75,10 +75,10 @@ Public Class ucTraspScaleMobili
         frm.dimensionaFrm()
 
         'Visualizzazione form
-        Dim useful As Nullable(Of Boolean) = frm.ShowDialog()
+        Dim ris As Nullable(Of Boolean) = frm.ShowDialog()
 
         'Se l'utente ha valorizato i dati correttamente
-        If useful.HasValue AndAlso useful.Value Then
+        If ris.HasValue AndAlso ris.Value Then
 
             'Assegnazione a txt
             txtNumPasseggeri.Text = mGlobalFunctions.LoadNum(frm.ValoreP).ToString("N02")
@@ -101,10 +101,10 @@ Public Class ucTraspScaleMobili
         frm.dimensionaFrm()
 
         'Visualizzazione form
-        Dim useful As Nullable(Of Boolean) = frm.ShowDialog()
+        Dim ris As Nullable(Of Boolean) = frm.ShowDialog()
 
         'Se l'utente ha valorizato i dati correttamente
-        If useful.HasValue AndAlso useful.Value Then
+        If ris.HasValue AndAlso ris.Value Then
 
             'Assegnazione a txt
             txtWSC.Text = mGlobalFunctions.LoadNum(frm.ValoreP).ToString("N02")
@@ -133,10 +133,10 @@ Public Class ucTraspScaleMobili
         ElseIf e.Text = "." Or e.Text = "," Then
 
             'Se punto o virgola forzo separatore decimale della macchina
-            Dim nuovaTextBox As TextBox = DirectCast(sender, TextBox)
+            Dim txt As TextBox = DirectCast(sender, TextBox)
             ' The machine separator is entered at the caret in place of the typed one.
-            nuovaTextBox.SelectedText = separatoreDecimale
-            nuovaTextBox.CaretIndex = nuovaTextBox.SelectionStart + nuovaTextBox.SelectionLength
+            txt.SelectedText = separatoreDecimale
+            txt.CaretIndex = txt.SelectionStart + txt.SelectionLength
             e.Handled = True
 
         Else
