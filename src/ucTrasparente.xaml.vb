@@ -1151,9 +1151,9 @@ Public Class ucTrasparente
     ''' ΔR 0 the total equals Uw.
     ''' </summary>
     Private Sub CalcoloUwInGriglia(Uw As Single)
-        Dim Fsh As Single
-        Dim intRes As Single
-        intRes = LoadNum(txtfshut.Text)
+        Dim Uws As Single
+        Dim fshut As Single
+        fshut = LoadNum(txtfshut.Text)
 
         ' For a double window, a zero Uw gives Rw 0 and a total equal to Uw, so no division by
         ' zero is attempted.
@@ -1168,8 +1168,8 @@ Public Class ucTrasparente
 
             lstResult(2).Valore = LoadNum(txtDR.Text)
             If Uw > 0 Then
-                Fsh = 1 / (1 / Uw + LoadNum(txtDR.Text))
-                lstResult(3).Valore = Fsh * intRes + Uw * (1 - intRes)
+                Uws = 1 / (1 / Uw + LoadNum(txtDR.Text))
+                lstResult(3).Valore = Uws * fshut + Uw * (1 - fshut)
             Else
                 lstResult(3).Valore = Uw
             End If
@@ -1179,8 +1179,8 @@ Public Class ucTrasparente
             lstResult(2).Valore = LoadNum(txtDR.Text)
 
             If Uw > 0 Then
-                Fsh = 1 / (1 / Uw + LoadNum(txtDR.Text))
-                lstResult(3).Valore = Fsh * intRes + Uw * (1 - intRes)
+                Uws = 1 / (1 / Uw + LoadNum(txtDR.Text))
+                lstResult(3).Valore = Uws * fshut + Uw * (1 - fshut)
             End If
         End If
 
