@@ -653,13 +653,13 @@ Public Class ucSerramento
                 ris = CalcoloKTelaioDaRes(0, LoadNum(txtA2.Text), LoadNum(txtA4.Text), LoadNum(txtA7.Text), LoadNum(txtA8.Text), LoadNum(txtAf.Text))
             ' Polyurethane and PVC frames take fixed Uf values. A tipo of 0 (no frame type
             ' selected) matches no Case and returns 0.
-            Case 5 + 0
+            Case 5
                 ris = 2.8
-            Case 6 + 0
+            Case 6
                 ris = 2.6
-            Case 7 + 0
+            Case 7
                 ris = 2.2
-            Case 8 + 0
+            Case 8
                 ris = 2.0
 
         End Select
