@@ -1307,7 +1307,7 @@ Public Class ucSerramento
 
         ' Waits 200 ms, then replaces the cell at row 1, column 2 (conductivity of the first
         ' cavity) with an empty TextBlock.
-        Await Task.Delay(2.00F * 100)
+        Await Task.Delay(200)
 
         Dim cellrange = grdVetri.ViewRange.Cells
         For Each cr As CellRange In cellrange
