@@ -2295,7 +2295,7 @@ Public Class ucVIgro
         Dim resSTMP As Single
         Dim nStrati As Integer
         Dim xnTemp As Chilkat.Xml
-        Dim sMeseCritico As String
+        Dim sData As String
         Dim v As New UNI13788()
 
         InizializzaVariabiliIgro()
@@ -2314,13 +2314,13 @@ Public Class ucVIgro
             iVTI.MeseSpegnimento = 0
             xnTemp = XMLPointerToPath(xmlParametriClimatici, "Durata_DPR412")
             If Not xnTemp Is Nothing Then
-                sMeseCritico = xnTemp.GetAttrValue("accensione")
+                sData = xnTemp.GetAttrValue("accensione")
 
                 ' Takes the two characters after the first '/', so '15/10' gives month 10. Without
                 ' a '/', InStr returns 0 and the first two characters are taken.
-                iVTI.MeseAccensione = Mid(sMeseCritico, InStr(1, sMeseCritico, "/", CompareMethod.Text) + 1, 2)
-                sMeseCritico = xnTemp.GetAttrValue("spegnimento")
-                iVTI.MeseSpegnimento = Mid(sMeseCritico, InStr(1, sMeseCritico, "/", CompareMethod.Text) + 1, 2)
+                iVTI.MeseAccensione = Mid(sData, InStr(1, sData, "/", CompareMethod.Text) + 1, 2)
+                sData = xnTemp.GetAttrValue("spegnimento")
+                iVTI.MeseSpegnimento = Mid(sData, InStr(1, sData, "/", CompareMethod.Text) + 1, 2)
 
             End If
 
