@@ -71,7 +71,7 @@ Public Class ucVentilazione
     ''' </summary>
     Private Sub cmbDestinazioneUso_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles cmbDestinazioneUso.SelectionChanged
 
-        Dim cugGiaScelto As Integer = cmbOrigineDatoQve.SelectedIndex
+        Dim OrigineDatoSelected As Integer = cmbOrigineDatoQve.SelectedIndex
 
         cmbAmbiente.Items.Clear()
         cmbAmbiente.IsEnabled = True
@@ -169,10 +169,10 @@ Public Class ucVentilazione
 
         ' Restores the origin chosen before the rebuild. When that index is one past the end of
         ' the new list, the last item is taken.
-        If cugGiaScelto = cmbOrigineDatoQve.Items.Count Then
-            cmbOrigineDatoQve.SelectedIndex = cugGiaScelto - 1
+        If OrigineDatoSelected = cmbOrigineDatoQve.Items.Count Then
+            cmbOrigineDatoQve.SelectedIndex = OrigineDatoSelected - 1
         Else
-            cmbOrigineDatoQve.SelectedIndex = cugGiaScelto
+            cmbOrigineDatoQve.SelectedIndex = OrigineDatoSelected
         End If
 
         ' Uses 11 and -1, and use 13 unless ventilation is natural, force origin 1 and lock the
