@@ -20,22 +20,22 @@ Public Class ucVettori
         Dim i As Integer
         xmlVettoriEnergeticiArchivio.LoadXmlFile(tablesPath & "Vettori_Energetici.xml")
 
-        Dim xnOur As Xml
-        xnOur = XMLPointerToPath(xmlVettoriEnergeticiArchivio, "Vettore_Energetico")
+        Dim xnV As Xml
+        xnV = XMLPointerToPath(xmlVettoriEnergeticiArchivio, "Vettore_Energetico")
 
-        While Not xnOur Is Nothing
+        While Not xnV Is Nothing
             ' Only entries from the "Base" archive define the classifications. The first entry
             ' seen for each id192 supplies that class's name and icon. "Utente" entries written by
             ' SalvaVettore never add classes.
-            If xnOur.FindChild("Archivio").Content = "Base" Then
+            If xnV.FindChild("Archivio").Content = "Base" Then
                 Dim t As Integer
-                t = LoadNum(xnOur.FindChild("id192").Content)
+                t = LoadNum(xnV.FindChild("id192").Content)
                 If Not Cl192.Classe192.ContainsKey(t) Then
-                    Cl192.Classe192.Add(t, xnOur.FindChild("Descrizione").Content)
-                    Cl192.image192.Add(t, xnOur.GetAttrValue("Image"))
+                    Cl192.Classe192.Add(t, xnV.FindChild("Descrizione").Content)
+                    Cl192.image192.Add(t, xnV.GetAttrValue("Image"))
                 End If
             End If
-            xnOur = xnOur.NextSibling
+            xnV = xnV.NextSibling
         End While
         For i = 0 To Cl192.Classe192.Count - 1 'aggiungi classificazione a vettori
             cboClassificazione.Items.Add(Cl192.Classe192(i))
