@@ -334,18 +334,18 @@ Partial Public Class wndMateriali
 
         ' A new CollectionViewSource is built on every call, so each search replaces the previous
         ' filter instead of stacking on it.
-        Dim passed As New CollectionViewSource 'creo un passed
+        Dim cvs As New CollectionViewSource 'creo un cvs
 
         'DESCRIZIONE 
         If Cosa Is Nothing Then Exit Sub
 
         If tipoGrd = 0 Then
-            passed.Source = lstMatBase
+            cvs.Source = lstMatBase
         Else
-            passed.Source = lstMatUtente
+            cvs.Source = lstMatUtente
         End If
 
-        Dim dataView1 As ICollectionView = passed.View
+        Dim dataView1 As ICollectionView = cvs.View
 
         If rdCod.IsChecked = True Then
             dataView1.Filter = Function(item) CType(item, CMat).Codice.ToLower.Contains(Cosa) 'cerco in base al codice del materiale
