@@ -346,7 +346,7 @@ Public Class ucTempAcqua
     ''' reset first so old highlights disappear.
     ''' </summary>
     Private Function ValidateForm() As Boolean
-        Dim bValid As Boolean = False
+        Dim bErr As Boolean = False
         Dim snVal As Single
         ucMsg.CancellaMessaggi()
 
@@ -366,17 +366,17 @@ Public Class ucTempAcqua
             If snVal = 0 Or snVal > 999 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura di mandata!")
                 txtTempMandata.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
             snVal = LoadNum(txtTempRitorno.Text)
             If snVal = 0 Or snVal > 999 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura di ritorno!")
                 txtTempRitorno.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             ElseIf snVal > LoadNum(txtTempMandata.Text) And LoadNum(txtTempMandata.Text) > 0 Then
                 ucMsg.NuovoMessaggio(Nothing, "Attenzione! La temperatura di ritorno non può essere maggiore della temperatura di mandata!")
                 txtTempRitorno.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
         ElseIf cboTipoRegolazione.SelectedIndex = 0 Then 'Temperatura esterna
             snVal = LoadNum(txtTempMandataProgetto.Text)
@@ -384,17 +384,17 @@ Public Class ucTempAcqua
             If snVal < 20 Or snVal > 999 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura di mandata di progetto!")
                 txtTempMandataProgetto.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             ElseIf snVal < LoadNum(txtTempRitornoProgetto.Text) And LoadNum(txtTempRitornoProgetto.Text) > 0 Then
                 ucMsg.NuovoMessaggio(Nothing, "Attenzione! La temperatura di mandata non può essere inferiore della temperatura di ritorno!")
                 txtTempMandataProgetto.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
             snVal = LoadNum(txtTempRitornoProgetto.Text)
             If snVal < 20 Or snVal > 999 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura di ritorno di progetto!")
                 txtTempRitornoProgetto.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
 
             snVal = LoadNum(txtEsponenteCurvaCaratt.Text)
@@ -402,20 +402,20 @@ Public Class ucTempAcqua
             If snVal = 0 Or snVal > 10 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per Esponente della curva caratteristica del terminale di erogazione!")
                 txtEsponenteCurvaCaratt.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
             snVal = LoadNum(txtPotTermicaUnitaTerminali.Text)
             If snVal = 0 Or snVal > 999 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Potenza termica di progetto delle unità terminali!")
                 txtPotTermicaUnitaTerminali.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
             snVal = LoadNum(txtTempAmbiente.Text)
             ' The ambient temperature must be greater than 0 and at most 30.
             If snVal = 0 Or snVal > 30 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura ambiente di progetto!")
                 txtTempAmbiente.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
         ElseIf cboTipoRegolazione.SelectedIndex = 1 Then
             snVal = LoadNum(txtTempSetPoint.Text)
@@ -425,7 +425,7 @@ Public Class ucTempAcqua
             If snVal = 0 Or snVal > 999 Or (snVal < LoadNum(txtTempMediaStagionaleRete.Text) And LoadNum(txtTempMediaStagionaleRete.Text) > 0) Then
                 ucMsg.NuovoMessaggio(Nothing, "Attenzione! La temperatura di point non può essere inferiore alla temperatura media stagionale della rete!")
                 txtTempSetPoint.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
 
             snVal = LoadNum(txtTempMediaStagionaleRete.Text)
@@ -434,36 +434,36 @@ Public Class ucTempAcqua
             If snVal = 0 Or snVal > 100 Or (snVal > LoadNum(txtTempSetPoint.Text) And LoadNum(txtTempSetPoint.Text) > 0) Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura media stagionale della rete!")
                 txtTempMediaStagionaleRete.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
 
             snVal = LoadNum(txtTempAmbiente.Text)
             If snVal = 0 Or snVal > 30 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura ambiente di progetto!")
                 txtTempAmbiente.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
         ElseIf cboTipoRegolazione.SelectedIndex = 2 Then 'Temperatura Ambiente
             snVal = LoadNum(txtTempMandataProgetto.Text)
             If snVal < 20 Or snVal > 999 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura di mandata di progetto!")
                 txtTempMandataProgetto.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             ElseIf snVal < LoadNum(txtTempRitornoProgetto.Text) And LoadNum(txtTempRitornoProgetto.Text) > 0 Then
                 ucMsg.NuovoMessaggio(Nothing, "Attenzione! La temperatura di mandata non può essere inferiore della temperatura di ritorno!")
                 txtTempMandataProgetto.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
             snVal = LoadNum(txtTempRitornoProgetto.Text)
             If snVal < 20 Or snVal > 999 Then
                 ucMsg.NuovoMessaggio(Nothing, "Inserire un valore valido per la Temperatura di ritorno di progetto!")
                 txtTempRitornoProgetto.Background = Brushes.Salmon
-                bValid = True
+                bErr = True
             End If
 
         End If
 
-        Return bValid
+        Return bErr
     End Function
     ''' <summary>
     ''' Appends children to xNode0 with NewChild. Nodes already present are left in place.
