@@ -23,9 +23,9 @@ Module mConstCalc
 
 #End Region
 
-#Region "Indice abaco condutto"
+#Region "Indice ambiente confinante"
     ''' <summary>
-    ''' Duct position indices are 1-based.
+    ''' Codes of the bordering environment (Ambiente_confinante|Codice), 1-based.
     ''' </summary>
     Public Const INDEX_AC_ESTERNO As Integer = 1
     Public Const INDEX_AC_TERRENO As Integer = 2
