@@ -542,7 +542,7 @@ Partial Module mGeneratori
             For m As Integer = 0 To 11
 
                 'EN 15316-5 3.2.4.3.3
-                'TonH(m) = Qgn,out,cons/Q_gn,nom * t * 1000  [kwh]
+                'TonW(m) = Qgn,out,cons/Q_gn,nom * t * 1000  [kwh]
 
                 If Pn > 0 Then
 

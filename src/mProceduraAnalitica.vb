@@ -1174,7 +1174,7 @@ Module mProceduraAnalitica
         ErroreGeneratore = False
 
         ' Results start from zero on each call, so months without demand report 0. gAnaliticoB3
-        ' relies on this when it reuses resG for two calls with tc = 4.
+        ' relies on this when it reuses resG for two calls with codUtilizzo = 4.
         resG.Qbr = Nothing
         resG.Qaf = Nothing
 
