@@ -706,14 +706,14 @@ Module common
 
         Dim glcDx As New GridLengthConverter
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panMainDx", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panMainDx", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
             panMainDx = CType(glcDx.ConvertFromString(s), GridLength)
         End If
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panSxTop", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panSxTop", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then
                 s = s.Replace("*", "")
@@ -722,21 +722,21 @@ Module common
             panSxTop = CType(glcDx.ConvertFromString(s), GridLength)
         End If
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panDxTop", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panDxTop", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
             panDxTop = CType(glcDx.ConvertFromString(s), GridLength)
         End If
 
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panCompTree", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panCompTree", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
             panCompTree = CType(glcDx.ConvertFromString(s), GridLength)
 
         End If
-        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panTrasmTree", Microsoft.Win32.Registry.CurrentUser).ToString
+        s = readRegistryValue("SOFTWARE\Aldenex\IXDEZAnet", "panTrasmTree", Microsoft.Win32.Registry.CurrentUser)
         If s IsNot String.Empty Then
             If s.EndsWith("*") And s.Length > 3 Then s = s.Replace("*", "")
             If s.Contains(".") Then s = s.Substring(0, s.IndexOf("."))
@@ -1768,9 +1768,7 @@ Module common
 
 
     Public Sub CambiaArrayNumPiani(ByVal i As Integer)
-        Dim NumFase As Integer
-        NumFase = i
-        Select Case NumFase
+        Select Case i
             Case 1
                 ReDim gArrayNumPiani(2)
                 gArrayNumPiani(0) = "Fino a 3 piani"
@@ -1788,9 +1786,7 @@ Module common
 
 
     Public Sub CambiaArrayTipoTubazione(ByVal i As Integer)
-        Dim NumFase As Integer
-        NumFase = i
-        Select Case NumFase
+        Select Case i
             Case 8  'Tubazioni in condotto interrato
                 ReDim gArrayTipoTubazioni(1)
                 gArrayTipoTubazioni(0) = "Tubazioni singole interrate"
@@ -1894,7 +1890,7 @@ Module common
             End If
             If IsIconic(t) Then
                 'minmizzato 
-                ShowWindow(t, 9)
+                ShowWindow(t, SW_RESTORE)
             Else
                 'non minimizzato
                 BringWindowToTop(t)

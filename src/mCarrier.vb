@@ -285,7 +285,7 @@ Module mCarrier
         Dim rsv, varC As String
         Dim i, ii, j, k, m As Integer
         Dim ncur, nCurU As Integer
-        Dim Cursore, ritperc, sc As String
+        Dim Cursore, oreFunz, sc As String
         Dim jj As Integer
         Dim mesi(11), orie(11) As String
         Dim tb(19), temp2(19), tb2(19), temp3(19) As Single
@@ -795,9 +795,9 @@ Module mCarrier
                                 sc = Mid(Cursore, jj * 3 - 2, 2)
                                 xn10 = xn10s.NewChild(sc, "")
                                 xn10.AddAttribute("Ore", "24")
-                                ritperc = "24"
+                                oreFunz = "24"
 
-                                ReadTab(rsv, sc, Tdefb, CSng(ritperc))
+                                ReadTab(rsv, sc, Tdefb, CSng(oreFunz))
 
                                 If nP <> 0 Then
                                     GoTo fineCalcolo
@@ -826,9 +826,9 @@ Module mCarrier
                                 Next
 
 
-                                ritperc = "16"
+                                oreFunz = "16"
 
-                                ReadTab(rsv, sc, Tdefb, CSng(ritperc))
+                                ReadTab(rsv, sc, Tdefb, CSng(oreFunz))
 
                                 If nP <> 0 Then
                                     GoTo fineCalcolo
@@ -865,8 +865,8 @@ Module mCarrier
                                     Next ii
                                 Next
 
-                                ritperc = "12"
-                                ReadTab(rsv, sc, Tdefb, CSng(ritperc))
+                                oreFunz = "12"
+                                ReadTab(rsv, sc, Tdefb, CSng(oreFunz))
 
                                 If nP <> 0 Then
                                     GoTo fineCalcolo
@@ -1056,7 +1056,7 @@ fineCalcolo:
     ''' </summary>
     Private Function IrrMassimo(orientamento As String, latitudine As Single, MeseRif As Integer) As Single
         'irraggiamento solare massimo TAB 13 UNI 10349
-        Dim meno As Integer
+        Dim indiceOrie As Integer
         Dim o1 As Integer
         Dim mese(11), orie(8) As String
         Dim n(9), m(9) As Single, temp(23) As Single
@@ -1081,20 +1081,20 @@ fineCalcolo:
 
         ' cerca orientamento
         Dim orientamentoalto As String
-        meno = -1
+        indiceOrie = -1
         orientamentoalto = UCase(orientamento)
         For i = 0 To 8
             If LTrim(RTrim(orientamentoalto)) = LTrim(RTrim(orie(i))) Then
-                meno = i
+                indiceOrie = i
                 Exit For
             End If
         Next
-        If meno = -1 Then
+        If indiceOrie = -1 Then
             Exit Function
         End If
 
 
-        If meno >= 0 Then
+        If indiceOrie >= 0 Then
             o1 = 0
             orCur = xmlCarrier.SearchForAttribute(Nothing, "Tabella", "id", "13")
 
@@ -1104,7 +1104,7 @@ fineCalcolo:
                 n(o1) = ce.GetAttrValue("id")
                 ce = ce.FindChild(mese(MeseRif - 1))
 
-                m(o1) = LoadNum(ce.GetAttrValue(orie(meno)))
+                m(o1) = LoadNum(ce.GetAttrValue(orie(indiceOrie)))
 
             Next
 
@@ -1327,7 +1327,7 @@ fineCalcolo:
     ''' </summary>
     Private Sub cInterni(Sensibile() As Single, Latente() As Single, xnA As Chilkat.Xml)
         Dim x, y, Sens, Lat, UnS As Single
-        Dim k, nop, opa, pow, ora As Integer
+        Dim k, nop, opa, oraEff, ora As Integer
         Dim xr As Chilkat.Xml
 
         For k = 0 To 23
@@ -1353,10 +1353,10 @@ fineCalcolo:
         ' 24 fills the whole day once.
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
+            oraEff = OraEffettiva(ora, opa)
 
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
-            Latente(pow - 1) = Latente(pow - 1) + Trunc(y, 2)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
+            Latente(oraEff - 1) = Latente(oraEff - 1) + Trunc(y, 2)
             opa = opa - 1
         Loop
 
@@ -1370,8 +1370,8 @@ fineCalcolo:
         x = Sens * UnS
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            oraEff = OraEffettiva(ora, opa)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
 
@@ -1385,8 +1385,8 @@ fineCalcolo:
 
         x = Sens * UnS
         Do While opa > 0 And opa <= 24
-            pow = OraEffettiva(ora, opa)
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            oraEff = OraEffettiva(ora, opa)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
         Loop
@@ -1401,8 +1401,8 @@ fineCalcolo:
 
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            oraEff = OraEffettiva(ora, opa)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
         Loop
@@ -1420,13 +1420,13 @@ fineCalcolo:
 
         Do While opa > 0 And opa <= 24
 
-            pow = OraEffettiva(ora, opa)
+            oraEff = OraEffettiva(ora, opa)
 
             x = Sens * UnS
-            Sensibile(pow - 1) = Sensibile(pow - 1) + Trunc(x, 2)
+            Sensibile(oraEff - 1) = Sensibile(oraEff - 1) + Trunc(x, 2)
 
             x = Lat * UnS
-            Latente(pow - 1) = Latente(pow - 1) + Trunc(x, 2)
+            Latente(oraEff - 1) = Latente(oraEff - 1) + Trunc(x, 2)
 
             opa = opa - 1
         Loop
@@ -1468,13 +1468,13 @@ fineCalcolo:
 
         Dim NRicxVol As Single
         Dim xnS As Chilkat.Xml
-        Dim tInt(23) As Single, carlat(23) As Single
+        Dim carsens(23) As Single, carlat(23) As Single
 
-        cInterni(tInt, carlat, xnA)
+        cInterni(carsens, carlat, xnA)
 
         xnS = xmlOut.NewChild("Carichi_Interni_Sensibile", "")
         For i = 0 To 23
-            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(tInt(i), 0)))
+            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(carsens(i), 0)))
         Next
         xnS = xmlOut.NewChild("Carichi_Interni_Latente", "")
         For i = 0 To 23
@@ -1484,25 +1484,25 @@ fineCalcolo:
         'write to array
         For i = 0 To 23
             c(i).CarichiLat = carlat(i)
-            c(i).CarichiSens = tInt(i)
+            c(i).CarichiSens = carsens(i)
         Next
 
         ' The arrays are zeroed first because cInfiltrazioni exits without writing when the room
         ' has no air change. Without this, the internal gains would be stored again as
         ' infiltration.
         For i = 0 To 23
-            tInt(i) = 0
+            carsens(i) = 0
             carlat(i) = 0
         Next
 
         ' Example: volume 250 with 0.5 air changes gives 125.
         NRicxVol = Voll * infiltr
         ' parametri infiltrazione
-        cInfiltrazioni(xnA, NRicxVol, tInt, carlat, temploc, UmRel, orefun)
+        cInfiltrazioni(xnA, NRicxVol, carsens, carlat, temploc, UmRel, orefun)
 
         xnS = xmlOut.NewChild("Infiltrazioni_Sensibile", "")
         For i = 0 To 23
-            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(tInt(i), 0)))
+            xnS.AddAttribute("A" & i + 1, ReplaceComma(Math.Round(carsens(i), 0)))
         Next
         xnS = xmlOut.NewChild("Infiltrazioni_Latente", "")
         For i = 0 To 23
@@ -1511,7 +1511,7 @@ fineCalcolo:
 
         For i = 0 To 23
             c(i).InfiltrazioniLat = carlat(i)
-            c(i).InfiltrazioniSens = tInt(i)
+            c(i).InfiltrazioniSens = carsens(i)
         Next
 
     End Sub
@@ -1959,7 +1959,7 @@ fineCalcolo:
 
         Dim irraggiamento As Chilkat.Xml
         Dim acr, st As String
-        Dim Azzero(23) As CarLoc, kappa, esse, xIsola, pes, x1 As Single
+        Dim Azzero(23) As CarLoc, kappa, esse, area, pes, x1 As Single
         Dim flagSch As Boolean
         Dim numr As Integer
         Dim xnB, xnC, xnE, xnElem, xn1 As Chilkat.Xml
@@ -2025,7 +2025,7 @@ fineCalcolo:
 
                             'Inserita gestione dello XmlStruttura per componente estivo con schermo
                             z = XMLValueFromPath(xnE, "Esposizione|Acronimo")
-                            xIsola = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
+                            area = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
                             kappa = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Termica"))
                             Select Case st
 
@@ -2045,7 +2045,7 @@ fineCalcolo:
                                         esse = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Energia_Solare|Ggl"))
                                         x1 = LoadNum(XMLValueFromPath(xnE, "Schermatura_Permanente|Fglsh"))
                                         ' Solar factor is Ggl × Fglsh, × 1.17 with a metal frame.
-                                        ' It is passed to cVetri as c, while xIsola goes in as
+                                        ' It is passed to cVetri as c, while area goes in as
                                         ' esse.
                                         esse = esse * x1
 
@@ -2059,9 +2059,9 @@ fineCalcolo:
                                         ' elements and the room Irraggiamento and Trasmissione
                                         ' rows are skipped, and clocale keeps what was added so
                                         ' far.
-                                        If Not cTrasmissione(Azzero, temploc, kappa, xIsola, orefun) Then GoTo fineElementi
+                                        If Not cTrasmissione(Azzero, temploc, kappa, area, orefun) Then GoTo fineElementi
                                         'provvede al calcolo degli irraggiamenti dei vetri...
-                                        If Not cVetri(flagSch, esse, Azzero, z, xIsola, pes, orefun, xnE) Then Exit Sub
+                                        If Not cVetri(flagSch, esse, Azzero, z, area, pes, orefun, xnE) Then Exit Sub
 
 
                                     Else
@@ -2093,12 +2093,12 @@ fineCalcolo:
                                             ' calcolo elementi pesanti...
 
                                             If z = "OR(P)" Then
-                                                If Not cTetti("O", Azzero, temploc, kappa, xIsola, pes, esse, xnE) Then Exit Sub
+                                                If Not cTetti("O", Azzero, temploc, kappa, area, pes, esse, xnE) Then Exit Sub
                                             Else
                                                 If z = "OR(C)" Then
-                                                    If Not cTetti("S", Azzero, temploc, kappa, xIsola, pes, esse, xnE) Then Exit Sub
+                                                    If Not cTetti("S", Azzero, temploc, kappa, area, pes, esse, xnE) Then Exit Sub
                                                 Else
-                                                    If Not cMuri(z, Azzero, temploc, kappa, xIsola, pes, esse, xnE) Then Exit Sub
+                                                    If Not cMuri(z, Azzero, temploc, kappa, area, pes, esse, xnE) Then Exit Sub
 
                                                 End If
 
@@ -2109,7 +2109,7 @@ fineCalcolo:
 
                                             rse = LoadNum(XMLValueFromPath(xnElem, "Dati_Componente|Rse"))
 
-                                            If Not cElemLeggeri(xnE, Azzero, temploc, rse, kappa, xIsola) Then Exit Sub
+                                            If Not cElemLeggeri(xnE, Azzero, temploc, rse, kappa, area) Then Exit Sub
                                         End If
 
                                     Else
@@ -2129,7 +2129,7 @@ fineCalcolo:
                             Select Case XMLValueFromPath(xnE, "Tipo_Di_Componente|Acronimo")
                                 Case "TR", "OP"
                                     ' componente verso locale non climatizzato
-                                    xIsola = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
+                                    area = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
                                     kappa = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Termica"))
 
                                     ' Exposure code 2 adds no transmission here.
@@ -2137,17 +2137,17 @@ fineCalcolo:
                                         ' cLocConfinante receives TempAc, read from
                                         ' Temperatura_Edificio_Adiacente. cLocAdiacNC below
                                         ' receives TempAd, read from Temperatura_Locali_NC.
-                                        cLocConfinante(xnE, Azzero, orefun, temploc, kappa, xIsola, TempAc)
+                                        cLocConfinante(xnE, Azzero, orefun, temploc, kappa, area, TempAc)
                                     End If
 
                             End Select
                         Case "U"
                             Select Case XMLValueFromPath(xnE, "Tipo_Di_Componente|Acronimo")
                                 Case "TR", "OP"
-                                    xIsola = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
+                                    area = LoadNum(XMLValueFromPath(xnE, "Valore|Raffrescamento"))
                                     kappa = LoadNum(XMLValueFromPath(xnE, "Trasmittanza_Termica"))
 
-                                    cLocAdiacNC(xnE, Azzero, TempAd, temploc, kappa, xIsola)
+                                    cLocAdiacNC(xnE, Azzero, TempAd, temploc, kappa, area)
 
                             End Select
 
@@ -2282,7 +2282,7 @@ fineElementi:
         Dim temp1(23) As Single
         Dim peso As Single
         Dim i, k As Integer, ora As String
-        Dim ris As String
+        Dim sch As String
 
         cFattAcc = False
 
@@ -2292,10 +2292,10 @@ fineElementi:
         ''******************************************************************************
         'ricerca il ricambio e lo schermo
         If Not flagSchermo Then
-            ris = "NO"
+            sch = "NO"
 
         Else
-            ris = "SI"
+            sch = "SI"
         End If
 
         peso = pesopav
@@ -2312,7 +2312,7 @@ fineElementi:
         If DFunz = 24 Then
             ora = "24"
             ' CERCA IL VALORE RELATIVO AI FENESTRAMENTI(RIC)
-            ReadTabFattAcc(esposizione, ris, ora, fasp)
+            ReadTabFattAcc(esposizione, sch, ora, fasp)
 
             If k <> 0 Then GoTo continueElem
 
@@ -2327,7 +2327,7 @@ fineElementi:
         If DFunz = 16 Then
             ora = "16"
             ' CERCA IL VALORE RELATIVO AI FENESTRAMENTI(RIC)
-            ReadTabFattAcc(esposizione, ris, ora, fasp)
+            ReadTabFattAcc(esposizione, sch, ora, fasp)
 
             ' With 16 hours only hours 6..21 are copied, and the other hours of fattpes stay 0.
             For k = 0 To 2
@@ -2341,7 +2341,7 @@ fineElementi:
         If DFunz = 12 Then
             ora = "12"
             'RICERCA IL VALORE RELATIVO AI FENESTRAMENTI(RIC)
-            ReadTabFattAcc(esposizione, ris, ora, fasp)
+            ReadTabFattAcc(esposizione, sch, ora, fasp)
             For k = 0 To 2
                 For ll = 5 To 16
                     fattpes(k, ll) = fasp(k, ll)
@@ -2416,7 +2416,7 @@ continueElem:
     Private Function cTetti(orient As String, c24() As CarLoc, temploc As Single, kappa As Single, esse As Single, peso As Single, colore As Single, xnEEl As Chilkat.Xml) As Boolean
         Dim matrixcol(4, 23), temp(23) As Single
         Dim np1, np2, xn, xn1 As Chilkat.Xml
-        Dim peknob As String
+        Dim classeColore As String
         Dim xls(4), xls1(4, 23), xls2(4, 23), tempnuda(23), pesiconf(4), tmp(23) As Single
         Dim indice, i, ii As Integer
         Dim Fshob(11) As Single, ombrett As Single
@@ -2457,11 +2457,11 @@ continueElem:
         ' keeps 7/9, and above 0.6 keeps all of it.
         Select Case colore
             Case Is <= 0.3
-                peknob = "C"
+                classeColore = "C"
             Case Is <= 0.6
-                peknob = "M"
+                classeColore = "M"
             Case Is <= 0.9
-                peknob = "S"
+                classeColore = "S"
 
         End Select
 
@@ -2475,12 +2475,12 @@ continueElem:
                 matrixcol(i, ii) = xls2(i, ii) + irrM * ombrett / irrE * (xls1(i, ii) - xls2(i, ii))
             Next
 
-            If peknob = "C" Then
+            If classeColore = "C" Then
                 For ii = 0 To 23
                     matrixcol(i, ii) = xls2(i, ii) + (5 / 9) * (matrixcol(i, ii) - xls2(i, ii))
                 Next
             Else
-                If peknob = "M" Then
+                If classeColore = "M" Then
                     For ii = 0 To 23
                         matrixcol(i, ii) = xls2(i, ii) + (7 / 9) * (matrixcol(i, ii) - xls2(i, ii))
                     Next
@@ -2542,7 +2542,7 @@ continueElem:
     Private Function cMuri(orient As String, c24() As CarLoc, temploc As Single, kappa As Single, esse As Single, peso As Single, colore As Single, xnEEl As Chilkat.Xml) As Boolean
         Dim matrixcol(4, 23), temp(23) As Single
         Dim np1, np2, xn, xn1 As Chilkat.Xml
-        Dim peknob As String
+        Dim classeColore As String
         Dim xls(4), xls1(3, 23), xls2(3, 23), tempnuda(23), pesiconf(3), tmp(23) As Single
         Dim indice, i, ii As Integer
         Dim Fshob(11) As Single, ombrett As Single
@@ -2583,11 +2583,11 @@ continueElem:
 
         Select Case colore
             Case Is <= 0.3
-                peknob = "C"
+                classeColore = "C"
             Case Is <= 0.6
-                peknob = "M"
+                classeColore = "M"
             Case Is <= 0.9
-                peknob = "S"
+                classeColore = "S"
         End Select
 
 
@@ -2600,12 +2600,12 @@ continueElem:
                 matrixcol(i, ii) = xls2(i, ii) + irrM * ombrett / irrE * (xls1(i, ii) - xls2(i, ii))
             Next
 
-            If peknob = "C" Then
+            If classeColore = "C" Then
                 For ii = 0 To 23
                     matrixcol(i, ii) = xls2(i, ii) + (5 / 9) * (matrixcol(i, ii) - xls2(i, ii))
                 Next
             Else
-                If peknob = "M" Then
+                If classeColore = "M" Then
 
                     For ii = 0 To 23
                         matrixcol(i, ii) = xls2(i, ii) + (7 / 9) * (matrixcol(i, ii) - xls2(i, ii))

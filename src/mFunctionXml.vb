@@ -109,13 +109,11 @@ Module mFunctionXml
         If pXML Is Nothing Then Exit Sub
 
         Dim i As Integer
-        Dim itmp As Double
         For i = 0 To 12 - 1
             ' Attributes are read by position, not by name. They must be in the order
             ' XMLSaveArray12N writes them, gMonthDesc(0) to gMonthDesc(11). pArray needs at least
             ' 12 elements, and values are added to what it already holds.
-            itmp = LoadNum(pXML.GetAttributeValue(i))
-            pArray(i) = pArray(i) + itmp
+            pArray(i) = pArray(i) + LoadNum(pXML.GetAttributeValue(i))
         Next
 
     End Sub
@@ -297,9 +295,7 @@ Module mFunctionXml
     ''' Only swaps commas for points, with no LoadNum and no separator removal; "3,5" becomes "3.5".
     ''' </summary>
     Public Function ReplaceCommastr(ByVal s As String) As String
-        Dim str As String
-        str = Replace(s, ",", ".",,, CompareMethod.Text)
-        Return str
+        Return Replace(s, ",", ".",,, CompareMethod.Text)
     End Function
     ''' <summary>
     ''' Order matters. The group separator is stripped before the comma becomes a point. Example
@@ -308,11 +304,9 @@ Module mFunctionXml
     ''' </summary>
     Public Function ReplaceComma(ByVal s As String) As String
 
-        Dim str As String
         s = LoadNum(s)
         s = s.Replace(separatoreMigliaia, "")
-        str = Replace(s, ",", ".",,, CompareMethod.Text)
-        Return str
+        Return Replace(s, ",", ".",,, CompareMethod.Text)
     End Function
     ''' <summary>
     ''' Writes one child with 12 attributes named gMonthDesc(0..11) in that order. A Nothing array
@@ -395,10 +389,8 @@ Module mFunctionXml
         If pXML Is Nothing Then Exit Sub
 
         Dim i As Integer
-        Dim itmp As Double
         For i = 0 To 12 - 1
-            itmp = LoadNum(pXML.GetAttributeValue(i))
-            pArray(i) = itmp
+            pArray(i) = LoadNum(pXML.GetAttributeValue(i))
         Next
 
     End Sub
@@ -410,7 +402,6 @@ Module mFunctionXml
     ''' needs all four tags; otherwise FindChild returns Nothing and the member access throws.
     ''' </summary>
     Public Function creaVettoriEnergeticiBaseInProgetto() As Boolean
-        Dim n As Integer
         Dim i As Integer
 
         creaVettoriEnergeticiBaseInProgetto = False
@@ -418,11 +409,10 @@ Module mFunctionXml
 
         If xmlVettoriEnergeticiProgetto.NumChildren <= 0 Then
             For i = 0 To xmlVettoriEnergeticiArchivio.NumChildren - 1
-                n = i
-                If xmlVettoriEnergeticiArchivio.GetChild(n).FindChild("id").Content = "0" _
+                If xmlVettoriEnergeticiArchivio.GetChild(i).FindChild("id").Content = "0" _
                 Or
-                xmlVettoriEnergeticiArchivio.GetChild(n).FindChild("id").Content = "1" Then
-                    XMLCopyTree(xmlVettoriEnergeticiArchivio.GetChild(n), xmlVettoriEnergeticiProgetto)
+                xmlVettoriEnergeticiArchivio.GetChild(i).FindChild("id").Content = "1" Then
+                    XMLCopyTree(xmlVettoriEnergeticiArchivio.GetChild(i), xmlVettoriEnergeticiProgetto)
                 End If
             Next
             'Fase 2 :Rimuovo i tag non più utilizzati

@@ -26,31 +26,31 @@ Partial Module mGeneratori
         Dim fabbProvv() As Double = New Double(11) {}
         Dim enelProv() As Double = New Double(11) {}
         Dim flagEnel As Boolean = False
-        Dim fhP1() As Single = New Single(11) {}
-        Dim fhP2() As Single = New Single(11) {}
+        Dim Ph() As Single = New Single(11) {}
+        Dim Pw() As Single = New Single(11) {}
         Dim codSpecTecnica, codTipoImpianto, codUtilizzo, suddivisione As Integer
 
         Dim QelPV() As Double = New Double(11) {}
         Dim QElCg() As Double = New Double(11) {}
         Dim QElCgRen() As Double = New Double(11) {}
-        Dim QAuxRen() As Double = New Double(11) {}
         Dim QAuxNRen() As Double = New Double(11) {}
+        Dim QAuxRen() As Double = New Double(11) {}
         Dim QAuxH_Tot() As Double = New Double(11) {}
         Dim QAuxW_Tot() As Double = New Double(11) {}
 
         calcoloGruppoTermico = True
         Dim xmlGenerazione As Chilkat.Xml = xmlSistemaGenerazione
         ' CALCOLO DEI FABBISOGNI MENSILI
-        wRapportoFabbisogno(QgnOutH, QgnOutW, fhP1, fhP2, 3)
+        wRapportoFabbisogno(QgnOutH, QgnOutW, Ph, Pw, 3)
         If pOggetto = "Zona" Then
             For i As Integer = 0 To 11
-                DatiC.ZoneT(sguid).FabbRisc.Ph(i) = fhP1(i)
-                DatiC.ZoneT(sguid).FabbACS.Pw(i) = fhP2(i)
+                DatiC.ZoneT(sguid).FabbRisc.Ph(i) = Ph(i)
+                DatiC.ZoneT(sguid).FabbACS.Pw(i) = Pw(i)
             Next
         Else
             For i As Integer = 0 To 11
-                DatiC.IRisc.Ph(i) = fhP1(i)
-                DatiC.IACS.Pw(i) = fhP2(i)
+                DatiC.IRisc.Ph(i) = Ph(i)
+                DatiC.IACS.Pw(i) = Pw(i)
             Next
         End If
         ' Must be set before the loop: generator routines read the module-level kemaux to compute
@@ -90,7 +90,7 @@ Partial Module mGeneratori
                         flagEnel = True
                     End If
                 Case 1 'SOLARE TERMICO
-                    If Not gSolareTermico(xGTermico, QgnOutH, QgnOutW, fhP1, fhP2, QAuxH, QAuxW, pOggetto, sguid) Then Return False
+                    If Not gSolareTermico(xGTermico, QgnOutH, QgnOutW, Ph, Pw, QAuxH, QAuxW, pOggetto, sguid) Then Return False
 
                 Case 3 'biomassa
                     Select Case codSpecTecnica
@@ -212,25 +212,25 @@ Partial Module mGeneratori
             End If
         Loop
         For i As Integer = 0 To 11
-            QAuxRen(i) = Math.Round(QAuxH(i) * tEL.fpel, 2)
-            QAuxNRen(i) = Math.Round(QAuxH(i) * tEL.fpelren, 2)
+            QAuxNRen(i) = Math.Round(QAuxH(i) * tEL.fpel, 2)
+            QAuxRen(i) = Math.Round(QAuxH(i) * tEL.fpelren, 2)
             If pOggetto = "Zona" Then
-                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbRisc.gt.QPauxRen(i) = QAuxRen(i)
             Else
-                DatiC.IRisc.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.IRisc.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.IRisc.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.IRisc.gt.QPauxRen(i) = QAuxRen(i)
             End If
         Next
         For i As Integer = 0 To 11
-            QAuxNRen(i) = Math.Round(QAuxW(i) * tEL.fpelren, 2)
-            QAuxRen(i) = Math.Round(QAuxW(i) * tEL.fpel, 2)
+            QAuxRen(i) = Math.Round(QAuxW(i) * tEL.fpelren, 2)
+            QAuxNRen(i) = Math.Round(QAuxW(i) * tEL.fpel, 2)
             If pOggetto = "Zona" Then
-                DatiC.ZoneT(sguid).FabbACS.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.ZoneT(sguid).FabbACS.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbACS.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.ZoneT(sguid).FabbACS.gt.QPauxRen(i) = QAuxRen(i)
             Else
-                DatiC.IACS.gt.QPauxNRen(i) = QAuxRen(i)
-                DatiC.IACS.gt.QPauxRen(i) = QAuxNRen(i)
+                DatiC.IACS.gt.QPauxNRen(i) = QAuxNRen(i)
+                DatiC.IACS.gt.QPauxRen(i) = QAuxRen(i)
             End If
         Next
 
@@ -288,10 +288,9 @@ exit_:
         Dim tonfabb() As Single = New Single(11) {}
         Dim mese As Integer
         Dim deltaT, t1 As Double
-        Dim pPotenzainW As Boolean
+        Dim bLocaleRiscaldato As Boolean
         Dim tauxamb As Double
         Dim aux As Double
-        Dim fc As Single
         Dim pest As Double
         Dim fpNren As Single 'FONTI PREVALENTI PER EDIFICIO
         Dim fpUsato As Single
@@ -303,13 +302,13 @@ exit_:
         Dim QPtotW() As Double = New Double(11) {}
         Dim QelPDCRen() As Double = New Double(11) {}
         Dim QelPDCen() As Double = New Double(11) {}
-        Dim Qelfils() As Double = New Double(11) {}
+        Dim Qel() As Double = New Double(11) {}
         Dim QPel() As Double = New Double(11) {}
         Dim QPren() As Double = New Double(11) {}
         Dim QPtot() As Double = New Double(11) {}
         Dim QPel_Ren() As Double = New Double(11) {}
         Dim QPelA() As Double = New Double(11) {}
-        Dim QelQCgn() As Double = New Double(11) {}
+        Dim QelW() As Double = New Double(11) {}
         Dim QgnAusEl() As Double = New Double(11) {}
         Dim QgnAuxEl_PH() As Double = New Double(11) {}
 
@@ -391,7 +390,6 @@ exit_:
         fpNren = sottoInv.Vett.fpnren
         fpren = sottoInv.Vett.fpren
         Co2em = sottoInv.Vett.fCo2
-        fc = sottoInv.Vett.PCI
         idesccomb = sottoInv.Vett.TipoCombId192
 
         ' fpUsato is the total primary-energy factor, non-renewable plus renewable.
@@ -445,7 +443,7 @@ exit_:
         End If
         t1 = LoadNum(XMLValueFromPath(xmlG, "Temperatura_Locale_Installazione"))
         ' Installation in a heated room sets heating losses to 0.
-        pPotenzainW = XMLValueFromPath(xmlG, "Installazione_In_locale_Riscaldato") = "True"
+        bLocaleRiscaldato = XMLValueFromPath(xmlG, "Installazione_In_locale_Riscaldato") = "True"
         QenIn = Nothing
         QenInW = Nothing
         etagn = Nothing
@@ -482,7 +480,7 @@ exit_:
                 ' Equals the month's demand unless the hour cap was hit.
                 Qgn(mese) = pest * tonfabb(mese)
 
-                If pPotenzainW = False Then
+                If bLocaleRiscaldato = False Then
                     ' Loss = pest * pdp / 100 * (tauxamb - t1) / deltaT * hours. It is negative
                     ' when t1 exceeds tauxamb. QenIn takes the unrounded loss; only Qgnlt is
                     ' rounded.
@@ -507,7 +505,7 @@ exit_:
                 ' idesccomb "0" sends delivered energy to the electric fields (Qel, QPdel_EL,
                 ' QPren_EL); any other carrier fills QPren instead.
                 If idesccomb = "0" Then
-                    Qelfils(mese) = QenIn(mese)
+                    Qel(mese) = QenIn(mese)
                     QelPDCen(mese) = Math.Round(QenIn(mese) * fpNren, 0)
                     QelPDCRen(mese) = Math.Round(QenIn(mese) * fpren, 0)
                 Else
@@ -556,7 +554,7 @@ exit_:
             sottoInv.QPdel = QPel
             sottoInv.QPren = QPren
             sottoInv.QPtot = QPtot
-            sottoInv.Qel = Qelfils
+            sottoInv.Qel = Qel
             sottoInv.QPdel_EL = QelPDCen
             sottoInv.QPren_EL = QelPDCRen
             sottoInv.CO2emdel = CO2emDel
@@ -634,7 +632,7 @@ exit_:
                 QPelW(mese) = Math.Round(QenInW(mese) * fpNren, 0)
                 If idesccomb = "0" Then
 
-                    QelQCgn(mese) = QenInW(mese)
+                    QelW(mese) = QenInW(mese)
                     QPelA(mese) = Math.Round(QenInW(mese) * fpNren, 0)
                     QPel_Ren(mese) = Math.Round(QenInW(mese) * fpren, 0)
 
@@ -682,7 +680,7 @@ exit_:
             sottoeInv.QPdel = QPelW
             sottoeInv.QPren = QPrenW
             sottoeInv.QPtot = QPtotW
-            sottoeInv.Qel = QelQCgn
+            sottoeInv.Qel = QelW
             sottoeInv.QPdel_EL = QPelA
             sottoeInv.QPren_EL = QPel_Ren
             sottoeInv.CO2emdel = Co2EmVett

@@ -15,7 +15,7 @@ Module mParametriClimatici
 
     Public Function calcoloGradiGiorno(ByVal xNodeDatiClimatici As Xml) As Double
 
-        Dim mesiGG(11) As Double, tMESI(11) As Double, GGGCS As Double
+        Dim HorMese(11) As Double, tMESI(11) As Double, GGGCS As Double
         Dim ccGG As Integer, cmGG As Integer, iPrimoGG As Integer, caGG As Integer
         Dim arrGGPerc As String, arrGGOre As String
         Dim Ghh As Double, HorGennaio As Double
@@ -25,20 +25,20 @@ Module mParametriClimatici
         xChild = xNodeDatiClimatici.NewChild("Gradi_Giorno", vbNullString)
         With xChild
             For iMese = 0 To 11 'Tmed
-                ' mesiGG holds horizontal irradiation Hor, and Hor, Tmae and the winter design
+                ' HorMese holds horizontal irradiation Hor, and Hor, Tmae and the winter design
                 ' temperature must already be set.
-                mesiGG(iMese) = DClimatici.Hor(iMese)
+                HorMese(iMese) = DClimatici.Hor(iMese)
                 tMESI(iMese) = DClimatici.Tmae(iMese)
             Next
 
             Dim U As Double, dGradiGiorno As Double, dSomma As Double
             Dim TempProgetto As Double, TempGennaio As Double, TempEstern As Double
-            Dim TempRiscalda As Double, JolleyTrapezio As Double, DevStd As Double
+            Dim TempRiscalda As Double, densita As Double, DevStd As Double
             Dim OreMese As Double, SogliaOre As Double
 
             TempProgetto = mCalcolo.DClimatici.temperaturaEsternaProgettoInvernale
             TempGennaio = tMESI(0)
-            HorGennaio = mesiGG(0)
+            HorGennaio = HorMese(0)
             ' January spread correction from the gap between January mean and winter design
             ' temperature and from January irradiation. Example: 5 °C, −5 °C and Hor 6 gives
             ' −0.502 − 1.5825 + 6.375 − 0.96 = 3.3305.
@@ -62,8 +62,8 @@ Module mParametriClimatici
                             giorniFrazione = 22
                             deltaMese = tMESI(3) - tMESI(2)
                             TempEstern = tMESI(2) + giorniFrazione * deltaMese / giorniMese
-                            deltaMese = mesiGG(3) - mesiGG(2)
-                            Ghh = mesiGG(2) + giorniFrazione * deltaMese / giorniMese
+                            deltaMese = HorMese(3) - HorMese(2)
+                            Ghh = HorMese(2) + giorniFrazione * deltaMese / giorniMese
                         ' October counts 384 h (16 days), interpolated from October back toward
                         ' September.
                         Case 10
@@ -72,10 +72,10 @@ Module mParametriClimatici
                             giorniFrazione = 22
                             deltaMese = tMESI(9) - tMESI(10)
                             TempEstern = tMESI(10) + giorniFrazione * deltaMese / giorniMese
-                            deltaMese = mesiGG(9) - mesiGG(10)
-                            Ghh = mesiGG(10) + giorniFrazione * deltaMese / giorniMese
+                            deltaMese = HorMese(9) - HorMese(10)
+                            Ghh = HorMese(10) + giorniFrazione * deltaMese / giorniMese
                         Case Else
-                            Ghh = mesiGG(iMese - 1)
+                            Ghh = HorMese(iMese - 1)
                             TempEstern = tMESI(iMese - 1)
                             OreMese = GGMeseP(iMese) * 24
                     End Select
@@ -116,8 +116,8 @@ Module mParametriClimatici
                             ArrGGX.Add(iSTZ, CSng(iSTZ))
                             ' Normal density (2π under the root) times month hours gives the hours
                             ' spent at each integer temperature.
-                            JolleyTrapezio = 1 / (DevStd * Math.Sqrt(6.28318530711796)) * Math.Exp(-0.5 * ((ArrGGX(iSTZ) - TempEstern) / DevStd) ^ 2)
-                            ArrGGY.Add(iSTZ, CSng(JolleyTrapezio * OreMese))
+                            densita = 1 / (DevStd * Math.Sqrt(6.28318530711796)) * Math.Exp(-0.5 * ((ArrGGX(iSTZ) - TempEstern) / DevStd) ^ 2)
+                            ArrGGY.Add(iSTZ, CSng(densita * OreMese))
 
                             If ArrGGY(iSTZ) < SogliaOre Then
                                 ' 9999 marks a dropped bin, and every later loop tests for it.
@@ -326,7 +326,7 @@ Module mParametriClimatici
         Dim strHdH As String, strHbh As String, latitudine As Single, pArray() As String
         Dim iMese As Integer
         Dim xChild As Xml
-        Dim JolleyTrapezio As Single
+        Dim pesoLatitudine As Single
 
         latitudineEffettiva = latitudineLocEffettiva
 
@@ -422,11 +422,11 @@ Module mParametriClimatici
             Else
 
                 ' Linear weight by latitude. Example: references at 44 and 46 with 45 gives 0.5.
-                JolleyTrapezio = (latitudineEffettiva - latitudine_lRif1) / (latitudine_lRif2 - latitudine_lRif1)
+                pesoLatitudine = (latitudineEffettiva - latitudine_lRif1) / (latitudine_lRif2 - latitudine_lRif1)
                 latitudine = latitudineEffettiva
                 For iMese = 0 To 11
-                    HdH(iMese) = Math.Round(HdH_lRif1(iMese) + (HdH_lRif2(iMese) - HdH_lRif1(iMese)) * JolleyTrapezio, 3)
-                    Hbh(iMese) = Math.Round(Hbh_lRif1(iMese) + (Hbh_lRif2(iMese) - Hbh_lRif1(iMese)) * JolleyTrapezio, 3)
+                    HdH(iMese) = Math.Round(HdH_lRif1(iMese) + (HdH_lRif2(iMese) - HdH_lRif1(iMese)) * pesoLatitudine, 3)
+                    Hbh(iMese) = Math.Round(Hbh_lRif1(iMese) + (Hbh_lRif2(iMese) - Hbh_lRif1(iMese)) * pesoLatitudine, 3)
                 Next
 
                 ' The warning covers a latitude outside both references, where the weight falls
@@ -749,7 +749,7 @@ Module mParametriClimatici
 
     End Function
 
-    Public Function HVEsp(ByVal mese As Integer, ByVal Hdiretto As Single, ByVal Hdiffuso As Single, ByVal Esp As String, ByVal lat As Double, ByVal riflettanza As Single, Optional ByVal Inclinazione As Single = 90) As Single
+    Public Function HVEsp(ByVal mese As Integer, ByVal Hdiffuso As Single, ByVal Hdiretto As Single, ByVal Esp As String, ByVal lat As Double, ByVal riflettanza As Single, Optional ByVal Inclinazione As Single = 90) As Single
 
         Dim delta As Double, Beta As Double, Gamma As Double
         Dim wo As Double, wsr As Double, wss As Double, wsx As Double, WSY As Double
@@ -767,14 +767,14 @@ Module mParametriClimatici
         Dim Ap As Double, AS1 As Double, AP1 As Double
 
 
-        Dim pHdiretto As Double, pHdiffuso As Double
+        Dim pHdiffuso As Double, pHdiretto As Double
         Dim pRiflettanza As Single
 
         ' Per ora  Valutata allo zenith per il giorno centrale del mese in esame.
 
 
-        pHdiretto = Hdiretto
         pHdiffuso = Hdiffuso
+        pHdiretto = Hdiretto
         pRiflettanza = riflettanza
         ' Azimuth is measured from south, and east and west get the same angle. Any other text,
         ' "S" included, gives 0.
@@ -898,8 +898,8 @@ Module mParametriClimatici
                 i9 = (Math.Sin(WSY) - Math.Sin(-wo)) + (Math.Sin(wo) - Math.Sin(wsx))
                 i10 = (Math.Cos(WSY)) - (Math.Cos(-wo)) + (Math.Cos(wo) - Math.Cos(wsx))
                 AP1 = ((a * i8) + (ag * i9) - (b * i10)) / (m * wo + n * Math.Sin(wo)) / 2
-                AS1 = pHdiffuso * AP1 / (pHdiffuso + pHdiretto) + pHdiretto / (pHdiffuso + pHdiretto) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
-                Beta = (pHdiffuso + pHdiretto) * AS1
+                AS1 = pHdiretto * AP1 / (pHdiretto + pHdiffuso) + pHdiffuso / (pHdiretto + pHdiffuso) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
+                Beta = (pHdiretto + pHdiffuso) * AS1
                 HVEsp = Beta + 0.0051
                 Exit Function
             Else
@@ -923,9 +923,9 @@ Module mParametriClimatici
         ' The second amount (callers pass Hbh) is scaled by Ap. The first (callers pass HdH) is
         ' scaled by the sky-view factor (1+cos β)/2. Ground reflection adds riflettanza·(1−cos
         ' β)/2 of the total. At β = 90° that is HdH/2 plus 0.1 of the total with ALBEDO 0.2.
-        AS1 = pHdiffuso * Ap / (pHdiffuso + pHdiretto) + pHdiretto / (pHdiffuso + pHdiretto) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
+        AS1 = pHdiretto * Ap / (pHdiretto + pHdiffuso) + pHdiffuso / (pHdiretto + pHdiffuso) / 2 * (1 + Math.Cos(Beta)) + pRiflettanza / 2 * (1 - Math.Cos(Beta))
         ' Beta is reused to hold the result.
-        Beta = (pHdiffuso + pHdiretto) * AS1
+        Beta = (pHdiretto + pHdiffuso) * AS1
         HVEsp = Beta + 0.0051
     End Function
 

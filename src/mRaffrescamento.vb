@@ -781,7 +781,7 @@ Module mRaffrescamento
       ReDim pEER(0 To 11)
       Dim fktmp As Double
       If Val(XMLValueFromPath(recGeneratore, "Tipo_Circuito|Codice")) = 3 Then
-         Dim da As Double = LoadNum(XMLValueFromPath(recGeneratore, "GUE"))
+         Dim GUE As Double = LoadNum(XMLValueFromPath(recGeneratore, "GUE"))
          recTmp = XMLPointerToPath(recGeneratore, "Prestazioni_Carico_Ridotto|Fattore_Correzione_Dichiarato_Macchine_Assorbimento")
          ' Without this table the code-3 branch does nothing, and all twelve EER values stay 0,
          ' which leaves Qdel at zero.
@@ -799,7 +799,7 @@ Module mRaffrescamento
             For i = 0 To 11
                If pFk(i) > 0 Then
                   fktmp = pFk(i) * 100
-                  pEER(i) = Math.Round(da * iLinInt.ResValue(fktmp), 4)
+                  pEER(i) = Math.Round(GUE * iLinInt.ResValue(fktmp), 4)
                Else
                   pEER(i) = 0
                End If
@@ -814,7 +814,7 @@ Module mRaffrescamento
             For j = 0 To recTmp.NumChildren - 1
                ' Valore is a percentage turned into a fraction to line up with fk: 75 becomes
                ' 0.75.
-               iLinInt.AddItem(CDbl(recTmp.GetChild(j).FindChild("Valore").Content) / 100, CDbl(LoadNum(recTmp.GetChild(j).FindChild("EER").Content)))
+               iLinInt.AddItem(CDbl(recTmp.GetChild(j).FindChild("Valore").Content) / 100, LoadNum(recTmp.GetChild(j).FindChild("EER").Content))
             Next
          End If
 
@@ -1044,7 +1044,7 @@ Module mRaffrescamento
       Dim tmp1(0 To 11) As Double
       Dim DiamTrasmTub As Single
       Dim AmbConfinante As Integer
-      Dim ClimAmb As Integer
+      Dim CalcoloPer As Integer
 
 
       ' -- per lo scambio tra circuito idraulico e trasmittanza lineare
@@ -1125,8 +1125,8 @@ Module mRaffrescamento
                ' code for the A.2-3 tables.
                AmbConfinante = CInt(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Ubicazione|Ambiente|Codice")))
 
-               ClimAmb = CInt(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Calcolo_Per|Codice")))
-               If ClimAmb = 1 Then
+               CalcoloPer = CInt(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Calcolo_Per|Codice")))
+               If CalcoloPer = 1 Then
                   ' -- Diametro equivalente
                   DiamTrasmTub = CSng(LoadNum(XMLValueFromPath(pRecordSottosistema, "Calcolo_Semplificato|Diametro_Equivalente")))
                Else
@@ -1141,7 +1141,7 @@ Module mRaffrescamento
                ' -- condizioni di calcolo della formula A.2-3
                For i = 0 To 11
                   ' -- determinazione della potenza frigorifera persa per unità di lunghezza (W/m) del canale
-                  Qvmk = calcoloPotenzaFrigoriferaPersa_A_2_3(AmbConfinante, ClimAmb, DiamTrasmTub, tai(i), HeightEnv, False)
+                  Qvmk = calcoloPotenzaFrigoriferaPersa_A_2_3(AmbConfinante, CalcoloPer, DiamTrasmTub, tai(i), HeightEnv, False)
                   ' -- calcolo del fabbisogno di raffrescamento
                   rpImp(i) = System.Math.Round(Qvmk * LunTubazPers * pHk(i), 0)
                Next i
@@ -1700,8 +1700,8 @@ Module mRaffrescamento
       ' -- appoggio le curve per il successivo calcolo di Y = Y(X1, Y1), Y = Y(X2, Y2)
       iLinInt.Clear()
 
-      iLinInt.AddItem(CDbl(XS), CDbl(curvaInf))
-      iLinInt.AddItem(CDbl(XR), CDbl(curvaSop))
+      iLinInt.AddItem(XS, curvaInf)
+      iLinInt.AddItem(XR, curvaSop)
 
       wCoefficienteAppendiceC = iLinInt.ResValue(x)
 

@@ -95,7 +95,7 @@ Partial Module mTrasmissione
                             mheatingZ.Ucopertura.Stot = mheatingZ.Ucopertura.Stot + Area
                         End If
                     ElseIf C_type = "TR" Then
-                        Dim zFsOlare As Double = 0.6
+                        Dim fshut As Double = 0.6
                         ' Trasmittanza Trasparente
                         TrasmittanzaTermica = 0
                         TrasmittanzaTermica = LoadNum(XMLValueFromPath(wkXml1, "Trasmittanza_Termica"))
@@ -109,7 +109,7 @@ Partial Module mTrasmissione
                             ' + 2.0*0.4 = 1.4. A U of 0 gives 0 here rather than an exception,
                             ' because Double division by zero yields Infinity.
                             Valore = 1 / (1 / TrasmittanzaTermica + Denominatore)
-                            TrasmittanzaTermica_Nuova = Valore * zFsOlare + TrasmittanzaTermica * (1 - zFsOlare)
+                            TrasmittanzaTermica_Nuova = Valore * fshut + TrasmittanzaTermica * (1 - fshut)
                         Else
                             TrasmittanzaTermica_Nuova = TrasmittanzaTermica
                         End If
@@ -330,12 +330,12 @@ Partial Module mTrasmissione
         Temp_Types(3) = "Climatizzato"
         Temp_Types(4) = "Serra_Solare"
 
-        Dim dbg_XML_Sol_Descrizione_DA_TOGLIERE_GUID As String
+        Dim guidZ As String
         Dim idtype_ As Integer
 
 
         ' xmlIn must have a grandparent node. Its guid is passed to every element's calculation.
-        dbg_XML_Sol_Descrizione_DA_TOGLIERE_GUID = xmlIn.GetParent().GetParent().GetAttrValue("guid")
+        guidZ = xmlIn.GetParent().GetParent().GetAttrValue("guid")
 
 
         ' Unlike the transmission functions, this walks all five bordering categories. Only the
@@ -362,7 +362,7 @@ Partial Module mTrasmissione
                         ' It is an active component
 
                         ' Only surrounding type "1"
-                        If LoadNum(XMLValueFromPath(wkXml1, "Ambiente_confinante|Codice")) = 1 Then
+                        If LoadNum(XMLValueFromPath(wkXml1, "Ambiente_confinante|Codice")) = INDEX_AC_ESTERNO Then
 
                             MCITipoComponente_Acronimo = XMLValueFromPath(wkXml1, "Tipo_Di_Componente|Acronimo")
 
@@ -373,7 +373,7 @@ Partial Module mTrasmissione
 
                                 ' The per-element arrays are cleared just before this call, so
                                 ' each element's months are added only once.
-                                If Not wApportiSolariElemento(wkXml1, sup_in_OP_H, sup_in_OP_C, sup_in_TR_H, sup_in_TR_C, infodebug, False, False, dbg_XML_Sol_Descrizione_DA_TOGLIERE_GUID, Qsol_sXS_OP_H, Qsol_sXS_OP_C) Then
+                                If Not wApportiSolariElemento(wkXml1, sup_in_OP_H, sup_in_OP_C, sup_in_TR_H, sup_in_TR_C, infodebug, False, False, guidZ, Qsol_sXS_OP_H, Qsol_sXS_OP_C) Then
                                     ' Returns False, but sums from earlier elements already added
                                     ' to the ByRef arrays stay in place.
                                     Exit Function

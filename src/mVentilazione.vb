@@ -153,7 +153,7 @@ Module mVentilazione
                         coeffH = 1 ' al netto dei rendimenti
                         ' 1200 J/(m³K) times flow in m3/s gives W/K. Example: 237 m3/h gives 79
                         ' W/K.
-                        QveH = 1200 * coeffH * (Qvne / 3600)
+                        QveH = PaCa * coeffH * (Qvne / 3600)
                         'QveH = qve del form.2.44 (w)
                         'ql di cui al form 2.11 in funzione del mese e versa riscald passo per passo
 
@@ -163,8 +163,8 @@ Module mVentilazione
                         If XMLValueFromPath(ventMeccanica, "Ventilazione_Notturna|Stato") = "True" Then
                             Dim Qven As Double
                             Qven = LoadNum(XMLValueFromPath(ventMeccanica, "Ventilazione_Notturna|Tasso_Ricambio_Aria")) * volumePar
-                            QveC = 1200 * coeffH * Qvne * 0.67 / 3600 ' 2/3 di ore notturne
-                            QveC = QveC + 1200 * coeffH * 1.5 * Qven * 0.33 / 3600
+                            QveC = PaCa * coeffH * Qvne * 0.67 / 3600 ' 2/3 di ore notturne
+                            QveC = QveC + PaCa * coeffH * 1.5 * Qven * 0.33 / 3600
 
                         Else
                             QveC = QveH
@@ -236,7 +236,7 @@ Module mVentilazione
                                 Qvitot = Qvesp * (1 - Tweight) + (Qvei * coeffH * coeffFcve + Qvee) * Tweight
                             End If
 
-                            QvisH = 1200 * coeffH * (Qvitot / 3600)
+                            QvisH = PaCa * coeffH * (Qvitot / 3600)
                             QvisC = QvisH
 
                             ' Natural-only rooms leave qvesupH and qvesupC as the caller passed
@@ -267,7 +267,7 @@ Module mVentilazione
 
         Dim r As Double
         Dim ZeroValue, FixedRate As Boolean
-        Dim QopValue, QopArea, SupPav, Qopi As Double
+        Dim QopValue, QopArea, Ns, Qopi As Double
 
         r = 0
 
@@ -275,7 +275,7 @@ Module mVentilazione
         FixedRate = False
         QopValue = 0
         QopArea = 0
-        SupPav = 0
+        Ns = 0
         Qopi = 0
 
         ' Use index 11, and any index above 12, fall to Case Else and return 0.
@@ -284,20 +284,20 @@ Module mVentilazione
             Case 0, 1 ' Residenziale - Residenziale isolato
                 Select Case pTipoAmbiente
                     Case 0 ' Soggiorno/tinello/sala
-                        SupPav = 0.04
+                        Ns = 0.04
                         QopValue = 11
                     Case 1 ' Camera da letto
                         Qopi = 4
                         FixedRate = True
                     Case 2 ' Cucina
-                        SupPav = 0.6
-                        QopValue = calcoloQop_10339(9, SupPav, pVolume, pArea)
+                        Ns = 0.6
+                        QopValue = calcoloQop_10339(9, Ns, pVolume, pArea)
                     Case 3 ' Bagno/WC/ripostiglio
                         QopValue = 11
-                        SupPav = 0.1
+                        Ns = 0.1
                     Case 4 ' soffitta/corridoio/vano scale
                         QopValue = 11
-                        SupPav = 0.05
+                        Ns = 0.05
                     Case 5 ' autorimessa privata
                         QopArea = 16.5
                     Case 6 ' Studio
@@ -308,10 +308,10 @@ Module mVentilazione
                 Select Case pTipoAmbiente
                     Case 0 ' Sala da gioco/soggiorno/sala da pranzo/
                         QopValue = 11
-                        SupPav = 0.2
+                        Ns = 0.2
                     Case 1 ' Cucina/servizio
-                        SupPav = 0.6
-                        QopValue = calcoloQop_10339(5.5, SupPav, pVolume, pArea)
+                        Ns = 0.6
+                        QopValue = calcoloQop_10339(5.5, Ns, pVolume, pArea)
                     Case 2 ' Camera da letto con armadio a muro
                         ZeroValue = True
                     Case 3 ' Sala lettura 
@@ -319,7 +319,7 @@ Module mVentilazione
                         ZeroValue = True
                     Case 4 ' Soffitta/cantina
                         QopValue = 11
-                        SupPav = 0.05
+                        Ns = 0.05
                     Case 5 ' Autorimessa
                         ZeroValue = True
                 End Select
@@ -328,16 +328,16 @@ Module mVentilazione
                 Select Case pTipoAmbiente
                     Case 0 ' 'Locali di abitazione ed in generale accessibili al pubblico
                         QopValue = 11
-                        SupPav = 0.06
+                        Ns = 0.06
                     Case 1 ' uffici
                         QopValue = 11
-                        SupPav = 0.12
+                        Ns = 0.12
                     Case 2 ' sale conferenze
-                        SupPav = 0.6
-                        QopValue = calcoloQop_10339(10, SupPav, pVolume, pArea)
+                        Ns = 0.6
+                        QopValue = calcoloQop_10339(10, Ns, pVolume, pArea)
                     Case 3 ' sale lettura
                         QopValue = 7
-                        SupPav = 0.08
+                        Ns = 0.08
                     Case 4 ' corridoi e scale
                         Qopi = 8
                         FixedRate = True
@@ -347,21 +347,21 @@ Module mVentilazione
                 Select Case pTipoAmbiente
                     Case 0 ' uffici/aule/
                         QopValue = 11
-                        SupPav = 0.08
+                        Ns = 0.08
                     Case 1 ' soffitta
                         QopValue = 11
-                        SupPav = 0.12
+                        Ns = 0.12
                     Case 2 ' cantina
                         QopValue = 11
-                        SupPav = 0.08
+                        Ns = 0.08
                     Case 3 ' Locali di abitazione ed in generale accessibili al pubblico
                         ZeroValue = True
                     Case 4 ' Locali di abitazione ed in generale accessibili al pubblico
                         QopValue = 8.5
-                        SupPav = 0.2
+                        Ns = 0.2
                     Case 5 ' Locali di abitazione ed in generale accessibili al pubblico
                         QopValue = 11
-                        SupPav = 0.2
+                        Ns = 0.2
                     Case 6 ' Biblioteche
                         ZeroValue = True
                     Case 7 ' corridoi e sale di riunione
@@ -375,21 +375,21 @@ Module mVentilazione
                     Case 0 ' 'stalle/fienili
                         ZeroValue = True
                     Case 1 ' preparatori di attori
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(5.5, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(5.5, Ns, pVolume, pArea)
                     Case 2 ' preparatori di attori
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(12.5, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(12.5, Ns, pVolume, pArea)
                     Case 3 ' ristoranti
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(10, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(10, Ns, pVolume, pArea)
 
                     Case 4 ' corridoi e scale
                         Qopi = 8
                         FixedRate = True
                     Case 5 ' cucine
-                        SupPav = 0.5
-                        QopValue = calcoloQop_10339(10, SupPav, pVolume, pArea)
+                        Ns = 0.5
+                        QopValue = calcoloQop_10339(10, Ns, pVolume, pArea)
                     Case 6 ' Sale da spettacolo con concerti, inaugurazioni, consigli comunali
                         Qopi = 8
                         FixedRate = True
@@ -399,16 +399,16 @@ Module mVentilazione
             Case 6 ' Ospedali
                 Select Case pTipoAmbiente
                     Case 0 ' 'bagni
-                        SupPav = 0.3
-                        QopValue = calcoloQop_10339(6, SupPav, pVolume, pArea)
+                        Ns = 0.3
+                        QopValue = calcoloQop_10339(6, Ns, pVolume, pArea)
                     Case 1 ' ambulatori
-                        SupPav = 0.3
-                        QopValue = calcoloQop_10339(5.5, SupPav, pVolume, pArea)
+                        Ns = 0.3
+                        QopValue = calcoloQop_10339(5.5, Ns, pVolume, pArea)
                     Case 2 ' ripostiglio
                         QopArea = 1.5
                     Case 3 ' camere
-                        SupPav = 0.8
-                        QopValue = calcoloQop_10339(6, SupPav, pVolume, pArea)
+                        Ns = 0.8
+                        QopValue = calcoloQop_10339(6, Ns, pVolume, pArea)
                     Case 4 ' Sale da spettacolo con concerti, inaugurazioni, consigli comunali
                         Qopi = 8
                         FixedRate = True
@@ -418,17 +418,17 @@ Module mVentilazione
             Case 7 ' Alberghi
                 Select Case pTipoAmbiente
                     Case 0 ' 'stanze albergo
-                        SupPav = 0.8
+                        Ns = 0.8
                         QopValue = 11
                     Case 1 ' ristoranti
-                        SupPav = 0.8
+                        Ns = 0.8
                         QopValue = 6
                     Case 2 ' preparatori di attori
-                        SupPav = 0.6
+                        Ns = 0.6
                         QopValue = 10
                     Case 3 ' cucine
-                        SupPav = 1
-                        QopValue = calcoloQop_10339(16.5, SupPav, pVolume, pArea)
+                        Ns = 1
+                        QopValue = calcoloQop_10339(16.5, Ns, pVolume, pArea)
                     Case 4 ' autorimessa con ricambi appropriati
                         QopArea = 16.5
                     Case 5 ' corridoi e scale
@@ -442,22 +442,22 @@ Module mVentilazione
                     Case 0 ' 'stalle/fienili
                         ZeroValue = True
                     Case 1 ' aree gioco b
-                        SupPav = 0.25
+                        Ns = 0.25
                         QopValue = 6.5
                     Case 2 ' bagni
-                        SupPav = 0.2
+                        Ns = 0.2
                         QopValue = 14
                     Case 3 ' palestre indoor
-                        SupPav = 0.1
+                        Ns = 0.1
                         QopValue = 11.5
                     Case 4  ' settori scherma/ginnastica
-                        SupPav = 0.1
+                        Ns = 0.1
                         QopValue = 9
                     Case 5 ' autorimessa sprovvista di ricambi appropriati
-                        SupPav = 0.2
+                        Ns = 0.2
                         QopValue = 9
                     Case 6 ' autorimessa con ricambi appropriati
-                        SupPav = 0.2
+                        Ns = 0.2
                         QopValue = 10
                 End Select
 
@@ -477,14 +477,14 @@ Module mVentilazione
                     Case 0 ' 'stalle/fienili
                         ZeroValue = True
                     Case 1 ' grandi magazzini
-                        SupPav = 0.6
+                        Ns = 0.6
                         QopValue = 10
                     Case 2 ' negozio
-                        SupPav = 0.2
-                        QopValue = calcoloQop_10339(16.5, SupPav, pVolume, pArea)
+                        Ns = 0.2
+                        QopValue = calcoloQop_10339(16.5, Ns, pVolume, pArea)
                     Case 3 ' esposizione
-                        SupPav = 1.5
-                        QopValue = calcoloQop_10339(6.5, SupPav, pVolume, pArea)
+                        Ns = 1.5
+                        QopValue = calcoloQop_10339(6.5, Ns, pVolume, pArea)
                     Case 4, 5 ' corridoi e scale
                         Qopi = 8
                         FixedRate = True
@@ -493,19 +493,19 @@ Module mVentilazione
             Case 12
                 Select Case pTipoAmbiente
                     Case 0 ' studio
-                        SupPav = 0.4
+                        Ns = 0.4
                         QopValue = 4
                     Case 1 ' corridoio
-                        SupPav = 0.45
+                        Ns = 0.45
                         QopValue = 5
                     Case 2 ' soggiorno
-                        SupPav = 0.45
+                        Ns = 0.45
                         QopValue = 6
                     Case 3 ' cucina
-                        SupPav = 0.45
+                        Ns = 0.45
                         QopValue = 7
                     Case 4 ' bagno
-                        SupPav = 0.6
+                        Ns = 0.6
                         QopValue = 7
                     Case 5 ' Orinatoi e latrine utenti
                         ZeroValue = True
@@ -516,13 +516,13 @@ Module mVentilazione
                         QopValue = 6
                         ZeroValue = True
                     Case 8 ' lavanderia/stireria
-                        SupPav = 0.5
+                        Ns = 0.5
                         QopValue = 7
                     Case 9 ' cantina
-                        SupPav = 0.3
+                        Ns = 0.3
                         QopValue = 7
                     Case 10 ' soffitta
-                        SupPav = 0.3
+                        Ns = 0.3
                         QopValue = 6
                 End Select
             Case Else
@@ -538,9 +538,9 @@ Module mVentilazione
             r = Qopi * pVolume
         ElseIf QopValue > 0 Then
             ' The rate is rounded to 2 decimals before being multiplied back by volume. Example:
-            ' QopValue 11, SupPav 0.12, area 50, volume 150 gives 1.584, rounded to 1.58, so 237
+            ' QopValue 11, Ns 0.12, area 50, volume 150 gives 1.584, rounded to 1.58, so 237
             ' instead of 237.6 m3/h.
-            Qopi = System.Math.Round(QopValue * 3.6 * SupPav * (pArea / pVolume), 2)
+            Qopi = System.Math.Round(QopValue * 3.6 * Ns * (pArea / pVolume), 2)
             r = Qopi * pVolume
         ElseIf QopArea > 0 Then
             Qopi = System.Math.Round(QopArea * 3.6 * pArea / pVolume, 2)
@@ -879,12 +879,12 @@ Module mVentilazione
         'verrà denominata HVACElement (Impianto/Depumidificatore)
         'pOggetto può essere solo "Impianto" o "Zona"
 
-        Dim xSuperG, xn, xCanali As Chilkat.Xml
+        Dim xDistribuzione, xn, xCanali As Chilkat.Xml
 
         '#######################
         Dim xtmp, xT0, xn1 As Chilkat.Xml
         Dim xtmp1 As New Chilkat.Xml
-        Dim Tin_XVelIcRid(11) As Double
+        Dim TinMax(11) As Double
         Dim Tsurduct(11) As Double
 
         Dim pU1, pLrete, Pqv, pesoQv As Double
@@ -918,19 +918,19 @@ Module mVentilazione
 
         If pImpianto IsNot Nothing Then
 
-            xSuperG = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Estrazione")
-            Dim xtmpN, xn0, xnIdem As Chilkat.Xml
+            xDistribuzione = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Estrazione")
+            Dim xtmpN, xn0, xnUltimoNodo As Chilkat.Xml
             ' Cleared on every call, zone calls included; only the final plant call leaves its
             ' trees here.
             DatiC.IVent.xmlv.Clear()
 
-            If xSuperG IsNot Nothing Then
+            If xDistribuzione IsNot Nothing Then
 
                 xtmp1.Clear()
                 xtmp1.Tag = "Estrazione"
 
                 xtmp = New Chilkat.Xml
-                xtmp.LoadXml(xSuperG.GetXml())
+                xtmp.LoadXml(xDistribuzione.GetXml())
                 caricaAlberoDistribuzioneAria(xtmp, xtmp1)
 
                 If xtmp1.NumChildren > 0 Then
@@ -960,7 +960,7 @@ Module mVentilazione
                     ' all its earlier siblings. The loop ends when no unmarked Node is left.
                     Do
 
-                        xnIdem = Nothing
+                        xnUltimoNodo = Nothing
                         xn0 = xtmp1.GetSelf()
                         xn = xtmp1.SearchAllForContent(xn0, "*")
 
@@ -968,7 +968,7 @@ Module mVentilazione
 
                             If xn.Tag = "Node" Then
                                 If xn.FindChild("A") Is Nothing Then
-                                    xnIdem = xn
+                                    xnUltimoNodo = xn
                                 End If
                             End If
 
@@ -977,7 +977,7 @@ Module mVentilazione
 
                         Loop
 
-                        If xnIdem Is Nothing Then Exit Do
+                        If xnUltimoNodo Is Nothing Then Exit Do
 
                         For g = 0 To 11
 
@@ -987,7 +987,7 @@ Module mVentilazione
 
                         PqvTotalN = 0
                         TweightedN = 0
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         Do
 
@@ -996,7 +996,7 @@ Module mVentilazione
 
                         Loop While xtmpN.PreviousSibling2
 
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         Do
 
@@ -1122,15 +1122,15 @@ Module mVentilazione
             End If
 
 
-            xSuperG = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Immissione")
+            xDistribuzione = XMLPointerToPath(pImpianto, "Impianto|Ventilazione|Distribuzione_Aria|Immissione")
 
-            If xSuperG IsNot Nothing Then
+            If xDistribuzione IsNot Nothing Then
 
                 xtmp1.Clear()
                 xtmp1.Tag = "Immissione"
 
                 xtmp = New Chilkat.Xml
-                xtmp.LoadXml(xSuperG.GetXml())
+                xtmp.LoadXml(xDistribuzione.GetXml())
                 caricaAlberoDistribuzioneAria(xtmp, xtmp1)
 
                 If xtmp1.NumChildren > 0 Then
@@ -1155,7 +1155,7 @@ Module mVentilazione
 
                     Do
 
-                        xnIdem = Nothing
+                        xnUltimoNodo = Nothing
                         xn0 = xtmp1.GetSelf()
                         xn = xtmp1.SearchAllForContent(xn0, "*")
 
@@ -1163,7 +1163,7 @@ Module mVentilazione
 
                             If xn.Tag = "Node" Then
                                 If xn.FindChild("A") Is Nothing Then
-                                    xnIdem = xn
+                                    xnUltimoNodo = xn
                                 End If
                             End If
 
@@ -1172,11 +1172,11 @@ Module mVentilazione
 
                         Loop
 
-                        If xnIdem Is Nothing Then Exit Do
+                        If xnUltimoNodo Is Nothing Then Exit Do
 
                         PqvTotalN = 0
                         TweightedN = 0
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         Do
 
@@ -1185,12 +1185,12 @@ Module mVentilazione
 
                         Loop While xtmpN.PreviousSibling2
 
-                        xtmpN = xnIdem.GetSelf()
+                        xtmpN = xnUltimoNodo.GetSelf()
 
                         ' The supply side works back from the rooms: leaves deliver 20 °C and each
                         ' parent needs the inlet computed for its branches.
-                        Tin_XVelIcRid = Nothing
-                        Tin_XVelIcRid = New Double(11) {}
+                        TinMax = Nothing
+                        TinMax = New Double(11) {}
 
                         Do
 
@@ -1244,7 +1244,7 @@ Module mVentilazione
                                     ' The parent takes the highest required inlet among its
                                     ' branches, month by month. The array starts at zeros, so
                                     ' months where every branch needs less than 0 °C keep 0.
-                                    Tin_XVelIcRid(g) = IIf(Tin_i(g) > Tin_XVelIcRid(g), Tin_i(g), Tin_XVelIcRid(g))
+                                    TinMax(g) = IIf(Tin_i(g) > TinMax(g), Tin_i(g), TinMax(g))
                                 Next g
 
                             End If
@@ -1256,7 +1256,7 @@ Module mVentilazione
                         If TweightedN <= 1 Then
                             XMLSaveArray12N(xn1, "Tout", Tin_i)
                         Else
-                            XMLSaveArray12N(xn1, "Tout", Tin_XVelIcRid)
+                            XMLSaveArray12N(xn1, "Tout", TinMax)
 
                         End If
 
@@ -1368,7 +1368,7 @@ Module mVentilazione
                         If fGiorniFunzionamentoMeseRiscaldamento(g) > 0 Then
                             ' 1200·Qv·ΔT·hours/3600 gives Wh per month, rounded to whole. Example:
                             ' Qv 237, ΔT 4.5, 30 days gives 255960 Wh.
-                            QVIC = System.Math.Round(1200 * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
+                            QVIC = System.Math.Round(PaCa * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
                         Else
                             QVIC = 0
                         End If
@@ -1466,7 +1466,7 @@ Module mVentilazione
                 For g = 0 To 11
 
                     If fGiorniFunzionamentoMeseRiscaldamento(g) > 0 Then
-                        QVIC = System.Math.Round(1200 * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
+                        QVIC = System.Math.Round(PaCa * Qv_filtrata_rec * (Tin_doppioflusso(g) - Tt_rec_doppioflusso(g)) * (fGiorniFunzionamentoMeseRiscaldamento(g) * 24) / 3600, 0)
                     Else
                         QVIC = 0
                     End If
@@ -1758,13 +1758,13 @@ Module mVentilazione
         Dim xn As Chilkat.Xml
         Dim Evi(11) As Double
 
-        Dim guIndiceV As String
+        Dim sguid As String
 
         xn = XMLPointerToPath(xmlIn, "Zone|Zona")
         While xn IsNot Nothing
 
-            guIndiceV = xn.GetAttrValue("guid")
-            Call mainCalcoloFabbisognoVentilazione(xn, "Zona", guIndiceV, erif, Evi)
+            sguid = xn.GetAttrValue("guid")
+            Call mainCalcoloFabbisognoVentilazione(xn, "Zona", sguid, erif, Evi)
 
             xn = xn.NextSibling()
 
@@ -1772,9 +1772,9 @@ Module mVentilazione
 
         xn = XMLPointerToPath(xmlIn, "Impianto")
         If xn IsNot Nothing Then
-            guIndiceV = xn.GetAttrValue("guid")
+            sguid = xn.GetAttrValue("guid")
         End If
-        Call mainCalcoloFabbisognoVentilazione(xmlIn, "Impianto", guIndiceV, erif, Evi)
+        Call mainCalcoloFabbisognoVentilazione(xmlIn, "Impianto", sguid, erif, Evi)
 
     End Sub
 
@@ -1785,7 +1785,7 @@ Module mVentilazione
         Dim coeffUI As New clsMedia
 
         Dim i As Integer
-        Dim W_altrimenti As Double
+        Dim peso As Double
         Dim evis(11) As Double
         Dim Rv_EV As Single
         Dim pwist, pwisi, Ptmp As Double
@@ -1838,7 +1838,7 @@ Module mVentilazione
                     xN1 = xN1.NextSibling
                 Loop
 
-                W_altrimenti = pwisi + pwist
+                peso = pwisi + pwist
 
                 Dim WR As Double
 
@@ -1849,7 +1849,7 @@ Module mVentilazione
                 WR = 0
 
                 For i = 0 To 11
-                    evis(i) = W_altrimenti * Rv_EV * GGMese(i) * 24
+                    evis(i) = peso * Rv_EV * GGMese(i) * 24
                     WR = WR + evis(i)
                     evi(i) = evi(i) + evis(i)
                 Next i
@@ -1881,13 +1881,13 @@ Module mVentilazione
             evis = New Double(11) {}
 
             ' With weight 1, energy is power × GGMese × 24.
-            W_altrimenti = 1
+            peso = 1
 
-            If W_altrimenti > 0 And Ptmp > 0 Then
+            If peso > 0 And Ptmp > 0 Then
 
                 For i = 0 To 11
 
-                    evis(i) = System.Math.Round(Ptmp * W_altrimenti * GGMese(i) * 24, 0)
+                    evis(i) = System.Math.Round(Ptmp * peso * GGMese(i) * 24, 0)
                     evi(i) = evi(i) + evis(i)
 
                 Next i

@@ -83,7 +83,6 @@ Module mXMLRegionale
         Dim xslCompiledTransform As New System.Xml.Xsl.XslCompiledTransform
         Dim pRes, pResPredest As Xml
 
-        Dim pSefBenessere As Xml
         Dim pCert As New Xml
         Dim pFonte As New Xml
         Dim extErES, extEST As Double
@@ -104,14 +103,13 @@ Module mXMLRegionale
                 pFonte = pCert.FindChild(TAG_ER_FontiEnergeticheUtilizzate)
                 If pFonte IsNot Nothing Then
                     Do While pFonte IsNot Nothing
-                        pSefBenessere = pFonte
-                        Select Case CInt(LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_IDTipoFonteEnergetica)))
+                        Select Case CInt(LoadNum(XMLValueFromPath(pFonte, TAG_ER_IDTipoFonteEnergetica)))
                             Case 10, 18, 31, 44, 57 ' impianto fotovoltaico
-                                extErES = extErES + LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_EnergiaTermicaUtile))
+                                extErES = extErES + LoadNum(XMLValueFromPath(pFonte, TAG_ER_EnergiaTermicaUtile))
                             Case 11, 19, 32, 45, 58, 72, 86 ' impianto solare termico
-                                extEST = extEST + LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_EnergiaTermicaUtile))
+                                extEST = extEST + LoadNum(XMLValueFromPath(pFonte, TAG_ER_EnergiaTermicaUtile))
                             Case 71, 85, 92, 96, 100 ' impianto fotovoltaico
-                                extErES = extErES + LoadNum(XMLValueFromPath(pSefBenessere, TAG_ER_EnergiaTermicaUtile))
+                                extErES = extErES + LoadNum(XMLValueFromPath(pFonte, TAG_ER_EnergiaTermicaUtile))
                         End Select
                         pFonte = pFonte.NextSibling
                     Loop
@@ -1363,7 +1361,7 @@ kSuperfici:
         'aggiungo la quota millesimale solo se non è uguale a 0
         Dim dQuotaMillesimale2 As Double
         Dim EnergiaTermicaUtile As Double
-        Dim QuotaMillesimale As Double
+        Dim EnergiaFonte As Double
         Dim EnergiaElettricaRete As Double
         ' The caller passes a weight that is already a fraction: 1 for whole records, or the zone
         ' quota. It is divided by 1000 again here, so every sum below is scaled by weight/1000.
@@ -1408,17 +1406,17 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaTermicaUtile
+                        EnergiaFonte = EnergiaTermicaUtile
                     Case Else
                         'energia utile è Q1Out
                         EnergiaTermicaUtile = XMLSumArrayOfAttributes(pGeneratore.FindChild("Q1gnout")) * dQuotaMillesimale2
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qgnin")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
+                        EnergiaFonte = EnergiaElettricaRete
                         ' A generator whose network input sums to zero returns at once with zero
                         ' useful energy, so it adds nothing to the caller's totals.
-                        If QuotaMillesimale = 0 Then
+                        If EnergiaFonte = 0 Then
                             'se non ci sono consumi devo verificare se ci sono inserimenti più avanti da aggiungere
                             pEnergiaTermicaUtile = 0
                             Exit Sub
@@ -1454,7 +1452,7 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
+                        EnergiaFonte = EnergiaElettricaRete
                 End Select
             Case "3" 'produzione acqua calda
 
@@ -1480,15 +1478,15 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaTermicaUtile
+                        EnergiaFonte = EnergiaTermicaUtile
                     Case Else
                         'energia utile è Q1Out
                         EnergiaTermicaUtile = XMLSumArrayOfAttributes(pGeneratore.FindChild("Q1gnout")) * dQuotaMillesimale2
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qgnin")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
-                        If QuotaMillesimale = 0 Then
+                        EnergiaFonte = EnergiaElettricaRete
+                        If EnergiaFonte = 0 Then
                             'se non ci sono consumi devo verificare se ci sono inserimenti più avanti da aggiungere
                             pEnergiaTermicaUtile = 0
                             Exit Sub
@@ -1523,15 +1521,15 @@ kSuperfici:
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qdel")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaTermicaUtile
+                        EnergiaFonte = EnergiaTermicaUtile
                     Case Else
                         'energia utile è Q1Out
                         EnergiaTermicaUtile = XMLSumArrayOfAttributes(pGeneratore.FindChild("Q1gnout")) * dQuotaMillesimale2
                         pEnergiaTermicaUtile = EnergiaTermicaUtile
                         'added 26-06-2017
                         EnergiaElettricaRete = XMLSumArrayOfAttributes(pGeneratore.FindChild("Qgnin")) * dQuotaMillesimale2
-                        QuotaMillesimale = EnergiaElettricaRete
-                        If QuotaMillesimale = 0 Then
+                        EnergiaFonte = EnergiaElettricaRete
+                        If EnergiaFonte = 0 Then
                             'se non ci sono consumi devo verificare se ci sono inserimenti più avanti da aggiungere
                             pEnergiaTermicaUtile = 0
                             Exit Sub
@@ -1540,7 +1538,7 @@ kSuperfici:
         End Select
 
         ' gestione elettrico di tutto impianto (avviamento e circolazione)
-        If (sTagCombPrim <> 11) AndAlso (sTagCombPrim <> 32) AndAlso (sTagCombPrim <> 45) AndAlso QuotaMillesimale = 0 Then
+        If (sTagCombPrim <> 11) AndAlso (sTagCombPrim <> 32) AndAlso (sTagCombPrim <> 45) AndAlso EnergiaFonte = 0 Then
             If pEnergiaElettricaDaRete = 0 Then
                 pEnergiaTermicaUtile = 0
                 Exit Sub
@@ -1553,7 +1551,7 @@ kSuperfici:
                 If xApp IsNot Nothing Then
                     pFonte = xApp.GetParent.FindChild(TAG_ER_EnergiaTermicaUtile)
                     If pFonte Is Nothing Then Exit Sub
-                    t = LoadNum(pFonte.Content) + QuotaMillesimale
+                    t = LoadNum(pFonte.Content) + EnergiaFonte
                     pFonte.Content = ReplaceComma(t)
                     Exit Sub
                 End If
@@ -1563,7 +1561,7 @@ kSuperfici:
             xApp.NewChild(TAG_ER_IDFontiEnergeticheUtilizzate, "-1")
             xApp.NewChild(TAG_ER_IDSistemaEdificioImpianto, idSistemaEdificioImpianto)
             xApp.NewChild(TAG_ER_IDTipoFonteEnergetica, sTagCombPrim)
-            xApp.NewChild(TAG_ER_EnergiaTermicaUtile, ReplaceComma(QuotaMillesimale))
+            xApp.NewChild(TAG_ER_EnergiaTermicaUtile, ReplaceComma(EnergiaFonte))
 
             pForPrim = saceTableLookupGetRecord(xTableSACE, TAG_ER_TipoFonteEnergetica, TAG_ER_IDTipoFonteEnergetica, sTagCombPrim)
             If pForPrim IsNot Nothing Then

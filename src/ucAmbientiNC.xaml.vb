@@ -35,8 +35,8 @@ Partial Public Class ucAmbientiNC
             Dim pos As Integer = tmpText.SelectionStart
             Dim lung As Integer = tmpText.SelectionLength
             tmpText.Text = Replace(tmpText.Text, e.Text, separatoreDecimale)
-            tmpText.Text = tmpText.Text.Remove(pos, lung).Insert(pos, CStr(separatoreDecimale))
-            tmpText.SelectionStart = pos + CStr(separatoreDecimale).Length
+            tmpText.Text = tmpText.Text.Remove(pos, lung).Insert(pos, separatoreDecimale)
+            tmpText.SelectionStart = pos + separatoreDecimale.Length
             e.Handled = True
         Else
             e.Handled = True 'il carattere non valido non verrà accettato
@@ -840,7 +840,7 @@ Partial Public Class ucAmbientiNC
             xmlElemento.NewChild("Estivo", "")
         End If
 
-        'BUG2368 - la giacitura del figlio deve essere quella del padre 
+        'la giacitura del figlio deve essere quella del padre
         If livello = 0 Then
             ' After the rebuild the parent's orientation is read back and pushed to its level-1
             ' children, keeping them in line with the parent.

@@ -480,7 +480,7 @@ Public Class ucClimatici
 
     Private Sub CercaStazione()
 
-        Dim pObj = 0
+        Dim dSecondi = 0
         Dim pClId = 0
         Dim pV As New Chilkat.Xml
         Dim xnode As Chilkat.Xml
@@ -491,8 +491,8 @@ Public Class ucClimatici
         Dim distance As Double
         Dim diff As Double
         Dim dDDTemp As Double
-        Dim dMITemp As Integer
-        Dim dSETemp As Integer
+        Dim dGradi As Integer
+        Dim dMinuti As Integer
 
         ' Both coordinates must be positive, latitude up to 90 and longitude up to 180. Zero,
         ' empty or negative values stop the search with a message.
@@ -519,16 +519,16 @@ Public Class ucClimatici
         Do While xnode IsNot Nothing
 
             ''latitudine
-            dMITemp = xnode.GetAttrValue("z6")
-            dSETemp = xnode.GetAttrValue("z7")
-            pObj = xnode.GetAttrValue("z8")
-            convDMStoDD(dMITemp, dSETemp, pObj, dDDTemp)
+            dGradi = xnode.GetAttrValue("z6")
+            dMinuti = xnode.GetAttrValue("z7")
+            dSecondi = xnode.GetAttrValue("z8")
+            convDMStoDD(dGradi, dMinuti, dSecondi, dDDTemp)
             Dim latitS = dDDTemp * Math.PI / 180
             ''longitudine
-            dMITemp = xnode.GetAttrValue("z3")
-            dSETemp = xnode.GetAttrValue("z4")
+            dGradi = xnode.GetAttrValue("z3")
+            dMinuti = xnode.GetAttrValue("z4")
             pClId = xnode.GetAttrValue("z5")
-            convDMStoDD(dMITemp, dSETemp, pClId, dDDTemp)
+            convDMStoDD(dGradi, dMinuti, pClId, dDDTemp)
             Dim longitS = dDDTemp * Math.PI / 180
 
             diff = longitS - longit
@@ -864,8 +864,6 @@ Public Class ucClimatici
 
         iNode = xNode.NewChild("Dati_Calcolo_Dinamico", Nothing)
 
-        Dim CO As New CDatiClimaD
-
         For AI = 0 To DatiClimaMensili.Count - 1
             Dim X = iNode.NewChild(DatiClimaMensili.Item(AI).mese, "")
             X.AddAttribute("Temperatura_Media_Mensile", ReplaceComma(LoadNum(CStr(DatiClimaMensili.Item(AI).tempmediamensile))))
@@ -1000,18 +998,18 @@ Public Class ucClimatici
             ''Dinamico
             If gCalcoloDinamico Then
                 ''' controlla file esistenza
-                Dim sinoppe As String = My.Application.Info.DirectoryPath & "\db\Profili Climatici Orari\" & txtProvincia.Text & ".xml"
+                Dim percorsoProfilo As String = My.Application.Info.DirectoryPath & "\db\Profili Climatici Orari\" & txtProvincia.Text & ".xml"
 
                 ' Without an hourly profile for the province the save stops here and nothing is
                 ' written to the project. The profile file is named after txtProvincia.Text.
-                If Not System.IO.File.Exists(sinoppe) Then
+                If Not System.IO.File.Exists(percorsoProfilo) Then
                     MsgBox("Provincia non trovata", vbOKOnly)
                     Me.grdDatiClimaticiMensili.ItemsSource = Nothing
                     Exit Sub
                 End If
                 ''XMLProfiloOrario - carica il file
                 Dim xmlP As New Chilkat.Xml
-                xmlP.LoadXmlFile(sinoppe)
+                xmlP.LoadXmlFile(percorsoProfilo)
                 ''carico i dati
                 If xmlP IsNot Nothing Then
 
@@ -1523,8 +1521,7 @@ Public Class ucClimatici
 
     Private Sub CreateXMLParametriClimatici()
 
-        Dim Lambda As Single
-        Dim CoeffDyn As Single
+        Dim quotaReale As Single
 
         Call InitXMLParametriClimatici()
 
@@ -1532,8 +1529,7 @@ Public Class ucClimatici
 
         calcoloTemperaturaProgettoInvernale()
 
-        Lambda = LoadNum(txtLatitudine.Text)
-        CoeffDyn = LoadNum(txtHslm.Text)
+        quotaReale = LoadNum(txtHslm.Text)
 
         ' The station code is the two characters after "[" in the text built by
         ' caricaElencoStazioniRilevazione. A longer code would be cut to two characters here, in
@@ -1566,7 +1562,7 @@ Public Class ucClimatici
                         Inter.AddItem(3000, 1.38)
                         Inter.LimitToInterpolation(True)
                         ''Calcolo
-                        Dim ValX As Double = Math.Round(Inter.ResValue(CoeffDyn), 3)
+                        Dim ValX As Double = Math.Round(Inter.ResValue(quotaReale), 3)
                         xmlParametriClimatici.NewChild("Coefficiente_correttivo_ventilazione", ReplaceComma(ValX))
                         DClimatici.CoeffCorrVent = ValX
                         ''
@@ -1678,8 +1674,6 @@ Public Class ucClimatici
     '' Legge dati generali dalla tabella xmlCodiciISTAT
     Public Function LeggiDatiClimatici(xnode0 As Chilkat.Xml, xnode1 As Chilkat.Xml, xnode2 As Chilkat.Xml) As Boolean
 
-        Dim xmlTemp As New Chilkat.Xml
-        Dim zName As String, zContent As String
         Dim GGTemp As Chilkat.Xml = Nothing
 
         ' Loading a municipality detaches the form from any favourite. The next "Aggiungi ai
@@ -1690,11 +1684,9 @@ Public Class ucClimatici
         txtCodiceIstat.Text = xnode0.GetAttrValue("z4")
         txtRegione.Tag = xnode0.GetAttrValue("z0")
         txtRegione.Text = xnode0.GetAttrValue("z10")
-        zName = xnode0.GetAttrValue("z11")
-        txtProvincia.Text = zName
+        txtProvincia.Text = xnode0.GetAttrValue("z11")
         txtComune.Text = xnode0.GetAttrValue("z5")
-        zContent = xnode0.GetAttrValue("z13")
-        txtProvincia.Tag = zContent
+        txtProvincia.Tag = xnode0.GetAttrValue("z13")
 
         If xnode1 Is Nothing Then
             txtQuota.Text = "0"

@@ -374,11 +374,10 @@ Partial Public Class ucMainDatiClimatici
         ' Clearing the items raises this event with an empty list. That case only empties
         ' TxtCoordinates.
         If cboSender.Items.Count > 0 Then
-            Dim isv As KeyValuePair(Of String, String) = CType(cboSender.SelectedItem, KeyValuePair(Of String, String))
+            Dim kvp As KeyValuePair(Of String, String) = CType(cboSender.SelectedItem, KeyValuePair(Of String, String))
             ' Key "0" is the placeholder entry added by ResetPage and QueryOSM. It has no place
             ' behind it.
-            If isv.Key <> "0" Then
-                Dim kvp As KeyValuePair(Of String, String) = CType(cboSender.SelectedItem, KeyValuePair(Of String, String))
+            If kvp.Key <> "0" Then
                 Dim placeID = kvp.Key
                 nodeCurrent = doc.SearchForAttribute(doc, "place", "place_id", placeID)
                 If nodeCurrent IsNot Nothing Then
@@ -876,9 +875,7 @@ Partial Public Class ucMainDatiClimatici
     ''' nothing is loaded and the panel stays open.
     ''' </summary>
     Private Sub CaricaDatiDaISTAT(dcli As DClimaticiLista)
-        Dim codice As String = dcli.CodiceISTAT
         Dim ncl As New Chilkat.Xml
-        Dim istatn As String = Right("000000" & dcli.CodiceISTAT, 6)
         Dim el As Chilkat.Xml = mFunctionXml.xmlCodiciISTAT.SearchForAttribute(mFunctionXml.xmlCodiciISTAT, "row", "z4", dcli.CodiceISTAT)
         If el IsNot Nothing Then
             Dim provincia As String = el.GetAttrValue("z13")
@@ -1447,7 +1444,6 @@ Partial Public Class ucMainDatiClimatici
                 i = currentx
                 j = i + 4
             End If
-            Dim taskList As New List(Of Action)
             ' Then:
             Dim listOfTasks = New List(Of Task)
 
