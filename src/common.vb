@@ -2125,7 +2125,7 @@ Module common
         Dim zipFile As New Ionic.Zip.ZipFile
         zipFile.Password = "CHILKAT_KEY_ZIP"
 
-        Using zip As New Ionic.Zip.ZipFile
+        Using zip As Ionic.Zip.ZipFile = zipFile
             Dim mySecureEncoding As New System.Text.UTF8Encoding
             zip.AddEntry("Masterclima", xmlPrj.GetXml, mySecureEncoding)
             zip.AddEntry("RisultatiP", xmlResP.GetXml, mySecureEncoding)

@@ -33,8 +33,9 @@ Public Class ProgettoTests
         mFunctionXml.xmlAPEConvStampa = Doc("Elaborati", "APE", "conv")
         Privata("common", "scriviFile", d & "casa.mcfx")
 
-        ' Read back as LoadDocument does: the archive opened with its password, all entries extracted.
+        ' Every entry is password-protected; read back as LoadDocument does: opened with its password, all extracted.
         Using z As New Ionic.Zip.ZipFile(d & "casa.mcfx")
+            Assert.All(z.Entries, Sub(e) Assert.True(e.UsesEncryption, e.FileName))
             z.Password = "CHILKAT_KEY_ZIP"
             z.ExtractAll(d & "MC")
         End Using
