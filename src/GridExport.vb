@@ -42,8 +42,8 @@ Public NotInheritable Class GridExport
 
         Dim panel As Panel = Nothing
         Dim fe = TryCast(flex.Parent, FrameworkElement)
-        ' This keeps the outermost Panel ancestor. The page template has to be in the visual tree
-        ' before it can be laid out and drawn.
+        ' This keeps the outermost Panel ancestor, if any. The page template is put there while it is
+        ' laid out and drawn; without one, the Arrange below lays it out on its own.
         While fe IsNot Nothing
             If TypeOf fe Is Panel Then
                 panel = TryCast(fe, Panel)
@@ -56,7 +56,7 @@ Public NotInheritable Class GridExport
         page.Width = rc.Width
         page.Height = rc.Height
         page.SetPageMargin(options.Margin)
-        panel.Children.Add(page)
+        If panel IsNot Nothing Then panel.Children.Add(page)
 
         Dim fontSize = flex.FontSize
         Dim margin As Windows.Thickness = options.Margin
@@ -105,6 +105,6 @@ Public NotInheritable Class GridExport
         Next
 
         ' Removes the template so it does not stay in the window.
-        panel.Children.Remove(page)
+        If panel IsNot Nothing Then panel.Children.Remove(page)
     End Sub
 End Class
