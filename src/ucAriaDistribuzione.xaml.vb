@@ -632,7 +632,7 @@ Public Class ucAriaDistribuzione
                     selectedGuid = ""
                     tipoSelImmiss = tipoSelDistV.nullo
                 Case tipoSelDistV.figlio1
-                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto1)
                     Dim idxP, idxF, idxF1 As Integer
 
                     idxP = getIdxTrattoPadre(listDistribuzioniVI(0), selTratto.Padre)
@@ -669,7 +669,7 @@ Public Class ucAriaDistribuzione
                     selectedGuid = ""
                     tipoSelImmiss = tipoSelDistV.nullo
                 Case tipoSelDistV.figlio2
-                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto2)
 
                     Dim idxT As Integer
 
@@ -828,7 +828,7 @@ Public Class ucAriaDistribuzione
                     tipoSelEstraz = tipoSelDistV.nullo
 
                 Case tipoSelDistV.figlio1
-                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto1)
                     Dim idxP As Integer
                     Dim idxF As Integer
                     Dim idxF1 As Integer
@@ -866,7 +866,7 @@ Public Class ucAriaDistribuzione
                     selectedGuid = ""
                     tipoSelEstraz = tipoSelDistV.nullo
                 Case tipoSelDistV.figlio2
-                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto2)
 
                     Dim idxT As Integer
 
