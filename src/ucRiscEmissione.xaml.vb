@@ -139,7 +139,7 @@ Public Class ucRiscEmissione
                 ' The XML node is found through selectedGuid, not through the removed list entry.
                 ' This relies on SelectionChanged having kept selectedGuid in step with the
                 ' selection.
-                xItem = xmlEmisReg.GetChildWithAttr("Sottosistema", "guid", selectedGuid)
+                If xmlEmisReg IsNot Nothing Then xItem = xmlEmisReg.GetChildWithAttr("Sottosistema", "guid", selectedGuid)
                 If xItem IsNot Nothing Then
                     xItem.RemoveFromTree()
                     xItem = Nothing
@@ -155,9 +155,9 @@ Public Class ucRiscEmissione
     End Sub
     Private Sub btnAzzera_Click(sender As Object, e As RoutedEventArgs) Handles btnAzzera.Click
         If MessageBox.Show("Sei sicuro di voler eliminare tutti gli Elementi?", "IXDEZA", MessageBoxButton.YesNo, MessageBoxImage.Information) = MessageBoxResult.Yes Then
-            ' The container node is kept and only its children are removed. xmlEmisReg is fetched
-            ' again so later additions go into the same node.
-            xmlElemento.GetChildWithTag("Emissione_Regolazione").RemoveAllChildren()
+            ' The container node, when there is one, is kept and only its children are removed.
+            ' xmlEmisReg is fetched again so later additions go into the same node.
+            If xmlElemento.HasChildWithTag("Emissione_Regolazione") Then xmlElemento.GetChildWithTag("Emissione_Regolazione").RemoveAllChildren()
             xmlEmisReg = xmlElemento.GetChildWithTag("Emissione_Regolazione")
 
             selectedGuid = ""
