@@ -261,6 +261,7 @@ Partial Module mCalcolo
                         ' 1.333 and blended 1.333 × 0.6 + 2.0 × 0.4 = 1.6.
                         rah = 0.6
                         wTr = 0.0R
+                        Dt = 0.0R
                         xnChild = xnNode.FindChild("Trasmittanza_Termica")
                         If Not xnChild Is Nothing Then
                             wTr = LoadNum(xnChild.Content)

@@ -263,6 +263,20 @@ Public Class CalcoloTests
         Assert.Equal(600.0, z.Enel.QLElAux(1))
     End Sub
 
+    <Fact>
+    Public Sub ZonaNonClimatizzata_ChiusuraOscuranteSoloSullaPrimaFinestra()
+        Dim finestra = Function(chiusura As String) "<Elemento><Ambiente_confinante><Acronimo>D</Acronimo></Ambiente_confinante>" &
+            "<Tipo_Di_Componente><Acronimo>TR</Acronimo></Tipo_Di_Componente><Trasmittanza_Termica>2</Trasmittanza_Termica>" & chiusura &
+            "<Riscaldamento>True</Riscaldamento><Raffrescamento>False</Raffrescamento><Valore><Riscaldamento>1</Riscaldamento></Valore>" &
+            "<Superficie_Vetro_Totale><Riscaldamento>0.8</Riscaldamento></Superficie_Vetro_Totale></Elemento>"
+        Dim ambiente = Nodo("<Ambiente><Elementi><Esterno>" & finestra("<Chiusure_Oscuranti><Stato>True</Stato>" &
+            "<Resistenza_Termica_Addizionale>0.25</Resistenza_Termica_Addizionale></Chiusure_Oscuranti>") & finestra("") & "</Esterno></Elementi></Ambiente>")
+        Dim a As Object() = {ambiente, 0.0, 0.0, 0.0F, 0.0F, 0.0F, 0.0F, 0.0, 0.0, Nothing}
+        Assert.True(CBool(Privata("mCalcolo", "wTrasmissione", a)))
+        ' UNI/TS 11300-1: closed shutters U = 0.6·1/(1/2 + 0.25) + 0.4·2 = 1.6 W/(m²K); the second window has none: U 2
+        Assert.Equal(3.6, CDbl(a(1)), 6)
+    End Sub
+
     Private Shared Function Verifiche(intervento As Integer, sv As Double, ht As Double, destinazione As Integer) As Chilkat.Xml
         mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Ambito_Intervento><Codice>" & intervento & "</Codice></Ambito_Intervento></Dati_Generali></Progetto>")
         Dim ris = Nodo("<Output><Scambi_Termici><Zone><Zona guid=""z1"" ApeConvenzionale=""False""><Apporti_Solari>" &
