@@ -451,20 +451,19 @@ Partial Module mCalcolo
                             If xElementi.NumChildren > 0 Then
 
                                 If LoadNum(XMLValueFromPath(xElementi, "Livello")) = 0 Then
-                                    ' A group is written only when the next level-0 element
-                                    ' arrives. It uses the guid, description and exposure saved
-                                    ' from the element that opened it. Example: a wall of U 0.30
-                                    ' on 10.000 m² plus a bridge of 0.10 over 5 gives (3.0 + 0.5)
-                                    ' / 10 = 0.35.
+                                    ' A group is written when the next level-0 element arrives,
+                                    ' or when its element list ends. It uses the guid, description
+                                    ' and exposure saved from the element that opened it.
+                                    ' Example: a wall of U 0.30 on 10.000 m² plus a bridge of 0.10
+                                    ' over 5 gives (3.0 + 0.5) / 10 = 0.35.
                                     If TempSupPar > 0 Then
                                         If TempSupPar > 0 Then
                                             valoretrasmittanzamedia = tempValore2 / TempSupPar
                                         End If
                                         Dim xmlElem = temp4.NewChild("Elemento", Nothing)
                                         xmlElem.AddAttribute("guid", guidElemento)
-                                        ' The room written is the one of the element that closes
-                                        ' the group, since the sums are not reset per room or
-                                        ' zone.
+                                        ' The room is the group's own: a group never outlasts its
+                                        ' element list.
                                         xmlElem.AddAttribute("Ambiente", xAmbiente.GetAttrValue("guid"))
                                         xmlElem.AddAttribute("Descrizione", descrElemento)
                                         xmlElem.AddAttribute("Descrizione1", xAmbiente.GetAttrValue("Descrizione"))
@@ -476,11 +475,10 @@ Partial Module mCalcolo
                                     ' group has been written.
                                     tempValore2 = 0
                                     TempSupPar = 0
-                                    ' A level-0 element seeds a new group only when it is a heated
-                                    ' "Ponte termico". Otherwise the group starts from zero sums
-                                    ' and keeps the previously saved guid, description and
-                                    ' exposure.
-                                    If XMLValueFromPath(xElementi, "Tipo_Di_Componente|Descrizione") = "Ponte termico" _
+                                    ' A heated level-0 element other than a "Ponte termico" seeds
+                                    ' a new group. Otherwise the group starts from zero sums and
+                                    ' keeps the previously saved guid, description and exposure.
+                                    If XMLValueFromPath(xElementi, "Tipo_Di_Componente|Descrizione") <> "Ponte termico" _
                                         AndAlso XMLValueFromPath(xElementi, "Riscaldamento") = "True" Then
                                         guidElemento = xElementi.GetAttrValue("guid")
                                         descrElemento = xElementi.GetAttrValue("Descrizione")
@@ -510,6 +508,21 @@ Partial Module mCalcolo
 
                             xElementi = xElementi.NextSibling
                         End While
+                        ' A group still open at the end of the list is written here, under its
+                        ' own room and zone.
+                        If TempSupPar > 0 Then
+                            valoretrasmittanzamedia = tempValore2 / TempSupPar
+                            Dim xmlElem = temp4.NewChild("Elemento", Nothing)
+                            xmlElem.AddAttribute("guid", guidElemento)
+                            xmlElem.AddAttribute("Ambiente", xAmbiente.GetAttrValue("guid"))
+                            xmlElem.AddAttribute("Descrizione", descrElemento)
+                            xmlElem.AddAttribute("Descrizione1", xAmbiente.GetAttrValue("Descrizione"))
+                            xmlElem.NewChild("Trasmittanza_Media", ReplaceComma(Round(valoretrasmittanzamedia, 4)))
+                            xmlElem.NewChild("Limite", CStr(limitetrasmittanza))
+                            xmlElem.NewChild("Esposizione", strEsposizione)
+                        End If
+                        tempValore2 = 0
+                        TempSupPar = 0
                     Next
 
                     xAmbiente = xAmbiente.NextSibling

@@ -277,6 +277,27 @@ Public Class CalcoloTests
         Assert.Equal(3.6, CDbl(a(1)), 6)
     End Sub
 
+    <Fact>
+    Public Sub TrasmittanzaMedia_ParetiConPonteTermicoInDueZone()
+        mFunctionXml.xmlTabelle_DM_RequisitiMinimi.LoadXmlFile(TabelleDir() & "DM_Requisiti_minimi.xml")
+        Dim el = Function(guid As String, livello As Integer, tipo As String, u As String, a As Integer) "<Elemento guid=""" & guid & """><Livello>" & livello & "</Livello>" &
+            "<Tipo_Di_Componente><Descrizione>" & tipo & "</Descrizione></Tipo_Di_Componente><Riscaldamento>True</Riscaldamento>" &
+            "<Trasmittanza_Termica>" & u & "</Trasmittanza_Termica><Valore><Riscaldamento>" & a & "</Riscaldamento></Valore></Elemento>"
+        Dim zona = Function(id As String, elementi As String) "<Zona guid=""" & id & """><Ambienti><Ambiente guid=""a" & id & """><Elementi><Esterno>" & elementi & "</Esterno></Elementi></Ambiente></Ambienti></Zona>"
+        mCalcolo.pXmlProgetto = Nodo("<Progetto><Edifici><Edificio><Zone>" & zona("z1", el("w1", 0, "Parete", "0.3", 10) & el("p1", 1, "Ponte termico", "0.1", 5)) &
+            zona("z2", el("w2", 0, "Parete", "0.2", 5)) & "</Zone></Edificio></Edifici></Progetto>")
+        mCreaXMLRes.xmlOUT = Nodo("<Output><Calcolo_11300><Edifici><Edificio/></Edifici></Calcolo_11300></Output>")
+
+        mCalcolo.cTramittanzeMedie(Nothing, New Chilkat.Xml)
+
+        ' each wall with what follows it, in its own zone: (0.3·10 + 0.1·5)/10 = 0.35 and 0.2
+        Dim zone = mCreaXMLRes.xmlOUT.FindChild("Calcolo_11300|Edifici|Edificio|Trasmittanza_Media")
+        Dim gruppi = Function(i As Integer) Enumerable.Range(0, zone.GetChild(i).NumChildren).Select(Function(j) zone.GetChild(i).GetChild(j)).
+            Select(Function(x) x.GetAttrValue("guid") & ":" & x.GetAttrValue("Ambiente") & ":" & x.GetChildContent("Trasmittanza_Media"))
+        Assert.Equal({"w1:az1:0.35"}, gruppi(0))
+        Assert.Equal({"w2:az2:0.2"}, gruppi(1))
+    End Sub
+
     Private Shared Function Verifiche(intervento As Integer, sv As Double, ht As Double, destinazione As Integer) As Chilkat.Xml
         mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Ambito_Intervento><Codice>" & intervento & "</Codice></Ambito_Intervento></Dati_Generali></Progetto>")
         Dim ris = Nodo("<Output><Scambi_Termici><Zone><Zona guid=""z1"" ApeConvenzionale=""False""><Apporti_Solari>" &
