@@ -669,7 +669,7 @@ fineCalcolocarichiTermiciACSdm90:
 
     ''' <summary>
     ''' As with the heating need, the Static PotenzaNominale is reset only by the "Zona" call and
-    ''' rounded by the "Impianto" call.
+    ''' rounded by the "Impianto" call. It sums the generators' nominal power of the zones and the plant.
     ''' </summary>
     Public Function mainCalcoloGruppoTermicoDM90(ByVal pXML As Chilkat.Xml, ByRef pImpianto As Chilkat.Xml, ByVal pOggetto As String) As Boolean
         Static PotenzaNominale As Double
@@ -755,6 +755,7 @@ fineCalcolocarichiTermiciACSdm90:
                     '----------------------------
 
                     calcoloGruppoTermicoDM90(iz, QgnoutRisc, QgnoutACS, generazione, pOggetto, guidz)
+                    PotenzaNominale += If(pOggetto = "Zona", DatiC.ZoneT(guidz).FabbACS.gt.PotenzaNominale, DatiC.IACS.gt.PotenzaNominale)
                 End If
             End If
 

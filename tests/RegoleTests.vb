@@ -370,6 +370,21 @@ Public Class RegoleTests
         Assert.Equal("Energia elettrica da rete", descr)
     End Sub
 
+    <Fact>
+    Public Sub GruppoTermicoDM90_PotenzaNominaleDelleZoneEDellImpianto()
+        mCalcolo.DatiC = New cDatiCalc
+        mCalcolo.DatiC.ZoneT.Add("z1", New Fzone)
+        Dim gen = Function(pn As String) "<Impianto><Riscaldamento_ACS><Generazione><Generatore><Tipo><Codice>8</Codice></Tipo>" &
+            "<Potenza_Termica_Nominale>" & pn & "</Potenza_Termica_Nominale></Generatore></Generazione></Riscaldamento_ACS></Impianto>"
+        Dim edificio = Nodo("<Edificio>" & gen("6") & "<Zone><Zona guid=""z1"">" & gen("24") & "</Zona></Zone></Edificio>")
+
+        Assert.True(mDML90.mainCalcoloGruppoTermicoDM90(Nothing, edificio, "Zona"))
+        Assert.True(mDML90.mainCalcoloGruppoTermicoDM90(Nothing, edificio, "Impianto"))
+
+        ' the plant's nominal power totals the generators of the zones (24 kW) and of the plant (6 kW)
+        Assert.Equal(30.0, mCalcolo.DatiC.IRisc.gt.PotenzaNominale)
+    End Sub
+
 #End Region
 
 #Region "Climate data"
