@@ -552,12 +552,10 @@ Partial Module mDML90
         'scorro tutte le zone del edificio
 
         xml_edificio_progetto = mCreaXMLRes.xmlOUT.FindChild("Calcolo_11300|Edifici|Edificio|EP|Zona")
-        ' Each zone starts from the building's result, so a negative building result carries into
-        ' every zone's Verifica and EZero.
-        Dim verificaFEREdificio As Boolean = verificaFERglobale
+        ' Each zone starts from True, so its Verifica and EZero rest on its own coverage and flags.
         While Not xml_edificio_progetto Is Nothing
             If xml_edificio_progetto.Tag = "Zona" Then
-                verificaFERglobale = verificaFEREdificio
+                verificaFERglobale = True
                 srcIdGuidZona = xml_edificio_progetto.GetAttrValue("guid")
                 zona = xmlzero1.NewChild("Zona", "")
                 zona.AddAttribute("guid", srcIdGuidZona)
