@@ -395,6 +395,14 @@ Partial Module mGeneratori
 
             Case 3
                 'Servizi combinati
+                ' One efficiency serves both shares; the heating value is taken.
+                If erif = True Then
+                    DatiGenCG.EtaGn = LoadNum(xmlG.FindChild("Rendimento|Riscaldamento").Content)
+                    For i = 0 To 11
+                        DatiGenCG.aEtaGn(i) = DatiGenCG.EtaGn
+                    Next i
+                End If
+
                 For i = 0 To 11
                     DatiGenCG.Tgn(i) = GGMese(i) * 24
                 Next i

@@ -318,4 +318,21 @@ Public Class CalcoloTests
         Return {n("Valore"), n("Limite"), x.GetChildContent("Verifica")}
     End Function
 
+    ' issue 35
+
+    <Fact>
+    Public Sub Generazione_BiomassaServiziCombinatiConRendimentoDato()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim gen = Nodo("<Sottosistema guid=""b1""><Utilizzo><Codice>3</Codice></Utilizzo><Dati_Generali><Fluido_Termovettore>Acqua</Fluido_Termovettore></Dati_Generali>" &
+            "<Generatore><Potenza_Termica_Utile>100</Potenza_Termica_Utile><Potenza_utile_Intermedia>50</Potenza_utile_Intermedia><Quota_Energia_Utile>0</Quota_Energia_Utile></Generatore>" &
+            "<Rendimento><Riscaldamento>0.8</Riscaldamento><Acqua_Calda_Sanitaria>0.7</Acqua_Calda_Sanitaria></Rendimento><Circuito_Generazione></Circuito_Generazione></Sottosistema>")
+        Dim QH(11), QW(11), auxH(11), auxW(11) As Double
+        QH(0) = 600000 : QW(0) = 200000
+
+        mGeneratori.gPrecalcolatoBiomassa(gen, QH, QW, auxH, auxW, "Impianto", True, "")
+
+        ' heating and hot water together with the given efficiency 0.8: Qgn,in = 800000/0.8 = 1000000 Wh, split 3:1
+        Assert.Equal({750000.0, 250000.0}, {mCalcolo.DatiC.IRisc.gt.Gen("b1").Qgnin(0), mCalcolo.DatiC.IACS.gt.Gen("b1").Qgnin(0)})
+    End Sub
+
 End Class
