@@ -293,7 +293,7 @@ Partial Module mGeneratori
             Next kpcbis
             ' Without a declared minimum, the load value in the last curve row becomes the
             ' technical minimum.
-            If datiCog.FCtermin = 0 Then datiCog.FCtermin = datiCog.cPterCGout(kpc, 1)
+            If datiCog.FCtermin = 0 Then datiCog.FCtermin = datiCog.cPterCGout(kpc, 0)
             Call DetProfiloCaricoW(TprofiloW)
 
             datiCog.QCGterout = Nothing

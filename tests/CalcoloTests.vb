@@ -335,4 +335,24 @@ Public Class CalcoloTests
         Assert.Equal({750000.0, 250000.0}, {mCalcolo.DatiC.IRisc.gt.Gen("b1").Qgnin(0), mCalcolo.DatiC.IACS.gt.Gen("b1").Qgnin(0)})
     End Sub
 
+    <Fact>
+    Public Sub Cogenerazione_SenzaMinimoTecnicoDichiarato_MinimoDalCaricoDellUltimoPuntoDellaCurva()
+        mCalcolo.DatiC = New cDatiCalc
+        ' normalised curves of engine type 1 (10 kW electric, ηel 0.3, ηth 0.6): the last point is at 10 % load,
+        ' 1 kW electric with 8329.31 W thermal; a storage of 200 l from 20 to 60 °C holds more than the daily need (α >= 1)
+        Dim gen = Nodo("<Sottosistema guid=""c1""><Utilizzo><Codice>1</Codice></Utilizzo><Potenza_Termica_Nominale>20</Potenza_Termica_Nominale>" &
+            "<Potenza_Elettrica_Nominale>10</Potenza_Elettrica_Nominale><Rendimento_Termico_Nominale>0.6</Rendimento_Termico_Nominale><Rendimento_Elettrico_Nominale>0.3</Rendimento_Elettrico_Nominale>" &
+            "<Accumulo>Presente</Accumulo><Volume_Accumulo>200</Volume_Accumulo><Temperatura_Acqua_Uscita>60</Temperatura_Acqua_Uscita><Temperatura_Acqua_Ingresso>20</Temperatura_Acqua_Ingresso>" &
+            "<Metodo_Di_Calcolo><Codice>2</Codice></Metodo_Di_Calcolo><Profilo_Di_Carico_Mensile><Curve_Prestazionali_Normalizzate>True</Curve_Prestazionali_Normalizzate></Profilo_Di_Carico_Mensile>" &
+            "<Tipologia_Motore_Primo><Codice>1</Codice></Tipologia_Motore_Primo><Circuito_Generazione/></Sottosistema>")
+        Dim QH(11), QW(11), auxH(11), auxW(11), qel(11) As Double
+        QW(0) = 744000   ' January: 1 kW on average, 5 % of the nominal 20 kW, below the minimum
+
+        Privata("mGeneratori", "gCogenerazione", gen, QH, QW, auxH, auxW, qel, "Impianto", "")
+
+        ' below the minimum the demand is met with the ratios of the minimum point: 744000·1000/8329.31 = 89323 Wh electric
+        Dim g = mCalcolo.DatiC.IACS.gt.Gen("c1")
+        Assert.Equal({744000.0, 89323.0}, {g.Q1gnout(0), g.GenCogn.QCGelout(0)})
+    End Sub
+
 End Class
