@@ -307,53 +307,6 @@ Partial Public Class ucAQE
 
         End If
 
-        If cmbTipoImp1.Text > "" Then
-            item1 = item2.NewChild("climatizzazioneInvernale", "")
-
-            'SIMULATO
-            If cmbTipoImp1.IsEnabled = False Then
-                If lblRegione.Content = "Emilia-Romagna" Then
-                    item4 = item1.NewChild("impianto", "")
-                    item4.NewChild("tipoImpianto", cmbTipoImp1.SelectedIndex)
-                    item4.NewChild("descrizioneImpianto", cmbTipoImp1.Text)
-                    item4.NewChild("annoInstallazione", txtAnnoInst1.Text)
-                    item4.NewChild("codiceCatastoRegionaleImpiantiTermici", txtCatasto1.Text)
-                    item3 = item4.NewChild("vettoriEnergeticiUtilizzati", "")
-                    item3.NewChild("vettore", cmbVettore1.SelectedIndex)
-                    item4.NewChild("potenzaNominale", ReplaceComma(txtPotNom1.Text))
-                Else
-                    item1.NewChild("impiantoSimulato", cmbTipoImp1.Text)
-                End If
-            Else
-                If cmbTipoImp1.SelectedIndex > -1 Then
-                    item4 = item1.NewChild("impianto", "")
-                    item4.NewChild("tipoImpianto", cmbTipoImp1.SelectedIndex)
-                    item4.NewChild("descrizioneImpianto", cmbTipoImp1.Text)
-                    item4.NewChild("annoInstallazione", txtAnnoInst1.Text)
-                    item4.NewChild("codiceCatastoRegionaleImpiantiTermici", txtCatasto1.Text)
-                    item3 = item4.NewChild("vettoriEnergeticiUtilizzati", "")
-                    item3.NewChild("vettore", cmbVettore1.SelectedIndex)
-                    item4.NewChild("potenzaNominale", ReplaceComma(txtPotNom1.Text))
-                End If
-
-                If cmbTipoImp2.SelectedIndex > -1 Then
-                    item4 = item1.NewChild("impianto", "")
-                    item4.NewChild("tipoImpianto", cmbTipoImp2.SelectedIndex)
-                    item4.NewChild("descrizioneImpianto", cmbTipoImp2.Text)
-                    item4.NewChild("annoInstallazione", txtAnnoInst2.Text)
-                    item4.NewChild("codiceCatastoRegionaleImpiantiTermici", txtCatasto2.Text)
-                    item3 = item4.NewChild("vettoriEnergeticiUtilizzati", "")
-                    item3.NewChild("vettore", cmbVettore2.SelectedIndex)
-                    item4.NewChild("potenzaNominale", ReplaceComma(txtPotNom2.Text))
-                End If
-            End If
-            item1.NewChild("efficienza", ReplaceComma(LoadNum(lblEtaH.Content)))
-            item4 = item1.NewChild("prestazione", "")
-            item4.NewChild("epren", ReplaceComma(lblEPRenH.Content))
-            item4.NewChild("epnren", ReplaceComma(lblEPnRenH.Content))
-
-        End If
-
         ' The second summer system (cmbTipoImp4) is exported only inside this block. If only
         ' cmbTipoImp4 has a selection, nothing is written for summer cooling.
         If cmbTipoImp3.SelectedIndex > -1 Then
