@@ -329,7 +329,7 @@ Partial Module mControllo
                     ' Only subsystems whose Tipo code is 1 are inserted.
                     Do Until XmlTemp Is Nothing
                         If XMLValueFromPath(XmlTemp, "Tipo|Codice") = 1 Then
-                            XmlGN.InsertChildTreeBefore(k, XmlTX)
+                            XmlGN.InsertChildTreeBefore(k, XmlTemp)
                             k += 1
                         End If
                         XmlTemp = XmlTemp.NextSibling
