@@ -636,7 +636,8 @@ Public Class ucAriaDistribuzione
                     Dim idxP, idxF, idxF1 As Integer
 
                     idxP = getIdxTrattoPadre(listDistribuzioniVI(0), selTratto.Padre)
-                    idxF = getIdxTrattoFiglio(listDistribuzioniVI(0).Tratti(idxP), selTratto.Descrizione)
+                    ' Padre names a second-level segment, which the top segments often don't match.
+                    If idxP > -1 Then idxF = getIdxTrattoFiglio(listDistribuzioniVI(0).Tratti(idxP), selTratto.Descrizione)
 
                     xTmp = getElementoSelezionato(selTratto.Guid, "Immissione")
                     If Not xTmp Is Nothing Then
@@ -833,7 +834,8 @@ Public Class ucAriaDistribuzione
                     Dim idxF As Integer
                     Dim idxF1 As Integer
                     idxP = getIdxTrattoPadre(listDistribuzioniVE(0), selTratto.Padre)
-                    idxF = getIdxTrattoFiglio(listDistribuzioniVE(0).Tratti(idxP), selTratto.Descrizione)
+                    ' Padre names a second-level segment, which the top segments often don't match.
+                    If idxP > -1 Then idxF = getIdxTrattoFiglio(listDistribuzioniVE(0).Tratti(idxP), selTratto.Descrizione)
 
                     xTmp = getElementoSelezionato(selTratto.Guid, "Estrazione")
                     If Not xTmp Is Nothing Then
