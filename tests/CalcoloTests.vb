@@ -318,8 +318,6 @@ Public Class CalcoloTests
         Return {n("Valore"), n("Limite"), x.GetChildContent("Verifica")}
     End Function
 
-    ' issue 35
-
     <Fact>
     Public Sub Generazione_BiomassaServiziCombinatiConRendimentoDato()
         mCalcolo.DatiC = New cDatiCalc
