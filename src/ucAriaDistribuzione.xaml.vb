@@ -632,11 +632,12 @@ Public Class ucAriaDistribuzione
                     selectedGuid = ""
                     tipoSelImmiss = tipoSelDistV.nullo
                 Case tipoSelDistV.figlio1
-                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto1)
                     Dim idxP, idxF, idxF1 As Integer
 
                     idxP = getIdxTrattoPadre(listDistribuzioniVI(0), selTratto.Padre)
-                    idxF = getIdxTrattoFiglio(listDistribuzioniVI(0).Tratti(idxP), selTratto.Descrizione)
+                    ' Padre names a second-level segment, which the top segments often don't match.
+                    If idxP > -1 Then idxF = getIdxTrattoFiglio(listDistribuzioniVI(0).Tratti(idxP), selTratto.Descrizione)
 
                     xTmp = getElementoSelezionato(selTratto.Guid, "Immissione")
                     If Not xTmp Is Nothing Then
@@ -669,7 +670,7 @@ Public Class ucAriaDistribuzione
                     selectedGuid = ""
                     tipoSelImmiss = tipoSelDistV.nullo
                 Case tipoSelDistV.figlio2
-                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwImmissione.SelectedItem, DistVTratto2)
 
                     Dim idxT As Integer
 
@@ -828,12 +829,13 @@ Public Class ucAriaDistribuzione
                     tipoSelEstraz = tipoSelDistV.nullo
 
                 Case tipoSelDistV.figlio1
-                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto1)
                     Dim idxP As Integer
                     Dim idxF As Integer
                     Dim idxF1 As Integer
                     idxP = getIdxTrattoPadre(listDistribuzioniVE(0), selTratto.Padre)
-                    idxF = getIdxTrattoFiglio(listDistribuzioniVE(0).Tratti(idxP), selTratto.Descrizione)
+                    ' Padre names a second-level segment, which the top segments often don't match.
+                    If idxP > -1 Then idxF = getIdxTrattoFiglio(listDistribuzioniVE(0).Tratti(idxP), selTratto.Descrizione)
 
                     xTmp = getElementoSelezionato(selTratto.Guid, "Estrazione")
                     If Not xTmp Is Nothing Then
@@ -866,7 +868,7 @@ Public Class ucAriaDistribuzione
                     selectedGuid = ""
                     tipoSelEstraz = tipoSelDistV.nullo
                 Case tipoSelDistV.figlio2
-                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto)
+                    Dim selTratto = CType(tvwEstrazione.SelectedItem, DistVTratto2)
 
                     Dim idxT As Integer
 

@@ -263,6 +263,41 @@ Public Class CalcoloTests
         Assert.Equal(600.0, z.Enel.QLElAux(1))
     End Sub
 
+    <Fact>
+    Public Sub ZonaNonClimatizzata_ChiusuraOscuranteSoloSullaPrimaFinestra()
+        Dim finestra = Function(chiusura As String) "<Elemento><Ambiente_confinante><Acronimo>D</Acronimo></Ambiente_confinante>" &
+            "<Tipo_Di_Componente><Acronimo>TR</Acronimo></Tipo_Di_Componente><Trasmittanza_Termica>2</Trasmittanza_Termica>" & chiusura &
+            "<Riscaldamento>True</Riscaldamento><Raffrescamento>False</Raffrescamento><Valore><Riscaldamento>1</Riscaldamento></Valore>" &
+            "<Superficie_Vetro_Totale><Riscaldamento>0.8</Riscaldamento></Superficie_Vetro_Totale></Elemento>"
+        Dim ambiente = Nodo("<Ambiente><Elementi><Esterno>" & finestra("<Chiusure_Oscuranti><Stato>True</Stato>" &
+            "<Resistenza_Termica_Addizionale>0.25</Resistenza_Termica_Addizionale></Chiusure_Oscuranti>") & finestra("") & "</Esterno></Elementi></Ambiente>")
+        Dim a As Object() = {ambiente, 0.0, 0.0, 0.0F, 0.0F, 0.0F, 0.0F, 0.0, 0.0, Nothing}
+        Assert.True(CBool(Privata("mCalcolo", "wTrasmissione", a)))
+        ' UNI/TS 11300-1: closed shutters U = 0.6·1/(1/2 + 0.25) + 0.4·2 = 1.6 W/(m²K); the second window has none: U 2
+        Assert.Equal(3.6, CDbl(a(1)), 6)
+    End Sub
+
+    <Fact>
+    Public Sub TrasmittanzaMedia_ParetiConPonteTermicoInDueZone()
+        mFunctionXml.xmlTabelle_DM_RequisitiMinimi.LoadXmlFile(TabelleDir() & "DM_Requisiti_minimi.xml")
+        Dim el = Function(guid As String, livello As Integer, tipo As String, u As String, a As Integer) "<Elemento guid=""" & guid & """><Livello>" & livello & "</Livello>" &
+            "<Tipo_Di_Componente><Descrizione>" & tipo & "</Descrizione></Tipo_Di_Componente><Riscaldamento>True</Riscaldamento>" &
+            "<Trasmittanza_Termica>" & u & "</Trasmittanza_Termica><Valore><Riscaldamento>" & a & "</Riscaldamento></Valore></Elemento>"
+        Dim zona = Function(id As String, elementi As String) "<Zona guid=""" & id & """><Ambienti><Ambiente guid=""a" & id & """><Elementi><Esterno>" & elementi & "</Esterno></Elementi></Ambiente></Ambienti></Zona>"
+        mCalcolo.pXmlProgetto = Nodo("<Progetto><Edifici><Edificio><Zone>" & zona("z1", el("w1", 0, "Parete", "0.3", 10) & el("p1", 1, "Ponte termico", "0.1", 5)) &
+            zona("z2", el("w2", 0, "Parete", "0.2", 5)) & "</Zone></Edificio></Edifici></Progetto>")
+        mCreaXMLRes.xmlOUT = Nodo("<Output><Calcolo_11300><Edifici><Edificio/></Edifici></Calcolo_11300></Output>")
+
+        mCalcolo.cTramittanzeMedie(Nothing, New Chilkat.Xml)
+
+        ' each wall with what follows it, in its own zone: (0.3·10 + 0.1·5)/10 = 0.35 and 0.2
+        Dim zone = mCreaXMLRes.xmlOUT.FindChild("Calcolo_11300|Edifici|Edificio|Trasmittanza_Media")
+        Dim gruppi = Function(i As Integer) Enumerable.Range(0, zone.GetChild(i).NumChildren).Select(Function(j) zone.GetChild(i).GetChild(j)).
+            Select(Function(x) x.GetAttrValue("guid") & ":" & x.GetAttrValue("Ambiente") & ":" & x.GetChildContent("Trasmittanza_Media"))
+        Assert.Equal({"w1:az1:0.35"}, gruppi(0))
+        Assert.Equal({"w2:az2:0.2"}, gruppi(1))
+    End Sub
+
     Private Shared Function Verifiche(intervento As Integer, sv As Double, ht As Double, destinazione As Integer) As Chilkat.Xml
         mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Ambito_Intervento><Codice>" & intervento & "</Codice></Ambito_Intervento></Dati_Generali></Progetto>")
         Dim ris = Nodo("<Output><Scambi_Termici><Zone><Zona guid=""z1"" ApeConvenzionale=""False""><Apporti_Solari>" &
@@ -282,5 +317,40 @@ Public Class CalcoloTests
         Dim n = Function(t As String) mGlobalFunctions.LoadNum(x.GetChildContent(t)).ToString("0.####", Globalization.CultureInfo.InvariantCulture)
         Return {n("Valore"), n("Limite"), x.GetChildContent("Verifica")}
     End Function
+
+    <Fact>
+    Public Sub Generazione_BiomassaServiziCombinatiConRendimentoDato()
+        mCalcolo.DatiC = New cDatiCalc
+        Dim gen = Nodo("<Sottosistema guid=""b1""><Utilizzo><Codice>3</Codice></Utilizzo><Dati_Generali><Fluido_Termovettore>Acqua</Fluido_Termovettore></Dati_Generali>" &
+            "<Generatore><Potenza_Termica_Utile>100</Potenza_Termica_Utile><Potenza_utile_Intermedia>50</Potenza_utile_Intermedia><Quota_Energia_Utile>0</Quota_Energia_Utile></Generatore>" &
+            "<Rendimento><Riscaldamento>0.8</Riscaldamento><Acqua_Calda_Sanitaria>0.7</Acqua_Calda_Sanitaria></Rendimento><Circuito_Generazione></Circuito_Generazione></Sottosistema>")
+        Dim QH(11), QW(11), auxH(11), auxW(11) As Double
+        QH(0) = 600000 : QW(0) = 200000
+
+        mGeneratori.gPrecalcolatoBiomassa(gen, QH, QW, auxH, auxW, "Impianto", True, "")
+
+        ' heating and hot water together with the given efficiency 0.8: Qgn,in = 800000/0.8 = 1000000 Wh, split 3:1
+        Assert.Equal({750000.0, 250000.0}, {mCalcolo.DatiC.IRisc.gt.Gen("b1").Qgnin(0), mCalcolo.DatiC.IACS.gt.Gen("b1").Qgnin(0)})
+    End Sub
+
+    <Fact>
+    Public Sub Cogenerazione_SenzaMinimoTecnicoDichiarato_MinimoDalCaricoDellUltimoPuntoDellaCurva()
+        mCalcolo.DatiC = New cDatiCalc
+        ' normalised curves of engine type 1 (10 kW electric, ηel 0.3, ηth 0.6): the last point is at 10 % load,
+        ' 1 kW electric with 8329.31 W thermal; a storage of 200 l from 20 to 60 °C holds more than the daily need (α >= 1)
+        Dim gen = Nodo("<Sottosistema guid=""c1""><Utilizzo><Codice>1</Codice></Utilizzo><Potenza_Termica_Nominale>20</Potenza_Termica_Nominale>" &
+            "<Potenza_Elettrica_Nominale>10</Potenza_Elettrica_Nominale><Rendimento_Termico_Nominale>0.6</Rendimento_Termico_Nominale><Rendimento_Elettrico_Nominale>0.3</Rendimento_Elettrico_Nominale>" &
+            "<Accumulo>Presente</Accumulo><Volume_Accumulo>200</Volume_Accumulo><Temperatura_Acqua_Uscita>60</Temperatura_Acqua_Uscita><Temperatura_Acqua_Ingresso>20</Temperatura_Acqua_Ingresso>" &
+            "<Metodo_Di_Calcolo><Codice>2</Codice></Metodo_Di_Calcolo><Profilo_Di_Carico_Mensile><Curve_Prestazionali_Normalizzate>True</Curve_Prestazionali_Normalizzate></Profilo_Di_Carico_Mensile>" &
+            "<Tipologia_Motore_Primo><Codice>1</Codice></Tipologia_Motore_Primo><Circuito_Generazione/></Sottosistema>")
+        Dim QH(11), QW(11), auxH(11), auxW(11), qel(11) As Double
+        QW(0) = 744000   ' January: 1 kW on average, 5 % of the nominal 20 kW, below the minimum
+
+        Privata("mGeneratori", "gCogenerazione", gen, QH, QW, auxH, auxW, qel, "Impianto", "")
+
+        ' below the minimum the demand is met with the ratios of the minimum point: 744000·1000/8329.31 = 89323 Wh electric
+        Dim g = mCalcolo.DatiC.IACS.gt.Gen("c1")
+        Assert.Equal({744000.0, 89323.0}, {g.Q1gnout(0), g.GenCogn.QCGelout(0)})
+    End Sub
 
 End Class
