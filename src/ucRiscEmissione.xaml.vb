@@ -157,8 +157,8 @@ Public Class ucRiscEmissione
         If MessageBox.Show("Sei sicuro di voler eliminare tutti gli Elementi?", "IXDEZA", MessageBoxButton.YesNo, MessageBoxImage.Information) = MessageBoxResult.Yes Then
             ' The container node, when there is one, is kept and only its children are removed.
             ' xmlEmisReg is fetched again so later additions go into the same node.
-            If xmlElemento.HasChildWithTag("Emissione_Regolazione") Then xmlElemento.GetChildWithTag("Emissione_Regolazione").RemoveAllChildren()
             xmlEmisReg = xmlElemento.GetChildWithTag("Emissione_Regolazione")
+            If xmlEmisReg IsNot Nothing Then xmlEmisReg.RemoveAllChildren()
 
             selectedGuid = ""
             resettaDati()
