@@ -652,7 +652,7 @@ Public Class ucAriaDistribuzione
                                         listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).Guid = selTratto.Guid Then
                                             'RimuoviFratello selezionato dai fratelli di listDistV
                                             idxF1 = k
-                                            listDistribuzioniVI(0).Tratti(0).TrattiFigli(j).TrattiFigli1.RemoveAt(idxF1)
+                                            listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1.RemoveAt(idxF1)
                                             Exit For
                                         End If
                                     Next
@@ -689,7 +689,7 @@ Public Class ucAriaDistribuzione
                                             listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).Guid = selTratto.Guid Then
                                                 'RimuoviFratello selezionato dai fratelli di listDistV
                                                 idxT = h
-                                                listDistribuzioniVI(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.RemoveAt(idxT)
+                                                listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.RemoveAt(idxT)
                                                 Exit For
                                             End If
                                         Next
@@ -725,7 +725,7 @@ Public Class ucAriaDistribuzione
                                                 listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3(z).Guid = selTratto.Guid Then
                                                     'RimuoviFratello selezionato dai fratelli di listDistV
                                                     idxT = h
-                                                    listDistribuzioniVI(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.RemoveAt(z)
+                                                    listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.RemoveAt(z)
                                                     Exit For
                                                 End If
                                             Next
@@ -850,7 +850,7 @@ Public Class ucAriaDistribuzione
                                         listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).Guid = selTratto.Guid Then
                                             'RimuoviFratello selezionato dai fratelli di listDistV
                                             idxF1 = k
-                                            listDistribuzioniVE(0).Tratti(0).TrattiFigli(j).TrattiFigli1.RemoveAt(idxF1)
+                                            listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1.RemoveAt(idxF1)
                                             Exit For
                                         End If
                                     Next
@@ -887,7 +887,7 @@ Public Class ucAriaDistribuzione
                                             listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).Guid = selTratto.Guid Then
                                                 'RimuoviFratello selezionato dai fratelli di listDistV
                                                 idxT = h
-                                                listDistribuzioniVE(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.RemoveAt(idxT)
+                                                listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.RemoveAt(idxT)
                                                 Exit For
                                             End If
                                         Next
@@ -922,7 +922,7 @@ Public Class ucAriaDistribuzione
                                                 listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3(z).Guid = selTratto.Guid Then
                                                     idxT = h
                                                     'RimuoviFratello selezionato dai fratelli di listDistV
-                                                    listDistribuzioniVE(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.RemoveAt(z)
+                                                    listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.RemoveAt(z)
                                                     Exit For
                                                 End If
                                             Next
