@@ -1535,7 +1535,7 @@ Public Class ucAriaDistribuzione
                                 If listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).Descrizione = descPadre And
                             listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).Guid = guidP Then
                                     'Aggiungo il tratto
-                                    listDistribuzioniVI(0).Tratti(0).TrattiFigli(j).TrattiFigli1.Add(nuovoTratto2)
+                                    listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1.Add(nuovoTratto2)
                                     Exit For
                                 End If
                             Next
@@ -1562,7 +1562,7 @@ Public Class ucAriaDistribuzione
                                     If listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).Descrizione = descPadre And
                                 listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).Guid = guidP Then
                                         'Aggiungo il tratto
-                                        listDistribuzioniVI(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.Add(nuovoTratto3)
+                                        listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.Add(nuovoTratto3)
                                         Exit For
                                     End If
                                 Next
@@ -1590,7 +1590,7 @@ Public Class ucAriaDistribuzione
                                         If listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).Descrizione = descPadre And
                                 listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).Guid = guidP Then
                                             'Aggiungo il tratto
-                                            listDistribuzioniVI(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.Add(nuovoTratto4)
+                                            listDistribuzioniVI(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.Add(nuovoTratto4)
                                             Exit For
                                         End If
                                     Next
