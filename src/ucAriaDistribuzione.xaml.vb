@@ -1671,7 +1671,7 @@ Public Class ucAriaDistribuzione
                                 If listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).Descrizione = descPadre And
                             listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).Guid = guidP Then
                                     'Aggiungo il tratto
-                                    listDistribuzioniVE(0).Tratti(0).TrattiFigli(j).TrattiFigli1.Add(nuovoTratto2)
+                                    listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1.Add(nuovoTratto2)
                                     Exit For
                                 End If
                             Next
@@ -1698,7 +1698,7 @@ Public Class ucAriaDistribuzione
                                     If listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).Descrizione = descPadre And
                                 listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).Guid = guidP Then
                                         'Aggiungo il tratto
-                                        listDistribuzioniVE(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.Add(nuovoTratto3)
+                                        listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2.Add(nuovoTratto3)
                                         Exit For
                                     End If
                                 Next
@@ -1726,7 +1726,7 @@ Public Class ucAriaDistribuzione
                                         If listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).Descrizione = descPadre And
                                 listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).Guid = guidP Then
                                             'Aggiungo il tratto
-                                            listDistribuzioniVE(0).Tratti(0).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.Add(nuovoTratto4)
+                                            listDistribuzioniVE(0).Tratti(i).TrattiFigli(j).TrattiFigli1(k).TrattiFigli2(h).TrattiFigli3.Add(nuovoTratto4)
                                             Exit For
                                         End If
                                     Next
