@@ -263,10 +263,12 @@ Public Class ucRinnFotovoltaico
 #Region "GESTIONE DATI UI"
     Private Sub impostaXmlGenera()
         If xmlElemento IsNot Nothing Then
-            ' From here on xmlElemento is the Riscaldamento_ACS node, not the element passed in.
-            ' SalvaXMLFotovoltaico relies on that when no sottosistema exists.
-            xmlElemento = xmlElemento.GetChildWithTag("Riscaldamento_ACS")
-            If xmlElemento IsNot Nothing Then
+            ' From here on xmlElemento is the Riscaldamento_ACS node when the plant has one. A
+            ' plant without one stays as passed in, and SalvaXMLFotovoltaico creates the node.
+            If xmlElemento.HasChildWithTag("Riscaldamento_ACS") Then
+                xmlElemento = xmlElemento.GetChildWithTag("Riscaldamento_ACS")
+            End If
+            If xmlElemento.Tag = "Riscaldamento_ACS" Then
                 Dim xmlGenerazione = xmlElemento.GetChildWithTag("Generazione")
                 If xmlGenerazione IsNot Nothing Then
                     Dim xmlSottosistema = xmlGenerazione.GetChildWithTag("Sottosistema")
