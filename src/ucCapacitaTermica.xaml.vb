@@ -1826,7 +1826,7 @@ Public Class ucCapacitaTermica
             Loop
             If id_ana And id_prosp Then
                 ucMsg.NuovoMessaggio(0, "In questo progetto è stata inserita sia la capacità termica da prospetto che analitica. La capacità termica da prospetto verrà ignorata.")
-                id_origine = 1
+                id_origine = 2
             ElseIf id_ana Then
                 id_origine = 2
             ElseIf id_prosp Then
