@@ -1855,7 +1855,8 @@ Public Class ucCapacitaTermica
     ''' <summary>
     ''' Stores id_Origine as mode index + 1. In table mode every child is removed, analytic ones
     ''' included, and one Elemento is written from panProspetto. In analytic modes only the Elemento
-    ''' with selectedGuid is rewritten; when the list is empty, only the attribute changes.
+    ''' with selectedGuid is rewritten; when the list is empty or no element is selected, only the
+    ''' attribute changes.
     ''' </summary>
     Private Sub SalvaCTA()
         Dim xn0 As Chilkat.Xml
@@ -1865,7 +1866,7 @@ Public Class ucCapacitaTermica
             If cboOrigineDati.SelectedIndex = 0 Then 'calcolo coi prospetti
                 xmlCapacita.RemoveAllChildren()
                 salvare = True
-            ElseIf cCapTerm.Count > 0 Then 'ha compilato gli elementi inseriti a mano piu quelli in automatico
+            ElseIf cCapTerm.Count > 0 AndAlso selectedGuid <> "" Then 'ha compilato gli elementi inseriti a mano piu quelli in automatico
                 salvare = True
             End If
             If salvare Then
