@@ -989,7 +989,7 @@ Public Class ucGeneratoreBiomassa
         End If
 
         If chkAccumulo.IsChecked Then
-            If cboAccumulo.SelectedIndex < 0 Then
+            If cboAccumulo.SelectedIndex <= 0 Then
                 ucMsg.NuovoMessaggio(0, "Indicare l'Accumulo!")
                 cboAccumulo.BorderBrush = Brushes.Salmon
                 cboAccumulo.BorderThickness = New Thickness(4)
