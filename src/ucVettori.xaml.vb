@@ -37,6 +37,9 @@ Public Class ucVettori
             End If
             xnV = xnV.NextSibling
         End While
+        ' Loaded runs again each time the control re-enters the visual tree, so the combo and the
+        ' tree are emptied and refilled from the data.
+        cboClassificazione.Items.Clear()
         For i = 0 To Cl192.Classe192.Count - 1 'aggiungi classificazione a vettori
             cboClassificazione.Items.Add(Cl192.Classe192(i))
         Next
@@ -74,6 +77,7 @@ Public Class ucVettori
 
         'vettori progetto
         xmlVettoriEnergeticiProgetto = XMLPointerToPath(xmlProgetto, "Vettori_Energetici")
+        Vettoriprj1.DettaglioVettore1.Clear()
         xnode = xmlVettoriEnergeticiProgetto.FindChild("Vettore_Energetico")
         While Not xnode Is Nothing
 
