@@ -271,11 +271,11 @@ Public Class ucArchiviGeneratori
             ' CDbl parses with the current culture and throws on an empty or non-numeric Pnom.
             gen.Pnom = CDbl(XMLValueFromPath(nodoD, "Pnom"))
 
-            ' In the user archive only nodes with Utente="true", in any letter case, go to the top
-            ' grid. All others go to the lower grid. In the base archive every node goes to the
-            ' top grid.
+            ' In the user archive only nodes with Utente="true", in any letter case (Option Compare
+            ' Text), go to the top grid. All others, and nodes without Utente, go to the lower grid.
+            ' In the base archive every node goes to the top grid.
             If tipoArchivi = 2 Then
-                If nodoD.GetAttrValue("Utente").ToUpper = "True".ToUpper Then
+                If nodoD.GetAttrValue("Utente") = "True" Then
                     bUt = True
                 End If
             Else
