@@ -203,7 +203,8 @@ Partial Module mGeneratori
             DatiCog.QCGin(mese) = Qgnout(mese) * (1 + ry) * DatiCog.FiCGpinmin / DatiCog.FiCGteroutmin
         Else
             'Potenza compresa tra PnTerMod e PnTerNom
-            DatiCog.FiCGteroutmin = DatiCog.FiCGteroutnom * DatiCog.FCtermin
+            ' The unit modulates at the month's average load, so the curves are read at that power.
+            DatiCog.FiCGteroutmin = DatiCog.FiCGteroutnom * DatiCog.FCtermese
             If DatiCog.FiCGteroutmin < DatiCog.cPterCGout(nElemCurva, 1) Then
                 DatiCog.FiCGteroutmin = DatiCog.cPterCGout(nElemCurva, 1)
             End If
@@ -217,10 +218,11 @@ Partial Module mGeneratori
             Else
                 nOre = mFunctionCalc1.GGMese(mese) * 24
             End If
-            ' Monthly energies here are hours times the minimum-point powers.
-            DatiCog.QCGterout(mese) = nOre * DatiCog.FiCGteroutmin
-            DatiCog.QCGelout(mese) = nOre * DatiCog.FiCGeloutmin
-            DatiCog.QCGin(mese) = nOre * DatiCog.FiCGpinmin
+            ' Demand is met, and electricity and fuel scale with it in the ratio of the powers at
+            ' that load.
+            DatiCog.QCGterout(mese) = Qgnout(mese)
+            DatiCog.QCGelout(mese) = Qgnout(mese) * DatiCog.FiCGeloutmin / DatiCog.FiCGteroutmin
+            DatiCog.QCGin(mese) = Qgnout(mese) * DatiCog.FiCGpinmin / DatiCog.FiCGteroutmin
         End If
 
     End Sub

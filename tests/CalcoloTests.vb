@@ -353,4 +353,24 @@ Public Class CalcoloTests
         Assert.Equal({744000.0, 89323.0}, {g.Q1gnout(0), g.GenCogn.QCGelout(0)})
     End Sub
 
+    <Fact>
+    Public Sub Cogenerazione_ConAccumuloTraMinimoENominale_ErogaIlFabbisogno()
+        mCalcolo.DatiC = New cDatiCalc
+        ' the same unit as above with 2000 l of storage (α >= 1)
+        Dim gen = Nodo("<Sottosistema guid=""c1""><Utilizzo><Codice>1</Codice></Utilizzo><Potenza_Termica_Nominale>20</Potenza_Termica_Nominale>" &
+            "<Potenza_Elettrica_Nominale>10</Potenza_Elettrica_Nominale><Rendimento_Termico_Nominale>0.6</Rendimento_Termico_Nominale><Rendimento_Elettrico_Nominale>0.3</Rendimento_Elettrico_Nominale>" &
+            "<Accumulo>Presente</Accumulo><Volume_Accumulo>2000</Volume_Accumulo><Temperatura_Acqua_Uscita>60</Temperatura_Acqua_Uscita><Temperatura_Acqua_Ingresso>20</Temperatura_Acqua_Ingresso>" &
+            "<Metodo_Di_Calcolo><Codice>2</Codice></Metodo_Di_Calcolo><Profilo_Di_Carico_Mensile><Curve_Prestazionali_Normalizzate>True</Curve_Prestazionali_Normalizzate></Profilo_Di_Carico_Mensile>" &
+            "<Tipologia_Motore_Primo><Codice>1</Codice></Tipologia_Motore_Primo><Circuito_Generazione/></Sottosistema>")
+        Dim QH(11), QW(11), auxH(11), auxW(11), qel(11) As Double
+        QW(0) = 7440000   ' January: 10 kW on average, half the nominal 20 kW
+
+        Privata("mGeneratori", "gCogenerazione", gen, QH, QW, auxH, auxW, qel, "Impianto", "")
+
+        ' the unit modulates at 10 kW thermal, between the 10 % (8329.31 W) and 20 % (12332.14 W) points:
+        ' load 0.14174, 1417 W electric, so the demand is met with 7440000·1417/10000 = 1054248 Wh electric
+        Dim g = mCalcolo.DatiC.IACS.gt.Gen("c1")
+        Assert.Equal({7440000.0, 1054248.0}, {g.Q1gnout(0), g.GenCogn.QCGelout(0)})
+    End Sub
+
 End Class
