@@ -73,6 +73,7 @@ Partial Module mGeneratori
                 mese = fGiorniFunzionamentoMeseRiscaldamento(ICH)
 
                 If mese > 0 Then
+                    gg = LoadNum(xmlG.FindChild("Riscaldamento|Temperatura_Media_Mensile").GetAttrValue(gMonthDesc(ICH)))
                     GENH1.BinPdc(ICH).mese = ICH + 1
                     GENH1.BinPdc(ICH).tmin = CInt(gg)
                     GENH1.BinPdc(ICH).tmax = CInt(gg)
@@ -415,6 +416,7 @@ LINIZIOH:
                 GENW1.BinPdc(ICH) = New mBIN
                 mese = GGMese(ICH)
                 If mese > 0 Then
+                    ptarrayWin = LoadNum(xmlG.FindChild("Riscaldamento|Temperatura_Media_Mensile").GetAttrValue(gMonthDesc(ICH)))
                     GENW1.BinPdc(ICH).mese = ICH + 1
                     GENW1.BinPdc(ICH).tmin = CInt(ptarrayWin)
                     GENW1.BinPdc(ICH).tmax = CInt(ptarrayWin)

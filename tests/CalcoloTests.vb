@@ -373,4 +373,31 @@ Public Class CalcoloTests
         Assert.Equal({7440000.0, 1054248.0}, {g.Q1gnout(0), g.GenCogn.QCGelout(0)})
     End Sub
 
+    <Fact>
+    Public Sub PompaDiCalore_SorgenteATemperaturaMensile_BinAllaTemperaturaDelMese()
+        For i = 0 To 11
+            common.gMonthDesc(i) = Choose(i + 1, "gen", "feb", "mar", "apr", "mag", "giu", "lug", "ago", "set", "ott", "nov", "dic")
+        Next
+        StagioneE()
+        ' ground (code 4) at 10 °C in January
+        Dim gen = Nodo("<Sottosistema><Riscaldamento><Temperatura_Disattivazione_Riscaldamento>16</Temperatura_Disattivazione_Riscaldamento>" &
+            "<Temperatura_Disattivazione_ACS>16</Temperatura_Disattivazione_ACS><Temperatura_Media_Mensile gen=""10""/></Riscaldamento></Sottosistema>")
+        Dim ris = Function()
+                      Dim r As ValueType = New mDatiCalcolo.RisultatiGeneratori
+                      For Each f In r.GetType().GetFields()
+                          If f.FieldType.IsArray Then f.SetValue(r, Array.CreateInstance(f.FieldType.GetElementType(), 12))
+                      Next
+                      Return r
+                  End Function
+        Dim acs As New GenPdc, risc As New GenPdc, Q(11) As Double, P(11) As Single
+        Dim temp As New mDatiCalcolo.TpTemperatureAcqua With {.TempMandataPint = New Single(11) {}}
+
+        ' bivalence code 0 leaves every bin out, so only the monthly bins are built
+        Privata("mGeneratori", "CalcoloAcs", gen, Q, 4, temp, -20.0, -20.0, 0, 60.0, 0.0, P, P, ris(), True, acs)
+        Privata("mGeneratori", "CalcoloRiscaldamento", gen, Q, 4, temp, -20.0, -20.0, 0, 60.0, 0.0, P, P, ris(), True, risc, acs)
+
+        ' the one January bin of hot water and heating is at the source temperature
+        Assert.Equal({"10", "10"}, {acs.BinPdc(0).t, risc.BinPdc(0).t})
+    End Sub
+
 End Class
