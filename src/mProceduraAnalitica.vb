@@ -1609,7 +1609,7 @@ exitProcedure:
                                     ByVal ParametroP As Double, ByVal PchOff As Double, ByVal Wbr As Double, ByVal Kbr As Double, _
                                     ByVal Tgn() As Double, ByVal waf As Double, ByVal Kaf As Double, ByVal Qbr() As Double, _
                                     ByVal Qaf() As Double, ByVal WgnAux As Double, ByVal QAuxGn() As Double, ByVal QgnOut() As Double, ByVal FiRef As Double, _
-                                    ByVal FiCn As Double, ByVal ErroreGeneratore As Boolean)
+                                    ByVal FiCn As Double, ByRef ErroreGeneratore As Boolean)
         ' Linee guida: 11300-2 6.4.2 19
         While (fc - FC2 >= 0.01) Or (FC2 - fc >= 0.01)
             If (fc <> 1) Then ' Questo blocco seleziona l'ultima iterazione che ha un fc <= 1
@@ -1653,7 +1653,7 @@ exitProcedure:
                                ByVal Kbr As Double, _
                                ByVal Wbr As Double, _
                                ByVal PchOn As Double, _
-                               ByVal ErroreGeneratore As Boolean)
+                               ByRef ErroreGeneratore As Boolean)
         Dim pQgainH2 As Double
 
         pQgainH2 = QgnOut(mese) - Qaf(mese)
