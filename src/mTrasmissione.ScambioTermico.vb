@@ -375,7 +375,7 @@ Partial Module mTrasmissione
                 ' --- 20170306: qui va chiamato la prima volta per il riscaldamento e la seconda volta per il raffrescamento
                 If flgZnc = True Then
 
-                    If wApportiSerraSolareDiretti(xmlCopia_AmbientiNC, xmlZoneNonClimatizzate, GTResult, xmlRif, True) = False Then
+                    If wApportiSerraSolareDiretti(xmlCopia_AmbientiNC, xmlZoneNonClimatizzate, GTResult, xmlRif, False) = False Then
                         cNuovoMessaggio(0, "Errore in calcolo apporti solari serra (zona: '" & xmlOut.GetAttrValue("id") & "' ambiente: '" & xmlCopia_AmbientiNC.GetAttrValue("id") & "'). L'elaborazione viene interrotta.")
                     End If
 
@@ -704,7 +704,7 @@ Partial Module mTrasmissione
                 ' --- 20170306: qui va chiamato la prima volta per il riscaldamento e la seconda volta per il raffrescamento
                 If flgZnc = True Then
 
-                    If wApportiSerraSolareDiretti(xmlCopia_AmbientiNC, xmlZoneNonClimatizzate, GTResult, xmlRif, True) = False Then
+                    If wApportiSerraSolareDiretti(xmlCopia_AmbientiNC, xmlZoneNonClimatizzate, GTResult, xmlRif, False) = False Then
                         Err.Raise(ERRRORE_DEFINITO_DALLUTENTE)
                     End If
 
