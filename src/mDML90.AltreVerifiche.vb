@@ -191,7 +191,7 @@ Partial Module mDML90
         ' rf stays 0 and meets any limit.
         If r1 > 0 Then
             rf = Math.Round(Asoleest / r1, 4)
-            rf_def = Math.Round(AsoleSum / AsoleSumDef, 4)
+            If AsoleSumDef > 0 Then rf_def = Math.Round(AsoleSum / AsoleSumDef, 4)
         End If
         ' A zero table limit means the check does not apply, and "-" is written as the limit.
         If LimitRad = 0 Then

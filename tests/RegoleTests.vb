@@ -439,4 +439,28 @@ Public Class RegoleTests
 
 #End Region
 
+#Region "Other checks"
+
+    <Fact>
+    Public Sub AltreVerifiche_ApeConvenzionaleSenzaZoneIncluse()
+        mFunctionXml.xmlTabelle_DM_RequisitiMinimi.LoadXmlFile(TabelleDir() & "DM_Requisiti_minimi.xml")
+        Dim progetto = mFunctionXml.xmlProgetto
+        Dim out As New Chilkat.Xml
+        Try
+            mFunctionXml.xmlProgetto = Nodo("<Progetto><Dati_Generali><Ambito_Intervento><Codice>1</Codice></Ambito_Intervento></Dati_Generali></Progetto>")
+            Dim ris = Nodo("<Output><Scambi_Termici><Zone><Zona guid=""z1"" ApeConvenzionale=""False""><Apporti_Solari><Elemento><Asol>8</Asol></Elemento></Apporti_Solari>" &
+                "<Riscaldamento><Ht>100</Ht><Superficie>400</Superficie></Riscaldamento></Zona></Zone></Scambi_Termici><EP><Zona_Climatica>E</Zona_Climatica><Edificio>" &
+                "<Riscaldamento><Rapporto_SV>0,5</Rapporto_SV></Riscaldamento><Destinazione_Uso><Codice>0</Codice></Destinazione_Uso><Raffrescamento><Suc>400</Suc></Raffrescamento></Edificio></EP>" &
+                "<Dati_Dimensionali><Superficie_Utile><Impianto><Suh>400</Suh></Impianto></Superficie_Utile></Dati_Dimensionali></Output>")
+            mDML90.CalcoloAltriParametriPerVerifiche(ris, out, False, "Edificio", "", Nodo("<Progetto><Dati_Generali><ApeConvenzionale><Incluso>True</Incluso>" &
+                "</ApeConvenzionale></Dati_Generali><Edifici><Edificio><Zone/></Edificio></Edifici></Progetto>"))
+        Finally
+            mFunctionXml.xmlProgetto = progetto
+        End Try
+        ' no zone in the conventional rating: no solar area, so Asol/Suc 0 and YIE 0 rate the summer envelope Alta
+        Assert.Equal("Alta", out.FindChild("Altre_Verifiche|Verifica_Prestazione_Est_Involucro").GetChildContent("ApeConvenzionale"))
+    End Sub
+
+#End Region
+
 End Class
