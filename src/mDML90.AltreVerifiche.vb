@@ -422,11 +422,10 @@ Partial Module mDML90
     End Function
     Public Sub EdificioDIRiferimento()
         Dim xmlEdrif As New Chilkat.Xml
-        ' MsgBox shows only OK, and its result converts to True, so each message just pauses
-        ' before the step runs.
-        If MsgBox("Creo xml input eriferimento") Then ErifStep1()
+        ' Each step runs only when the user answers OK; Cancel skips it.
+        If MsgBox("Creo xml input eriferimento", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then ErifStep1()
         ' ErifStep3 runs only when ErifStep2 returns True.
-        If MsgBox("calcolo eriferimento") Then If ErifStep2() Then ErifStep3()
+        If MsgBox("calcolo eriferimento", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then If ErifStep2() Then ErifStep3()
     End Sub
 
     Public Sub CaricaTrasmittanze(ByVal anno As String)

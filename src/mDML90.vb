@@ -99,19 +99,19 @@ Partial Module mDML90
         mCreaXMLRes.xmlOUTEr = mCalcolo.xmlresER
 
         'carico la matrice delle trasmittanze inizializzandola sull'anno richiesto
-        If MsgBox("Calcolo edificio di riferimento standard") <> 0 Then
+        If MsgBox("Calcolo edificio di riferimento standard", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             DML90StdStep1()
             DML90StdStep2()
             DML90StdStep3()
             mCalcolo.cNuovoMessaggio(2, "Calcolo edificio di riferimento standard eseguito!")
         End If
 
-        If MsgBox("Scrivo xml edificio di riferimento standard") <> 0 Then
+        If MsgBox("Scrivo xml edificio di riferimento standard", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             'creo l'edificio di riferimento standard
             mCreaXMLRes.CreaXMLResErifstandard()
         End If
 
-        If MsgBox("Calcolo edificio di riferimento") <> 0 Then
+        If MsgBox("Calcolo edificio di riferimento", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             ' DatiC is recreated so that the values gathered for the standard reference building
             ' don't carry over into the reference building.
             mCalcolo.DatiC = Nothing
@@ -126,13 +126,13 @@ Partial Module mDML90
 
         End If
 
-        If MsgBox("Scrivo xml edificio di riferimento ") <> 0 Then
+        If MsgBox("Scrivo xml edificio di riferimento ", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             'creo l'edificio di riferimento
             mCreaXMLRes.CreaXMLResErif()
 
         End If
 
-        If MsgBox("Calcolo requisiti minimi") <> 0 Then
+        If MsgBox("Calcolo requisiti minimi", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             'devo fare una verifica per ogni zona tra quello di progetto, di riferimento reale e di riferimento standard
             Dim xml_edificio_progetto As Chilkat.Xml = xmlOUT.FindChild("Calcolo_11300|Edifici|Edificio|EP|Edificio")
             Dim xml_edificio_riferimento As Chilkat.Xml = xmlOUTEr.FindChild("Edificio_Riferimento|Edifici|Edificio|EP|Edificio")
@@ -180,7 +180,7 @@ Partial Module mDML90
 
         End If
 
-        If MsgBox("Calcolo edificio zero") <> 0 Then
+        If MsgBox("Calcolo edificio zero", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             'calcolo l'edificio di riferimento 2019 secondo le norme decreto Requisiti minimi e fac simile APE
             'xmlprogetto --> dati completi con correzione area pannelli
             If xmlprogetto1.FindChild("Dati_Generali|Edificio_Energia_Quasi_Zero").Content = "True" Then
@@ -198,7 +198,7 @@ Partial Module mDML90
         End If
 
         'calcolo ape convenzionale
-        If MsgBox("Calcolo ape convenzionale") <> 0 Then
+        If MsgBox("Calcolo ape convenzionale", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
 
             ' The conventional APE runs only for the PRO version, and only when ApeConvenzionale
             ' exists with Incluso "True".
