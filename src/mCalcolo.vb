@@ -117,23 +117,22 @@ Fine:
     Public Function CalcoloAStep()
         Dim XmlZona As Chilkat.Xml
 
-        ' Each step is gated by an OK-only MsgBox. Its result converts to True, so the box works
-        ' as a pause before each step.
-        If MsgBox("inizializza") Then
+        ' Each step runs only when the user answers OK; Cancel skips it.
+        If MsgBox("inizializza", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             Inizializza()
         End If
 
-        If MsgBox("Controllo dati di input") Then
+        If MsgBox("Controllo dati di input", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             Controllo11300(False)
         End If
 
-        If MsgBox("Calcolo comune") Then
+        If MsgBox("Calcolo comune", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             DatiC = Nothing
             DatiC = New cDatiCalc
             If Not CalcoloComune(pXmlProgetto) Then GoTo Fine
         End If
 
-        If MsgBox("Calcolo 11300") Then
+        If MsgBox("Calcolo 11300", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             XmlZona = pXmlProgetto.FindChild("Edifici").FirstChild
             If XMLPointerToPath(XmlZona, "Dati_Generali") Is Nothing Then
                 cNuovoMessaggio(1, "L'edificio '" & XmlZona.GetAttrValue("id") & "' (scheda 'Fabbricato') non è correttamente definito. I risultati potrebbero non essere validi.")
@@ -144,11 +143,11 @@ Fine:
                 CalcoloAStep = False
                 GoTo Fine
             End If
-            If MsgBox("Crea XML 11300") Then CreaXMLRes()
+            If MsgBox("Crea XML 11300", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then CreaXMLRes()
             ' XmlZona here is the building element, passed with level "Edificio".
-            If MsgBox("10200") Then OutputUNI10200(pXmlProgetto, XmlZona, False, "Edificio")
+            If MsgBox("10200", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then OutputUNI10200(pXmlProgetto, XmlZona, False, "Edificio")
             If regularPROVersion Then
-                If MsgBox("trasmittanza media") Then
+                If MsgBox("trasmittanza media", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                     VerificaTrasmittanza(XMLPointerToPath(mCreaXMLRes.xmlOUT, "Calcolo_11300|Edifici|Edificio"))
                     cTrasmittanzaMediaEmiliaRomagna(XmlZona)
                 End If
@@ -156,7 +155,7 @@ Fine:
             XmlZona = Nothing
         End If
 
-        If MsgBox("Calcolo Edifici di riferimento ") Then
+        If MsgBox("Calcolo Edifici di riferimento ", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
             If DClimatici.pmmOn > 0 And DClimatici.pmmOff > 0 Then
                 If Not mDatiClimatici.CaricaDatiClimatici(xmlDC, DClimatici.pmmOff, DClimatici.pmmOn, DClimatici.pddOff, DClimatici.pddOn, 0, 0, 0, 0) Then GoTo Fine
             End If
@@ -178,7 +177,7 @@ Fine:
             End If
             '***********************************************
             If gCalcoloInvernale Then
-                If MsgBox("12831") Then
+                If MsgBox("12831", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                     Calcolo12831(False)
                 End If
             Else
@@ -190,7 +189,7 @@ Fine:
 
             '''' CALCOLO ESTIVO
             If gCalcoloEstivo Then
-                If MsgBox("Carrier") Then
+                If MsgBox("Carrier", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                     ' The summer tables are reloaded and unzipped on every run before
                     ' CalcoloCarrier reads them.
                     xmlCarrier.LoadXmlFile(PercorsoTabelle & "\Tabelle_estivo.xml")

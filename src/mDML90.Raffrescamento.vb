@@ -432,19 +432,18 @@ Partial Module mDML90
         Dim x2019 As TrasmittanzeLimiteDM90
         x2019 = TLimite2019
 
-        ' MsgBox blocks until it is closed and never returns 0. Each step gated this way therefore
-        ' runs once the prompt is dismissed.
-        If MsgBox("Modifico input xml standard") <> 0 Then
+        ' Each step runs only when the user answers OK; Cancel skips it.
+        If MsgBox("Modifico input xml standard", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
 
             ModificaXMLINput(xP, True, x2019)
 
         End If
 
-        ' If the envelope calculation fails, the function ends without a Return and so gives
-        ' False.
-        If MsgBox("Calcolo involucro standard") = 0 OrElse CalcoloInvolucro(xmlPERif2019, True) Then
+        ' Cancel skips the envelope calculation and goes on. If it fails, the function ends without
+        ' a Return and so gives False.
+        If MsgBox("Calcolo involucro standard", MsgBoxStyle.OkCancel) = MsgBoxResult.Cancel OrElse CalcoloInvolucro(xmlPERif2019, True) Then
             '      aggiornamento qhz,qh, qhw
-            If MsgBox("Calcolo qh standard") <> 0 Then
+            If MsgBox("Calcolo qh standard", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
                 CalcoloQhDM90(xmlPERif2019, True)
             End If
 
