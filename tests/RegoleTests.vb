@@ -10,6 +10,7 @@ Public Class RegoleTests
 
     Shared Sub New()
         common.separatoreDecimale = ","
+        common.separatoreMigliaia = Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
     End Sub
 
     ''' <summary>The program's table load (common.initXMLTabelle) on the shipped files.</summary>
