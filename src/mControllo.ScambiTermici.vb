@@ -1168,8 +1168,9 @@ Partial Module mControllo
 
 
             ' Each zone must have a Capacita_Termica node. The id_Origine attribute chooses the
-            ' mode: "1" leaves the data as it is, "2" realigns manual rows and "3" rebuilds the
-            ' automatic rows.
+            ' mode: "1" leaves the data as it is, "2" realigns the rows taken from a structure code
+            ' (Origine Codice 3; rows typed by hand, Codice 2, stay as they are) and "3" rebuilds
+            ' the automatic rows.
             xmlSCT_Formula = xmlZona.FindChild("Capacita_Termica")
             Select Case xmlSCT_Formula.GetAttrValue("id_Origine")
                 Case "1"
@@ -1186,7 +1187,7 @@ Partial Module mControllo
                         End If
                         strTempFormula = xmlStruttura.FindChild("Origine_Dei_Dati|Codice").Content
                         Select Case strTempFormula
-                            Case 2
+                            Case 3
 
                                 codiceStruttura = xmlStruttura.FindChild("Codice_Struttura").Content
 
