@@ -1224,7 +1224,7 @@ Module mProceduraAnalitica
                                      resG.Qaf, _
                                      datigen.ArrayFattoreCaricoManuale, _
                                      datigen.FattoreCaricoManuale, _
-                                     0)
+                                     -1)
             Case 2 'Modulare
                 ProceduraModulari(datigen.Wbr, _
                                   (datigen.FiCn), _
@@ -1286,7 +1286,7 @@ Module mProceduraAnalitica
     ''' For each month with demand, first runs the load-factor iteration at the minimum power
     ''' fiCnMin. A load factor up to 1 means the lowest stage covers the month in on/off operation.
     ''' Above 1, the month goes to proceduraMultistadio2, which modulates between minimum and
-    ''' maximum power. Nmese = 0 processes all twelve months; any other value processes only that
+    ''' maximum power. Nmese = -1 processes all twelve months; any other value processes only that
     ''' month, without the demand check. ProceduraModulari calls it that way only for months with
     ''' positive demand. Output arrays are ByVal but share their elements with the caller.
     ''' </summary>
@@ -1337,7 +1337,7 @@ Module mProceduraAnalitica
         ' 11300-2 6.4.3 figura 2 __ 1° parte
 
         ' iniziano i passaggi della procedura *****
-        If Nmese = 0 Then
+        If Nmese = -1 Then
             For mese = 0 To 11
                 ' Passo 1
                 If QgnOut(mese) > 0 Then ' per ognuno dei mese
@@ -1597,7 +1597,8 @@ exitProcedure:
     ''' <summary>
     ''' Fixed-point iteration on the load factor. It starts at fc = 1, evaluates the losses at the
     ''' current fc, recomputes fc from them, and stops once two successive values differ by less
-    ''' than 0.01. The final Passi4_5 call leaves Qbr, Qaf and QAuxGn matching the returned fc.
+    ''' than 0.01. Unless ErroreGeneratore is set, the final Passi4_5 call leaves Qbr, Qaf and QAuxGn
+    ''' matching the returned fc.
     ''' PchOn, PgnEnv and PchOff are ByVal, so their updated values stay inside this call.
     ''' </summary>
     Private Function EseguiIterazioneFC(ByVal fc As Double, ByVal FC2 As Double, _
@@ -1796,7 +1797,7 @@ exitProcedure:
                 ' powers.
                 FiCnMax = FiCnMax * Nt
                 fiCnMin = fiCnMin * Nt
-                ProceduraMultistadio(WbrMax, FiCnMax, P1chOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, QgnIn, Qgnlt, QgnAux, QgnAuxRl, ErroreGeneratore, Qbr, Qaf, ArrayFattoreCaricoManuale, FattoreCaricoManuale, 0)
+                ProceduraMultistadio(WbrMax, FiCnMax, P1chOnMax, fiCnMin, P1chOnMin, WbrMin, QgnOut, TgnwPn, TgnTest, ParametroN, recuperoPn, recuperoPmin, recuperoPint, P1gnEnv, KgnEnv, TaGn, TaTest, ParametroM, P1chOff, ParametroP, Kbr, Tgn, waf, Kaf, FiRef, TgnwPmin, QgnIn, Qgnlt, QgnAux, QgnAuxRl, ErroreGeneratore, Qbr, Qaf, ArrayFattoreCaricoManuale, FattoreCaricoManuale, -1)
 
             Case 1 ' parallelo
                 ' First works out the group load factor at full group power, then how many modules
