@@ -211,13 +211,6 @@ Partial Module mGeneratori
             ry = lRPter.ResValue(DatiCog.FiCGteroutmin)
             DatiCog.FiCGeloutmin = Math.Round(CDbl(lRPel.ResValue(ry)), 0)
             DatiCog.FiCGpinmin = Math.Round(CDbl(lRPp.ResValue(ry)), 0)
-            ' For use 2 only the heating-operation days count; otherwise every day of the month
-            ' counts.
-            If iUtilizzo = 2 Then
-                nOre = mCalcolo.fGiorniFunzionamentoMeseRiscaldamento(mese) * 24
-            Else
-                nOre = mFunctionCalc1.GGMese(mese) * 24
-            End If
             ' Demand is met, and electricity and fuel scale with it in the ratio of the powers at
             ' that load.
             DatiCog.QCGterout(mese) = Qgnout(mese)
