@@ -11,13 +11,13 @@ Public Class CalcoloTests
     Shared Sub New()
         common.separatoreDecimale = ","
         common.separatoreMigliaia = Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
+        For i = 0 To 11
+            common.gMonthDesc(i) = Choose(i + 1, "gen", "feb", "mar", "apr", "mag", "giu", "lug", "ago", "set", "ott", "nov", "dic")
+        Next
     End Sub
 
     <Fact>
     Public Sub ApportiSolari_FinestraConSchermaturaMobileEComponenteOpaco()
-        For i = 0 To 11
-            common.gMonthDesc(i) = Choose(i + 1, "gen", "feb", "mar", "apr", "mag", "giu", "lug", "ago", "set", "ott", "nov", "dic")
-        Next
         Dim el = "<Ambiente_confinante><Codice>1</Codice></Ambiente_confinante>"
         Dim edificio = Nodo("<Edificio><Zone><Zona><Ambienti><Ambiente><Elementi><Esterno>" &
             "<Elemento>" & el & "<Tipo_Di_Componente><Codice>1</Codice></Tipo_Di_Componente><Fattore_assorbimento_solare>0.6</Fattore_assorbimento_solare>" &
@@ -375,9 +375,6 @@ Public Class CalcoloTests
 
     <Fact>
     Public Sub PompaDiCalore_SorgenteATemperaturaMensile_BinAllaTemperaturaDelMese()
-        For i = 0 To 11
-            common.gMonthDesc(i) = Choose(i + 1, "gen", "feb", "mar", "apr", "mag", "giu", "lug", "ago", "set", "ott", "nov", "dic")
-        Next
         StagioneE()
         ' ground (code 4) at 10 °C in January
         Dim gen = Nodo("<Sottosistema><Riscaldamento><Temperatura_Disattivazione_Riscaldamento>16</Temperatura_Disattivazione_Riscaldamento>" &
