@@ -338,11 +338,7 @@ Public Class CalcoloTests
         mCalcolo.DatiC = New cDatiCalc
         ' normalised curves of engine type 1 (10 kW electric, ηel 0.3, ηth 0.6): the last point is at 10 % load,
         ' 1 kW electric with 8329.31 W thermal; a storage of 200 l from 20 to 60 °C holds more than the daily need (α >= 1)
-        Dim gen = Nodo("<Sottosistema guid=""c1""><Utilizzo><Codice>1</Codice></Utilizzo><Potenza_Termica_Nominale>20</Potenza_Termica_Nominale>" &
-            "<Potenza_Elettrica_Nominale>10</Potenza_Elettrica_Nominale><Rendimento_Termico_Nominale>0.6</Rendimento_Termico_Nominale><Rendimento_Elettrico_Nominale>0.3</Rendimento_Elettrico_Nominale>" &
-            "<Accumulo>Presente</Accumulo><Volume_Accumulo>200</Volume_Accumulo><Temperatura_Acqua_Uscita>60</Temperatura_Acqua_Uscita><Temperatura_Acqua_Ingresso>20</Temperatura_Acqua_Ingresso>" &
-            "<Metodo_Di_Calcolo><Codice>2</Codice></Metodo_Di_Calcolo><Profilo_Di_Carico_Mensile><Curve_Prestazionali_Normalizzate>True</Curve_Prestazionali_Normalizzate></Profilo_Di_Carico_Mensile>" &
-            "<Tipologia_Motore_Primo><Codice>1</Codice></Tipologia_Motore_Primo><Circuito_Generazione/></Sottosistema>")
+        Dim gen = Cogeneratore(200)
         Dim QH(11), QW(11), auxH(11), auxW(11), qel(11) As Double
         QW(0) = 744000   ' January: 1 kW on average, 5 % of the nominal 20 kW, below the minimum
 
@@ -353,15 +349,20 @@ Public Class CalcoloTests
         Assert.Equal({744000.0, 89323.0}, {g.Q1gnout(0), g.GenCogn.QCGelout(0)})
     End Sub
 
+    ''' <summary>A 20 kW thermal, 10 kW electric cogeneration unit for hot water, on engine type 1's normalised curves.</summary>
+    Private Shared Function Cogeneratore(volumeAccumulo As Integer) As Chilkat.Xml
+        Return Nodo("<Sottosistema guid=""c1""><Utilizzo><Codice>1</Codice></Utilizzo><Potenza_Termica_Nominale>20</Potenza_Termica_Nominale>" &
+            "<Potenza_Elettrica_Nominale>10</Potenza_Elettrica_Nominale><Rendimento_Termico_Nominale>0.6</Rendimento_Termico_Nominale><Rendimento_Elettrico_Nominale>0.3</Rendimento_Elettrico_Nominale>" &
+            "<Accumulo>Presente</Accumulo><Volume_Accumulo>" & volumeAccumulo & "</Volume_Accumulo><Temperatura_Acqua_Uscita>60</Temperatura_Acqua_Uscita><Temperatura_Acqua_Ingresso>20</Temperatura_Acqua_Ingresso>" &
+            "<Metodo_Di_Calcolo><Codice>2</Codice></Metodo_Di_Calcolo><Profilo_Di_Carico_Mensile><Curve_Prestazionali_Normalizzate>True</Curve_Prestazionali_Normalizzate></Profilo_Di_Carico_Mensile>" &
+            "<Tipologia_Motore_Primo><Codice>1</Codice></Tipologia_Motore_Primo><Circuito_Generazione/></Sottosistema>")
+    End Function
+
     <Fact>
     Public Sub Cogenerazione_ConAccumuloTraMinimoENominale_ErogaIlFabbisogno()
         mCalcolo.DatiC = New cDatiCalc
         ' the same unit as above with 2000 l of storage (α >= 1)
-        Dim gen = Nodo("<Sottosistema guid=""c1""><Utilizzo><Codice>1</Codice></Utilizzo><Potenza_Termica_Nominale>20</Potenza_Termica_Nominale>" &
-            "<Potenza_Elettrica_Nominale>10</Potenza_Elettrica_Nominale><Rendimento_Termico_Nominale>0.6</Rendimento_Termico_Nominale><Rendimento_Elettrico_Nominale>0.3</Rendimento_Elettrico_Nominale>" &
-            "<Accumulo>Presente</Accumulo><Volume_Accumulo>2000</Volume_Accumulo><Temperatura_Acqua_Uscita>60</Temperatura_Acqua_Uscita><Temperatura_Acqua_Ingresso>20</Temperatura_Acqua_Ingresso>" &
-            "<Metodo_Di_Calcolo><Codice>2</Codice></Metodo_Di_Calcolo><Profilo_Di_Carico_Mensile><Curve_Prestazionali_Normalizzate>True</Curve_Prestazionali_Normalizzate></Profilo_Di_Carico_Mensile>" &
-            "<Tipologia_Motore_Primo><Codice>1</Codice></Tipologia_Motore_Primo><Circuito_Generazione/></Sottosistema>")
+        Dim gen = Cogeneratore(2000)
         Dim QH(11), QW(11), auxH(11), auxW(11), qel(11) As Double
         QW(0) = 7440000   ' January: 10 kW on average, half the nominal 20 kW
 
